@@ -1,0 +1,104 @@
+using System;
+using System.Windows;
+using System.Windows.Controls;
+using QuaveTix.ViewModels;
+using Telerik.Windows.Controls;
+
+namespace QuaveTix.Views.ApexConfigView.Settings
+{
+    /// <summary>
+    /// Interaction logic for TimePanel.xaml
+    /// </summary>
+    public partial class TimePanel : UserControl
+    {
+        public TimePanel()
+        {
+            InitializeComponent();
+            this.DataContextChanged += TimePanel_DataContextChanged;
+        }
+
+        private ApexZViewModel ApexZViewModel { get; set; }
+
+        void ButtonBase_OnClick(object sender, RoutedEventArgs e)
+        {
+            var checkbox = sender as CheckBox;
+
+            // An indeterminate check state leaves the daylight-saving setting unchanged.
+            if (checkbox != null && checkbox.IsChecked.HasValue)
+            {
+                ApexZViewModel.Settings.dateTimeParam.daylightSavingTime = checkbox.IsChecked.Value;
+            }
+        }
+
+        void ComboBox_OnSelectionChanged(object sender, SelectionChangedEventArgs e)
+        {
+            var combobox = sender as RadComboBox;
+
+            // Only a selection made while the dropdown is open is written back. Changes from code
+            // or bindings while it is closed are ignored.
+            if (combobox == null || !combobox.IsDropDownOpen)
+            {
+                return;
+            }
+
+            if (ApexZViewModel.ApexZSettingsViewModel != null)
+            {
+                if (combobox.Name == "TimeZoneComboBox")
+                {
+                    if (combobox.SelectionBoxItem is TimeZoneInfo)
+                    {
+                        ApexZViewModel.Settings.dateTimeParam.timeZone = ApexZViewModel.ApexZSettingsViewModel.TimeZoneInfoToApexZTimeZone(
+                            (TimeZoneInfo) combobox.SelectionBoxItem);
+                    }
+                }
+
+                if (combobox.Name == "DateFormatComboBox")
+                {
+                    // The combo box's displayed text is stored as the format string.
+                    ApexZViewModel.Settings.dateTimeParam.dateFormat = combobox.Text;
+                }
+
+                if (combobox.Name == "TimeFormatComboBox")
+                {
+                    ApexZViewModel.Settings.dateTimeParam.timeFormat = combobox.Text;
+                }
+            }
+        }
+
+        void TimePanel_DataContextChanged(object sender, DependencyPropertyChangedEventArgs e)
+        {
+            ApexZViewModel = e.NewValue as ApexZViewModel;
+        }
+
+        async void OnSetToSystemTime(object sender, RoutedEventArgs e)
+        {
+            var vm = DataContext as ApexZViewModel;
+            if (vm == null) { return; }
+
+            DateTime newTime = DateTime.Now;
+            // Daylight saving is judged for the current moment and sent as a separate flag,
+            // because BaseUtcOffset never includes it.
+            bool isDst = TimeZoneInfo.Local.IsDaylightSavingTime(newTime);
+            TimeSpan offet = TimeZoneInfo.Local.BaseUtcOffset;
+            int newTimezoneSetting;
+
+            // The offset is encoded as hours*100 plus minutes with the sign carried through.
+            // UTC-03:30 gives -330, and UTC+05:30 gives 530.
+            if (offet.Hours < 0)
+            {
+                newTimezoneSetting = offet.Hours * 100 - Math.Abs(offet.Minutes);
+            }
+            else
+            {
+                newTimezoneSetting = offet.Hours * 100 + offet.Minutes;
+            }
+
+            // The settings are updated before the instrument call, so they hold the new values
+            // even if the awaited call fails.
+            vm.Settings.dateTimeParam.daylightSavingTime = isDst;
+            vm.Settings.dateTimeParam.timeZone = newTimezoneSetting;
+
+            await vm.SetUniToSystemTime(isDst, newTimezoneSetting);
+        }
+    }
+}

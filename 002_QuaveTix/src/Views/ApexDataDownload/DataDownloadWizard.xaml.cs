@@ -1,0 +1,11 @@
+using System.Windows.Controls;
+
+namespace QuaveTix.Views.ApexDataDownload
+{
+    /// <summary>
+    /// Interaction logic for DataDownloadWizard.xaml
+    /// </summary>
+    public partial class DataDownloadWizard : UserControl
+    {
+    }
+}

@@ -1,0 +1,21 @@
+using DortaTra.DataStructures.Instrumentation.IO;
+
+namespace DortaTra.Database.Instrumentation.IO
+{
+    public class ConfigConnEthernetModbus : ConfigConnEthernet
+    {   
+        #region Public 
+
+        // init members
+        public ConfigConnEthernetModbus() : base()
+        { }
+
+        // ConfigConn methods
+        public override ConnectionType ConnectionType
+        {
+            get { return ConnectionType.Ethernet_MODBUS; }
+        }
+
+        #endregion Public
+    }
+}

@@ -1,0 +1,22 @@
+using DortaTra.DataStructures.Settings;
+using DortaTra.DataStructures.Instrumentation.Drivers;
+
+namespace Instrumentation.Drivers
+{
+    /// <summary>
+    /// Message with only a driver ID and tag; the parameterless form uses driver ID -1 and no tag.
+    /// </summary>
+    public class DriverMsgRtUpdateClock : DriverMsg
+    {
+        public DriverMsgRtUpdateClock()
+            : this(-1, null)
+        {
+        }
+
+        public DriverMsgRtUpdateClock(int iDriverID, object objTag)
+        {
+            m_iDriverID = iDriverID;
+            m_objTag = objTag;
+        }
+    }
+}

@@ -1,0 +1,166 @@
+Namespace Alarming
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class FormPanelAlarmsUnacked
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    Friend WithEvents lnkSaveAs As Bribelio.WinForms.ImageLinkLabel
+    Friend WithEvents lnkPrint As Bribelio.WinForms.ImageLinkLabel
+    Friend WithEvents lnkAck As Bribelio.WinForms.ImageLinkLabel
+    Friend WithEvents lnkViewAlarmLog As Bribelio.WinForms.ImageLinkLabel
+    Friend WithEvents lblDetails As System.Windows.Forms.Label
+    Friend WithEvents boxTasks As Bribelio.WinForms.TaskPanel
+    Friend WithEvents boxDetails As Bribelio.WinForms.TaskPanel
+    Friend WithEvents BackgroundExtender1 As Bribelio.WinForms.BackgroundExtender
+    Friend WithEvents lnkPrintPreview As Bribelio.WinForms.ImageLinkLabel
+    Friend WithEvents lnkAckAll As Bribelio.WinForms.ImageLinkLabel
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FormPanelAlarmsUnacked))
+        Me.lblDetails = New System.Windows.Forms.Label()
+        Me.lnkAckAll = New Bribelio.WinForms.ImageLinkLabel()
+        Me.lnkViewAlarmLog = New Bribelio.WinForms.ImageLinkLabel()
+        Me.lnkAck = New Bribelio.WinForms.ImageLinkLabel()
+        Me.lnkPrint = New Bribelio.WinForms.ImageLinkLabel()
+        Me.lnkSaveAs = New Bribelio.WinForms.ImageLinkLabel()
+        Me.boxTasks = New Bribelio.WinForms.TaskPanel()
+        Me.lnkPrintPreview = New Bribelio.WinForms.ImageLinkLabel()
+        Me.boxDetails = New Bribelio.WinForms.TaskPanel()
+        Me.BackgroundExtender1 = New Bribelio.WinForms.BackgroundExtender(Me.components)
+        Me.boxTasks.SuspendLayout()
+        Me.boxDetails.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'lblDetails
+        '
+        resources.ApplyResources(Me.lblDetails, "lblDetails")
+        Me.lblDetails.AutoEllipsis = True
+        Me.lblDetails.Name = "lblDetails"
+        '
+        'lnkAckAll
+        '
+        resources.ApplyResources(Me.lnkAckAll, "lnkAckAll")
+        Me.lnkAckAll.AutoEllipsis = True
+        Me.lnkAckAll.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.lnkAckAll.Image = Images.AlarmAck_16x16
+        Me.lnkAckAll.Name = "lnkAckAll"
+        '
+        'lnkViewAlarmLog
+        '
+        resources.ApplyResources(Me.lnkViewAlarmLog, "lnkViewAlarmLog")
+        Me.lnkViewAlarmLog.AutoEllipsis = True
+        Me.lnkViewAlarmLog.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.lnkViewAlarmLog.Image = Images.ViewAlarmLog_16x16
+        Me.lnkViewAlarmLog.Name = "lnkViewAlarmLog"
+        '
+        'lnkAck
+        '
+        resources.ApplyResources(Me.lnkAck, "lnkAck")
+        Me.lnkAck.AutoEllipsis = True
+        Me.lnkAck.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.lnkAck.Image = Images.AlarmAck_16x16
+        Me.lnkAck.Name = "lnkAck"
+        '
+        'lnkPrint
+        '
+        resources.ApplyResources(Me.lnkPrint, "lnkPrint")
+        Me.lnkPrint.AutoEllipsis = True
+        Me.lnkPrint.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.lnkPrint.Image = Images.Print_16x16
+        Me.lnkPrint.Name = "lnkPrint"
+        '
+        'lnkSaveAs
+        '
+        resources.ApplyResources(Me.lnkSaveAs, "lnkSaveAs")
+        Me.lnkSaveAs.AutoEllipsis = True
+        Me.lnkSaveAs.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.lnkSaveAs.Image = Images.Save_16x16
+        Me.lnkSaveAs.Name = "lnkSaveAs"
+        '
+        'boxTasks
+        '
+        Me.boxTasks.BackColor = System.Drawing.Color.Transparent
+        Me.boxTasks.BorderColor = System.Drawing.SystemColors.InactiveCaption
+        Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Internal3D
+        Me.boxTasks.Controls.Add(Me.lnkPrintPreview)
+        Me.boxTasks.Controls.Add(Me.lnkViewAlarmLog)
+        Me.boxTasks.Controls.Add(Me.lnkAckAll)
+        Me.boxTasks.Controls.Add(Me.lnkSaveAs)
+        Me.boxTasks.Controls.Add(Me.lnkPrint)
+        Me.boxTasks.Controls.Add(Me.lnkAck)
+        resources.ApplyResources(Me.boxTasks, "boxTasks")
+        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.BackColor, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.TopColor, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.BottomColor, System.Drawing.Color.White)
+        Me.boxTasks.HeaderImage = Images.Tasks_32x32
+        Me.boxTasks.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
+        Me.boxTasks.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
+        Me.boxTasks.Name = "boxTasks"
+        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.BackColor, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.MedBrushColor, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.DarkBrushColor, System.Drawing.Color.White)
+        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Theme2010
+        '
+        'lnkPrintPreview
+        '
+        resources.ApplyResources(Me.lnkPrintPreview, "lnkPrintPreview")
+        Me.lnkPrintPreview.AutoEllipsis = True
+        Me.lnkPrintPreview.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.lnkPrintPreview.Image = Images.PrintPreview_16x16
+        Me.lnkPrintPreview.Name = "lnkPrintPreview"
+        '
+        'boxDetails
+        '
+        Me.boxDetails.BackColor = System.Drawing.Color.Transparent
+        Me.boxDetails.BorderColor = System.Drawing.SystemColors.InactiveCaption
+        Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Internal3D
+        Me.boxDetails.Controls.Add(Me.lblDetails)
+        resources.ApplyResources(Me.boxDetails, "boxDetails")
+        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.BackColor, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.LightBrushColor, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.MedLightBrushColor, System.Drawing.Color.White)
+        Me.boxDetails.HeaderImage = Images.Details_32x32
+        Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
+        Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
+        Me.boxDetails.Name = "boxDetails"
+        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.BackColor, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.MedBrushColor, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.DarkBrushColor, System.Drawing.Color.White)
+        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Theme2007
+        '
+        'BackgroundExtender1
+        '
+        Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
+        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Etched
+        Me.BackgroundExtender1.ControlToExtend = Me
+        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.BackColor, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.BaseColor, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.HighlightColor, System.Drawing.Color.White)
+        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Etched
+        '
+        'FormPanelAlarmsUnacked
+        '
+        resources.ApplyResources(Me, "$this")
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
+        Me.ControlBox = False
+        Me.Controls.Add(Me.boxDetails)
+        Me.Controls.Add(Me.boxTasks)
+        Me.DoubleBuffered = True
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "FormPanelAlarmsUnacked"
+        Me.ShowInTaskbar = False
+        Me.boxTasks.ResumeLayout(False)
+        Me.boxDetails.ResumeLayout(False)
+        Me.ResumeLayout(False)
+
+    End Sub
+End Class
+End Namespace

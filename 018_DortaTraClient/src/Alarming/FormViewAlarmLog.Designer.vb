@@ -1,0 +1,125 @@
+Namespace Alarming
+Partial Class FormViewAlarmLog
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    Friend WithEvents sprLog As FarPoint.Win.Spread.FpSpread
+    Friend WithEvents sprLog_Sheet1 As FarPoint.Win.Spread.SheetView
+    Friend WithEvents dlgSaveAs As System.Windows.Forms.SaveFileDialog
+    Friend WithEvents timUpdate As System.Windows.Forms.Timer
+    Friend WithEvents dlgPrint As System.Windows.Forms.PrintDialog
+    Friend WithEvents docPrinter As DortaTra.Client.Printing.SpreadsheetPrintDocument
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FormViewAlarmLog))
+        Dim defaultScrollBarRenderer1 As FarPoint.Win.Spread.DefaultScrollBarRenderer = New FarPoint.Win.Spread.DefaultScrollBarRenderer()
+        Dim defaultScrollBarRenderer2 As FarPoint.Win.Spread.DefaultScrollBarRenderer = New FarPoint.Win.Spread.DefaultScrollBarRenderer()
+        Me.sprLog = New FarPoint.Win.Spread.FpSpread()
+        Me.sprLog_Sheet1 = New FarPoint.Win.Spread.SheetView()
+        Me.dlgSaveAs = New System.Windows.Forms.SaveFileDialog()
+        Me.timUpdate = New System.Windows.Forms.Timer(Me.components)
+        Me.dlgPrint = New System.Windows.Forms.PrintDialog()
+        Me.docPrinter = New DortaTra.Client.Printing.SpreadsheetPrintDocument()
+        CType(Me.sprLog, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.sprLog_Sheet1, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SuspendLayout()
+        '
+        'sprLog
+        '
+        resources.ApplyResources(Me.sprLog, "sprLog")
+        Me.sprLog.AllowUserZoom = False
+        Me.sprLog.ColumnSplitBoxPolicy = FarPoint.Win.Spread.SplitBoxPolicy.Never
+        Me.sprLog.HorizontalScrollBar.Buttons = New FarPoint.Win.Spread.FpScrollBarButtonCollection("BackwardLineButton,ThumbTrack,ForwardLineButton")
+        Me.sprLog.HorizontalScrollBar.Name = ""
+        Me.sprLog.HorizontalScrollBar.Renderer = defaultScrollBarRenderer1
+        Me.sprLog.HorizontalScrollBar.TabIndex = CType(resources.GetObject("resource.TabIndex"), Integer)
+        Me.sprLog.HorizontalScrollBarPolicy = FarPoint.Win.Spread.ScrollBarPolicy.Never
+        Me.sprLog.Name = "sprLog"
+        Me.sprLog.RowSplitBoxPolicy = FarPoint.Win.Spread.SplitBoxPolicy.Never
+        Me.sprLog.ScrollBarTrackPolicy = FarPoint.Win.Spread.ScrollBarTrackPolicy.Both
+        Me.sprLog.SelectionBlockOptions = FarPoint.Win.Spread.SelectionBlockOptions.Rows
+        Me.sprLog.Sheets.AddRange(New FarPoint.Win.Spread.SheetView() {Me.sprLog_Sheet1})
+        Me.sprLog.VerticalScrollBar.Buttons = New FarPoint.Win.Spread.FpScrollBarButtonCollection("BackwardLineButton,ThumbTrack,ForwardLineButton")
+        Me.sprLog.VerticalScrollBar.Name = ""
+        Me.sprLog.VerticalScrollBar.Renderer = defaultScrollBarRenderer2
+        Me.sprLog.VerticalScrollBar.TabIndex = CType(resources.GetObject("resource.TabIndex1"), Integer)
+        '
+        'sprLog_Sheet1
+        '
+        Me.sprLog_Sheet1.Reset()
+        Me.sprLog_Sheet1.SheetName = "Sheet1"
+        '  Formulas and custom names must be loaded with R1C1 reference style
+        Me.sprLog_Sheet1.ReferenceStyle = FarPoint.Win.Spread.Model.ReferenceStyle.R1C1
+        Me.sprLog_Sheet1.ColumnCount = 5
+        Me.sprLog_Sheet1.RowCount = 5
+        Me.sprLog_Sheet1.AllowNoteEdit = True
+        Me.sprLog_Sheet1.AlternatingRows.Get(1).BackColor = System.Drawing.Color.White
+        Me.sprLog_Sheet1.AutoUpdateNotes = False
+        Me.sprLog_Sheet1.ColumnHeader.AutoText = FarPoint.Win.Spread.HeaderAutoText.Blank
+        Me.sprLog_Sheet1.Columns.Get(0).HorizontalAlignment = FarPoint.Win.Spread.CellHorizontalAlignment.Left
+        Me.sprLog_Sheet1.Columns.Get(0).Width = 90.0!
+        Me.sprLog_Sheet1.Columns.Get(1).HorizontalAlignment = FarPoint.Win.Spread.CellHorizontalAlignment.Left
+        Me.sprLog_Sheet1.Columns.Get(2).HorizontalAlignment = FarPoint.Win.Spread.CellHorizontalAlignment.Left
+        Me.sprLog_Sheet1.Columns.Get(3).HorizontalAlignment = FarPoint.Win.Spread.CellHorizontalAlignment.Left
+        Me.sprLog_Sheet1.HorizontalGridLine = New FarPoint.Win.Spread.GridLine(FarPoint.Win.Spread.GridLineType.None)
+        Me.sprLog_Sheet1.OperationMode = FarPoint.Win.Spread.OperationMode.SingleSelect
+        Me.sprLog_Sheet1.RowHeader.Visible = False
+        Me.sprLog_Sheet1.SelectionPolicy = FarPoint.Win.Spread.Model.SelectionPolicy.Single
+        Me.sprLog_Sheet1.SelectionUnit = FarPoint.Win.Spread.Model.SelectionUnit.Row
+        '  The formulas and custom names in this sheet must be updated to R1C1 reference style before editing the sheet. 
+        Me.sprLog_Sheet1.ReferenceStyle = FarPoint.Win.Spread.Model.ReferenceStyle.A1
+        '
+        'dlgSaveAs
+        '
+        '
+        'timUpdate
+        '
+        Me.timUpdate.Interval = 60000
+        '
+        'dlgPrint
+        '
+        Me.dlgPrint.AllowCurrentPage = True
+        Me.dlgPrint.AllowPrintToFile = False
+        Me.dlgPrint.Document = Me.docPrinter
+        Me.dlgPrint.UseEXDialog = True
+        '
+        'docPrinter
+        '
+        Me.docPrinter.AutoUpdateStatus = True
+        Me.docPrinter.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.docPrinter.Spreadsheet = Nothing
+        '
+        'FormViewAlarmLog
+        '
+        resources.ApplyResources(Me, "$this")
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
+        Me.ControlBox = False
+        Me.Controls.Add(Me.sprLog)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "FormViewAlarmLog"
+        Me.ShowInTaskbar = False
+        CType(Me.sprLog, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.sprLog_Sheet1, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+
+    End Sub
+
+End Class
+End Namespace

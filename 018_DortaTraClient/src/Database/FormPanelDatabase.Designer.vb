@@ -1,0 +1,126 @@
+Namespace Database
+    <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+    Partial Class FormPanelDatabase
+        Inherits System.Windows.Forms.Form
+
+        'Form overrides dispose to clean up the component list.
+        <System.Diagnostics.DebuggerNonUserCode()> _
+        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+            MyBase.Dispose(disposing)
+        End Sub
+
+        'Required by the Windows Form Designer
+        Private components As System.ComponentModel.IContainer
+
+        'NOTE: The following procedure is required by the Windows Form Designer
+        'It can be modified using the Windows Form Designer.  
+        'Do not modify it using the code editor.
+        <System.Diagnostics.DebuggerStepThrough()> _
+        Private Sub InitializeComponent()
+            Me.components = New System.ComponentModel.Container()
+            Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FormPanelDatabase))
+            Me.lblDetails = New System.Windows.Forms.Label()
+            Me.btnSetupMaintenance = New System.Windows.Forms.Button()
+            Me.lblMaintenanceInfo = New System.Windows.Forms.Label()
+            Me.lblMaintenanceEnabled = New System.Windows.Forms.Label()
+            Me.boxAutoMaintenance = New Bribelio.WinForms.TaskPanel()
+            Me.boxDetails = New Bribelio.WinForms.TaskPanel()
+            Me.BackgroundExtender1 = New Bribelio.WinForms.BackgroundExtender(Me.components)
+            Me.boxAutoMaintenance.SuspendLayout()
+            Me.boxDetails.SuspendLayout()
+            Me.SuspendLayout()
+            '
+            'lblDetails
+            '
+            resources.ApplyResources(Me.lblDetails, "lblDetails")
+            Me.lblDetails.AutoEllipsis = True
+            Me.lblDetails.Name = "lblDetails"
+            '
+            'btnSetupMaintenance
+            '
+            resources.ApplyResources(Me.btnSetupMaintenance, "btnSetupMaintenance")
+            Me.btnSetupMaintenance.Name = "btnSetupMaintenance"
+            '
+            'lblMaintenanceInfo
+            '
+            resources.ApplyResources(Me.lblMaintenanceInfo, "lblMaintenanceInfo")
+            Me.lblMaintenanceInfo.AutoEllipsis = True
+            Me.lblMaintenanceInfo.Name = "lblMaintenanceInfo"
+            '
+            'lblMaintenanceEnabled
+            '
+            Me.lblMaintenanceEnabled.AutoEllipsis = True
+            resources.ApplyResources(Me.lblMaintenanceEnabled, "lblMaintenanceEnabled")
+            Me.lblMaintenanceEnabled.Name = "lblMaintenanceEnabled"
+            '
+            'boxAutoMaintenance
+            '
+            Me.boxAutoMaintenance.BackColor = System.Drawing.Color.Transparent
+            Me.boxAutoMaintenance.BorderColor = System.Drawing.SystemColors.InactiveCaption
+            Me.boxAutoMaintenance.BorderStyle = Bribelio.WinForms.PanelBorderStyle.AllBorder
+            Me.boxAutoMaintenance.Controls.Add(Me.btnSetupMaintenance)
+            Me.boxAutoMaintenance.Controls.Add(Me.lblMaintenanceEnabled)
+            Me.boxAutoMaintenance.Controls.Add(Me.lblMaintenanceInfo)
+            resources.ApplyResources(Me.boxAutoMaintenance, "boxAutoMaintenance")
+            Me.boxAutoMaintenance.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.HeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.HeaderGradientEnd, System.Drawing.Color.White)
+            Me.boxAutoMaintenance.HeaderImage = Images.AutomaticTask_32x32
+            Me.boxAutoMaintenance.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
+            Me.boxAutoMaintenance.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
+            Me.boxAutoMaintenance.Name = "boxAutoMaintenance"
+            Me.boxAutoMaintenance.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.PanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.PanelGradientEnd, System.Drawing.Color.White)
+            Me.boxAutoMaintenance.Theme = Bribelio.WinForms.TaskPanelThemeStyle.OfficeXP
+            '
+            'boxDetails
+            '
+            Me.boxDetails.BackColor = System.Drawing.Color.Transparent
+            Me.boxDetails.BorderColor = System.Drawing.SystemColors.InactiveCaption
+            Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.AllBorder
+            Me.boxDetails.Controls.Add(Me.lblDetails)
+            resources.ApplyResources(Me.boxDetails, "boxDetails")
+            Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.SpecialHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.SpecialHeaderGradientEnd, System.Drawing.Color.White)
+            Me.boxDetails.HeaderImage = Images.Details_32x32
+            Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
+            Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
+            Me.boxDetails.Name = "boxDetails"
+            Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.PanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.PanelGradientEnd, System.Drawing.Color.White)
+            Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Office2010Black
+            '
+            'BackgroundExtender1
+            '
+            Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
+            Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.RaisedBorder
+            Me.BackgroundExtender1.ControlToExtend = Me
+            Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.BackgroundGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.BackgroundGradientEnd, System.Drawing.Color.White)
+            Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Native
+            '
+            'FormPanelDatabase
+            '
+            resources.ApplyResources(Me, "$this")
+            Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
+            Me.BackColor = System.Drawing.SystemColors.Control
+            Me.ControlBox = False
+            Me.Controls.Add(Me.boxDetails)
+            Me.Controls.Add(Me.boxAutoMaintenance)
+            Me.DoubleBuffered = True
+            Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
+            Me.MaximizeBox = False
+            Me.MinimizeBox = False
+            Me.Name = "FormPanelDatabase"
+            Me.ShowInTaskbar = False
+            Me.boxAutoMaintenance.ResumeLayout(False)
+            Me.boxDetails.ResumeLayout(False)
+            Me.ResumeLayout(False)
+
+        End Sub
+        Friend WithEvents lblDetails As System.Windows.Forms.Label
+        Friend WithEvents lblMaintenanceEnabled As System.Windows.Forms.Label
+        Friend WithEvents btnSetupMaintenance As System.Windows.Forms.Button
+        Friend WithEvents boxAutoMaintenance As Bribelio.WinForms.TaskPanel
+        Friend WithEvents boxDetails As Bribelio.WinForms.TaskPanel
+        Friend WithEvents BackgroundExtender1 As Bribelio.WinForms.BackgroundExtender
+        Friend WithEvents lblMaintenanceInfo As System.Windows.Forms.Label
+    End Class
+End Namespace

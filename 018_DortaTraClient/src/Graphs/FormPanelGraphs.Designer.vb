@@ -1,0 +1,172 @@
+Namespace Graphs
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class FormPanelGraphs
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    Friend WithEvents lnkNew As Bribelio.WinForms.ImageLinkLabel
+    Friend WithEvents lnkDisplay As Bribelio.WinForms.ImageLinkLabel
+    Friend WithEvents lnkSetup As Bribelio.WinForms.ImageLinkLabel
+    Friend WithEvents lnkDelete As Bribelio.WinForms.ImageLinkLabel
+    Friend WithEvents lblDetailsName As System.Windows.Forms.Label
+    Friend WithEvents lblDetailsOwner As System.Windows.Forms.Label
+    Friend WithEvents lblDetailsDuration As System.Windows.Forms.Label
+    Friend WithEvents boxTasks As Bribelio.WinForms.TaskPanel
+    Friend WithEvents boxDetails As Bribelio.WinForms.TaskPanel
+    Friend WithEvents BackgroundExtender1 As Bribelio.WinForms.BackgroundExtender
+    Friend WithEvents lblDetailsAccess As System.Windows.Forms.Label
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FormPanelGraphs))
+        Me.lblDetailsDuration = New System.Windows.Forms.Label()
+        Me.lblDetailsOwner = New System.Windows.Forms.Label()
+        Me.lblDetailsAccess = New System.Windows.Forms.Label()
+        Me.lblDetailsName = New System.Windows.Forms.Label()
+        Me.lnkDelete = New Bribelio.WinForms.ImageLinkLabel()
+        Me.lnkSetup = New Bribelio.WinForms.ImageLinkLabel()
+        Me.lnkDisplay = New Bribelio.WinForms.ImageLinkLabel()
+        Me.lnkNew = New Bribelio.WinForms.ImageLinkLabel()
+        Me.boxTasks = New Bribelio.WinForms.TaskPanel()
+        Me.boxDetails = New Bribelio.WinForms.TaskPanel()
+        Me.BackgroundExtender1 = New Bribelio.WinForms.BackgroundExtender(Me.components)
+        Me.boxTasks.SuspendLayout()
+        Me.boxDetails.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'lblDetailsDuration
+        '
+        resources.ApplyResources(Me.lblDetailsDuration, "lblDetailsDuration")
+        Me.lblDetailsDuration.AutoEllipsis = True
+        Me.lblDetailsDuration.Name = "lblDetailsDuration"
+        '
+        'lblDetailsOwner
+        '
+        resources.ApplyResources(Me.lblDetailsOwner, "lblDetailsOwner")
+        Me.lblDetailsOwner.AutoEllipsis = True
+        Me.lblDetailsOwner.Name = "lblDetailsOwner"
+        '
+        'lblDetailsAccess
+        '
+        Me.lblDetailsAccess.AutoEllipsis = True
+        resources.ApplyResources(Me.lblDetailsAccess, "lblDetailsAccess")
+        Me.lblDetailsAccess.Name = "lblDetailsAccess"
+        '
+        'lblDetailsName
+        '
+        resources.ApplyResources(Me.lblDetailsName, "lblDetailsName")
+        Me.lblDetailsName.AutoEllipsis = True
+        Me.lblDetailsName.Name = "lblDetailsName"
+        '
+        'lnkDelete
+        '
+        resources.ApplyResources(Me.lnkDelete, "lnkDelete")
+        Me.lnkDelete.AutoEllipsis = True
+        Me.lnkDelete.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.lnkDelete.Image = Global.Images.Delete_16x16
+        Me.lnkDelete.Name = "lnkDelete"
+        '
+        'lnkSetup
+        '
+        resources.ApplyResources(Me.lnkSetup, "lnkSetup")
+        Me.lnkSetup.AutoEllipsis = True
+        Me.lnkSetup.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.lnkSetup.Image = Global.Images.Properties_16x16
+        Me.lnkSetup.Name = "lnkSetup"
+        '
+        'lnkDisplay
+        '
+        resources.ApplyResources(Me.lnkDisplay, "lnkDisplay")
+        Me.lnkDisplay.AutoEllipsis = True
+        Me.lnkDisplay.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.lnkDisplay.Image = Global.Images.Display_16x16
+        Me.lnkDisplay.Name = "lnkDisplay"
+        '
+        'lnkNew
+        '
+        resources.ApplyResources(Me.lnkNew, "lnkNew")
+        Me.lnkNew.AutoEllipsis = True
+        Me.lnkNew.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.lnkNew.Image = Global.Images.ViewGraph_16x16
+        Me.lnkNew.Name = "lnkNew"
+        '
+        'boxTasks
+        '
+        Me.boxTasks.BackColor = System.Drawing.Color.Transparent
+        Me.boxTasks.BorderColor = System.Drawing.SystemColors.InactiveCaption
+        Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Rounded
+        Me.boxTasks.Controls.Add(Me.lnkDelete)
+        Me.boxTasks.Controls.Add(Me.lnkNew)
+        Me.boxTasks.Controls.Add(Me.lnkSetup)
+        Me.boxTasks.Controls.Add(Me.lnkDisplay)
+        resources.ApplyResources(Me.boxTasks, "boxTasks")
+        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Background1, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Background2, System.Drawing.Color.White)
+        Me.boxTasks.HeaderImage = Global.Images.Tasks_32x32
+        Me.boxTasks.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
+        Me.boxTasks.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
+        Me.boxTasks.Name = "boxTasks"
+        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Background5, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Background6, System.Drawing.Color.White)
+        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Alternate 
+        '
+        'boxDetails
+        '
+        Me.boxDetails.BackColor = System.Drawing.Color.Transparent
+        Me.boxDetails.BorderColor = System.Drawing.SystemColors.InactiveCaption
+        Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Rounded
+        Me.boxDetails.Controls.Add(Me.lblDetailsDuration)
+        Me.boxDetails.Controls.Add(Me.lblDetailsOwner)
+        Me.boxDetails.Controls.Add(Me.lblDetailsAccess)
+        Me.boxDetails.Controls.Add(Me.lblDetailsName)
+        resources.ApplyResources(Me.boxDetails, "boxDetails")
+        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Background3, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Background4, System.Drawing.Color.White)
+        Me.boxDetails.HeaderImage = Global.Images.Details_32x32
+        Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
+        Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
+        Me.boxDetails.Name = "boxDetails"
+        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Background5, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Background6, System.Drawing.Color.White)
+        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.OfficeXp
+        '
+        'BackgroundExtender1
+        '
+        Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
+        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Straight
+        Me.BackgroundExtender1.ControlToExtend = Me
+        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Background9, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Background10, System.Drawing.Color.White)
+        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Event
+        '
+        'FormPanelGraphs
+        '
+        resources.ApplyResources(Me, "$this")
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
+        Me.ControlBox = False
+        Me.Controls.Add(Me.boxDetails)
+        Me.Controls.Add(Me.boxTasks)
+        Me.DoubleBuffered = True
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "FormPanelGraphs"
+        Me.ShowInTaskbar = False
+        Me.boxTasks.ResumeLayout(false)
+        Me.boxDetails.ResumeLayout(false)
+        Me.ResumeLayout(false)
+
+End Sub
+
+End Class
+End Namespace

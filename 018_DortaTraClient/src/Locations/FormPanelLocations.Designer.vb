@@ -1,0 +1,156 @@
+Namespace Locations
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class FormPanelLocations
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    Friend WithEvents lnkSetup As Bribelio.WinForms.ImageLinkLabel
+    Friend WithEvents lnkSaveAs As Bribelio.WinForms.ImageLinkLabel
+    Friend WithEvents lnkPrint As Bribelio.WinForms.ImageLinkLabel
+    Friend WithEvents lnkUpload As Bribelio.WinForms.ImageLinkLabel
+
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FormPanelLocations))
+        Me.lblDetailsGeneral = New System.Windows.Forms.Label()
+        Me.lnkUpload = New Bribelio.WinForms.ImageLinkLabel()
+        Me.lnkPrint = New Bribelio.WinForms.ImageLinkLabel()
+        Me.lnkSaveAs = New Bribelio.WinForms.ImageLinkLabel()
+        Me.lnkSetup = New Bribelio.WinForms.ImageLinkLabel()
+        Me.boxTasks = New Bribelio.WinForms.TaskPanel()
+        Me.boxDetails = New Bribelio.WinForms.TaskPanel()
+        Me.BackgroundExtender1 = New Bribelio.WinForms.BackgroundExtender(Me.components)
+        Me.lnkPrintPreview = New Bribelio.WinForms.ImageLinkLabel()
+        Me.boxTasks.SuspendLayout()
+        Me.boxDetails.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'lblDetailsGeneral
+        '
+        resources.ApplyResources(Me.lblDetailsGeneral, "lblDetailsGeneral")
+        Me.lblDetailsGeneral.AutoEllipsis = True
+        Me.lblDetailsGeneral.Name = "lblDetailsGeneral"
+        '
+        'lnkUpload
+        '
+        resources.ApplyResources(Me.lnkUpload, "lnkUpload")
+        Me.lnkUpload.AutoEllipsis = True
+        Me.lnkUpload.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.lnkUpload.Image = Global.DortaTra.Client.My.Resources.Images.ViewUpload_16x16
+        Me.lnkUpload.Name = "lnkUpload"
+        '
+        'lnkPrint
+        '
+        resources.ApplyResources(Me.lnkPrint, "lnkPrint")
+        Me.lnkPrint.AutoEllipsis = True
+        Me.lnkPrint.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.lnkPrint.Image = Global.DortaTra.Client.My.Resources.Images.Print_16x16
+        Me.lnkPrint.Name = "lnkPrint"
+        '
+        'lnkSaveAs
+        '
+        resources.ApplyResources(Me.lnkSaveAs, "lnkSaveAs")
+        Me.lnkSaveAs.AutoEllipsis = True
+        Me.lnkSaveAs.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.lnkSaveAs.Image = Global.DortaTra.Client.My.Resources.Images.Save_16x16
+        Me.lnkSaveAs.Name = "lnkSaveAs"
+        '
+        'lnkSetup
+        '
+        resources.ApplyResources(Me.lnkSetup, "lnkSetup")
+        Me.lnkSetup.AutoEllipsis = True
+        Me.lnkSetup.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.lnkSetup.Image = Global.DortaTra.Client.My.Resources.Images.Properties_16x16
+        Me.lnkSetup.Name = "lnkSetup"
+        '
+        'boxTasks
+        '
+        Me.boxTasks.BackColor = System.Drawing.Color.Transparent
+        Me.boxTasks.BorderColor = System.Drawing.SystemColors.InactiveCaption
+        Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Outset
+        Me.boxTasks.Controls.Add(Me.lnkPrintPreview)
+        Me.boxTasks.Controls.Add(Me.lnkUpload)
+        Me.boxTasks.Controls.Add(Me.lnkSetup)
+        Me.boxTasks.Controls.Add(Me.lnkPrint)
+        Me.boxTasks.Controls.Add(Me.lnkSaveAs)
+        resources.ApplyResources(Me.boxTasks, "boxTasks")
+        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.TaskPanelHeaderBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.TaskPanelHeaderEnd, System.Drawing.Color.White)
+        Me.boxTasks.HeaderImage = Global.DortaTra.Client.My.Resources.Images.Tasks_32x32
+        Me.boxTasks.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
+        Me.boxTasks.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
+        Me.boxTasks.Name = "boxTasks"
+        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.TaskPanelBackgroundBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.TaskPanelBackgroundEnd, System.Drawing.Color.White)
+        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Office2003Blue
+        '
+        'boxDetails
+        '
+        Me.boxDetails.BackColor = System.Drawing.Color.Transparent
+        Me.boxDetails.BorderColor = System.Drawing.SystemColors.InactiveCaption
+        Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Outset
+        Me.boxDetails.Controls.Add(Me.lblDetailsGeneral)
+        resources.ApplyResources(Me.boxDetails, "boxDetails")
+        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.TaskPanelSpecialHeaderBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.TaskPanelSpecialHeaderEnd, System.Drawing.Color.White)
+        Me.boxDetails.HeaderImage = Global.DortaTra.Client.My.Resources.Images.Details_32x32
+        Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
+        Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
+        Me.boxDetails.Name = "boxDetails"
+        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.TaskPanelBackgroundBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.TaskPanelBackgroundEnd, System.Drawing.Color.White)
+        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Office2007Black
+        '
+        'BackgroundExtender1
+        '
+        Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
+        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Inset
+        Me.BackgroundExtender1.ControlToExtend = Me
+        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.PanelBackgroundBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.PanelBackgroundEnd, System.Drawing.Color.White)
+        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Office2010Blue
+        '
+        'lnkPrintPreview
+        '
+        resources.ApplyResources(Me.lnkPrintPreview, "lnkPrintPreview")
+        Me.lnkPrintPreview.AutoEllipsis = True
+        Me.lnkPrintPreview.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.lnkPrintPreview.Image = Global.DortaTra.Client.My.Resources.Images.PrintPreview_16x16
+        Me.lnkPrintPreview.Name = "lnkPrintPreview"
+        '
+        'FormPanelLocations
+        '
+        resources.ApplyResources(Me, "$this")
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
+        Me.ControlBox = False
+        Me.Controls.Add(Me.boxDetails)
+        Me.Controls.Add(Me.boxTasks)
+        Me.DoubleBuffered = True
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "FormPanelLocations"
+        Me.ShowInTaskbar = False
+        Me.boxTasks.ResumeLayout(False)
+        Me.boxDetails.ResumeLayout(False)
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents lblDetailsGeneral As Label
+    Friend WithEvents boxTasks As Bribelio.WinForms.TaskPanel
+    Friend WithEvents boxDetails As Bribelio.WinForms.TaskPanel
+    Friend WithEvents lnkPrintPreview As Bribelio.WinForms.ImageLinkLabel
+    Friend WithEvents BackgroundExtender1 As Bribelio.WinForms.BackgroundExtender
+End Class
+End Namespace

@@ -1,0 +1,111 @@
+Namespace Maps
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class FormSetupMapItemWebCam
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    Friend WithEvents lblName As Label
+    Friend WithEvents txtName As TextBox
+    Friend WithEvents lblUrl As Label
+    Friend WithEvents txtUrl As TextBox
+    Friend WithEvents lnkTest As LinkLabel
+    Friend WithEvents btnOK As Button
+    Friend WithEvents m_fontController As Bribelio.WinForms.FontController
+    Friend WithEvents btnCancel As Button
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FormSetupMapItemWebCam))
+        Me.lblName = New System.Windows.Forms.Label()
+        Me.txtName = New System.Windows.Forms.TextBox()
+        Me.lblUrl = New System.Windows.Forms.Label()
+        Me.txtUrl = New System.Windows.Forms.TextBox()
+        Me.lnkTest = New System.Windows.Forms.LinkLabel()
+        Me.btnOK = New System.Windows.Forms.Button()
+        Me.btnCancel = New System.Windows.Forms.Button()
+        Me.m_fontController = New Bribelio.WinForms.FontController(Me.components)
+        Me.SuspendLayout()
+        '
+        'lblName
+        '
+        resources.ApplyResources(Me.lblName, "lblName")
+        Me.lblName.Name = "lblName"
+        '
+        'txtName
+        '
+        resources.ApplyResources(Me.txtName, "txtName")
+        Me.txtName.Name = "txtName"
+        '
+        'lblUrl
+        '
+        resources.ApplyResources(Me.lblUrl, "lblUrl")
+        Me.lblUrl.Name = "lblUrl"
+        '
+        'txtUrl
+        '
+        resources.ApplyResources(Me.txtUrl, "txtUrl")
+        Me.txtUrl.Name = "txtUrl"
+        '
+        'lnkTest
+        '
+        resources.ApplyResources(Me.lnkTest, "lnkTest")
+        Me.lnkTest.LinkBehavior = System.Windows.Forms.LinkBehavior.HoverUnderline
+        Me.lnkTest.Name = "lnkTest"
+        Me.lnkTest.TabStop = True
+        '
+        'btnOK
+        '
+        Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
+        resources.ApplyResources(Me.btnOK, "btnOK")
+        Me.btnOK.Name = "btnOK"
+        '
+        'btnCancel
+        '
+        Me.btnCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        resources.ApplyResources(Me.btnCancel, "btnCancel")
+        Me.btnCancel.Name = "btnCancel"
+        '
+        'm_fontController
+        '
+        Me.m_fontController.Target = Me
+        '
+        'FormSetupMapItemWebCam
+        '
+        Me.AcceptButton = Me.btnOK
+        resources.ApplyResources(Me, "$this")
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
+        Me.CancelButton = Me.btnCancel
+        Me.Controls.Add(Me.btnCancel)
+        Me.Controls.Add(Me.btnOK)
+        Me.Controls.Add(Me.lnkTest)
+        Me.Controls.Add(Me.txtUrl)
+        Me.Controls.Add(Me.lblUrl)
+        Me.Controls.Add(Me.txtName)
+        Me.Controls.Add(Me.lblName)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "FormSetupMapItemWebCam"
+        Me.ShowInTaskbar = False
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+
+End Class
+End Namespace

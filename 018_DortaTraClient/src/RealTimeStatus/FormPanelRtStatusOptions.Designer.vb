@@ -1,0 +1,97 @@
+Imports Bribelio.WinForms
+
+Namespace RealTimeStatus
+Partial Class FormPanelRtStatusOptions
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    Friend WithEvents boxDetails As Bribelio.WinForms.TaskPanel
+    Friend WithEvents BackgroundExtender1 As Bribelio.WinForms.BackgroundExtender
+    Friend WithEvents lblInfo As System.Windows.Forms.Label
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()>
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FormPanelRtStatusOptions))
+        Me.lblInfo = New System.Windows.Forms.Label()
+        Me.boxDetails = New Bribelio.WinForms.TaskPanel()
+        Me.BackgroundExtender1 = New Bribelio.WinForms.BackgroundExtender(Me.components)
+        Me.boxDetails.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'lblInfo
+        '
+        resources.ApplyResources(Me.lblInfo, "lblInfo")
+        Me.lblInfo.AutoEllipsis = True
+        Me.lblInfo.Name = "lblInfo"
+        '
+        'boxDetails
+        '
+        Me.boxDetails.BackColor = System.Drawing.Color.Transparent
+        Me.boxDetails.BorderColor = System.Drawing.SystemColors.InactiveCaption
+        Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Thick
+        Me.boxDetails.Controls.Add(Me.lblInfo)
+        resources.ApplyResources(Me.boxDetails, "boxDetails")
+        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(
+            Bribelio.WinForms.FillStyle.Gradient,
+            Bribelio.WinForms.ThemeComponentColorType.Font, System.Drawing.Color.White,
+            System.Drawing.Drawing2D.LinearGradientMode.Vertical,
+            Bribelio.WinForms.ThemeComponentColorType.ToolBorderHot, System.Drawing.Color.White,
+            Bribelio.WinForms.ThemeComponentColorType.ToolWindowNcActive, System.Drawing.Color.White)
+        Me.boxDetails.HeaderImage = CType(Images.Details_32x32, System.Drawing.Image)
+        Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
+        Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
+        Me.boxDetails.Name = "boxDetails"
+        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(
+            Bribelio.WinForms.FillStyle.Gradient,
+            Bribelio.WinForms.ThemeComponentColorType.Font, System.Drawing.Color.White,
+            System.Drawing.Drawing2D.LinearGradientMode.Vertical,
+            Bribelio.WinForms.ThemeComponentColorType.ToolFloatHot, System.Drawing.Color.White,
+            Bribelio.WinForms.ThemeComponentColorType.ToolFloatPaneActive, System.Drawing.Color.White)
+        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Office2007
+        '
+        'BackgroundExtender1
+        '
+        Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
+        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Single
+        Me.BackgroundExtender1.ControlToExtend = Me
+        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(
+            Bribelio.WinForms.FillStyle.Gradient,
+            Bribelio.WinForms.ThemeComponentColorType.Font, System.Drawing.Color.White,
+            System.Drawing.Drawing2D.LinearGradientMode.Vertical,
+            Bribelio.WinForms.ThemeComponentColorType.ToolGripLight, System.Drawing.Color.White,
+            Bribelio.WinForms.ThemeComponentColorType.ToolGripDark, System.Drawing.Color.White)
+        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Office2003
+        '
+        'FormPanelRtStatusOptions
+        '
+        resources.ApplyResources(Me, "$this")
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
+        Me.ControlBox = False
+        Me.Controls.Add(Me.boxDetails)
+        Me.DoubleBuffered = True
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "FormPanelRtStatusOptions"
+        Me.ShowInTaskbar = False
+        Me.boxDetails.ResumeLayout(False)
+        Me.ResumeLayout(False)
+
+    End Sub
+End Class
+End Namespace

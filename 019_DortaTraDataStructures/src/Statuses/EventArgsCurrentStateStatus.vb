@@ -1,0 +1,46 @@
+Imports DortaTra.Core
+
+Namespace Statuses
+  ''' <summary>
+  ''' A class that adds code to handle related event args.
+  ''' </summary>
+  Public Class EventArgsCurrentStateStatus : Inherits EventArgs
+
+#Region " Fields "
+
+    ''' <summary>
+    ''' Set once in the constructor and never changed afterwards.
+    ''' </summary>
+    Private m_status As CurrentStateStatus
+
+#End Region 'Fields
+
+#Region " Constructor "
+
+    ''' <summary>
+    ''' Constructor.
+    ''' </summary>
+    ''' <param name="status">Modified status.</param>
+    Public Sub New(ByVal status As CurrentStateStatus)
+      ' Rejecting Nothing here means handlers can read Status without a null check.
+      If IsNothing(status) Then
+        Throw New ArgumentNullException("status")
+      End If
+
+      m_status = status
+    End Sub
+
+#End Region 'Constructor
+
+#Region " Properties "
+
+    Public ReadOnly Property Status() As CurrentStateStatus
+      Get
+        Return m_status
+      End Get
+    End Property
+
+#End Region 'Properties
+
+  End Class 'EventArgsCurrentStateStatus
+End Namespace

@@ -1,0 +1,6 @@
+namespace LORLEDOR.Communication.Socket.Concretes
+{
+    public partial class ApexZDriverTranslator_v210 : ApexZDriverTranslator_v200
+    {
+    }
+}
