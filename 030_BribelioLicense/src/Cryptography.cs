@@ -56,7 +56,7 @@ namespace Bribelio.License
             cryptoStream.Close();
 
             // Convert the cipher text to base 64 so it is returned as a string.
-            string cipherTextb64 = Convert.ToBase64String(cipherTextBytes);
+            string cipherTextb64 = System.Convert.ToBase64String(cipherTextBytes);
 
             return cipherTextb64;
         }
@@ -70,7 +70,7 @@ namespace Bribelio.License
             // use a try catch in the case the cipher text is not valid
             try
             {
-                byte[] cipherTextBytes = Convert.FromBase64String(cipherText);
+                byte[] cipherTextBytes = System.Convert.FromBase64String(cipherText);
 
                 Rfc2898DeriveBytes password = new Rfc2898DeriveBytes(PASSPHRASE, saltValueBytes, PASSWORDITERATIONS);
 

@@ -1,6 +1,5 @@
 using System.Windows;
 
-using Bribelio.License.Logging;
 
 namespace Bribelio.License
 {
