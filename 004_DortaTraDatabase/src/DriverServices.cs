@@ -459,7 +459,7 @@ namespace DortaTra.Database
             // Log driver error
             if (e.CanSave)
             {
-                DortaTra.Database.Database.LogServices.Write(NonUserNames.System, LogEntryType.DRIVER, sLog, false);
+                DortaTra.Database.Database.LogServices.Write(NonUserNames.System, LogEntryType.Driver, sLog, false);
             }
             else
             {

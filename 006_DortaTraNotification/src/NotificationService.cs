@@ -1,8 +1,8 @@
 using System;
 using DortaTra.Core.Notification;
 using DortaTra.DataStructures.Alarming;
-using DortaTra.Security;
-using DortaTra.Logging;
+using Security;
+using Logging;
 using DortaTra.Notification.Clients;
 
 namespace DortaTra.Notification

@@ -63,7 +63,7 @@ Public Class ListBoxItem
                 End If
             Next iIndex
         Catch e As Exception
-            DortaTra.Logging.DiagnosticServices.Log(e)
+            Logging.DiagnosticServices.Log(e)
         End Try
 
         Return -1
@@ -90,7 +90,70 @@ Public Class ListBoxItem
         Catch e As Exception
             ' On an exception the loop stops. Items already removed stay removed, and the
             ' result reports them.
-            DortaTra.Logging.DiagnosticServices.Log(e)
+            Logging.DiagnosticServices.Log(e)
+        End Try
+
+        Return bChangesMade
+    End Function
+End Class
+
+''' <summary>
+''' A combo box entry: Name is shown, Data is what FindItem compares.
+''' </summary>
+Public Class ComboBoxItem
+    Inherits ItemData
+
+    Public Sub New(ByVal sName As String, ByVal objData As Object)
+        MyBase.New(sName, objData)
+    End Sub
+
+    ''' <summary>
+    ''' Returns the index of the first item whose Data equals objData, using objData's own
+    ''' Equals, ready for SelectedIndex. Returns -1 when either argument is Nothing or nothing
+    ''' matches.
+    ''' </summary>
+    Public Shared Function FindItem(ByVal objData As Object, ByVal ctrl As ComboBox) As Integer
+        Dim iIndex As Integer
+        Dim citm As ItemData
+
+        If (objData Is Nothing) OrElse (ctrl Is Nothing) Then
+            Return -1
+        End If
+
+        Try
+            For iIndex = 0 To (ctrl.Items.Count - 1)
+                citm = CType(ctrl.Items(iIndex), ItemData)
+                If objData.Equals(citm.Data) Then
+                    Return iIndex
+                End If
+            Next iIndex
+        Catch e As Exception
+            Logging.DiagnosticServices.Log(e)
+        End Try
+
+        Return -1
+    End Function
+
+    Public Shared Function RemoveAllItems(ByVal objData As Object, ByVal ctrl As ComboBox) As Boolean
+        Dim citm As ItemData
+        Dim iIndex As Integer
+        Dim bChangesMade As Boolean = False
+
+        If (objData Is Nothing) OrElse (ctrl Is Nothing) Then
+            Return False
+        End If
+
+        Try
+            ' Walks backward so RemoveAt does not shift items that are still to be checked.
+            For iIndex = (ctrl.Items.Count - 1) To 0 Step -1
+                citm = CType(ctrl.Items(iIndex), ItemData)
+                If objData.Equals(citm.Data) Then
+                    ctrl.Items.RemoveAt(iIndex)
+                    bChangesMade = True
+                End If
+            Next iIndex
+        Catch e As Exception
+            Logging.DiagnosticServices.Log(e)
         End Try
 
         Return bChangesMade
@@ -122,7 +185,7 @@ Public Class ListViewItemTag
                 End If
             Next iIndex
         Catch e As Exception
-            DortaTra.Logging.DiagnosticServices.Log(e)
+            Logging.DiagnosticServices.Log(e)
         End Try
 
         Return -1
@@ -159,7 +222,7 @@ Public Class ListViewItemTag
                 End If
             Next iIndex
         Catch e As Exception
-            DortaTra.Logging.DiagnosticServices.Log(e)
+            Logging.DiagnosticServices.Log(e)
         End Try
 
         Return bChangesMade

@@ -12,6 +12,31 @@ Public Enum MessageBoxType
     ErrConfig
     ErrCritical
     ErrInternal
+
+    ' Names the callers use, joined to the member of the same meaning
+    [Error] = Err
+    ErrorMessage = Err
+    ERROR_OK = Err
+    MessageBoxError = Err
+    ExclaimError = Err
+    Failed = Err
+    [Stop] = Err
+    Exclamation = Warning
+    MessageBoxExclamation = Warning
+    ExclaimWarning = Warning
+    WarningMessage = Warning
+    WarningOKCancel = Warning
+    Critical = ErrCritical
+    CriticalMessage = ErrCritical
+    Exception = ErrInternal
+    Exceptional = ErrInternal
+    Information = Info
+    INFORMATION_OK = Info
+    YesNo = Question
+    YesNo_DefaultNo = Question
+    OKCancel = Question ' its callers ask "OK to delete?" and test for Yes
+    ExclaimQuestion = WarningYesNo
+    MessageBoxYesNoExclamation = WarningYesNo
 End Enum
 
 ''' <summary>

@@ -589,7 +589,7 @@ Public Class FormMain
             ' A logout entry is written for the previous user only when a different user logs in.
             ' The same user logging in again writes nothing.
             If iPreviousUser IsNot Nothing AndAlso Not e.User.Equals(iPreviousUser) Then
-                DortaTra.Database.Database.LogServices.Write(iPreviousUser.NameFull, Logging.LogEntryType.SecurityLogOut, String.Empty, False)
+                DortaTra.Database.Database.LogServices.Write(iPreviousUser.NameFull, Logging.LogEntryType.Logout, String.Empty, False)
             End If
             ' A UserID of -1 stands for no one logged in and uses the same image and text as a
             ' logout.
@@ -612,7 +612,7 @@ Public Class FormMain
         Me.m_statusbarItemUser.Text = DortaTra.Core.Strings.UserNotLoggedIn
         Me.m_statusbarItemUser.Tag = Nothing
         ' e.User must be set here, since its name is written to the log.
-        DortaTra.Database.Database.LogServices.Write(e.User.NameFull, Logging.LogEntryType.SecurityLogOut, String.Empty, False)
+        DortaTra.Database.Database.LogServices.Write(e.User.NameFull, Logging.LogEntryType.Logout, String.Empty, False)
 
         ' After a logout the window returns to the home view.
         If Me.m_frmViewMain IsNot Nothing AndAlso Me.m_frmViewMain.Controller IsNot Nothing Then Viewing.ViewLinkServices.InvokeLink(New Viewing.ViewLink(Me.m_frmViewMain.Controller.ViewID))

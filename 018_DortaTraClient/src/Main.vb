@@ -199,7 +199,7 @@ Public Class Main
     Bribelio.DortaTra.Service.Maps.MapServices.Init()
 
     ' write product version info to log
-    LogServices.Write(Logging.NonUserNames.System, Logging.LogEntryType.Generic, String.Format(Strings.EventLogSWVersion, AppInfo.VerString(True)), False)
+    LogServices.Write(Logging.NonUserNames.System, Logging.LogEntryType.Startup, String.Format(Strings.EventLogSWVersion, AppInfo.VerString(True)), False)
 
     ' check for database repair and compact
     If DatabaseServices.DB.Main.DidLastQueryFail Then
@@ -299,7 +299,7 @@ Public Class Main
     Else
       ' if login is disabled, automatic authentication
       UserServices.CurrentUserID = UserServices.GodUserID
-      LogServices.Write(Logging.LogEntryType.ApplicationStarted, String.Empty, False)
+      LogServices.Write(Logging.LogEntryType.Startup, String.Empty, False)
     End If
 
     Return True
@@ -367,7 +367,7 @@ Public Class Main
     ' nop
 
     ' write shutdown to log
-    LogServices.Write(Logging.NonUserNames.System, Logging.LogEntryType.ApplicationExited, String.Empty, False)
+    LogServices.Write(Logging.NonUserNames.System, Logging.LogEntryType.Shutdown, String.Empty, False)
 
     ' shutdown web interface
     DortaTraWebServer.StopServer()

@@ -98,4 +98,16 @@ public class Math
       double dEquivalentVolume = 0.5235987755982988 * System.Math.Pow(m * 0.000001, 3);
       return particleDensity * 1000000000000 * dEquivalentVolume;
    }
+
+
+   //System.Math members that callers reach through this class, since it hides System.Math
+   public static double Abs (double dValue) { return System.Math.Abs(dValue); }
+   public static double Ceiling (double dValue) { return System.Math.Ceiling(dValue); }
+   public static double Sqrt (double dValue) { return System.Math.Sqrt(dValue); }
+   public static int Max (int iValue1, int iValue2) { return System.Math.Max(iValue1, iValue2); }
+   public static float Max (float fValue1, float fValue2) { return System.Math.Max(fValue1, fValue2); }
+   public static double Max (double dValue1, double dValue2) { return System.Math.Max(dValue1, dValue2); }
+   public static int Min (int iValue1, int iValue2) { return System.Math.Min(iValue1, iValue2); }
+   public static float Min (float fValue1, float fValue2) { return System.Math.Min(fValue1, fValue2); }
+   public static double Min (double dValue1, double dValue2) { return System.Math.Min(dValue1, dValue2); }
 }

@@ -100,9 +100,9 @@ namespace LORLEDOR.Communication.Socket
 
         #region Get Abstract Methods
         public abstract AutoDiscoverResponse GetAutoDiscoverResponse(bool enableJsonExceptions = false);
-        public abstract object GetCalibration(bool enableJsonExceptions = false);
-        public abstract object GetCurrentSettings(bool enableJsonExceptions = false);
-        public abstract object GetStatus(bool enableJsonExceptions = false);
+        public abstract dynamic GetCalibration(bool enableJsonExceptions = false);
+        public abstract dynamic GetCurrentSettings(bool enableJsonExceptions = false);
+        public abstract dynamic GetStatus(bool enableJsonExceptions = false);
         public abstract IList<object> GetHistoricSamples(int page, int pageSize, DateTime? startDateTime,
             DateTime? endDateTime, List<int> locations, bool enableJsonExceptions = false);
         public abstract int GetHistoricSampleCount(DateTime? startDateTime,
@@ -127,7 +127,7 @@ namespace LORLEDOR.Communication.Socket
         #region Set Abstract Methods
         public abstract object UpdateRecipe(object recipe, bool enableJsonExceptions = false);
         public abstract object UpdatePreset(object preset, bool enableJsonExceptions = false);
-        public abstract object UpdateCurrentSettings(object settings, bool enableJsonExceptions = false);
+        public abstract dynamic UpdateCurrentSettings(object settings, bool enableJsonExceptions = false);
         #endregion
 
         /// <summary>

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Threading.Tasks;
 using ApexZDriver.Communication;
+using ApexZDriver.Communication.Concretes;
 using ApexZDriver.Instrument;
 using LORLEDOR.Core;
 using LORLEDOR.DataStructures;
@@ -36,7 +37,7 @@ namespace LORLEDOR.Communication.Socket
         {
             // Status uses the shorter LowDelayTimeout wait, unlike the other reads, which use the
             // base default.
-            return GetSafeAsyncResult<ApexZDriver.v101.Concretes.Status>(apexZInstrument.GetStatus,lowDelayTimeout:LowDelayTimeout, enableJsonExceptions:enableJsonExceptions);
+            return GetSafeAsyncResult<ApexZDriver.v101.Concretes.Status>(apexZInstrument.GetStatus,timeout:LowDelayTimeout, enableJsonExceptions:enableJsonExceptions);
         }
 
         public override IList<dynamic> GetHistoricSamples(int page, int pageSize, DateTime? startDateTime, DateTime? endDateTime, List<int> locations, bool enableJsonExceptions=false)
@@ -193,6 +194,24 @@ namespace LORLEDOR.Communication.Socket
         public override void UpdateClock(DateTime dateTime,  bool enableJsonExceptions = false)
         {
             GetSafeAsyncResult<DateTime, bool?>(apexZInstrument.UpdateClock, dateTime, LowDelayTimeout, enableJsonExceptions);
+        }
+
+        public override AutoDiscoverResponse GetAutoDiscoverResponse(bool enableJsonExceptions = false)
+        {
+            return apexZInstrument.InstrumentInfo;
+        }
+
+        /// <summary>
+        /// Groups are not supported by this version; always returns null.
+        /// </summary>
+        public override dynamic GetGroup(int groupNum, bool includeDefault, bool includeTemplate, bool enableJsonExceptions = false)
+        {
+            return null;
+        }
+
+        public override void SetRemoteControl(bool value, bool enableJsonExceptions = false)
+        {
+            GetSafeAsyncResult<bool, bool?>(apexZInstrument.SetRemoteControl, value, LowDelayTimeout, enableJsonExceptions);
         }
     }
 }

@@ -1,12 +1,10 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using ApexZDriver.Exceptions;
-using ApexZDriver.Utils;
-using LORLEDOR.Computers;
 using System.Threading.Tasks;
 using ApexZDriver.v200;
 using ApexZDriver.v200.Concretes;
+using ApexZDriver.Communication.Concretes;
 using CurrentSettings = ApexZDriver.v200.Concretes.CurrentSettings;
 using Location = ApexZDriver.v200.Concretes.Location;
 
@@ -237,6 +235,26 @@ namespace LORLEDOR.Communication.Socket {
 		public override void Stop(bool enableJsonExceptions = false) {
 			// Stop uses the same short timeout as Start, and its result is likewise discarded.
 			GetSafeAsyncResult<int?, bool?>(apexZInstrument.Stop, LowDelayTimeout, enableJsonExceptions: enableJsonExceptions);
+		}
+
+		public override AutoDiscoverResponse GetAutoDiscoverResponse(bool enableJsonExceptions = false) {
+			return apexZInstrument.InstrumentInfo;
+		}
+
+		public override object GetCalibration(bool enableJsonExceptions = false) {
+			return GetSafeAsyncResult<Calibration>(apexZInstrument.GetCalibration, enableJsonExceptions: enableJsonExceptions);
+		}
+
+		public override object GetStatus(bool enableJsonExceptions = false) {
+			return GetSafeAsyncResult<Status>(apexZInstrument.GetStatus, timeout: LowDelayTimeout, enableJsonExceptions: enableJsonExceptions);
+		}
+
+		public override void UpdateClock(DateTime dateTime, bool enableJsonExceptions = false) {
+			GetSafeAsyncResult<DateTime, bool?>(apexZInstrument.UpdateClock, dateTime, LowDelayTimeout, enableJsonExceptions);
+		}
+
+		public override void SetRemoteControl(bool value, bool enableJsonExceptions = false) {
+			GetSafeAsyncResult<bool, bool?>(apexZInstrument.SetRemoteControl, value, LowDelayTimeout, enableJsonExceptions);
 		}
 	}
 }

@@ -248,5 +248,35 @@ namespace LORLEDOR.Communication.Socket
         {
             this.GetSafeAsyncResult<int?, bool?>(this.apexZInstrument.Stop, LowDelayTimeout, enableJsonExceptions);
         }
+
+        public override ApexZDriver.Communication.Concretes.AutoDiscoverResponse GetAutoDiscoverResponse(bool enableJsonExceptions = false)
+        {
+            return this.apexZInstrument.InstrumentInfo;
+        }
+
+        public override object GetCalibration(bool enableJsonExceptions = false)
+        {
+            return this.GetSafeAsyncResult<ApexZDriver.v200.Concretes.Calibration>(this.apexZInstrument.GetCalibration, 0, enableJsonExceptions);
+        }
+
+        public override object GetStatus(bool enableJsonExceptions = false)
+        {
+            return this.GetSafeAsyncResult<ApexZDriver.v200.Concretes.Status>(this.apexZInstrument.GetStatus, LowDelayTimeout, enableJsonExceptions);
+        }
+
+        public override void UpdateClock(DateTime dateTime, bool enableJsonExceptions = false)
+        {
+            this.GetSafeAsyncResult<DateTime, bool?>(this.apexZInstrument.UpdateClock, dateTime, LowDelayTimeout, enableJsonExceptions);
+        }
+
+        public override void SetRemoteControl(bool value, bool enableJsonExceptions = false)
+        {
+            this.GetSafeAsyncResult<bool, bool?>(this.apexZInstrument.SetRemoteControl, value, LowDelayTimeout, enableJsonExceptions);
+        }
+
+        public override object ChangeCurrentRecipe(int recNum = 0, bool enableJsonExceptions = false)
+        {
+            return this.GetSafeAsyncResult<int, ApexZDriver.v200.Concretes.Recipe>(this.apexZInstrument.ChangeCurrentRecipe, recNum, 0, enableJsonExceptions);
+        }
     }
 }

@@ -184,5 +184,35 @@ namespace LORLEDOR.Communication.Socket
         {
             GetSafeAsyncResult<int?, bool?>(apexZInstrument.Stop, LowDelayTimeout, enableJsonExceptions);
         }
+
+        public override ApexZDriver.Communication.Concretes.AutoDiscoverResponse GetAutoDiscoverResponse(bool enableJsonExceptions = false)
+        {
+            return apexZInstrument.InstrumentInfo;
+        }
+
+        public override object GetCalibration(bool enableJsonExceptions = false)
+        {
+            return GetSafeAsyncResult<ApexZDriver.v200.Concretes.Calibration>(apexZInstrument.GetCalibration, 0, enableJsonExceptions);
+        }
+
+        public override object GetStatus(bool enableJsonExceptions = false)
+        {
+            return GetSafeAsyncResult<ApexZDriver.v200.Concretes.Status>(apexZInstrument.GetStatus, LowDelayTimeout, enableJsonExceptions);
+        }
+
+        public override void UpdateClock(DateTime dateTime, bool enableJsonExceptions = false)
+        {
+            GetSafeAsyncResult<DateTime, bool?>(apexZInstrument.UpdateClock, dateTime, LowDelayTimeout, enableJsonExceptions);
+        }
+
+        public override void SetRemoteControl(bool value, bool enableJsonExceptions = false)
+        {
+            GetSafeAsyncResult<bool, bool?>(apexZInstrument.SetRemoteControl, value, LowDelayTimeout, enableJsonExceptions);
+        }
+
+        public override object ChangeCurrentRecipe(int recNum = 0, bool enableJsonExceptions = false)
+        {
+            return GetSafeAsyncResult<int, ApexZDriver.v230.Concretes.Recipe>(apexZInstrument.ChangeCurrentRecipe, recNum, 0, enableJsonExceptions);
+        }
     }
 }

@@ -1,6 +1,4 @@
 using ApexZDriver.v240;
-using LORLEDOR.Communication.Socket.JSONObjects.Responses.v200;
-using LORLEDOR.Core.Time;
 using System;
 using System.Collections.Generic;
 using System.Threading.Tasks;
@@ -167,6 +165,31 @@ namespace LORLEDOR.Communication.Socket
         public override void Stop(bool enableJsonExceptions = false)
         {
             GetSafeAsyncResult<int?, bool?>(apexZInstrument.Stop, LowDelayTimeout, enableJsonExceptions);
+        }
+
+        public override ApexZDriver.Communication.Concretes.AutoDiscoverResponse GetAutoDiscoverResponse(bool enableJsonExceptions = false)
+        {
+            return apexZInstrument.InstrumentInfo;
+        }
+
+        public override object GetCalibration(bool enableJsonExceptions = false)
+        {
+            return GetSafeAsyncResult<ApexZDriver.v200.Concretes.Calibration>(apexZInstrument.GetCalibration, 0, enableJsonExceptions);
+        }
+
+        public override object GetStatus(bool enableJsonExceptions = false)
+        {
+            return GetSafeAsyncResult<ApexZDriver.v200.Concretes.Status>(apexZInstrument.GetStatus, LowDelayTimeout, enableJsonExceptions);
+        }
+
+        public override void UpdateClock(DateTime dateTime, bool enableJsonExceptions = false)
+        {
+            GetSafeAsyncResult<DateTime, bool?>(apexZInstrument.UpdateClock, dateTime, LowDelayTimeout, enableJsonExceptions);
+        }
+
+        public override void SetRemoteControl(bool value, bool enableJsonExceptions = false)
+        {
+            GetSafeAsyncResult<bool, bool?>(apexZInstrument.SetRemoteControl, value, LowDelayTimeout, enableJsonExceptions);
         }
 
         public override dynamic UpdateCurrentSettings(dynamic settings, bool enableJsonExceptions = false)

@@ -7,6 +7,7 @@ using LORLEDOR.DataStructures;
 using System;
 using System.Collections.Generic;
 using System.Configuration;
+using System.Linq;
 using System.IO;
 using System.Net;
 using System.Runtime.Serialization;
@@ -356,7 +357,8 @@ namespace LORLEDOR.Communication.Socket
 
         public bool SetProperty(string propertyName, string value)
         {
-            return false;
+            var results = SetProperties(new ISetting[] { new SocketSetting { Name = propertyName, Data = value } });
+            return results.Count > 0 && results.Values.All(result => result);
         }
 
         public bool SendCommand(string command, object value)

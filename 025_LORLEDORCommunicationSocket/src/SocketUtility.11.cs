@@ -1,4 +1,3 @@
-using LORLEDOR.Core.Utility;
 using LORLEDOR.DataStructures;
 using System.Collections.Generic;
 using System.Net.Sockets;

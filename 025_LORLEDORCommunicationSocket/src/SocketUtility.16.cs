@@ -29,9 +29,9 @@ namespace LORLEDOR.Communication.Socket
             Dictionary<string, dynamic> dict = new Dictionary<string, dynamic>();
             dict.Add("all", laserError.all);
             dict.Add("laserCurrent", laserError.laserCurrent);
-            dict.Add("laserPower", laserError.laserCurrent);
-            dict.Add("laserSupply", laserError.laserCurrent);
-            dict.Add("laserLife", laserError.laserCurrent);
+            dict.Add("laserPower", laserError.laserPower);
+            dict.Add("laserSupply", laserError.laserSupply);
+            dict.Add("laserLife", laserError.laserLife);
             return dict;
         }
     }

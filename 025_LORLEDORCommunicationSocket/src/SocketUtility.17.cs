@@ -1,7 +1,5 @@
 using System.Collections.Generic;
 using ApexZDriver.Instrument.Components;
-using ApexZDriver.v210.CLSCompliant;
-using ApexZDriver.v210.CLSCompliant.Components;
 using LORLEDOR.DataStructures;
 
 namespace LORLEDOR.Communication.Socket

@@ -1,8 +1,5 @@
 using System.Collections.Generic;
 
-using LORLEDOR.Core.V3.ActionExecution;
-using LORLEDOR.Core.V3.DataStructures;
-using LORLEDOR.Core.V3.Logging;
 
 namespace LORLEDOR.Communication.Socket
 {

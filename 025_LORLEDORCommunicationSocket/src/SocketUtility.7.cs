@@ -1,8 +1,5 @@
 using System.Collections.Generic;
 using System.Net.Sockets;
-using ApexZDriver.Results.ASTM;
-using ApexZDriver.Configurations;
-using LORLEDOR.Core.Configurations;
 
 namespace LORLEDOR.Communication.Socket
 {

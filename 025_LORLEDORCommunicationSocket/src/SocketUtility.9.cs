@@ -1,7 +1,5 @@
-using LORLEDOR.Communication.Serial;
 using System.Collections.Generic;
 using System.Net.Sockets;
-using LORLEDOR.Communication.Serial.MessageDataUnit;
 using System.Runtime.Serialization.Json;
 using LORLEDOR.Communication.Socket;
 namespace LORLEDOR.Communication.Socket

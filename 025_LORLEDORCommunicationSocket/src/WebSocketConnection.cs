@@ -23,8 +23,8 @@ namespace LORLEDOR.Communication.Socket
 
         /// <summary>
         /// Does nothing until LoadConnection has stored settings. The whole connect must finish
-        /// within 3 seconds or a TimeoutException is thrown; the background task is not cancelled
-        /// and may still finish later.
+        /// within the Timeout setting or a TimeoutException is thrown; the background task is not
+        /// cancelled and may still finish later.
         /// </summary>
         public override void Connect()
         {
@@ -41,9 +41,8 @@ namespace LORLEDOR.Communication.Socket
                     (!Uri.TryCreate("http://" + settings.IP, UriKind.Absolute, out uri) ||
                      !IPAddress.TryParse(uri.Host, out intendedIpAddress))) return;
 
-                // Without a port in the IP string, 8181 is used; the Port setting is not used
-                // here.
-                var ep = new IPEndPoint(intendedIpAddress, uri?.Port ?? 8181);
+                // Without a port in the IP string, the Port setting is used.
+                var ep = new IPEndPoint(intendedIpAddress, uri?.Port ?? settings.Port);
 
                 lock (connectionLock)
                 {
@@ -55,7 +54,7 @@ namespace LORLEDOR.Communication.Socket
                         {
                             DeviceIp = ep.Address.ToString(),
                             Port = ep.Port.ToString()
-                        }, false, ConnectionTimeOut).Result;
+                        }, false, settings.Timeout).Result;
 
                     // Picks the translator for the instrument's firmware. An unmatched type leaves
                     // the previous translator in place.
@@ -87,7 +86,7 @@ namespace LORLEDOR.Communication.Socket
                 ApexZDriverTranslator.LoadSettings(connection, ConnectionTimeoutAdjustment);
                 ApexZDriverTranslator.OnNewSample += OnNotifyNewSample;
                 ApexZDriverTranslator.OnStatusChanged += OnNotifyNewStatusChange;
-            }).Wait(TimeSpan.FromSeconds(3));
+            }).Wait(TimeSpan.FromMilliseconds(settings.Timeout));
 
             if (!completed)
                 throw new TimeoutException($"Error: Could not open a websocket to IP: {settings.IP} on Port: {settings.Port}.");

@@ -443,7 +443,7 @@ namespace LORLEDOR.Instrument.Driver.Socket_v001.Concretes
             var date = time.ToOffset(DateTimeOffset.Now.Offset);
             try
             {
-                connection.SendCommand(SocketMessageCommand.SETCLOCK.ToString(), date.ToString(@"yyyy-MM-ddTHH\:mm\:ss.fffffffzzz"));
+                connection.SendCommand(SocketMessageCommand.SetRealTimeClock.ToString(), date.ToString(@"yyyy-MM-ddTHH\:mm\:ss.fffffffzzz"));
                 var setting = Read("Clock");
                 if (setting == null || setting.Data == null) return null;
                 // A drift larger than the window is thrown and then caught below, so the caller
@@ -477,7 +477,7 @@ namespace LORLEDOR.Instrument.Driver.Socket_v001.Concretes
                 SetRemoteMode(true);
                 Thread.Sleep(1000);
             }
-            var command =connection.SendCommand(SocketMessageCommand.START.ToString());
+            var command =connection.SendCommand(SocketMessageCommand.InstrumentStart.ToString());
             Thread.Sleep(1000);
             return command;
         }
@@ -485,7 +485,7 @@ namespace LORLEDOR.Instrument.Driver.Socket_v001.Concretes
         {
             // After stopping, portable units are put back into remote mode as well. The command
             // result returned is that of STOP alone.
-            var command = connection.SendCommand(SocketMessageCommand.STOP.ToString());
+            var command = connection.SendCommand(SocketMessageCommand.InstrumentStop.ToString());
             Thread.Sleep(1000);
             if (IsPortable() && !portableMode)
             {
@@ -499,8 +499,8 @@ namespace LORLEDOR.Instrument.Driver.Socket_v001.Concretes
         {
             return
                 value
-                ? connection.SendCommand(SocketMessageCommand.REMOTE.ToString())
-                : connection.SendCommand(SocketMessageCommand.LOCAL.ToString());
+                ? connection.SendCommand(SocketMessageCommand.EnableRemoteControl.ToString())
+                : connection.SendCommand(SocketMessageCommand.EnableLocalControl.ToString());
         }
 
         public DateTimeOffset? UpdateClock(Type retryExcludedException = null)
@@ -519,7 +519,7 @@ namespace LORLEDOR.Instrument.Driver.Socket_v001.Concretes
                 // the host time on arrival. For example, a 40 ms ping sends now + 40 ms.
                 setTime = networkDelay != -1 ? DateTime.Now.AddMilliseconds(networkDelay) : DateTime.Now.AddMilliseconds(ClockCommandDelay);
                 // The timestamp carries the local UTC offset through the "zzz" specifier.
-                connection.SendCommand(SocketMessageCommand.SETCLOCK.ToString(), setTime.ToString(@"yyyy-MM-ddTHH\:mm\:ss.fffffffzzz"));
+                connection.SendCommand(SocketMessageCommand.SetRealTimeClock.ToString(), setTime.ToString(@"yyyy-MM-ddTHH\:mm\:ss.fffffffzzz"));
                 timeResults = Read("Clock");
                 // The value read back is converted through its string form, so it must be text
                 // that Convert.ToDateTime can parse with the current culture.

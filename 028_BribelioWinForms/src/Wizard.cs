@@ -485,11 +485,8 @@ namespace Bribelio.WinForms
 					throw new InvalidOperationException( "The Wizard's NextPage property was not set to a page reference belonging to the Wizard's Pages collection." );
 			}
 
-			// Show the page and raise the PageOpened event
-			WizardPageOpenedEventArgs pageOpenedEventArgs =
-				new WizardPageOpenedEventArgs( m_currentPage );
+			// Show the page; ShowPage raises the PageClosed and PageOpened events
 			ShowPage( nextPage );
-			nextPage.OnOpened( pageOpenedEventArgs );
 		}
 
 		public void GoToPage( WizardPage page )

@@ -35,7 +35,7 @@ namespace Bribelio.Instrumentation
       /// <param name="receiveResult">The bytes received through the communications channel, including the describe how
       /// errors were detected within the bytes which were received.</param>
       public BinaryCommunicationsResult(ImmutableByteBuffer sentBytes, ReceiveBinaryPacketResult receiveResult) :
-         base(receiveResult.HasSucceeded ? CommunicationsError.None : CommunicationsError.InvalidResponse,
+         base(receiveResult.HasSucceeded ? CommunicationsError.None : CommunicationsError.BadInputReceived,
             receiveResult.Message)
       {
          // Null is replaced by Empty so that SentBytes is never null.

@@ -81,7 +81,7 @@ namespace Bribelio.Instrumentation
 
 			try
 			{
-				if (this.IsConnectionClosed)
+				if (this.IsConnectionClosed || this.IsConnectionBroken)
 				{
 					m_serialPort = new SerialPort();
 

@@ -23,6 +23,11 @@ namespace Bribelio.Instrumentation
 		/// <summary>
 		/// The connection is closed.
 		/// </summary>
-		Closed
+		Closed,
+
+		/// <summary>
+		/// The connection was lost or failed.
+		/// </summary>
+		Broken
 	}
 }

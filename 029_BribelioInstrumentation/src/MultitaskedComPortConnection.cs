@@ -45,9 +45,9 @@ namespace Bribelio.Instrumentation
 
 		public new void PollExecution()
 		{
-			// A waiting task is asked to run the poll itself; otherwise the poll runs here
+			// A yielding task is asked to run the poll itself; otherwise the poll runs here
 			// directly.
-			if (m_task.State == TaskState.Waiting)
+			if (m_task.State == TaskState.Yielding)
 			{
 				m_task.RequestProcessing();
 			}

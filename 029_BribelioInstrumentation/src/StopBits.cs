@@ -8,9 +8,9 @@ using System.Globalization;
 using System.IO.Ports;
 using System.Reflection;
 
-using ResourceServices = Bribelio.InstrumentationEntities.Resources.ResourceServices;
+using ResourceServices = Bribelio.Instrumentation.ResourceServices;
 
-using Strings = Bribelio.InstrumentationEntities.Resources.Strings;
+using Strings = Bribelio.Instrumentation.Strings;
 
 #endregion
 

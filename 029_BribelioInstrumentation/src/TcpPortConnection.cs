@@ -95,9 +95,8 @@ namespace Bribelio.Instrumentation
             // finished operation with a status.
             ExecutionScope<OperationResult> scope = BeginOperation<OperationResult>(OpenOperationName);
 
-            // Only a Closed connection is opened; a Broken one falls to the else branch and is
-            // reported as already open.
-            if (base.IsConnectionClosed)
+            // A Closed or Broken connection is opened; any other state is reported as already open.
+            if (base.IsConnectionClosed || base.IsConnectionBroken)
             {
                 ConnectionStatus.UpdateState(ConnectionState.Opening, String.Format(ResourceServices.LocalCulture, Strings.NetworkConnectionOpening, Name));
                 try

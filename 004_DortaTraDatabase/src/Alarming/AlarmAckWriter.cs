@@ -77,12 +77,12 @@ namespace DortaTra.Database.Alarming
             // name.
             if (String.IsNullOrWhiteSpace(sEnteredBy))
             {
-                Database.LogServices.Write(Logging.LogEntryType.AlarmEntryAck, sSQL, true);
+                Database.LogServices.Write(Logging.LogEntryType.Alert, sSQL, true);
             }
             else
             {
                 // log as user's name
-                 Database.LogServices.Write(sEnteredBy, Logging.LogEntryType.AlarmEntryAck, sSQL, true);
+                 Database.LogServices.Write(sEnteredBy, Logging.LogEntryType.Alert, sSQL, true);
             }
 
             // create and return the AlarmAck

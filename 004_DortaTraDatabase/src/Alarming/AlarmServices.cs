@@ -590,7 +590,7 @@ namespace DortaTra.Database.Alarming
             if (cfgTriggerNew.Name.Equals(cfgTriggerOld.Name) == false)
             {
                 sLogEntry = string.Format(Strings.LogAlarmTriggerNameChanged, cfgTriggerOld.Name, cfgTriggerNew.Name);
-                LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                LogServices.Write(LogEntryType.Modify, sLogEntry, false);
             }
 
             if (cfgTriggerNew.Enabled != cfgTriggerOld.Enabled)
@@ -598,7 +598,7 @@ namespace DortaTra.Database.Alarming
                 // IIf chooses 1 or -1 to select the enabled or disabled wording in the format
                 // string.
                 sLogEntry = string.Format(Strings.LogAlarmTriggerEnableChanged, Core.Eval.IIf(cfgTriggerNew.Enabled, 1, -1), cfgTriggerNew.Name);
-                LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                LogServices.Write(LogEntryType.Modify, sLogEntry, false);
             }
 
             if (cfgTriggerNew.TriggerType.Equals(AlarmTriggerTypes.DataLimits))
@@ -616,7 +616,7 @@ namespace DortaTra.Database.Alarming
                             string sDataTypeNew = cfgDataTypeNew.DataType.FullName;
                             string sDataTypeOld = cfgDataTypeOld.DataType.FullName;
                             sLogEntry = string.Format(Strings.LogAlarmTriggerDataTypeChanged, sDataTypeOld, sDataTypeNew, cfgTriggerNew.Name);
-                            LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                            LogServices.Write(LogEntryType.Modify, sLogEntry, false);
                         }
                     }
                 }
@@ -633,7 +633,7 @@ namespace DortaTra.Database.Alarming
                             if (cfgAggrTypeNew.AggregateType.Equals(cfgAggrTypeOld.AggregateType) == false)
                             {
                                 sLogEntry = string.Format(Convert.ToString(Strings.LogAlarmTriggerAggregateTypeChanged), cfgAggrTypeOld.AggregateType.Name, cfgAggrTypeNew.AggregateType.Name, cfgTriggerNew.Name);
-                                LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                                LogServices.Write(LogEntryType.Modify, sLogEntry, false);
                             }
                         }
                     }
@@ -642,7 +642,7 @@ namespace DortaTra.Database.Alarming
                 if (cfgTriggerNew.Units.Equals(cfgTriggerOld.Units) == false)
                 {
                     sLogEntry = string.Format(Convert.ToString(Strings.LogAlarmTriggerUnitsChanged), cfgTriggerOld.Units.NameLong, cfgTriggerNew.Units.NameLong, cfgTriggerNew.Name);
-                    LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                    LogServices.Write(LogEntryType.Modify, sLogEntry, false);
                 }
 
                 if (cfgTriggerNew.Limits != null && cfgTriggerOld.Limits != null)
@@ -658,13 +658,13 @@ namespace DortaTra.Database.Alarming
                                 if (cfgLimitNew.Enabled != cfgLimitOld.Enabled)
                                 {
                                     sLogEntry = string.Format(Strings.LogAlarmTriggerLimitEnableChanged, Core.Eval.IIf(cfgLimitNew.Enabled, 1, -1), cfgLimitNew.Type.Name, cfgTriggerNew.Name);
-                                    LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                                    LogServices.Write(LogEntryType.Modify, sLogEntry, false);
                                 }
 
                                 if (cfgLimitNew.Value != cfgLimitOld.Value)
                                 {
                                     sLogEntry = string.Format(Strings.LogAlarmTriggerLimitValueChanged, cfgLimitNew.Type.Name, cfgLimitOld.Value.ToString("0.000"), cfgLimitNew.Value.ToString("0.000"), cfgTriggerNew.Name);
-                                    LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                                    LogServices.Write(LogEntryType.Modify, sLogEntry, false);
                                 }
                             }
                         }
@@ -674,31 +674,31 @@ namespace DortaTra.Database.Alarming
                 if (cfgTriggerNew.AlarmDelayCount != cfgTriggerOld.AlarmDelayCount)
                 {
                     sLogEntry = string.Format(Strings.LogAlarmTriggerLimitValueChanged, Strings.LogAlarmTriggerXStatusFlags, cfgTriggerOld.AlarmDelayCount, cfgTriggerNew.AlarmDelayCount, cfgTriggerNew.Name);
-                    LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                    LogServices.Write(LogEntryType.Modify, sLogEntry, false);
                 }
 
                 if (cfgTriggerNew.AlarmDelayTotalCount != cfgTriggerOld.AlarmDelayTotalCount)
                 {
                     sLogEntry = string.Format(Strings.LogAlarmTriggerLimitValueChanged, Strings.LogAlarmTriggerYSamples, cfgTriggerOld.AlarmDelayTotalCount, cfgTriggerNew.AlarmDelayTotalCount, cfgTriggerNew.Name);
-                    LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                    LogServices.Write(LogEntryType.Modify, sLogEntry, false);
                 }
 
                 if (cfgTriggerNew.AlarmDelayIncludeAlarms != cfgTriggerOld.AlarmDelayIncludeAlarms)
                 {
                     sLogEntry = string.Format(Strings.LogAlarmTriggerLimitEnableChanged, Core.Eval.IIf(cfgTriggerNew.AlarmDelayIncludeAlarms, 1, -1), Strings.LogAlarmTriggerIncludeAlarms, cfgTriggerNew.Name);
-                    LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                    LogServices.Write(LogEntryType.Modify, sLogEntry, false);
                 }
 
                 if (cfgTriggerNew.AlarmDelayIncludeWarnings != cfgTriggerOld.AlarmDelayIncludeWarnings)
                 {
                     sLogEntry = string.Format(Strings.LogAlarmTriggerLimitEnableChanged, Core.Eval.IIf(cfgTriggerNew.AlarmDelayIncludeWarnings, 1, -1), Strings.LogAlarmTriggerIncludeWarnings, cfgTriggerNew.Name);
-                    LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                    LogServices.Write(LogEntryType.Modify, sLogEntry, false);
                 }
 
                 if (cfgTriggerNew.AlarmDelayIncludeFaults != cfgTriggerOld.AlarmDelayIncludeFaults)
                 {
                     sLogEntry = string.Format(Strings.LogAlarmTriggerLimitEnableChanged, Core.Eval.IIf(cfgTriggerNew.AlarmDelayIncludeFaults, 1, -1), Strings.LogAlarmTriggerIncludeFaults, cfgTriggerNew.Name);
-                    LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                    LogServices.Write(LogEntryType.Modify, sLogEntry, false);
                 }
             }
             else if (cfgTriggerNew.TriggerType.Equals(AlarmTriggerTypes.GroupStatus))
@@ -710,12 +710,12 @@ namespace DortaTra.Database.Alarming
                     if (cfgTriggerNew.DataTypes.Count == 0 && cfgTriggerOld.DataTypes.Count > 0)
                     {
                         sLogEntry = string.Format(Strings.LogAlarmTriggerDataTypesSelectedAll, cfgTriggerNew.Name);
-                        LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                        LogServices.Write(LogEntryType.Modify, sLogEntry, false);
                     }
                     else if (cfgTriggerOld.DataTypes.Count == 0 && cfgTriggerNew.DataTypes.Count > 0)
                     {
                         sLogEntry = string.Format(Strings.LogAlarmTriggerDataTypesSelected, cfgTriggerNew.Name);
-                        LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                        LogServices.Write(LogEntryType.Modify, sLogEntry, false);
                     }
 
                     if (cfgTriggerNew.DataTypes.Count > 0)
@@ -728,7 +728,7 @@ namespace DortaTra.Database.Alarming
                                 if (cfgTriggerOld.DataTypes.GetByDataType(cfgDataTypeNew.DataType) == null)
                                 {
                                     sLogEntry = string.Format(Strings.LogAlarmTriggerDataTypeAdded, cfgDataTypeNew.DataType.FullName, cfgTriggerNew.Name);
-                                    LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                                    LogServices.Write(LogEntryType.Modify, sLogEntry, false);
                                 }
                             }
                         }
@@ -741,7 +741,7 @@ namespace DortaTra.Database.Alarming
                                 if (cfgTriggerNew.DataTypes.GetByDataType(cfgDataTypeOld.DataType) == null)
                                 {
                                     sLogEntry = string.Format(Strings.LogAlarmTriggerDataTypeRemoved, cfgDataTypeOld.DataType.FullName, cfgTriggerNew.Name);
-                                    LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                                    LogServices.Write(LogEntryType.Modify, sLogEntry, false);
                                 }
                             }
                         }
@@ -755,12 +755,12 @@ namespace DortaTra.Database.Alarming
                 if (cfgTriggerNew.Locations.Count == 0 && cfgTriggerOld.Locations.Count > 0)
                 {
                     sLogEntry = string.Format(Strings.LogAlarmTriggerLocationsSelectedAll, cfgTriggerNew.Name);
-                    LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                    LogServices.Write(LogEntryType.Modify, sLogEntry, false);
                 }
                 else if (cfgTriggerOld.Locations.Count == 0 && cfgTriggerNew.Locations.Count > 0)
                 {
                     sLogEntry = string.Format(Strings.LogAlarmTriggerLocationsSelected, cfgTriggerNew.Name);
-                    LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                    LogServices.Write(LogEntryType.Modify, sLogEntry, false);
                 }
 
                 if (cfgTriggerNew.Locations.Count > 0)
@@ -773,7 +773,7 @@ namespace DortaTra.Database.Alarming
                             if (cfgTriggerOld.Locations.GetByLocationID(cfgSourceLocNew.LocationID) == null)
                             {
                                 sLogEntry = string.Format(Strings.LogAlarmTriggerLocationAdded, cfgSourceLocNew.LocationName(), cfgTriggerNew.Name);
-                                LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                                LogServices.Write(LogEntryType.Modify, sLogEntry, false);
                             }
                         }
                     }
@@ -786,7 +786,7 @@ namespace DortaTra.Database.Alarming
                             if (cfgTriggerNew.Locations.GetByLocationID(cfgSourceLocOld.LocationID) == null)
                             {
                                 sLogEntry = string.Format(Strings.LogAlarmTriggerLocationRemoved, cfgSourceLocOld.LocationName(), cfgTriggerNew.Name);
-                                LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                                LogServices.Write(LogEntryType.Modify, sLogEntry, false);
                             }
                         }
                     }
@@ -806,7 +806,7 @@ namespace DortaTra.Database.Alarming
             if (cfgAckNew.Message.Equals(cfgAckOld.Message) == false)
             {
                 sLogEntry = string.Format(Strings.LogPredefinedAlarmAckMessageChanged, cfgAckOld.Message, cfgAckNew.Message);
-                LogServices.Write(LogEntryType.Administrative, sLogEntry, false);
+                LogServices.Write(LogEntryType.Modify, sLogEntry, false);
             }
         }
 

@@ -274,7 +274,7 @@ namespace DortaTra.Database.Database
             // Log operation
             sMessage = Convert.ToString(Strings.LogDatabaseArchivedFromFileToFile);
             sMessage = string.Format(sMessage, sCurrentFile, sTargetFile);
-            LogServices.Write(LogEntryType.DatabaseOperation, sMessage, false);
+            LogServices.Write(LogEntryType.Archive, sMessage, false);
 
             // Return Result
             return OperationResults.Succeeded;
@@ -1349,7 +1349,7 @@ namespace DortaTra.Database.Database
 
                         sMessage = Convert.ToString(Strings.LogDatabaseArchiveV1Renamed);
                         sMessage = string.Format(sMessage, sPathFile, sPathFileNew);
-                        LogServices.Write(NonUserNames.System, LogEntryType.DatabaseSchema,
+                        LogServices.Write(NonUserNames.System, LogEntryType.Modify,
                             sMessage, false);
 
                         // Assign new filename.
@@ -1823,7 +1823,7 @@ namespace DortaTra.Database.Database
             foreach (string sItem in setMessageExtra)
             {
                 sMessage = sItem;
-                LogServices.Write(NonUserNames.System, LogEntryType.DatabaseSchema, sMessage, false);
+                LogServices.Write(NonUserNames.System, LogEntryType.Modify, sMessage, false);
             }
 
             // Success.

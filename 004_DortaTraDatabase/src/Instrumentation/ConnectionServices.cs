@@ -753,7 +753,7 @@ namespace DortaTra.Database.Instrumentation
             log = string.Format(log, e.Connection.Config.Name, e.Message);
             if (e.CanSave)
             {
-                DortaTra.Database.Database.LogServices.Write(Logging.NonUserNames.System, Logging.LogEntryType.ConnectionMessage, log, false);
+                DortaTra.Database.Database.LogServices.Write(Logging.NonUserNames.System, Logging.LogEntryType.Driver, log, false);
             }
             else
             {

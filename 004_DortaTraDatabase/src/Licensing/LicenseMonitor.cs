@@ -180,7 +180,7 @@ namespace DortaTra.Database.Licensing
                     {
                         sLogMessage = Convert.ToString(Strings.LogLicenseReceivedInvalid);
                     }
-                    Database.LogServices.Write(Logging.NonUserNames.System, Logging.LogEntryType.LicenseEvent, sLogMessage, false);
+                    Database.LogServices.Write(Logging.NonUserNames.System, Logging.LogEntryType.Alert, sLogMessage, false);
                 }
 
                 if (DoValidation_s_bWasLicenseValid
@@ -223,7 +223,7 @@ namespace DortaTra.Database.Licensing
                     s_timCheck.Start();
                 }
                 sLogMessage = Strings.LogLicenseReceivedValid;
-                Database.LogServices.Write(Logging.NonUserNames.System, Logging.LogEntryType.LicenseEvent, sLogMessage, false);
+                Database.LogServices.Write(Logging.NonUserNames.System, Logging.LogEntryType.Alert, sLogMessage, false);
 
                 if (EventMgr.HasListeners(ref LicenseFoundEvent))
                 {

@@ -276,14 +276,14 @@ namespace DortaTra.Database.Locations
             {
                 sLogMessage = Convert.ToString(Strings.LogLocationLongNameChanged);
                 sLogMessage = string.Format(sLogMessage, cfgNew.ID.ToString("000"), cfgOld.NameLong, cfgNew.NameLong);
-                LogServices.Write(Logging.LogEntryType.Configuration, sLogMessage, false);
+                LogServices.Write(Logging.LogEntryType.Modify, sLogMessage, false);
             }
 
             if (!cfgNew.NameShort.Equals(cfgOld.NameShort))
             {
                 sLogMessage = Convert.ToString(Strings.LogLocationShortNameChanged);
                 sLogMessage = string.Format(sLogMessage, cfgNew.ID.ToString("000"), cfgOld.NameShort, cfgNew.NameShort);
-                LogServices.Write(Logging.LogEntryType.Configuration, sLogMessage, false);
+                LogServices.Write(Logging.LogEntryType.Modify, sLogMessage, false);
             }
         }
 

@@ -337,7 +337,7 @@ namespace Instrumentation
             {
                 text = Strings.LogRTConnectionSerialPortChanged;
                 text = string.Format(text, cfgOld.ComPort, ((ConfigConn)cfgNew).Name);
-                LogServices.Write(LogEntryType.Information, text, false);
+                LogServices.Write(LogEntryType.Modify, text, false);
             }
             if (((ConfigConn)cfgOld).Enabled != ((ConfigConn)cfgNew).Enabled)
             {
@@ -346,31 +346,31 @@ namespace Instrumentation
                 // it is disabled. The same 1/-1 scheme is used for the other enable, sampling and
                 // pause messages.
                 text = string.Format(text, Eval.IIf(((ConfigConn)cfgNew).Enabled, 1, -1), ((ConfigConn)cfgNew).Name);
-                LogServices.Write(LogEntryType.Information, text, false);
+                LogServices.Write(LogEntryType.Modify, text, false);
             }
             if (!cfgOld.BaudRate.Equals(cfgNew.BaudRate))
             {
                 text = Strings.LogRTConnectionSerialBaudRateChanged;
                 text = string.Format(text, cfgOld.BaudRate.Name, cfgNew.BaudRate.Name, ((ConfigConn)cfgNew).Name);
-                LogServices.Write(LogEntryType.Information, text, false);
+                LogServices.Write(LogEntryType.Modify, text, false);
             }
             if (cfgOld.DataBits != cfgNew.DataBits)
             {
                 text = Strings.LogRTConnectionSerialDataBitsChanged;
                 text = string.Format(text, cfgOld.DataBits, cfgNew.DataBits, ((ConfigConn)cfgNew).Name);
-                LogServices.Write(LogEntryType.Information, text, false);
+                LogServices.Write(LogEntryType.Modify, text, false);
             }
             if (cfgOld.StopBits != cfgNew.StopBits)
             {
                 text = Strings.LogRTConnectionSerialStopBitsChanged;
                 text = string.Format(text, cfgOld.StopBits, cfgNew.StopBits, ((ConfigConn)cfgNew).Name);
-                LogServices.Write(LogEntryType.Information, text, false);
+                LogServices.Write(LogEntryType.Modify, text, false);
             }
             if (!cfgOld.Parity.Equals(cfgNew.Parity))
             {
                 text = Strings.LogRTConnectionSerialParityChanged;
                 text = string.Format(text, cfgOld.Parity.Name, cfgNew.Parity.Name, ((ConfigConn)cfgNew).Name);
-                LogServices.Write(LogEntryType.Information, text, false);
+                LogServices.Write(LogEntryType.Modify, text, false);
             }
         }
 
@@ -388,13 +388,13 @@ namespace Instrumentation
             {
                 text = Strings.LogRTConnectionEthernetDestinationChanged;
                 text = string.Format(text, ((ConfigConn)cfgOld).Name, ((ConfigConn)cfgNew).Name);
-                LogServices.Write(LogEntryType.Information, text, false);
+                LogServices.Write(LogEntryType.Modify, text, false);
             }
             if (((ConfigConn)cfgOld).Enabled != ((ConfigConn)cfgNew).Enabled)
             {
                 text = Strings.LogRTConnectionEthernetEnableChanged;
                 text = string.Format(text, Eval.IIf(((ConfigConn)cfgNew).Enabled, 1, -1), ((ConfigConn)cfgNew).Name);
-                LogServices.Write(LogEntryType.Information, text, false);
+                LogServices.Write(LogEntryType.Modify, text, false);
             }
         }
 
@@ -414,25 +414,25 @@ namespace Instrumentation
             {
                 text2 = Strings.LogRTInstrumentContactAddressChanged;
                 text2 = string.Format(text2, cfgOld.InstrumentAddress, cfgNew.InstrumentAddress, text);
-                LogServices.Write(LogEntryType.Information, text2, false);
+                LogServices.Write(LogEntryType.Modify, text2, false);
             }
             if (cfgOld.Enabled != cfgNew.Enabled)
             {
                 text2 = Strings.LogRTInstrumentContactEnableChanged;
                 text2 = string.Format(text2, Eval.IIf(cfgNew.Enabled, 1, -1), cfgNew.InstrumentAddress, text);
-                LogServices.Write(LogEntryType.Information, text2, false);
+                LogServices.Write(LogEntryType.Modify, text2, false);
             }
             if (cfgOld.Sampling != cfgNew.Sampling)
             {
                 text2 = Strings.LogRTInstrumentContactSamplingChanged;
                 text2 = string.Format(text2, Eval.IIf(cfgNew.Sampling, 1, -1), cfgNew.InstrumentAddress, text);
-                LogServices.Write(LogEntryType.Information, text2, false);
+                LogServices.Write(LogEntryType.Modify, text2, false);
             }
             if (cfgOld.Pause != cfgNew.Pause)
             {
                 text2 = Strings.LogRTInstrumentContactPauseChanged;
                 text2 = string.Format(text2, Eval.IIf(cfgNew.Pause, 1, -1), cfgNew.InstrumentAddress, text);
-                LogServices.Write(LogEntryType.Information, text2, false);
+                LogServices.Write(LogEntryType.Modify, text2, false);
             }
             // A location move is logged only when both the old and the new location IDs resolve to
             // known locations.
@@ -440,7 +440,7 @@ namespace Instrumentation
             {
                 text2 = Strings.LogRTInstrumentContactLocationChanged;
                 text2 = string.Format(text2, configLocation.NameLong, configLocation2.NameLong, cfgNew.InstrumentAddress, text);
-                LogServices.Write(LogEntryType.Information, text2, false);
+                LogServices.Write(LogEntryType.Modify, text2, false);
             }
         }
 
@@ -476,7 +476,7 @@ namespace Instrumentation
                 text2 = cfgOld.DriverType.Name;
                 text3 = cfgNew.DriverType.Name;
                 text4 = "Changed driver from \"" + text2 + "\" to \"" + text3 + "\" for" + text;
-                LogServices.Write(LogEntryType.Information, text4, false);
+                LogServices.Write(LogEntryType.Modify, text4, false);
                 return;
             }
             // The three passes log added parameters (empty before, set now), removed parameters
@@ -496,7 +496,7 @@ namespace Instrumentation
                 {
                     text4 = configDriverParam.Key.Replace("_", " ");
                     text4 = "Added \"" + text4 + "\" " + text3 + " to" + text;
-                    LogServices.Write(LogEntryType.Information, text4, false);
+                    LogServices.Write(LogEntryType.Modify, text4, false);
                 }
             }
 
@@ -513,7 +513,7 @@ namespace Instrumentation
                 {
                     text4 = configDriverParam.Key.Replace("_", " ");
                     text4 = "Removed \"" + text4 + "\" from" + text;
-                    LogServices.Write(LogEntryType.Information, text4, false);
+                    LogServices.Write(LogEntryType.Modify, text4, false);
                 }
             }
 
@@ -530,7 +530,7 @@ namespace Instrumentation
                 {
                     text4 = configDriverParam.Key.Replace("_", " ");
                     text4 = "Modified \"" + text4 + "\" from " + text2 + " to " + text3 + " for" + text;
-                    LogServices.Write(LogEntryType.Information, text4, false);
+                    LogServices.Write(LogEntryType.Modify, text4, false);
                 }
             }
         }
@@ -906,7 +906,7 @@ namespace Instrumentation
             if (s_timService == null) return;
             s_timService.Enabled = false;
             text = Strings.LogRealTimeDisabledDueToInvalidLicense;
-            LogServices.Write(NonUserNames.System, LogEntryType.ProductLicense, text, false);
+            LogServices.Write(NonUserNames.System, LogEntryType.Alert, text, false);
         }
 
         private static void LicenseMonitor_LicenseFound(object sender, EventArgs e)
@@ -918,7 +918,7 @@ namespace Instrumentation
 
             DataCollectionEnabled = true;
             text = Strings.LogRealTimeEnabled;
-            LogServices.Write(NonUserNames.System, LogEntryType.ProductLicense, text, false);
+            LogServices.Write(NonUserNames.System, LogEntryType.Alert, text, false);
         }
 
         /// <summary>
@@ -931,7 +931,7 @@ namespace Instrumentation
             s_clockChangeDetector.CheckClock();
             if (!s_clockChangeDetector.HasClockChanged) return;
 
-            LogServices.Write(NonUserNames.System, LogEntryType.Information,
+            LogServices.Write(NonUserNames.System, LogEntryType.Alert,
                 string.Format(Strings.LogSystemClockChanged, s_dtRecentSystemTime, DateTime.Now), false);
         }
 

@@ -6,8 +6,8 @@ using System.Threading.Tasks;
 using AegisImplicitMail;
 using DortaTra.Core.Notification;
 using DortaTra.DataStructures.Alarming;
-using DortaTra.Security;
-using DortaTra.Logging;
+using Security;
+using Logging;
 
 namespace DortaTra.Notification.Clients
 {

@@ -1,8 +1,8 @@
 using System;
 using DortaTra.Core.Notification;
 using DortaTra.DataStructures.Alarming;
-using DortaTra.Security;
-using DortaTra.Logging;
+using Security;
+using Logging;
 using Twilio;
 using Twilio.Exceptions;
 using Twilio.Rest.Api.V2010.Account;

@@ -82,7 +82,7 @@ Namespace ImageLists
                 ' The failure is only logged, so the class still initializes. The list then holds
                 ' only the images added before the exception, and indices beyond them are out of
                 ' range.
-                DortaTra.Logging.DiagnosticServices.Log(e)
+                Logging.DiagnosticServices.Log(e)
             Finally
                 ' The brushes are needed only while AddIcon draws, so they are released here
                 ' whether or not every icon was added.
@@ -199,6 +199,48 @@ Namespace ImageLists
 
             Public Const InstrumentICPDas7017 As Integer = (27 * OverlayCount)
             Public Const InstrumentICPDas7045 As Integer = (28 * OverlayCount)
+
+            Private Sub New()
+                ' Do not allow this class to to be constructed.
+            End Sub
+        End Class
+
+        ''' <summary>
+        ''' The ImageIndex constants under the names the real-time status view picks them by.
+        ''' </summary>
+        Public Class SS_ImageIndex
+            Public Const Unassigned As Integer = ImageIndex.InstrumentOther
+
+            Public Const SerialPort As Integer = ImageIndex.ConnectionSerial
+            Public Const Ethernet As Integer = ImageIndex.ConnectionEthernet
+
+            Public Const Handheld As Integer = ImageIndex.InstrumentLorledorHandheld
+            Public Const Solair110 As Integer = ImageIndex.InstrumentLorledorSolair1100
+            Public Const Solair As Integer = ImageIndex.InstrumentLorledorSolair3100
+            Public Const Solair350 As Integer = ImageIndex.InstrumentLorledorSolair3200
+            Public Const NC As Integer = ImageIndex.InstrumentLorledorNanoCount50
+            Public Const NCPlus As Integer = ImageIndex.InstrumentLorledorNanoCount50Plus
+            Public Const RemoteLPC As Integer = ImageIndex.InstrumentLorledorRemoteLpc0_2
+            Public Const RemoteLD As Integer = ImageIndex.InstrumentLorledorRemote1100LD
+            Public Const Remote110 As Integer = ImageIndex.InstrumentLorledorRemote1104
+            Public Const Remote4 As Integer = ImageIndex.InstrumentLorledorRemote3014
+            Public Const Remote4P As Integer = ImageIndex.InstrumentLorledorRemote3014P
+            Public Const Remote4V As Integer = ImageIndex.InstrumentLorledorRemote3014i
+            Public Const Remote4PN As Integer = ImageIndex.InstrumentLorledorRemote5104PN
+            Public Const AMC As Integer = ImageIndex.InstrumentLorledorAmcManifoldCtrl
+            Public Const ManifoldMini As Integer = ImageIndex.InstrumentLorledorManifoldCtrl6
+            Public Const Manifold As Integer = ImageIndex.InstrumentLorledorManifoldCtrl32
+            Public Const Multiplexer As Integer = ImageIndex.InstrumentLorledorMiniMultiplexer
+            ' Both name the active count sampler (RAC).
+            Public Const Rac As Integer = ImageIndex.InstrumentLorledorActiveCountSampler
+            Public Const Neptune As Integer = ImageIndex.InstrumentLorledorActiveCountSampler
+            Public Const ApexR As Integer = ImageIndex.InstrumentLorledorApexR5
+            Public Const ApexRp As Integer = ImageIndex.InstrumentLorledorApexRXP
+            Public Const ApexZ As Integer = ImageIndex.InstrumentLorledorApexZ3
+            Public Const ApexP As Integer = ImageIndex.InstrumentLorledorPeak
+            Public Const Vertex As Integer = ImageIndex.InstrumentLorledorVertex
+            Public Const LD7017 As Integer = ImageIndex.InstrumentICPDas7017
+            Public Const LD7045 As Integer = ImageIndex.InstrumentICPDas7045
 
             Private Sub New()
                 ' Do not allow this class to to be constructed.

@@ -1,5 +1,5 @@
 Imports DortaTra.Core
-Imports DortaTra.Security
+Imports Security
 
 Namespace ImageLists
     ''' <summary>
@@ -33,7 +33,7 @@ Namespace ImageLists
             Catch e As Exception
                 ' Only logged. The lists may be left with fewer than six images, and a later index
                 ' can then be out of range.
-                DortaTra.Logging.DiagnosticServices.Log(e)
+                Logging.DiagnosticServices.Log(e)
             End Try
         End Sub
 

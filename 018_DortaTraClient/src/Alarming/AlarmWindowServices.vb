@@ -87,7 +87,7 @@ Namespace Alarming
             ' Log the event
             Dim message As String = Core.Strings.LogAlarmTriggerAdded
             message = String.Format(message, addedConfig.Name)
-            Database.Database.LogServices.Write(LogEntryType.AlarmTriggerModified, message, False)
+            Database.Database.LogServices.Write(LogEntryType.Add, message, False)
 
             Return addedConfig
 

@@ -482,7 +482,7 @@ Public Class FormViewAlarmTriggers
 
                                 ' Log it.
                                 msg = String.Format(DortaTra.Core.Strings.LogAlarmTriggerDeleted, config.Name)
-                                Dim log As Logging.LogEntryType = Logging.LogEntryType.ConfigChanged
+                                Dim log As Logging.LogEntryType = Logging.LogEntryType.Delete
                                 DortaTra.Database.Database.LogServices.Write(log, msg, False)
                             End If
                         End If

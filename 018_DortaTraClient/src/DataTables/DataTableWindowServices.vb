@@ -52,7 +52,7 @@ Namespace DataTables
             End If
 
             Dim sMsg As String = String.Format(Strings.LogDataTableAdded, DataTableServices.BuildUniqueName(oConfig))
-            Database.LogServices.Write(Logging.LogEntryType.UserAction, sMsg, False)
+            Database.LogServices.Write(Logging.LogEntryType.Add, sMsg, False)
 
             Return oConfig
         End Function

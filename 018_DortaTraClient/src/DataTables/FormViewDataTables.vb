@@ -312,7 +312,7 @@ Public Class FormViewDataTables
 
                                         tableName = DataTableServices.BuildUniqueName(cfgTable)
                                         message = String.Format(Core.Strings.LogDataTableDeleted, tableName)
-                                        Database.Database.LogServices.Write(Logging.LogEntryType.Event, message, False)
+                                        Database.Database.LogServices.Write(Logging.LogEntryType.Delete, message, False)
                                     End If
                                 End If
                             End If

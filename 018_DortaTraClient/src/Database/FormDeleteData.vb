@@ -87,7 +87,7 @@ Namespace Database
                 msg = String.Format(msg, DatabaseServices.DB.Data.PathFileName, dtpEndTime.Value.ToShortDateString())
             End If
 
-            LogServices.Write(Logging.LogEntryType.DatabaseChanged, msg, False)
+            LogServices.Write(Logging.LogEntryType.Delete, msg, False)
             DatabaseServices.Compact(DatabaseServices.DB.Data, DatabaseServices.DB.Data.PathFileName)
 
             ' Publish message to GUI for user

@@ -122,7 +122,7 @@ Partial Public Class FormSetupAutoMaintenance
             PropertyManager.Set("db_auto_expire_enable", bitProperty)
             ' Logged as 1 when enabled and -1 when disabled.
             quip = String.Format(Strings.LogDatabaseAutoExpireEnableChanged, Eval.IIf(bitProperty, 1, -1))
-            LogServices.Write(Logging.LogEntryType.DatabaseSettingChanged, quip, False)
+            LogServices.Write(Logging.LogEntryType.Modify, quip, False)
         End If
 
         ' Used when the combo has no selection.
@@ -152,7 +152,7 @@ Partial Public Class FormSetupAutoMaintenance
                 .TimeSpan = New TimeSpan(time2, 0, 0, 0)
                 Dim oldvalue As String = .ToString
                 quip = String.Format(Strings.LogDatabaseAutoExpireTimeChanged, oldvalue, newvalue)
-                LogServices.Write(Logging.LogEntryType.DatabaseSettingChanged, quip, False)
+                LogServices.Write(Logging.LogEntryType.Modify, quip, False)
             End With
         End If
 

@@ -37,7 +37,7 @@ Public Class FormPost
 		End If
 
 		' Post to the Event Log
-		DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.UserDefined,
+		DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Post,
 													Me.txtMessage.Text, False)
 		' Log successful, allow dialog closing
 		Me.DialogResult = DialogResult.OK

@@ -375,7 +375,7 @@ Partial Public Class FormViewGraphs
                                             ' log it
                                             msg = String.Format(Strings.LogGraphDeleted, _
                                                                 GraphServices.BuildUniqueName(config))
-                                            Database.Database.LogServices.Write(Logging.LogEntryType.GraphDeleted, msg, False)
+                                            Database.Database.LogServices.Write(Logging.LogEntryType.Delete, msg, False)
                                         End If
 
                                     End If

@@ -40,7 +40,7 @@ Public Class GraphWindowServices
             Dim strLog As String = String.Format(
                 DortaTra.Core.Strings.LogGraphAdded, GraphServices.BuildUniqueName(cfgGraph))
             ' Logged only after the add succeeded.
-            Database.Database.LogServices.Write(Logging.LogEntryType.GraphAdded, strLog, False)
+            Database.Database.LogServices.Write(Logging.LogEntryType.Add, strLog, False)
 
             Return cfgGraph
         End If

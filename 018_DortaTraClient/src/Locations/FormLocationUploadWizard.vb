@@ -623,7 +623,7 @@ Partial Public Class FormLocationUploadWizard
         ' The timeout is logged as an error before the user is warned, then the wizard returns to
         ' connection setup.
         Dim sMessage As String = Strings.LogLocationUploadTimeout
-        Database.Database.LogServices.Write(Logging.LogEntryType.ErrorMessage, sMessage, False)
+        Database.Database.LogServices.Write(Logging.LogEntryType.Error, sMessage, False)
 
         ' Warn the user about the error
         sMessage = Strings.ErrorLocationUploadWizardTimeout
@@ -698,7 +698,7 @@ Partial Public Class FormLocationUploadWizard
         If (dlgResult = Windows.Forms.DialogResult.Yes) Then Return False
 
         sMessage = Strings.LogLocationUploadCanceled
-        Database.Database.LogServices.Write(Logging.LogEntryType.ErrorMessage, sMessage, False)
+        Database.Database.LogServices.Write(Logging.LogEntryType.Error, sMessage, False)
         Return True
     End Function
 

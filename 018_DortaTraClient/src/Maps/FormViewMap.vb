@@ -332,7 +332,7 @@ Public Class FormViewMap
         If MapServices.Items.Remove(m_mapController.MapConfig.MapID) Then
             'success
             strMsg = String.Format(Strings.LogMapDeleted, MapServices.BuildUniqueName(m_mapController.MapConfig))
-            Database.Database.LogServices.Write(LogEntryType.Definitions, strMsg, False)
+            Database.Database.LogServices.Write(LogEntryType.Delete, strMsg, False)
         End If
     End Sub
 

@@ -337,7 +337,7 @@ Namespace Maps
 
                                     'Log the event.
                                     strMsg = String.Format(Strings.LogMapDeleted, MapServices.BuildUniqueName(cfgMap))
-                                    Database.Database.LogServices.Write(Logging.LogEntryType.ObjectModified, strMsg, False)
+                                    Database.Database.LogServices.Write(Logging.LogEntryType.Delete, strMsg, False)
                                 End If
                             End If
                         End If

@@ -72,7 +72,7 @@ Public Class MapWindowServices
         '   Log It
         '-------------------------------------------------------------------------------------
 
-        Database.Database.LogServices.Write(Logging.LogEntryType.Creation, String.Format(Strings.LogMapAdded, MapServices.BuildUniqueName(itsConfig)), False)
+        Database.Database.LogServices.Write(Logging.LogEntryType.Add, String.Format(Strings.LogMapAdded, MapServices.BuildUniqueName(itsConfig)), False)
 
         '-------------------------------------------------------------------------------------
         '   Return

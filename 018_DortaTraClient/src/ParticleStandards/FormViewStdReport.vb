@@ -184,7 +184,7 @@ Public Class FormViewStdReport
 
                         'Delete report
                         If StdReportServices.Items.Remove(m_reportBuilder.Config.StdReportID) Then
-                            Database.LogServices.Write(Logging.LogEntryType.Journal, String.Format(LogStdReportDeleted, StdReportServices.BuildUniqueName(m_reportBuilder.Config)), False)
+                            Database.LogServices.Write(Logging.LogEntryType.Delete, String.Format(LogStdReportDeleted, StdReportServices.BuildUniqueName(m_reportBuilder.Config)), False)
                         End If
                     End If
                 End If

@@ -460,7 +460,7 @@ Namespace ParticleStandards
                                         Core.Strings.LogStdReportDeleted, _
                                         StdReportServices.BuildUniqueName(cfgReport))
 
-                                    Database.LogServices.Write(Logging.LogEntryType.Deleted, strMessage, False)
+                                    Database.LogServices.Write(Logging.LogEntryType.Delete, strMessage, False)
                                 End If
                             End If
                         End If

@@ -36,7 +36,7 @@ Public Class StdReportWindowServices
 
         ' write a log entry
         Dim sMessage As String = String.Format(DortaTra.Core.Strings.LogStdReportAdded, StdReportServices.BuildUniqueName(config))
-        DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.ConfigChange, sMessage, False)
+        DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Add, sMessage, False)
 
         Return config
     End Function

@@ -316,7 +316,7 @@ Namespace Properties
             ' Nothing is stored through PropertyManager; the registry value is the only record of
             ' this setting.
             sReason = String.Format(sReason, Eval.IIf(chkRunOnStartup.Checked, 1, -1))
-            Database.Database.LogServices.Write(Logging.LogEntryType.Update, sReason, False)
+            Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sReason, False)
 
         End Sub
 
@@ -607,7 +607,7 @@ Namespace Properties
             ' Log
             sReason = String.Format(sLogFormatMessage, Eval.IIf(bNewValue, 1, -1))
             ' Logged only after PropertyManager.Set reports success.
-            Database.Database.LogServices.Write(Logging.LogEntryType.Update, sReason, False)
+            Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sReason, False)
 
         End Sub
 
@@ -704,7 +704,7 @@ Namespace Properties
                 ' Log
                 sReason = String.Format(sLogFormatMessage, curUnit.NameShort, newUnit.NameShort)
                 ' The log format receives the old and new short unit names.
-                Database.Database.LogServices.Write(Logging.LogEntryType.Update, sReason, False)
+                Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sReason, False)
             End If
 
         End Sub
@@ -754,7 +754,7 @@ Namespace Properties
 
                 ' Log
                 strCurrentValue = String.Format(sLogResKey, oldValue.ToString(), newValue.ToString())
-                Database.Database.LogServices.Write(Logging.LogEntryType.Update, strCurrentValue, False)
+                Database.Database.LogServices.Write(Logging.LogEntryType.Modify, strCurrentValue, False)
             End If
 
         End Sub
@@ -827,7 +827,7 @@ Namespace Properties
                 ' Log
                 sReason = String.Format(sLogFormatMessage, oldVal, newVal)
                 ' The log shows the formatted old text and the raw new text.
-                Database.Database.LogServices.Write(Logging.LogEntryType.Update, sReason, False)
+                Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sReason, False)
             End If
 
         End Sub
@@ -864,7 +864,7 @@ Namespace Properties
 
                 ' Log
                 sReason = String.Format(sLogFormatMessage, oldVal.ToString(), newVal.ToString())
-                Database.Database.LogServices.Write(Logging.LogEntryType.Update, sReason, False)
+                Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sReason, False)
 
             End If
 

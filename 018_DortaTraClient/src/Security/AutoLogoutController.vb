@@ -348,7 +348,7 @@ Namespace Security
                End If
 
                If bContinue Then
-                  DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Security, _
+                  DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Logout, _
                      Strings.LogAutoLogout, _
                      False)
                   ' The warning interval stays on this timer until Update sets a new one. Interval

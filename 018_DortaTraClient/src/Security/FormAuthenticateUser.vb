@@ -76,7 +76,7 @@ Namespace Security
                   Exit Sub
 
                Else
-                  DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Security, _
+                  DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Alert, _
                      Strings.LogUserAuthenticationFailed, _
                      False)
                   Me.DialogResult = Windows.Forms.DialogResult.Abort

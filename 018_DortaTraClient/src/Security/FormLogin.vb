@@ -109,7 +109,7 @@ Public Class FormLogin
                 Me.DialogResult = Windows.Forms.DialogResult.None
             Else
                 ' Maximum number of retries exceeded.
-                Database.Database.LogServices.Write(Logging.LogEntryType.SystemFailure, Core.Strings.LogLoginMaxRetriesExceeded, False)
+                Database.Database.LogServices.Write(Logging.LogEntryType.Alert, Core.Strings.LogLoginMaxRetriesExceeded, False)
                 Me.DialogResult = Windows.Forms.DialogResult.Abort
             End If
         ElseIf cfgUser.Authority.CompareTo(m_minAuthority) < 0 Then
@@ -159,9 +159,9 @@ Public Class FormLogin
             Database.Database.UserServices.CurrentUser = cfgUser
 
             ' Write entries to system log: for successful login and where present, password change
-            Database.Database.LogServices.Write(Logging.LogEntryType.LoginSuccess, String.Empty, False)
+            Database.Database.LogServices.Write(Logging.LogEntryType.Login, String.Empty, False)
             ' sMessage is non-empty only after a successful forced or expiry change.
-            If sMessage.Length > 0 Then Database.Database.LogServices.Write(Logging.LogEntryType.LoginPasswordChanged, sMessage, False)
+            If sMessage.Length > 0 Then Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sMessage, False)
 
             Me.DialogResult = Windows.Forms.DialogResult.OK
         End If

@@ -78,7 +78,7 @@ Public Class FormSetupAppLogin
             Message = DortaTra.Core.Strings.LogLoginEnableModified
             ' Logged as 1 for on and -1 for off.
             Message = String.Format(Message, Eval.IIf(NewValue, 1, -1))
-            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.PropertyModified, Message, False)
+            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Modify, Message, False)
         End If
 
         ' Set login_on_startup
@@ -87,7 +87,7 @@ Public Class FormSetupAppLogin
             DortaTra.Database.Properties.PropertyManager.Set("login_on_startup", NewValue)
             Message = DortaTra.Core.Strings.LogLoginOnStartupModified
             Message = String.Format(Message, Eval.IIf(NewValue, 1, -1))
-            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.PropertyModified, Message, False)
+            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Modify, Message, False)
         End If
 
         ' Set simple login
@@ -97,7 +97,7 @@ Public Class FormSetupAppLogin
             Message = DortaTra.Core.Strings.LogLoginSimpleEnableModified
             ' Inverted back so the log records the checkbox state, not the stored property.
             Message = String.Format(Message, Eval.IIf(Not NewValue, 1, -1))
-            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.PropertyModified, Message, False)
+            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Modify, Message, False)
         End If
 
         ' Set authenticate
@@ -106,7 +106,7 @@ Public Class FormSetupAppLogin
             DortaTra.Database.Properties.PropertyManager.Set("login_authenticate", NewValue)
             Message = DortaTra.Core.Strings.LogLoginAuthenticateEnableModified
             Message = String.Format(Message, Eval.IIf(NewValue, 1, -1))
-            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.PropertyModified, Message, False)
+            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Modify, Message, False)
         End If
 
         ' Set min password length
@@ -115,7 +115,7 @@ Public Class FormSetupAppLogin
             DortaTra.Database.Properties.PropertyManager.Set("login_minimum_password_length", NewIntValue)
             Message = DortaTra.Core.Strings.LogLoginMinPasswordLengthChanged
             Message = String.Format(Message, NewIntValue)
-            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.PropertyModified, Message, False)
+            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Modify, Message, False)
         End If
 
         Me.DialogResult = DialogResult.OK

@@ -355,7 +355,7 @@ Public Class FormViewUsers
                             If DortaTra.Database.Database.UserServices.Items.Remove(cfg.UserID) Then
                                 'log the event
                                 sMessage = String.Format(DortaTra.Core.Strings.LogUserDeleted, cfg.NameFull)
-                                DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Security, sMessage, False)
+                                DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Delete, sMessage, False)
                             End If
                         End If
                     End If

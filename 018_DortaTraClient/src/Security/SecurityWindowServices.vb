@@ -123,7 +123,7 @@ Public Class SecurityWindowServices
 
         'log request
         Dim strMsg As String = String.Format(Core.Strings.LogUserAdded(), config.NameFull)
-        LogServices.Write(Logging.LogEntryType.UserMessage, strMsg, False)
+        LogServices.Write(Logging.LogEntryType.Add, strMsg, False)
         Return config
     End Function
 

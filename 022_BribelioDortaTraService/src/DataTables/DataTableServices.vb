@@ -284,14 +284,14 @@ Public Class DataTableServices
             ' The old name is built with the old owner, so an owner change also shows in this
             ' entry.
             Dim s_entry As String = String.Format(s_template, BuildUniqueName(cfgTableOld), sDataTableDesc)
-            LogServices.Write(Logging.LogEntryType.ConfigurationChange, s_entry, False)
+            LogServices.Write(Logging.LogEntryType.Modify, s_entry, False)
         End If
 
         ' owner
         If cfgTableNew.OwnerID <> cfgTableOld.OwnerID Then
             Dim s_template As String = Strings.LogDataTableOwnerChanged
             Dim s_entry As String = String.Format(s_template, cfgOwnerOld.NameFull, cfgOwnerNew.NameFull, sDataTableDesc)
-            LogServices.Write(Logging.LogEntryType.ConfigurationChange, s_entry, False)
+            LogServices.Write(Logging.LogEntryType.Modify, s_entry, False)
         End If
 
         ' is public
@@ -300,35 +300,35 @@ Public Class DataTableServices
             ' The template gets 1 when the flag is turned on and -1 when it is turned off, not a
             ' Boolean.
             Dim s_entry As String = String.Format(s_template, Eval.IIf(cfgTableNew.IsPublic, 1, -1), sDataTableDesc)
-            LogServices.Write(Logging.LogEntryType.ConfigurationChange, s_entry, False)
+            LogServices.Write(Logging.LogEntryType.Modify, s_entry, False)
         End If
 
         ' show instrument
         If cfgTableNew.ShowInstrument <> cfgTableOld.ShowInstrument Then
             Dim s_template As String = Strings.LogDataTableShowInstrumentChanged
             Dim s_entry As String = String.Format(s_template, Eval.IIf(cfgTableNew.ShowInstrument, 1, -1), sDataTableDesc)
-            LogServices.Write(Logging.LogEntryType.ConfigurationChange, s_entry, False)
+            LogServices.Write(Logging.LogEntryType.Modify, s_entry, False)
         End If
 
         ' show location
         If cfgTableNew.ShowLocation <> cfgTableOld.ShowLocation Then
             Dim s_template As String = Strings.LogDataTableShowLocationChanged
             Dim s_entry As String = String.Format(s_template, Eval.IIf(cfgTableNew.ShowLocation, 1, -1), sDataTableDesc)
-            LogServices.Write(Logging.LogEntryType.ConfigurationChange, s_entry, False)
+            LogServices.Write(Logging.LogEntryType.Modify, s_entry, False)
         End If
 
         ' show channel
         If cfgTableNew.ShowChannel <> cfgTableOld.ShowChannel Then
             Dim s_template As String = Strings.LogDataTableShowChannelChanged
             Dim s_entry As String = String.Format(s_template, Eval.IIf(cfgTableNew.ShowChannel, 1, -1), sDataTableDesc)
-            LogServices.Write(Logging.LogEntryType.ConfigurationChange, s_entry, False)
+            LogServices.Write(Logging.LogEntryType.Modify, s_entry, False)
         End If
 
         ' duration type
         If cfgTableNew.DurationType <> cfgTableOld.DurationType Then
             Dim s_template As String = Strings.LogDataTableDurationTypeChanged
             Dim s_entry As String = String.Format(s_template, GetDurationTypeName(cfgTableOld.DurationType), GetDurationTypeName(cfgTableNew.DurationType), sDataTableDesc)
-            LogServices.Write(Logging.LogEntryType.ConfigurationChange, s_entry, False)
+            LogServices.Write(Logging.LogEntryType.Modify, s_entry, False)
         End If
 
         ' start time
@@ -338,7 +338,7 @@ Public Class DataTableServices
             Dim s_format As String = Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern & " HH:mm:ss"
             Dim s_template As String = Strings.LogDataTableStartTimeChanged
             Dim s_entry As String = String.Format(s_template, cfgTableOld.StartTime.ToString(s_format), cfgTableNew.StartTime.ToString(s_format), sDataTableDesc)
-            LogServices.Write(Logging.LogEntryType.ConfigurationChange, s_entry, False)
+            LogServices.Write(Logging.LogEntryType.Modify, s_entry, False)
         End If
 
         ' end time
@@ -346,7 +346,7 @@ Public Class DataTableServices
             Dim s_format As String = Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern & " HH:mm:ss"
             Dim s_template As String = Strings.LogDataTableEndTimeChanged
             Dim s_entry As String = String.Format(s_template, cfgTableOld.EndTime.ToString(s_format), cfgTableNew.EndTime.ToString(s_format), sDataTableDesc)
-            LogServices.Write(Logging.LogEntryType.ConfigurationChange, s_entry, False)
+            LogServices.Write(Logging.LogEntryType.Modify, s_entry, False)
         End If
 
         ' rolling time
@@ -359,7 +359,7 @@ Public Class DataTableServices
             t2 = cfgTableNew.RollingDuration.Subtract(t2)
             Dim s_template As String = Strings.LogDataTableRollingDurationChanged
             Dim s_entry As String = String.Format(s_template, cfgTableOld.RollingDuration.Days.ToString("0"), t1.ToString, cfgTableNew.RollingDuration.Days.ToString("0"), t2.ToString, sDataTableDesc)
-            LogServices.Write(Logging.LogEntryType.ConfigurationChange, s_entry, False)
+            LogServices.Write(Logging.LogEntryType.Modify, s_entry, False)
         End If
 
         ' data set list
@@ -388,7 +388,7 @@ Public Class DataTableServices
                         sTemplate = Strings.LogDataTableAddedDataSet
                         ' DataOrder is zero-based, so one is added for display.
                         sEntry = String.Format(sTemplate, DataSetServices.Items.Item(c_item_new.DataSetID), (c_item_new.DataOrder + 1S).ToString, sDataTableDesc)
-                        LogServices.Write(Logging.LogEntryType.ConfigurationChange, sEntry, False)
+                        LogServices.Write(Logging.LogEntryType.Modify, sEntry, False)
 
                     End If
 
@@ -414,7 +414,7 @@ Public Class DataTableServices
                         ' removed
                         sTemplate = Strings.LogDataTableRemovedDataSet
                         sEntry = String.Format(sTemplate, DataSetServices.Items.Item(c_item_new.DataSetID), sDataTableDesc)
-                        LogServices.Write(Logging.LogEntryType.ConfigurationChange, sEntry, False)
+                        LogServices.Write(Logging.LogEntryType.Modify, sEntry, False)
 
                     End If
 
@@ -445,7 +445,7 @@ Public Class DataTableServices
                         ' moved
                         s_template = Strings.LogDataTableMovedDataSet
                         s_entry = String.Format(s_template, DataSetServices.Items.Item(i_configuration_item_id), c_ditem_old.DataOrder + 1S, i_display_order + 1S, sDataTableDesc)
-                        LogServices.Write(Logging.LogEntryType.ConfigurationChange, s_entry, False)
+                        LogServices.Write(Logging.LogEntryType.Modify, s_entry, False)
                     End If
 
                 End If

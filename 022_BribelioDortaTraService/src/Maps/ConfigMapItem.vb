@@ -291,7 +291,7 @@ Public Class ConfigMapItemAlarmGroup
 
         Dim sMessage As String = Global.DortaTra.Core.Strings.LogMapItemAlarmGroupAdded
         sMessage = String.Format(sMessage, Name, sMapName)
-        Global.DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Configuration_MapModule, sMessage, False)
+        Global.DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sMessage, False)
     End Sub
 
     Public Overloads Overrides Sub LogRemove(ByVal sMapName As String)
@@ -301,7 +301,7 @@ Public Class ConfigMapItemAlarmGroup
 
         Dim sMessage As String = Global.DortaTra.Core.Strings.LogMapItemAlarmGroupRemoved
         sMessage = String.Format(sMessage, Name, sMapName)
-        Global.DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Configuration_MapModule, sMessage, False)
+        Global.DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sMessage, False)
     End Sub
 
     Public Overrides Sub LogChanges(ByVal sMapName As String, ByVal cfgMapItemOld As ConfigMapItem)
@@ -322,7 +322,7 @@ Public Class ConfigMapItemAlarmGroup
             sMessage = String.Format(sMessage, Name,
                                      CSng(cfgMapItemOld.Point.X * 100).ToString("0.00"), CSng(cfgMapItemOld.Point.Y * 100).ToString("0.00"),
                                      CSng(Me.Point.X * 100).ToString("0.00"), CSng(Me.Point.Y * 100).ToString("0.00"), sMapName)
-            Global.DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Configuration_MapModule, sMessage, False)
+            Global.DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sMessage, False)
         End If
     End Sub
 

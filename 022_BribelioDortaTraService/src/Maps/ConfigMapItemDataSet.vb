@@ -117,7 +117,7 @@ Public Class ConfigMapItemDataSet
         sText = String.Format(sText, DataSetName, sMapName)
 
         ' (1) Log our messages
-        Database.LogServices.Write(Logging.LogEntryType.Notice, sText, False)
+        Database.LogServices.Write(Logging.LogEntryType.Modify, sText, False)
     End Sub
 
     Public Overrides Sub LogRemove(sMapName As String)
@@ -134,7 +134,7 @@ Public Class ConfigMapItemDataSet
         sText = String.Format(sText, DataSetName, sMapName)
 
         ' (1) Log our messages
-        Database.LogServices.Write(Logging.LogEntryType.Notice, sText, False)
+        Database.LogServices.Write(Logging.LogEntryType.Modify, sText, False)
     End Sub
 
     Public Overrides Sub LogChanges(sMapName As String, cfgMapItemOld As ConfigMapItem)
@@ -162,7 +162,7 @@ Public Class ConfigMapItemDataSet
             sText = String.Format(sText, DataSetName, (cfgMapItemOld.Point.X * 100.0F).ToString("0.00"), (cfgMapItemOld.Point.Y * 100.0F).ToString("0.00"), (Point.X * 100.0F).ToString("0.00"), (Point.Y * 100.0F).ToString("0.00"), sMapName)
 
             ' (4) Log our messages
-            Database.LogServices.Write(Logging.LogEntryType.Notice, sText, False)
+            Database.LogServices.Write(Logging.LogEntryType.Modify, sText, False)
         End If
     End Sub
 #End Region

@@ -95,7 +95,7 @@ Public Class ConfigMapItemInstrument
         sText = String.Format(sText, Name, sMapName)
 
         ' (1) Log our messages
-        Database.LogServices.Write(Logging.LogEntryType.Notice, sText, False)
+        Database.LogServices.Write(Logging.LogEntryType.Modify, sText, False)
     End Sub
 
     Public Overrides Sub LogRemove(sMapName As String)
@@ -112,7 +112,7 @@ Public Class ConfigMapItemInstrument
         sText = String.Format(sText, Name, sMapName)
 
         ' (1) Log our messages
-        Database.LogServices.Write(Logging.LogEntryType.Notice, sText, False)
+        Database.LogServices.Write(Logging.LogEntryType.Modify, sText, False)
     End Sub
 
     Public Overrides Sub LogChanges(sMapName As String, cfgMapItemOld As ConfigMapItem)
@@ -140,7 +140,7 @@ Public Class ConfigMapItemInstrument
             sText = String.Format(sText, Name, (cfgMapItemOld.Point.X * 100.0F).ToString("0.00"), (cfgMapItemOld.Point.Y * 100.0F).ToString("0.00"), (Point.X * 100.0F).ToString("0.00"), (Point.Y * 100.0F).ToString("0.00"), sMapName)
 
             ' (4) Log our messages
-            Database.LogServices.Write(Logging.LogEntryType.Notice, sText, False)
+            Database.LogServices.Write(Logging.LogEntryType.Modify, sText, False)
         End If
     End Sub
 #End Region

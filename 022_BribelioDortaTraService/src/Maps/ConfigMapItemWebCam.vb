@@ -125,7 +125,7 @@ Public Class ConfigMapItemWebCam
         sText = String.Format(sText, Name, sMapName)
 
         ' (1) Log our messages
-        Database.LogServices.Write(Logging.LogEntryType.Notice, sText, False)
+        Database.LogServices.Write(Logging.LogEntryType.Modify, sText, False)
     End Sub
 
     Public Overrides Sub LogRemove(sMapName As String)
@@ -142,7 +142,7 @@ Public Class ConfigMapItemWebCam
         sText = String.Format(sText, Name, sMapName)
 
         ' (1) Log our messages
-        Database.LogServices.Write(Logging.LogEntryType.Notice, sText, False)
+        Database.LogServices.Write(Logging.LogEntryType.Modify, sText, False)
     End Sub
 
     Public Overrides Sub LogChanges(sMapName As String, cfgMapItemOld As ConfigMapItem)
@@ -172,7 +172,7 @@ Public Class ConfigMapItemWebCam
             sText = String.Format(sText, cfgMapItemOld.Name, Name, sMapName)
 
             ' (4) Log our messages
-            Database.LogServices.Write(Logging.LogEntryType.Notice, sText, False)
+            Database.LogServices.Write(Logging.LogEntryType.Modify, sText, False)
         End If
 
         ' (5) Check for url changes
@@ -182,7 +182,7 @@ Public Class ConfigMapItemWebCam
             sText = String.Format(sText, Name, cfgMapItemWebCam.WebCamUrl, WebCamUrl, sMapName)
 
             ' (7) Log our messages
-            Database.LogServices.Write(Logging.LogEntryType.Notice, sText, False)
+            Database.LogServices.Write(Logging.LogEntryType.Modify, sText, False)
         End If
 
         ' (8) Check for location changes
@@ -194,7 +194,7 @@ Public Class ConfigMapItemWebCam
             sText = String.Format(sText, Name, (cfgMapItemOld.Point.X * 100.0F).ToString("0.00"), (cfgMapItemOld.Point.Y * 100.0F).ToString("0.00"), (Point.X * 100.0F).ToString("0.00"), (Point.Y * 100.0F).ToString("0.00"), sMapName)
 
             ' (10) Log our messages
-            Database.LogServices.Write(Logging.LogEntryType.Notice, sText, False)
+            Database.LogServices.Write(Logging.LogEntryType.Modify, sText, False)
         End If
     End Sub
 #End Region

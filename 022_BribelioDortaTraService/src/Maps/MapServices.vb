@@ -247,7 +247,7 @@ Namespace Maps
         ''' </summary>
         Public Shared Sub LogChanges(ByVal cfgMapNew As ConfigMap, ByVal cfgMapOld As ConfigMap)
 
-            Const LogType As LogEntryType = LogEntryType.ConfigMap
+            Const LogType As LogEntryType = LogEntryType.Modify
             Dim sLogMessage As String
 
             Dim cfgUserOwnerNew As ConfigUser

@@ -255,20 +255,20 @@ Namespace ParticleStandards
 				' The old name is built with the old owner, so a rename that also changes owner
 				' shows both full names.
 				sText = String.Format(sFormatter, BuildUniqueName(cfgReportOld), sUniqueName)
-				LogServices.Write(LogEntryType.ConfigEdit, sText, False)
+				LogServices.Write(LogEntryType.Modify, sText, False)
 			End If
 
 			If Not cfgReportNew.OwnerID = cfgReportOld.OwnerID Then
 				sFormatter = LogStdReportOwnerChanged
 				sText = String.Format(sFormatter, cfgUserOld.NameFull, cfgUserNew.NameFull, sUniqueName)
-				LogServices.Write(LogEntryType.ConfigEdit, sText, False)
+				LogServices.Write(LogEntryType.Modify, sText, False)
 			End If
 
 			If Not cfgReportNew.IsPublic = cfgReportOld.IsPublic Then
 				sFormatter = LogStdReportPublicAccessChanged
 				' Public access is passed as 1 for public and -1 for private, not as a Boolean.
 				sText = String.Format(sFormatter, Eval.IIf(cfgReportNew.IsPublic, 1, -1), sUniqueName)
-				LogServices.Write(LogEntryType.ConfigEdit, sText, False)
+				LogServices.Write(LogEntryType.Modify, sText, False)
 			End If
 
 			If Not cfgReportNew.StartTime.Equals(cfgReportOld.StartTime) Then
@@ -276,19 +276,19 @@ Namespace ParticleStandards
 				' log text differs between cultures.
 				sFormatter = CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern + " HH:mm:ss"
 				sText = String.Format(LogStdReportStartTimeChanged, cfgReportOld.StartTime.ToString(sFormatter), cfgReportNew.StartTime.ToString(sFormatter), sUniqueName)
-				LogServices.Write(LogEntryType.ConfigEdit, sText, False)
+				LogServices.Write(LogEntryType.Modify, sText, False)
 			End If
 
 			If Not cfgReportNew.EndTime.Equals(cfgReportOld.EndTime) Then
 				sFormatter = CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern + " HH:mm:ss"
 				sText = String.Format(LogStdReportEndTimeChanged, cfgReportOld.EndTime.ToString(sFormatter), cfgReportNew.EndTime.ToString(sFormatter), sUniqueName)
-				LogServices.Write(LogEntryType.ConfigEdit, sText, False)
+				LogServices.Write(LogEntryType.Modify, sText, False)
 			End If
 
 			If Not cfgReportNew.StandardType.Equals(cfgReportOld.StandardType) Then
 				sFormatter = LogStdReportStandardChanged
 				sText = String.Format(sFormatter, StdServices.GetStandardName(cfgReportOld.StandardType), StdServices.GetStandardName(cfgReportNew.StandardType), sUniqueName)
-				LogServices.Write(LogEntryType.ConfigEdit, sText, False)
+				LogServices.Write(LogEntryType.Modify, sText, False)
 			End If
 
 			' Only the new level is checked for Nothing before both are compared.
@@ -296,7 +296,7 @@ Namespace ParticleStandards
 				If Not cfgReportNew.ClassLevel.Equals(cfgReportOld.ClassLevel) Then
 					sFormatter = LogStdReportClassChanged
 					sText = String.Format(sFormatter, cfgReportOld.ClassLevel.Name, cfgReportNew.ClassLevel.Name, sUniqueName)
-					LogServices.Write(LogEntryType.ConfigEdit, sText, False)
+					LogServices.Write(LogEntryType.Modify, sText, False)
 				End If
 			End If
 
@@ -305,13 +305,13 @@ Namespace ParticleStandards
 				' "0.0##" keeps one to three decimals, e.g. 12 gives "12.0" and 3.14159 gives
 				' "3.142".
 				sText = String.Format(sFormatter, cfgReportOld.RoomArea.ToString("0.0##"), cfgReportNew.RoomArea.ToString("0.0##"), sUniqueName)
-				LogServices.Write(LogEntryType.ConfigEdit, sText, False)
+				LogServices.Write(LogEntryType.Modify, sText, False)
 			End If
 
 			If Not cfgReportNew.RoomAreaUnits.Equals(cfgReportOld.RoomAreaUnits) Then
 				sFormatter = LogStdReportRoomAreaUnitsChanged
 				sText = String.Format(sFormatter, cfgReportOld.RoomAreaUnits.NameShort, cfgReportNew.RoomAreaUnits.NameShort, sUniqueName)
-				LogServices.Write(LogEntryType.ConfigEdit, sText, False)
+				LogServices.Write(LogEntryType.Modify, sText, False)
 			End If
 
 			If Not cfgReportNew.RoomAirFlow = cfgReportOld.RoomAirFlow Then
@@ -319,14 +319,14 @@ Namespace ParticleStandards
 				' Each side's name is resolved with its own standard type, since air flow names
 				' depend on the standard.
 				sText = String.Format(sFormatter, StdServices.GetRoomAirFlowName(cfgReportOld.StandardType, cfgReportOld.RoomAirFlow), StdServices.GetRoomAirFlowName(cfgReportNew.StandardType, cfgReportNew.RoomAirFlow), sUniqueName)
-				LogServices.Write(LogEntryType.ConfigEdit, sText, False)
+				LogServices.Write(LogEntryType.Modify, sText, False)
 			End If
 
 			If Not cfgReportNew.RoomStatus = cfgReportOld.RoomStatus Then
 				sFormatter = LogStdReportRoomStatusChanged
 				' The header text comes from the new standard's rules.
 				sText = String.Format(sFormatter, rules.RoomStatusHeaderName, StdServices.GetRoomStatusName(cfgReportOld.StandardType, cfgReportOld.RoomStatus), StdServices.GetRoomStatusName(cfgReportNew.StandardType, cfgReportNew.RoomStatus), sUniqueName)
-				LogServices.Write(LogEntryType.ConfigEdit, sText, False)
+				LogServices.Write(LogEntryType.Modify, sText, False)
 			End If
 
 			' Location Changes
@@ -339,7 +339,7 @@ Namespace ParticleStandards
 					If cfgReportOld.Locations.GetByLocationID(cfgLocation.LocationID) Is Nothing Then
 						sFormatter = LogStdReportAddedLocation
 						sText = String.Format(sFormatter, cfgLocation.LocationName, sUniqueName)
-						LogServices.Write(LogEntryType.ConfigEdit, sText, False)
+						LogServices.Write(LogEntryType.Modify, sText, False)
 					End If
 				Next
 
@@ -348,7 +348,7 @@ Namespace ParticleStandards
 					If cfgReportNew.Locations.GetByLocationID(cfgLocation.LocationID) Is Nothing Then
 						sFormatter = LogStdReportRemovedLocation
 						sText = String.Format(sFormatter, cfgLocation.LocationName, sUniqueName)
-						LogServices.Write(LogEntryType.ConfigEdit, sText, False)
+						LogServices.Write(LogEntryType.Modify, sText, False)
 					End If
 				Next
 
@@ -364,7 +364,7 @@ Namespace ParticleStandards
 					If cfgReportOld.ParticleSizes.GetByDataType(cfgParticleSize.ParticleSize) Is Nothing Then
 						sFormatter = LogStdReportAddedParticleSize
 						sText = String.Format(sFormatter, cfgParticleSize.ParticleSize.Name, sUniqueName)
-						LogServices.Write(LogEntryType.ConfigEdit, sText, False)
+						LogServices.Write(LogEntryType.Modify, sText, False)
 					End If
 				Next
 
@@ -373,7 +373,7 @@ Namespace ParticleStandards
 					If cfgReportNew.ParticleSizes.GetByDataType(cfgParticleSize.ParticleSize) Is Nothing Then
 						sFormatter = LogStdReportRemovedParticleSize
 						sText = String.Format(sFormatter, cfgParticleSize.ParticleSize.Name, sUniqueName)
-						LogServices.Write(LogEntryType.ConfigEdit, sText, False)
+						LogServices.Write(LogEntryType.Modify, sText, False)
 					End If
 				Next
 

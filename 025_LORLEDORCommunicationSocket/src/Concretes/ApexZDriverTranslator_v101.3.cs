@@ -6,7 +6,6 @@ using ApexZDriver.v220.Concretes;
 using ApexZDriver.v230.Concretes;
 using ApexZDriver.v240.Concretes;
 using LORLEDOR.Communication.Socket.Interfaces;
-using LORLEDOR.Core.Expression;
 using LORLEDOR.DataStructures;
 using System;
 using System.Collections.Generic;

@@ -3,9 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using ApexZDriver.v101;
 using ApexZDriver.v101.Concretes;
-using LORLEDOR.Core.Utilities;
 using ApexZDriver.Instrument;
-using LORLEDOR.Communication.Socket.Exceptions;
 using LORLEDOR.Core;
 using LORLEDOR.Communication.Socket.Interfaces;
 

@@ -1,10 +1,6 @@
 namespace LORLEDOR.Communication.Socket.Concretes
 {
     using System;
-    using LORLEDOR.Core.Helpers;
-    using LORLEDOR.Communication.Socket.DataStructures;
-    using LORLEDOR.Communication.Socket.Enums;
-    using LORLEDOR.Communication.Socket.Exceptions;
     using LORLEDOR.Communication.Socket.Interfaces;
 #if SANDBOX_MODE
 #else

@@ -3,19 +3,14 @@ using ApexZDriver.v101.Concretes;
 using ApexZDriver.v200;
 using ApexZDriver.v200.Concretes;
 using LORLEDOR.Core;
-using LORLEDOR.Core.Concretes;
 using LORLEDOR.DataStructures;
-using LORLEDOR.DataStructures.Concretes;
-using LORLEDOR.DataStructures.Enumerations;
-using LORLEDOR.DataStructures.Interfaces;
-using LORLEDOR.DataStructures.Miscellaneous;
 using System;
 using System.Collections.Generic;
 using System.Linq;
 
 namespace LORLEDOR.Communication.Socket.Concretes
 {
-    public class ApexZDriverTranslator_v200 : ApexZDriverTranslator_v101
+    public partial class ApexZDriverTranslator_v200 : ApexZDriverTranslator_v101
     {
         /// <summary>
         /// Filtering and paging are done by the driver; this method only maps the samples it gets
@@ -41,7 +36,7 @@ namespace LORLEDOR.Communication.Socket.Concretes
 
         public override bool SetDefaultSetting(int location)
         {
-            var defaultPreset = ApexZDriver.GetPreset(0, defaultIfNotFound: true, forceDeviceDefault: true) as Preset;
+            var defaultPreset = ApexZDriver.GetPreset(0, template: true, defaultPreset: true) as Preset;
             // A cycle count of 0 puts the preset into continuous sampling.
             defaultPreset.sampleParam.sampleCycles = 0; // <- Continuous 
             // The location is checked before any settings are built, so a missing location throws
@@ -50,7 +45,7 @@ namespace LORLEDOR.Communication.Socket.Concretes
                 throw new InvalidLocationException("Selected location does not exist in device.");
                 
             dynamic currentLocation = ApexZDriver.GetLocation(location);
-            dynamic currentGroup = ApexZDriver.GetGroup(0, defaultIfNotFound: true, forceDeviceDefault: true);
+            dynamic currentGroup = ApexZDriver.GetGroup(0, includeDefault: true, includeTemplate: true);
             var newSettings = ApexZDriver.GetCurrentSettings() as CurrentSettings;
             if (newSettings == null)
                 return false;
@@ -122,7 +117,7 @@ namespace LORLEDOR.Communication.Socket.Concretes
                 case "InstrumentSettings":
                     // Edits always start from preset 0's device default, so fields not named in
                     // this call go back to their defaults instead of keeping the current values.
-                    preset = ApexZDriver.GetPreset(0, defaultIfNotFound: true, forceDeviceDefault: true) as Preset;
+                    preset = ApexZDriver.GetPreset(0, template: true, defaultPreset: true) as Preset;
                     foreach (var setting in settings)
                     {
                         switch (setting.Name)

@@ -34,7 +34,7 @@ namespace LORLEDOR.Communication.Socket.Concretes
         /// </summary>
         public override bool SetDefaultSetting(int location)
         {
-            Preset default_preset = ApexZDriver.GetPreset(presetNumber: 0, setDefault: true, throwJsonExceptions: true) as Preset;
+            Preset default_preset = ApexZDriver.GetPreset(presetNum: 0, template: true, defaultPreset: true, enableJsonExceptions: true) as Preset;
             // Zero sample cycles is set on this local copy only. The preset itself is not written
             // back, so the value reaches the device only through the settings update below.
             default_preset.sampleParam.sampleCycles = 0;
@@ -44,7 +44,7 @@ namespace LORLEDOR.Communication.Socket.Concretes
             if (host_location_found.FirstOrDefault(lc => lc.locationNumber == location) == null)
                 throw new InvalidLocationException("Selected location does not exist in device.");
 
-            dynamic changed_location = ApexZDriver.GetLocation(location: location);
+            dynamic changed_location = ApexZDriver.GetLocation(locNumber: location);
             dynamic default_group = ApexZDriver.GetGroup(0, true, true);
             CurrentSettings currentSettings = ApexZDriver.GetCurrentSettings() as CurrentSettings;
             if (currentSettings == null)
@@ -74,7 +74,7 @@ namespace LORLEDOR.Communication.Socket.Concretes
                     {
                         // Timing edits always start from preset 0 and are applied to preset 0,
                         // whatever preset is current.
-                        Preset current_preset = ApexZDriver.GetPreset(presetNumber: 0, setDefault: true, throwJsonExceptions: true) as Preset;
+                        Preset current_preset = ApexZDriver.GetPreset(presetNum: 0, template: true, defaultPreset: true, enableJsonExceptions: true) as Preset;
 
                         foreach (var item in settings)
                         {

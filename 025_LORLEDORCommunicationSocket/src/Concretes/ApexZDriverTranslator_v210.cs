@@ -8,7 +8,7 @@ namespace LORLEDOR.Communication.Socket.Concretes
     /// Translator for 2.1 instruments; overrides the 2.0 translator so samples and status changes
     /// raise this class's own events.
     /// </summary>
-    public class ApexZDriverTranslator_v210 : ApexZDriverTranslator_v200
+    public partial class ApexZDriverTranslator_v210 : ApexZDriverTranslator_v200
     {
 		private ApexZInstrument             instrument;
 

@@ -25,9 +25,7 @@ namespace Bribelio.Core.Operations
         {
           throw new InvalidOperationException("You cannot change DelayTime while the operation is in the middle of execution.");
         }
-        // This checks the current delay, not the incoming value, so an out-of-range value is
-        // stored and only the next set fails.
-        if (m_delayTime.CompareTo(MinDelayTime) < 0 || m_delayTime.CompareTo(MaxDelayTime) > 0)
+        if (value.CompareTo(MinDelayTime) < 0 || value.CompareTo(MaxDelayTime) > 0)
         {
           throw new ArgumentOutOfRangeException("value");
         }

@@ -9,9 +9,9 @@ using System.Reflection;
 
 using Bribelio.Core.Resources;
 
-using ResourceServices = Bribelio.InstrumentationEntities.Resources.ResourceServices;
+using ResourceServices = Bribelio.Instrumentation.ResourceServices;
 
-using Strings = Bribelio.InstrumentationEntities.Resources.Strings;
+using Strings = Bribelio.Instrumentation.Strings;
 
 #endregion
 

@@ -319,7 +319,7 @@ namespace DortaTra.Database.Instrumentation.Devices
             {
                 sMessage    = Convert.ToString(Strings.LogInstrumentNameChanged);
                 sMessage    = string.Format(sMessage, cfgOld.Name, cfgNew.Name, cfgNew.SerialNumber);
-                LogServices.Write(LogEntryType.Device, sMessage, false);
+                LogServices.Write(LogEntryType.Modify, sMessage, false);
             }
         }
 

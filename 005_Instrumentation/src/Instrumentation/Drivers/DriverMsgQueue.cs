@@ -2,7 +2,7 @@ using System;
 using System.Collections;
 
 using DortaTra.Core.Settings;
-using DortaTra.Core.Logging;
+using Logging;
 
 
 using DortaTra.DataStructures.Settings;

@@ -166,7 +166,7 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.Configuration
         }
 
         string result = string.Format(Strings.LogLoginAuthenticateEnableModified, valueString);
-        expressLogService.Write(LogEntryType.ExpressConfigUpdate, result);
+        expressLogService.Write(LogEntryType.Modify, result);
       }
 
       return response;

@@ -168,7 +168,7 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.User
 			{
 				wrappedUser = new LorledorUser(convertedUser);
 				var message = string.Format(Strings.LogUserAdded, wrappedUser.Name);
-				this.expressLogService.Write(Logging.LogEntryType.UserAdded, message);
+				this.expressLogService.Write(Logging.LogEntryType.Add, message);
 			}
 
 			return wrappedUser;
@@ -207,7 +207,7 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.User
 			if (deleted)
 			{
 				var message = string.Format(Strings.LogUserDeleted, expressUser.NameLogin);
-				this.expressLogService.Write(Logging.LogEntryType.UserDeleted, message);
+				this.expressLogService.Write(Logging.LogEntryType.Delete, message);
 			}
 
 			return deleted;
@@ -554,7 +554,7 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.User
 			{
 				authResult.ErrorCode = LorledorAuthorizationErrorCode.TooManyAttempts;
 				authResult.ErrorMessage = Strings.ErrorLoginTooManyAttempts;
-				this.expressLogService.Write(authResult.User?.Username ?? username ?? "Unknown", Logging.LogEntryType.SystemWarning, Strings.LogLoginMaxRetriesExceeded);
+				this.expressLogService.Write(authResult.User?.Username ?? username ?? "Unknown", Logging.LogEntryType.Alert, Strings.LogLoginMaxRetriesExceeded);
 			}
 
 			return authResult;

@@ -49,7 +49,7 @@ Namespace DataCollection.RealTime
 
             'Add to the log
             Dim sLog As String = String.Format(DortaTra.Core.Strings.LogRTConnectionAdded, cfg.Name)
-            Database.Database.LogServices.Write(Logging.LogEntryType.RealTimeEvent, sLog, False)
+            Database.Database.LogServices.Write(Logging.LogEntryType.Add, sLog, False)
 
             Return cfg
         End Function
@@ -107,7 +107,7 @@ Namespace DataCollection.RealTime
 
             'Add to the log
             Dim sLog As String = String.Format(DortaTra.Core.Strings.LogRTConnectionAdded, cfg.Name)
-            Database.Database.LogServices.Write(Logging.LogEntryType.RealTimeEvent, sLog, False)
+            Database.Database.LogServices.Write(Logging.LogEntryType.Add, sLog, False)
 
             Return cfg
         End Function
@@ -161,7 +161,7 @@ Namespace DataCollection.RealTime
 
             'Add to the log
             Dim sLog As String = String.Format(DortaTra.Core.Strings.LogRTConnectionAdded, cfg.Name)
-            Database.Database.LogServices.Write(Logging.LogEntryType.RealTimeEvent, sLog, False)
+            Database.Database.LogServices.Write(Logging.LogEntryType.Add, sLog, False)
 
             Return cfg
         End Function
@@ -258,7 +258,7 @@ Namespace DataCollection.RealTime
 
             'Add to the log
             Dim sLog As String = String.Format(DortaTra.Core.Strings.LogRTInstrumentContactAdded, cfgContact.InstrumentAddress.ToString, cfgConn.Name)
-            Database.Database.LogServices.Write(Logging.LogEntryType.RealTimeEvent, sLog, False)
+            Database.Database.LogServices.Write(Logging.LogEntryType.Add, sLog, False)
 
             'Return new config to calling routine
             Return cfgContact
@@ -321,7 +321,7 @@ Namespace DataCollection.RealTime
 
             'Add to the log
             Dim sLog As String = String.Format(DortaTra.Core.Strings.LogRTInstrumentContactAdded, cfgContact.InstrumentAddress.ToString, cfgConn.Name)
-            Database.Database.LogServices.Write(Logging.LogEntryType.RealTimeEvent, sLog, False)
+            Database.Database.LogServices.Write(Logging.LogEntryType.Add, sLog, False)
 
             'Return new config to calling routine
             Return cfgContact
@@ -447,7 +447,7 @@ Namespace DataCollection.RealTime
 
             'Add to the log
             Dim sLog As String = String.Format(DortaTra.Core.Strings.LogRTInstrumentContactAdded, cfgContact.InstrumentAddress.ToString, cfgConn.Name)
-            Database.Database.LogServices.Write(Logging.LogEntryType.RealTimeEvent, sLog, False)
+            Database.Database.LogServices.Write(Logging.LogEntryType.Add, sLog, False)
 
             'Return new config to calling routine
             Return cfgContact

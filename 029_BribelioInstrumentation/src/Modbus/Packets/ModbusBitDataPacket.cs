@@ -97,12 +97,9 @@ namespace Bribelio.Instrumentation.Modbus.Packets {
 
       Int32 i;
       for (i = 0; i < bits.Count; i++) {
-        // Each bit shifts the earlier ones left, so the first bit in a byte ends up in the highest
-        // bit position.
-        data <<= 1;
-
+        // The first bit in a byte goes in the lowest bit position, as the parser below reads it.
         if (bits[i]) {
-          data |= 0x01;
+          data |= (Byte) (1 << (i % 8));
         }
 
         // A full byte is flushed after every 8th bit, for example after indexes 7, 15 and so on.
@@ -111,8 +108,8 @@ namespace Bribelio.Instrumentation.Modbus.Packets {
           data = 0;
         }
       }
-      // A partial last byte is appended as it stands, without shifting; with 3 bits true, false,
-      // true the byte is 0b101, so those bits sit in the low positions.
+      // A partial last byte is appended with its unused high bits zero; with 3 bits true, false,
+      // true the byte is 0b101.
       if ((i % 8) != 0) {
         buffer.Append(data);
       }
@@ -139,8 +136,7 @@ namespace Bribelio.Instrumentation.Modbus.Packets {
       foreach (Byte data in binary) {
 
         Int32 i;
-        // Here the bits are read from least significant upward, the opposite order from packing
-        // above, so a packed buffer does not read back in the same order.
+        // Here the bits are read from least significant upward, the same order as packing above.
         for (i = 0; i < 8; i++) { // Little endian.
           Boolean bit = ((data & (1 << i)) == 0) ? false : true;
           // Every byte gives 8 bits, so the count is always a multiple of 8, for example 2 bytes

@@ -26,7 +26,7 @@ namespace Bribelio.Instrumentation.Modbus.Packets
         {
             // The bytes are shown right to left; that is the display order for logs, not the order
             // sent on the wire.
-            return m_binary.ToHexadecimalString(ByteFlow.FromRightToLeft);
+            return m_binary.ToHexadecimalString(ByteFlow.RightToLeft);
         }
 
         /// <summary>Gets the packet's contents.</summary>

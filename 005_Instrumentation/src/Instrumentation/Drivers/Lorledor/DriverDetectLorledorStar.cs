@@ -2,7 +2,7 @@ using System;
 
 using DortaTra.Core;
 using DortaTra.Core.Settings;
-using DortaTra.Core.Logging;
+using Logging;
 
 
 

@@ -687,7 +687,7 @@ namespace Instrumentation.Drivers.Lorledor
                         // attempted then.
                         if (m_qMessages.Count <= 0)
                         {
-                            DortaTra.Database.Database.LogServices.Write(LogEntryType.Message,
+                            DortaTra.Database.Database.LogServices.Write(LogEntryType.InstrumentDownload,
                                 Strings.LogDataDownloadInstrumentSyncComplete, false);
 
                             if(!SendClearDataCommand())
@@ -733,7 +733,7 @@ namespace Instrumentation.Drivers.Lorledor
                 {
                     sLog = Strings.LogDataDownloadStarted;
                     sLog = String.Format(sLog, m_cfgInstrument.Name);
-                    DortaTra.Database.Database.LogServices.Write(LogEntryType.Event, sLog, false);
+                    DortaTra.Database.Database.LogServices.Write(LogEntryType.InstrumentDownload, sLog, false);
                 }
 
                 SaveData(rawReg);
@@ -767,7 +767,7 @@ namespace Instrumentation.Drivers.Lorledor
                             sLog = string.Format(sLog,
                                 m_dtRecordTimeStampFirst.ToString(sTimeFormatString));
                         }
-                        DortaTra.Database.Database.LogServices.Write(LogEntryType.Event, sLog, false);
+                        DortaTra.Database.Database.LogServices.Write(LogEntryType.InstrumentDownload, sLog, false);
                     }
 
                     bool bLocatioNamesSyncronized;
@@ -807,7 +807,7 @@ namespace Instrumentation.Drivers.Lorledor
                 var sLog = Strings.LogDataDownloadClearedInstrumentData;
                 sLog = string.Format(sLog,
                     m_cfgInstrument.Name);
-                DortaTra.Database.Database.LogServices.Write(LogEntryType.Message, sLog, false);
+                DortaTra.Database.Database.LogServices.Write(LogEntryType.InstrumentDownload, sLog, false);
             }
 
             OnFinished();
@@ -905,7 +905,7 @@ namespace Instrumentation.Drivers.Lorledor
 
             string sLog = Strings.LogDataDownloadInstrumentSyncingLocations;
             sLog = string.Format(sLog, m_cfgInstrument.Name);
-            DortaTra.Database.Database.LogServices.Write(LogEntryType.Message, sLog, false);
+            DortaTra.Database.Database.LogServices.Write(LogEntryType.InstrumentDownload, sLog, false);
             
             byte bNameRegisterLength = 4;
             if (m_bAreLocationNamesHalved)

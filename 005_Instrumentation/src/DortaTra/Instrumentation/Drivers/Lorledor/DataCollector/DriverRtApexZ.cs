@@ -380,7 +380,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
             }
             catch (Exception ex)
             {
-                DortaTra.Database.Database.LogServices.Write(LogEntryType.ErrorReport,
+                DortaTra.Database.Database.LogServices.Write(LogEntryType.Error,
                     $"There was a problem updating the ApexZ clock:\r\n{ex.Message}", false);
             }
 

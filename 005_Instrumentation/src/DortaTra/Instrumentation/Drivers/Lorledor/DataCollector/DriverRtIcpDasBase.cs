@@ -87,7 +87,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
             }
             catch (Exception ex)
             {
-                Database.Database.LogServices.Write(Logging.LogEntryType.Debug, "There was a problem updating the DCon device clock:\r\n" + ex.Message, false);
+                Database.Database.LogServices.Write(Logging.LogEntryType.Error, "There was a problem updating the DCon device clock:\r\n" + ex.Message, false);
             }
 
             return didUpdate;

@@ -1,0 +1,39 @@
+// Stands in for the ApexZ driver library: the calibration record's parts, shared by every firmware
+// generation.
+using System;
+using System.Collections.Generic;
+
+namespace ApexZDriver.Instrument.Components
+{
+    public abstract class CalibrationBase
+    {
+        public DateTime CalAt { get; set; }
+        public DateTime DueAt { get; set; }
+        public CalibrationInstrumentParam InstrumentParam { get; set; }
+        public CalibrationFlowParam FlowParam { get; set; }
+        public CalibrationChannelParam ChannelParam { get; set; }
+    }
+
+    public class CalibrationInstrumentParam
+    {
+        public string Model { get; set; }
+        public string Type { get; set; }
+        public string SerialNumber { get; set; }
+        public string SensorNumber { get; set; }
+    }
+
+    public class CalibrationFlowParam
+    {
+        public double FlowRate { get; set; }
+        public string FlowRateUnits { get; set; }
+    }
+
+    public class CalibrationChannelParam
+    {
+        public IList<string> ChannelLabels { get; set; }
+        public IList<int> ChannelThreshold { get; set; }
+        public int PwdChannel { get; set; }
+        public bool PwdEnable { get; set; }
+        public int PwdValue { get; set; }
+    }
+}

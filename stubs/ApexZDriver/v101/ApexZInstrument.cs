@@ -1,0 +1,88 @@
+// Stands in for the ApexZ driver library: the instrument class for 1.x firmware.
+using System;
+using System.Collections.Generic;
+using System.Threading.Tasks;
+using ApexZDriver.Instrument;
+using ApexZDriver.v101.Concretes;
+using Newtonsoft.Json.Linq;
+using static ApexZDriver.Communication.Concretes.ApexZAPI_v101;
+
+namespace ApexZDriver.v101
+{
+    public class ApexZInstrument : ApexZInstrumentBase
+    {
+        public event Action<SimplifiedSample> OnNewData;
+        public event Action<Status> OnNewStatus;
+
+        protected override void HandleEvent(string name, JToken data)
+        {
+            if (name == EventNewData)
+            {
+                var sample = EventData<SimplifiedSample>(data);
+                if (sample != null) OnNewData?.Invoke(sample);
+            }
+            else if (name == EventNewStatus)
+            {
+                var status = EventData<Status>(data);
+                if (status != null) OnNewStatus?.Invoke(status);
+            }
+        }
+
+        public Task<Calibration> GetCalibration(bool enableJsonExceptions = false) =>
+            Call<Calibration>(CommandGetCalibration, null, null, enableJsonExceptions);
+
+        public Task<CurrentSettings> GetCurrentSettings(bool enableJsonExceptions = false) =>
+            Call<CurrentSettings>(CommandGetCurrentSettings, null, null, enableJsonExceptions);
+
+        public Task<Status> GetStatus(int timeout = 0, bool enableJsonExceptions = false) =>
+            Call<Status>(CommandGetStatus, null, timeout, enableJsonExceptions);
+
+        public Task<IList<SimplifiedSample>> GetHistoricSamples(int page, int pageSize, DateTime? startDateTime, DateTime? endDateTime, List<int> locations, int timeout = 0, bool enableJsonExceptions = false) =>
+            GetSamples<SimplifiedSample>(page, pageSize, startDateTime, endDateTime, locations, timeout, enableJsonExceptions);
+
+        public Task<int?> GetHistoricSamplesCount(DateTime? startDateTime, DateTime? endDateTime, List<int> locations, int timeout = 0, bool enableJsonExceptions = false) =>
+            GetSampleCount(startDateTime, endDateTime, locations, timeout, enableJsonExceptions);
+
+        public Task<int> GetDataRecordsCount(bool enableJsonExceptions = false) =>
+            GetRecordCount(null, enableJsonExceptions);
+
+        public Task<DateTime?> GetLastDataRecordTimestamp(bool enableJsonExceptions = false) =>
+            GetLastRecordTime(null, enableJsonExceptions);
+
+        public Task<Room> ChangeCurrentRoom(int roomNum, bool enableJsonExceptions = false) =>
+            ChangeCurrent<Room>(ItemRoom, roomNum, null, enableJsonExceptions);
+
+        public Task<Recipe> ChangeCurrentRecipe(int recNum, bool enableJsonExceptions = false) =>
+            ChangeCurrent<Recipe>(ItemRecipe, recNum, null, enableJsonExceptions);
+
+        public Task<Location> ChangeCurrentLocation(int locNum, bool enableJsonExceptions = false) =>
+            ChangeCurrent<Location>(ItemLocation, locNum, null, enableJsonExceptions);
+
+        public Task<string> ChangeCurrentBatch(string batch, bool enableJsonExceptions = false) =>
+            ChangeCurrent<string>(ItemBatch, batch ?? string.Empty, null, enableJsonExceptions);
+
+        public Task<Recipe> GetRecipe(int recNum, bool includeDefault, bool defaultRecipe, int timeout = 0, bool enableJsonExceptions = false) =>
+            GetItem<Recipe>(ItemRecipe, recNum, includeDefault, defaultRecipe, timeout, enableJsonExceptions);
+
+        public Task<Location> GetLocation(int locNumber, bool enableJsonExceptions = false) =>
+            GetItem<Location>(ItemLocation, locNumber, false, false, null, enableJsonExceptions);
+
+        public Task<IList<Location>> GetLocations(bool enableJsonExceptions = false) =>
+            GetItems<Location>(ItemLocation, null, enableJsonExceptions);
+
+        public Task<Recipe> UpdateRecipe(Recipe recipe, bool enableJsonExceptions = false) =>
+            UpdateItem(ItemRecipe, recipe, null, enableJsonExceptions);
+
+        public Task<bool?> Start(int? timeout = null, bool enableJsonExceptions = false) =>
+            Call<bool?>(CommandStart, null, timeout, enableJsonExceptions);
+
+        public Task<bool?> Stop(int? timeout = null, bool enableJsonExceptions = false) =>
+            Call<bool?>(CommandStop, null, timeout, enableJsonExceptions);
+
+        public Task<bool?> UpdateClock(DateTime dateTime, int timeout, bool enableJsonExceptions = false) =>
+            SetClock(dateTime, timeout, enableJsonExceptions);
+
+        public Task<bool?> SetRemoteControl(bool remote, int timeout = 0, bool enableJsonExceptions = false) =>
+            Call<bool?>(CommandSetRemoteControl, new { remote }, timeout, enableJsonExceptions);
+    }
+}

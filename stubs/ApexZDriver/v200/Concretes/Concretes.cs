@@ -1,0 +1,104 @@
+// Stands in for the ApexZ driver library: the second-generation (2.x firmware) records.
+using System;
+using System.Collections.Generic;
+using ApexZDriver.Instrument.Components;
+
+namespace ApexZDriver.v200.Concretes
+{
+    public class Calibration : CalibrationBase
+    {
+    }
+
+    public class Status : StatusBase
+    {
+    }
+
+    /// <summary>
+    /// A named set of sampling, channel and alarm parameters.
+    /// </summary>
+    public class Preset
+    {
+        public int id { get; set; }
+        public int presetNumber { get; set; }
+        public string name { get; set; }
+        public SampleParam sampleParam { get; set; }
+        public ChannelParam channelParam { get; set; }
+        public AlarmParam alarmParam { get; set; }
+    }
+
+    /// <summary>
+    /// The parameters a certification run samples with.
+    /// </summary>
+    public class Certification
+    {
+        public int id { get; set; }
+        public string name { get; set; }
+        public string standard { get; set; }
+        public SampleParam sampleParam { get; set; }
+        public ChannelParam channelParam { get; set; }
+        public AlarmParam alarmParam { get; set; }
+    }
+
+    /// <summary>
+    /// A group of locations.
+    /// </summary>
+    public class Group
+    {
+        public int id { get; set; }
+        public int groupNumber { get; set; }
+        public string name { get; set; }
+        public IList<int> locations { get; set; }
+    }
+
+    public class Location
+    {
+        public int id { get; set; }
+        public int locationNumber { get; set; }
+        public string name { get; set; }
+        public string type { get; set; }
+    }
+
+    /// <summary>
+    /// A sequence of locations, each sampled with a preset.
+    /// </summary>
+    public class Recipe
+    {
+        public int id { get; set; }
+        public int recipeNumber { get; set; }
+        public string name { get; set; }
+        public IList<RecipeStep> steps { get; set; }
+    }
+
+    public class RecipeStep
+    {
+        public int locationNumber { get; set; }
+        public int presetNumber { get; set; }
+    }
+
+    public class CurrentSettings
+    {
+        public Preset CurrentPreset { get; set; }
+        public Location CurrentLocation { get; set; }
+        public Group CurrentGroup { get; set; }
+        public string CurrentBatch { get; set; }
+        public Certification CurrentCertification { get; set; }
+        public Recipe CurrentRecipe { get; set; }
+    }
+
+    public class SimplifiedSample
+    {
+        public DateTime timestamp { get; set; }
+        public Preset preset { get; set; }
+        public Certification certification { get; set; }
+        public Location location { get; set; }
+        public Group group { get; set; }
+        public Recipe recipe { get; set; }
+        public string batch { get; set; }
+        public IList<string> channelLabels { get; set; }
+        public IList<long> channelData { get; set; }
+        public IList<string> analogLabels { get; set; }
+        public IList<double?> analogData { get; set; }
+        public IList<bool> validAnalogs { get; set; }
+        public RecordStatus recordStatus { get; set; }
+    }
+}

@@ -1,0 +1,4 @@
+// Stands in for the ApexZ driver library: records of 2.2 firmware.
+namespace ApexZDriver.v220.Concretes
+{
+}

@@ -1,0 +1,4 @@
+// Stands in for the ApexZ driver library: records of 2.4 firmware.
+namespace ApexZDriver.v240.Concretes
+{
+}
