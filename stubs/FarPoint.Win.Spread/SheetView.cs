@@ -76,8 +76,11 @@ namespace FarPoint.Win.Spread
             {
                 value = Math.Max(0, value);
                 while (m_rows.Count < value) m_rows.Add(new Row(this));
-                if (m_rows.Count > value) m_rows.RemoveRange(value, m_rows.Count - value);
-                if (m_activeRow != null && !m_rows.Contains(m_activeRow)) m_activeRow = null;
+                if (m_rows.Count > value)
+                {
+                    m_rows.RemoveRange(value, m_rows.Count - value);
+                    if (m_activeRow != null && !m_rows.Contains(m_activeRow)) m_activeRow = null;
+                }
                 Changed();
             }
         }
@@ -123,7 +126,7 @@ namespace FarPoint.Win.Spread
             if (row < 0 || count <= 0) return;
             m_rows.RemoveRange(row, count);
             if (m_activeRow != null && !m_rows.Contains(m_activeRow)) m_activeRow = null;
-            ShiftFormulas(row + count, -count);
+            ShiftFormulas(row, -count);
             Changed();
         }
 
@@ -139,7 +142,7 @@ namespace FarPoint.Win.Spread
         {
             foreach (Row r in m_rows)
                 foreach (CellData d in r.m_cells.Values)
-                    if (d.Formula != null) d.Formula.ShiftRows(count < 0 ? row + count : row, count);
+                    if (d.Formula != null) d.Formula.ShiftRows(row, count);
         }
 
         // Spans of the sheet (row, column, column span, row span) are reset here; this stand-in
@@ -356,8 +359,13 @@ namespace FarPoint.Win.Spread
         /// <summary>The stored value, or the result of the cell's formula (Nothing for an error).</summary>
         internal object GetValue(int row, int column)
         {
-            CellData d = GetData(row, column, false);
-            if (d == null) return null;
+            return row < 0 || row >= m_rows.Count || column < 0 || column >= m_columns.Count ? null : ValueOf(m_rows[row], column);
+        }
+
+        internal object ValueOf(Row row, int column)
+        {
+            CellData d;
+            if (!row.m_cells.TryGetValue(column, out d)) return null;
             if (d.Formula == null) return d.Value;
             if (d.Evaluating) return null;
             d.Evaluating = true;
@@ -459,7 +467,7 @@ namespace FarPoint.Win.Spread
 
         internal object Value(int column)
         {
-            return m_sheet.GetValue(Index, column);
+            return m_sheet.ValueOf(this, column);
         }
     }
 

@@ -138,7 +138,7 @@ namespace DortaTra.Core {
         }
         
         /// <summary>
-        ///   Looks up a localized string similar to ({0} in alarm; delay of {2} status flags within {1} samples,....
+        ///   Looks up a localized string similar to (Delay: {0} of {1} samples in alarm; triggers at {2} of {3}....
         /// </summary>
         public static string AlarmDelaySettings {
             get {
@@ -2415,7 +2415,7 @@ namespace DortaTra.Core {
         }
         
         /// <summary>
-        ///   Looks up a localized string similar to The selected locations are too long; at most {0} characters....
+        ///   Looks up a localized string similar to A selected location has a short name longer than {0} charact....
         /// </summary>
         public static string ErrorLocationSelectedTooLong {
             get {
@@ -5610,7 +5610,7 @@ namespace DortaTra.Core {
         }
         
         /// <summary>
-        ///   Looks up a localized string similar to Serial port changed from {0} to {1}..
+        ///   Looks up a localized string similar to Serial port changed from {0} on connection {1}..
         /// </summary>
         public static string LogRTConnectionSerialPortChanged {
             get {
@@ -7374,7 +7374,7 @@ namespace DortaTra.Core {
         }
         
         /// <summary>
-        ///   Looks up a localized string similar to Classification: {0} ({1}).
+        ///   Looks up a localized string similar to Cleanroom classification: {0}{1}.
         /// </summary>
         public static string StandardReportCleanroomClassification {
             get {
