@@ -1,0 +1,45 @@
+Imports System.Reflection
+Imports DortaTra.WinForms
+
+''' <summary>
+''' The buttons, icon and title each MessageBoxType gives, read through the private mapping
+''' functions Show uses, so no dialog is shown.
+''' </summary>
+Public Class MessageBoxTests
+
+    Private Shared Function Map(Of T)(ByVal sFunction As String, ByVal iType As MessageBoxType) As T
+        Dim method As MethodInfo = GetType(DortaTra.WinForms.MessageBox).GetMethod(sFunction, BindingFlags.NonPublic Or BindingFlags.Static)
+        Return DirectCast(method.Invoke(Nothing, New Object() {iType}), T)
+    End Function
+
+    <Theory>
+    <InlineData(MessageBoxType.Confirm, MessageBoxButtons.OKCancel, MessageBoxIcon.Question, "MessageTitleConfirm")>
+    <InlineData(MessageBoxType.Error, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, "MessageTitleError")>
+    <InlineData(MessageBoxType.Stop, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, "MessageTitleError")>
+    <InlineData(MessageBoxType.Exclamation, MessageBoxButtons.OK, MessageBoxIcon.Warning, "MessageTitleWarning")>
+    <InlineData(MessageBoxType.Critical, MessageBoxButtons.OK, MessageBoxIcon.Error, "MessageTitleCriticalError")>
+    <InlineData(MessageBoxType.Exception, MessageBoxButtons.OK, MessageBoxIcon.Error, "MessageTitleInternalError")>
+    <InlineData(MessageBoxType.Information, MessageBoxButtons.OK, MessageBoxIcon.Information, "MessageTitleInfo")>
+    <InlineData(MessageBoxType.YesNo, MessageBoxButtons.YesNo, MessageBoxIcon.Question, "MessageTitleQuestion")>
+    <InlineData(MessageBoxType.ExclaimQuestion, MessageBoxButtons.YesNo, MessageBoxIcon.Question, "MessageTitleWarning")>
+    <InlineData(MessageBoxType.YesNoCancel, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question, "MessageTitleQuestion")>
+    Public Sub TypeGivesButtonsIconAndTitle(ByVal iType As MessageBoxType, ByVal iButtons As MessageBoxButtons, ByVal iIcon As MessageBoxIcon, ByVal sTitleKey As String)
+        Assert.Equal(iButtons, Map(Of MessageBoxButtons)("GetButtons", iType))
+        Assert.Equal(iIcon, Map(Of MessageBoxIcon)("GetIcon", iType))
+        Assert.Equal(DortaTra.Core.Strings.ResourceManager.GetString(sTitleKey), Map(Of String)("GetTitle", iType))
+    End Sub
+
+    <Fact>
+    Public Sub OkCancelAsksYesOrNoAsItsCallersExpect()
+        ' "OK to delete?" callers go on only when the answer is Yes.
+        Assert.Equal(MessageBoxButtons.YesNo, Map(Of MessageBoxButtons)("GetButtons", MessageBoxType.OKCancel))
+    End Sub
+
+    <Fact>
+    Public Sub ValueOutsideTheEnumGetsOkNoIconAndTheProductName()
+        Dim iType As MessageBoxType = CType(999, MessageBoxType)
+        Assert.Equal(MessageBoxButtons.OK, Map(Of MessageBoxButtons)("GetButtons", iType))
+        Assert.Equal(MessageBoxIcon.None, Map(Of MessageBoxIcon)("GetIcon", iType))
+        Assert.Equal(Application.ProductName, Map(Of String)("GetTitle", iType))
+    End Sub
+End Class
