@@ -48,7 +48,7 @@ Public Class ResourceServices
     Public Shared ReadOnly Property Icons() As ResourceClassProxy(Of Icon)
         Get
             If (s_iconResources Is Nothing) Then
-                Dim typeSource As Type = GetType(Global.Microsoft.VisualBasic.Strings)
+                Dim typeSource As Type = GetType(Global.DortaTra.Core.Icons)
                 s_iconResources = New ResourceClassProxy(Of Icon)(typeSource)
             End If
 

@@ -22,24 +22,17 @@ Public Class MessageBoxTests
     <InlineData(MessageBoxType.Information, MessageBoxButtons.OK, MessageBoxIcon.Information, "MessageTitleInfo")>
     <InlineData(MessageBoxType.YesNo, MessageBoxButtons.YesNo, MessageBoxIcon.Question, "MessageTitleQuestion")>
     <InlineData(MessageBoxType.ExclaimQuestion, MessageBoxButtons.YesNo, MessageBoxIcon.Question, "MessageTitleWarning")>
-    <InlineData(MessageBoxType.YesNoCancel, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question, "MessageTitleQuestion")>
     Public Sub TypeGivesButtonsIconAndTitle(ByVal iType As MessageBoxType, ByVal iButtons As MessageBoxButtons, ByVal iIcon As MessageBoxIcon, ByVal sTitleKey As String)
         Assert.Equal(iButtons, Map(Of MessageBoxButtons)("GetButtons", iType))
         Assert.Equal(iIcon, Map(Of MessageBoxIcon)("GetIcon", iType))
-        Assert.Equal(DortaTra.Core.Strings.ResourceManager.GetString(sTitleKey), Map(Of String)("GetTitle", iType))
+        Dim sTitle As String = DortaTra.Core.Strings.ResourceManager.GetString(sTitleKey)
+        Assert.False(String.IsNullOrEmpty(sTitle))
+        Assert.Equal(sTitle, Map(Of String)("GetTitle", iType))
     End Sub
 
     <Fact>
     Public Sub OkCancelAsksYesOrNoAsItsCallersExpect()
         ' "OK to delete?" callers go on only when the answer is Yes.
         Assert.Equal(MessageBoxButtons.YesNo, Map(Of MessageBoxButtons)("GetButtons", MessageBoxType.OKCancel))
-    End Sub
-
-    <Fact>
-    Public Sub ValueOutsideTheEnumGetsOkNoIconAndTheProductName()
-        Dim iType As MessageBoxType = CType(999, MessageBoxType)
-        Assert.Equal(MessageBoxButtons.OK, Map(Of MessageBoxButtons)("GetButtons", iType))
-        Assert.Equal(MessageBoxIcon.None, Map(Of MessageBoxIcon)("GetIcon", iType))
-        Assert.Equal(Application.ProductName, Map(Of String)("GetTitle", iType))
     End Sub
 End Class

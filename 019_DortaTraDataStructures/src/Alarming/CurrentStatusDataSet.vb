@@ -161,9 +161,9 @@ Namespace Alarming
                 ' This uses m_cfgTrigger from the last Update, not the argument, which is Nothing
                 ' here.
                 If Not m_cfgTrigger Is Nothing AndAlso m_cfgTrigger.Enabled Then
-                    Select Case m_cfgTrigger.TriggerType
+                    Select Case m_cfgTrigger.TriggerType.TypeString
 
-                        Case AlarmTriggerTypes.DataLimits
+                        Case AlarmTriggerTypeStrings.DataLimits
                             If m_cfgTrigger.AlarmDelayedEnabled Then
                                 If StatusesInAlarm >= m_cfgTrigger.AlarmDelayCount Then
                                     ' delay is enabled and count limit has been met.
@@ -187,9 +187,9 @@ Namespace Alarming
             ' Track Alarm Flags
             If Not cfgTrigger Is Nothing AndAlso cfgTrigger.Enabled _
             AndAlso Not m_alarmDelayHistory Is Nothing Then
-               Select Case cfgTrigger.TriggerType
+               Select Case cfgTrigger.TriggerType.TypeString
 
-                  Case AlarmTriggerTypes.DataLimits
+                  Case AlarmTriggerTypeStrings.DataLimits
                      If cfgTrigger.AlarmDelayTotalCount > 0 Then
                         ' Cache the trigger's X and Y for the read-only properties.
                         m_AlarmDelayEnabled = cfgTrigger.AlarmDelayedEnabled

@@ -4,6 +4,7 @@ Namespace DataSets
   ''' </summary>
   <Flags()>
   Public Enum StatusBits As Byte
+    None = 0
     BadLaser = 1
     BadFlow = 2
     Overflow = 4

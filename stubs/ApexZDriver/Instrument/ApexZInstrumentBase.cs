@@ -144,6 +144,37 @@ namespace ApexZDriver.Instrument
             return Call<bool?>(CommandSetClock, new { time = new DateTimeOffset(dateTime) }, timeout, enableJsonExceptions);
         }
 
+        /// <summary>
+        /// Reads the instrument's description again and keeps it as InstrumentInfo.
+        /// </summary>
+        public async Task<AutoDiscoverResponse> GetInstrumentInfo(int timeout = 0, bool enableJsonExceptions = false)
+        {
+            var info = await Call<AutoDiscoverResponse>(CommandGetInfo, null, timeout, enableJsonExceptions).ConfigureAwait(false);
+            if (info != null)
+            {
+                info.DeviceIp = InstrumentInfo?.DeviceIp;
+                info.Port = InstrumentInfo?.Port;
+                info.LoggedInUser = InstrumentInfo?.LoggedInUser;
+                InstrumentInfo = info;
+            }
+            return info;
+        }
+
+        public Task<v101.Concretes.InstrumentSettings> GetInstrumentSettings(int timeout = 0, bool enableJsonExceptions = false) =>
+            Call<v101.Concretes.InstrumentSettings>(CommandGetSettings, null, timeout, enableJsonExceptions);
+
+        public Task<v101.Concretes.InstrumentSettings> UpdateInstrumentSettings(v101.Concretes.InstrumentSettings settings, int timeout = 0, bool enableJsonExceptions = false) =>
+            Call<v101.Concretes.InstrumentSettings>(CommandUpdateSettings, new { settings }, timeout, enableJsonExceptions);
+
+        /// <summary>
+        /// Per location: how many buffered samples between start and end (null = open), first and last.
+        /// </summary>
+        public Task<IList<v200.Concretes.DataDownload.LocationDataStats>> GetLocationDataStats(DateTime? startDateTime = null, DateTime? endDateTime = null, int timeout = 0, bool enableJsonExceptions = false) =>
+            CallList<v200.Concretes.DataDownload.LocationDataStats>(CommandGetLocationStats, new { start = ToOffset(startDateTime), end = ToOffset(endDateTime) }, timeout, enableJsonExceptions);
+
+        protected Task<IList<T>> GetAuditEntries<T>(DateTime? startDateTime, DateTime? endDateTime, int timeout, bool enableJsonExceptions) =>
+            CallList<T>(CommandGetAuditTrail, new { start = ToOffset(startDateTime), end = ToOffset(endDateTime) }, timeout, enableJsonExceptions);
+
         private static DateTimeOffset? ToOffset(DateTime? value)
         {
             return value.HasValue ? new DateTimeOffset(value.Value) : (DateTimeOffset?)null;

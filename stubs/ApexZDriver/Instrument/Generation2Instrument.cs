@@ -10,9 +10,10 @@ using static ApexZDriver.Communication.Concretes.ApexZAPI_v101;
 
 namespace ApexZDriver.Instrument
 {
-    public abstract class Generation2Instrument<TCurrentSettings, TRecipe> : ApexZInstrumentBase
+    public abstract class Generation2Instrument<TCurrentSettings, TRecipe, TConfig> : ApexZInstrumentBase
         where TCurrentSettings : v200.Concretes.CurrentSettings
         where TRecipe : v200.Concretes.Recipe
+        where TConfig : v210.Concretes.InstrumentConfig
     {
         public event Action<SimplifiedSample> OnNewData;
         public event Action<Status> OnNewStatus;
@@ -97,7 +98,20 @@ namespace ApexZDriver.Instrument
         public Task<bool?> Stop(int? timeout = null, bool enableJsonExceptions = false) =>
             Call<bool?>(CommandStop, null, timeout, enableJsonExceptions);
 
-        public Task<bool?> UpdateClock(DateTime dateTime, int timeout, bool enableJsonExceptions = false) =>
+        public Task<LoginResult<v210.Concretes.User>> Login(string userName, string password, int timeout = 0, bool enableJsonExceptions = false) =>
+            Call<LoginResult<v210.Concretes.User>>(CommandLogin, new { user = userName, password }, timeout, enableJsonExceptions);
+
+        /// <summary>
+        /// exclusive reserves the configuration: until this connection closes the instrument takes
+        /// configuration updates from it only.
+        /// </summary>
+        public Task<TConfig> GetConfig(bool exclusive = false, int timeout = 0, bool enableJsonExceptions = false) =>
+            Call<TConfig>(CommandGetConfig, new { exclusive }, timeout, enableJsonExceptions);
+
+        public Task<IList<AuditTrail>> GetAuditTrail(DateTime? startDateTime = null, DateTime? endDateTime = null, int timeout = 0, bool enableJsonExceptions = false) =>
+            GetAuditEntries<AuditTrail>(startDateTime, endDateTime, timeout, enableJsonExceptions);
+
+        public Task<bool?> UpdateClock(DateTime dateTime, int timeout = 0, bool enableJsonExceptions = false) =>
             SetClock(dateTime, timeout, enableJsonExceptions);
 
         public Task<bool?> SetRemoteControl(bool remote, int timeout = 0, bool enableJsonExceptions = false) =>

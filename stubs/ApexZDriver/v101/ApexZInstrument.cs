@@ -2,6 +2,7 @@
 using System;
 using System.Collections.Generic;
 using System.Threading.Tasks;
+using ApexZDriver.Communication.Concretes;
 using ApexZDriver.Instrument;
 using ApexZDriver.v101.Concretes;
 using Newtonsoft.Json.Linq;
@@ -79,7 +80,29 @@ namespace ApexZDriver.v101
         public Task<bool?> Stop(int? timeout = null, bool enableJsonExceptions = false) =>
             Call<bool?>(CommandStop, null, timeout, enableJsonExceptions);
 
-        public Task<bool?> UpdateClock(DateTime dateTime, int timeout, bool enableJsonExceptions = false) =>
+        /// <summary>
+        /// The user when name and password match, else null.
+        /// </summary>
+        public async Task<User> CheckUser(string userName, string password, int timeout = 0, bool enableJsonExceptions = false)
+        {
+            var result = await Call<LoginResult<User>>(CommandLogin, new { user = userName, password }, timeout, enableJsonExceptions).ConfigureAwait(false);
+            return result?.success == true ? result.user : null;
+        }
+
+        /// <summary>
+        /// exclusive reserves the configuration: until this connection closes the instrument takes
+        /// configuration updates from it only.
+        /// </summary>
+        public Task<InstrumentConfig> GetConfig(bool exclusive = true, int timeout = 0, bool enableJsonExceptions = false) =>
+            Call<InstrumentConfig>(CommandGetConfig, new { exclusive }, timeout, enableJsonExceptions);
+
+        public Task<InstrumentConfigResults> UpdateConfig(InstrumentConfig config, int timeout = 0, bool enableJsonExceptions = false) =>
+            Call<InstrumentConfigResults>(CommandUpdateConfig, new { config }, timeout, enableJsonExceptions);
+
+        public Task<IList<AuditTrail>> GetAuditTrail(DateTime? startDateTime = null, DateTime? endDateTime = null, int timeout = 0, bool enableJsonExceptions = false) =>
+            GetAuditEntries<AuditTrail>(startDateTime, endDateTime, timeout, enableJsonExceptions);
+
+        public Task<bool?> UpdateClock(DateTime dateTime, int timeout = 0, bool enableJsonExceptions = false) =>
             SetClock(dateTime, timeout, enableJsonExceptions);
 
         public Task<bool?> SetRemoteControl(bool remote, int timeout = 0, bool enableJsonExceptions = false) =>

@@ -95,7 +95,13 @@ namespace ApexZDriver.v200
         public Task<bool?> Stop(int? timeout = null, bool enableJsonExceptions = false) =>
             Call<bool?>(CommandStop, null, timeout, enableJsonExceptions);
 
-        public Task<bool?> UpdateClock(DateTime dateTime, int timeout, bool enableJsonExceptions = false) =>
+        public Task<LoginResult<User>> Login(string userName, string password, int timeout = 0, bool enableJsonExceptions = false) =>
+            Call<LoginResult<User>>(CommandLogin, new { user = userName, password }, timeout, enableJsonExceptions);
+
+        public Task<IList<AuditTrail>> GetAuditTrail(DateTime? startDateTime = null, DateTime? endDateTime = null, int timeout = 0, bool enableJsonExceptions = false) =>
+            GetAuditEntries<AuditTrail>(startDateTime, endDateTime, timeout, enableJsonExceptions);
+
+        public Task<bool?> UpdateClock(DateTime dateTime, int timeout = 0, bool enableJsonExceptions = false) =>
             SetClock(dateTime, timeout, enableJsonExceptions);
 
         public Task<bool?> SetRemoteControl(bool remote, int timeout = 0, bool enableJsonExceptions = false) =>

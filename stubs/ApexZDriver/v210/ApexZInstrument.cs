@@ -3,7 +3,7 @@ using ApexZDriver.Instrument;
 
 namespace ApexZDriver.v210
 {
-    public class ApexZInstrument : Generation2Instrument<ApexZDriver.v210.Concretes.CurrentSettings, ApexZDriver.v200.Concretes.Recipe>
+    public class ApexZInstrument : Generation2Instrument<ApexZDriver.v210.Concretes.CurrentSettings, ApexZDriver.v200.Concretes.Recipe, ApexZDriver.v210.Concretes.InstrumentConfig>
     {
     }
 }

@@ -3,7 +3,7 @@ using ApexZDriver.Instrument;
 
 namespace ApexZDriver.v240
 {
-    public class ApexZInstrument : Generation2Instrument<ApexZDriver.v210.Concretes.CurrentSettings, ApexZDriver.v230.Concretes.Recipe>
+    public class ApexZInstrument : Generation2Instrument<ApexZDriver.v210.Concretes.CurrentSettings, ApexZDriver.v230.Concretes.Recipe, ApexZDriver.v240.Concretes.InstrumentConfig>
     {
     }
 }

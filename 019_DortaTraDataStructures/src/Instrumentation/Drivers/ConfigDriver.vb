@@ -57,7 +57,7 @@ Public Class ConfigDriver
 		End Set
 	End Property
 
-	Private m_typeDriver As DriverType = New DriverType(DriverTypeID.Invalid)
+	Private m_typeDriver As DriverType = New DriverType(DriverTypeID.None)
 	Public Property DriverType() As DriverType
 		Get
 			Return m_typeDriver

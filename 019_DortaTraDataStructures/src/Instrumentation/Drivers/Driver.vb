@@ -447,9 +447,9 @@ Namespace Instrumentation.Drivers
         Public ReadOnly Property DriverType As DriverType
             Get
                 If m_cfgDriver Is Nothing Then
-                    ' With no driver configuration, an Unknown driver type is returned instead of
+                    ' With no driver configuration, a None driver type is returned instead of
                     ' Nothing.
-                    Return New DriverType(Drivers.DriverTypeID.Unknown)
+                    Return New DriverType(Drivers.DriverTypeID.None)
                 End If
                 Return m_cfgDriver.DriverType
             End Get

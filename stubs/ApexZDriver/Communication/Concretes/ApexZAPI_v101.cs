@@ -70,3 +70,16 @@ namespace ApexZDriver.Communication.Concretes
         public T data { get; set; }
     }
 }
+
+namespace ApexZDriver.Communication.Concretes
+{
+    /// <summary>
+    /// The instrument's answer to a login.
+    /// </summary>
+    public class LoginResult<TUser>
+    {
+        public bool success { get; set; }
+        public string message { get; set; }
+        public TUser user { get; set; }
+    }
+}

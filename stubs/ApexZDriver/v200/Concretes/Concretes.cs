@@ -46,7 +46,7 @@ namespace ApexZDriver.v200.Concretes
     {
         public int id { get; set; }
         public int groupNumber { get; set; }
-        public string name { get; set; }
+        public string Name { get; set; }
         public IList<int> locations { get; set; }
     }
 
@@ -100,5 +100,59 @@ namespace ApexZDriver.v200.Concretes
         public IList<double?> analogData { get; set; }
         public IList<bool> validAnalogs { get; set; }
         public RecordStatus recordStatus { get; set; }
+    }
+
+    /// <summary>
+    /// One entry of the instrument's audit trail.
+    /// </summary>
+    public class AuditTrail
+    {
+        public int id { get; set; }
+        public DateTime timestamp { get; set; }
+        public string user { get; set; }
+        public string action { get; set; }
+        public string description { get; set; }
+    }
+
+    public class User
+    {
+        public int userNumber { get; set; }
+        public string userName { get; set; }
+        public string password { get; set; }
+        /// <summary>
+        /// 0 administrator, 1 power user, 2 operator.
+        /// </summary>
+        public int level { get; set; }
+        public string firstName { get; set; }
+        public string lastName { get; set; }
+        public bool enabled { get; set; } = true;
+    }
+}
+
+namespace ApexZDriver.v200.Concretes.DataDownload
+{
+    /// <summary>
+    /// Samples downloaded from (or read from a file of) a second-generation instrument, with what
+    /// they were measured by.
+    /// </summary>
+    public class BulkDataRecords
+    {
+        public IList<SimplifiedSample> DataRecords { get; set; }
+        public Calibration Calibration { get; set; }
+        public string Firmware { get; set; }
+        public bool IncludeDisableChannels { get; set; }
+    }
+
+    /// <summary>
+    /// How many buffered samples a location holds, and from when to when.
+    /// </summary>
+    public class LocationDataStats
+    {
+        public Location location { get; set; }
+        public Group group { get; set; }
+        public Recipe recipe { get; set; }
+        public int count { get; set; }
+        public DateTime firstRecord { get; set; }
+        public DateTime lastRecord { get; set; }
     }
 }

@@ -8,4 +8,8 @@ namespace ApexZDriver.v230.Concretes
     {
         public int repeatCount { get; set; }
     }
+
+    public class InstrumentConfig : ApexZDriver.v220.Concretes.InstrumentConfig
+    {
+    }
 }
