@@ -1,6 +1,5 @@
 using Logging;
 using System.Net;
-using WIN32 = DortaTra.Core.Win32.Api;
 
 namespace DortaTra.Database
 {

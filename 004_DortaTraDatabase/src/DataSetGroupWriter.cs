@@ -1,11 +1,9 @@
 using DortaTra.Database.DataSets;
 using DortaTra.DataStructures.DataSets;
-using DortaTra.DataStructures.Triggers;
 using Logging;
 using System;
 using System.Collections.Concurrent;
 using System.Collections.Generic;
-using WIN32 = DortaTra.Core.Win32.Api;
 
 namespace DortaTra.Database
 {

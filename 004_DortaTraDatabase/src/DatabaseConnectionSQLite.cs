@@ -1,5 +1,4 @@
 using DortaTra.DataStructures.DataSets;
-using DortaTra.DataStructures.Triggers;
 using Logging;
 using System;
 using System.Data;

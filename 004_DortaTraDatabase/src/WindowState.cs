@@ -5,7 +5,7 @@ using System.Globalization;
 
 using Bribelio.Core.Resources;
 
-using DortaTra.DataStructures.ResourceServices;
+using static DortaTra.DataStructures.ResourceServices;
 
 using System.Collections.ObjectModel;
 

@@ -34,7 +34,7 @@ namespace DortaTra.Notification
             // It is logged, and the method still returns true.
             try
             {
-                foreach (var user in users)
+                foreach (ConfigUser user in users)
                 {
                     if (notificationConfiguration.EmailNotificationEnabled && user.EmailNotificationEnabled)
                     {

@@ -1,5 +1,4 @@
 using LORLEDOR.Dynamic.FileManager;
-using LORLEDOR.Cache.Instrument.Setting;
 using LORLEDOR.Core;
 using LORLEDOR.Communication;
 using LORLEDOR.DataStructures;

@@ -1,5 +1,4 @@
 using LORLEDOR.Communication;
-using LORLEDOR.Cache.Instrument.Setting;
 using System;
 using System.Collections.Generic;
 using System.Reflection;

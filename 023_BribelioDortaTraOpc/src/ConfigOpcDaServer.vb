@@ -21,7 +21,8 @@ Public Class ConfigOpcDaServer
     Public Event UpdatedItem As EventHandler(Of EventArgsConfigOpcDaItem)
 
     ''' <summary>
-    ''' Occurs when an item has been removed from the items.
+    ''' Occurs when an item has been removed from the items. Items are only removed by
+    ''' CopyFrom and Dispose, which raise no events.
     ''' </summary>
     Public Event RemovedItem As EventHandler(Of EventArgsConfigOpcDaItem)
 
@@ -113,14 +114,14 @@ Public Class ConfigOpcDaServer
         Me.m_sNameAndVersion = cfg.m_sNameAndVersion
         Me.m_sDescription = cfg.m_sDescription
 
-        Me.m_items.Clear(False)
+        Me.m_items.Clear()
         For Each cfgItem As ConfigOpcDaItem In cfg.m_items
             Me.m_items.Add(New ConfigOpcDaItem(cfgItem.Handle, cfgItem.Name, cfgItem.Data), False)
         Next
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Me.m_items.Clear(False)
+        Me.m_items.Clear()
     End Sub
 
     Friend Sub OnAddedItem(cfgItem As ConfigOpcDaItem)
@@ -129,10 +130,6 @@ Public Class ConfigOpcDaServer
 
     Friend Sub OnUpdatedItem(cfgItem As ConfigOpcDaItem)
         RaiseEvent UpdatedItem(Me, New EventArgsConfigOpcDaItem(cfgItem))
-    End Sub
-
-    Friend Sub OnRemovedItem(cfgItem As ConfigOpcDaItem)
-        RaiseEvent RemovedItem(Me, New EventArgsConfigOpcDaItem(cfgItem))
     End Sub
 
 #Region " Implementation "
@@ -165,12 +162,6 @@ Public Class ConfigOpcDaItemCollection
         MyBase.New()
         Me.m_owner = owner
     End Sub
-
-    Public ReadOnly Property Count() As Integer
-        Get
-            Return Me.m_list.Count
-        End Get
-    End Property
 
     ''' <summary>
     ''' Returns the item with the given name, or Nothing when there is none.
@@ -206,17 +197,6 @@ Public Class ConfigOpcDaItemCollection
         Me.Add(cfgItem, True)
     End Sub
 
-    Public Sub Remove(sName As String)
-        Dim cfgItem As ConfigOpcDaItem = Me.Item(sName)
-        If cfgItem Is Nothing Then
-            Return
-        End If
-        Me.m_dictByName.Remove(sName)
-        Me.m_list.Remove(cfgItem)
-        cfgItem.Owner = Nothing
-        Me.m_owner.OnRemovedItem(cfgItem)
-    End Sub
-
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
         Return Me.m_list.GetEnumerator()
     End Function
@@ -238,16 +218,12 @@ Public Class ConfigOpcDaItemCollection
         End If
     End Sub
 
-    Friend Sub Clear(bRaiseEvents As Boolean)
-        Dim arrItems As ConfigOpcDaItem() = Me.m_list.ToArray()
+    Friend Sub Clear()
+        For Each cfgItem As ConfigOpcDaItem In Me.m_list
+            cfgItem.Owner = Nothing
+        Next
         Me.m_list.Clear()
         Me.m_dictByName.Clear()
-        For Each cfgItem As ConfigOpcDaItem In arrItems
-            cfgItem.Owner = Nothing
-            If bRaiseEvents Then
-                Me.m_owner.OnRemovedItem(cfgItem)
-            End If
-        Next
     End Sub
 
 #Region " Implementation "

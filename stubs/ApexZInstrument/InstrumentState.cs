@@ -23,6 +23,7 @@ namespace ApexZInstrument
         private JObject settings;
         private JArray userGroups;
         private JObject current;
+        private Session configOwner;
         private TimeSpan clockOffset = TimeSpan.Zero;
         private DateTime nextSampleAt;
         private int cyclesDone;
@@ -33,7 +34,7 @@ namespace ApexZInstrument
         private static readonly Dictionary<string, string> KeyFields = new Dictionary<string, string>
         {
             { "recipe", "recipeNumber" }, { "preset", "presetNumber" }, { "group", "groupNumber" },
-            { "room", "roomNumber" }, { "location", "locationNumber" }, { "user", "userNumber" },
+            { "room", "RoomNumber" }, { "location", "locationNumber" }, { "user", "userNumber" },
         };
 
         public string Firmware { get; }
@@ -42,7 +43,11 @@ namespace ApexZInstrument
         public string Name { get; set; }
         public string Model { get; set; }
         public string SerialNumber { get; set; }
-        public bool UsersEnabled { get; set; }
+        public bool UsersEnabled
+        {
+            get { lock (sync) return (bool?)settings["authenticationParam"]?["enableUsers"] ?? false; }
+            set { lock (sync) settings["authenticationParam"]["enableUsers"] = value; }
+        }
         public string RunningState { get; private set; } = "IDLE";
         public bool RemoteControl { get; private set; }
         public string[] ChannelLabels { get; } = { "0.3", "0.5", "1.0", "3.0", "5.0", "10.0" };
@@ -109,8 +114,11 @@ namespace ApexZInstrument
             };
             settings = new JObject
             {
-                ["instrumentName"] = Name, ["dateFormat"] = "yyyy-MM-dd", ["timeFormat"] = "HH:mm:ss",
-                ["timeZone"] = "+00:00", ["language"] = "en", ["countUnits"] = "counts", ["screenTimeout"] = 300,
+                ["instrumentName"] = Name,
+                ["dateTimeParam"] = new JObject { ["timeZone"] = 0, ["daylightSavingTime"] = false, ["dateFormat"] = "yyyy-MM-dd", ["timeFormat"] = "HH:mm:ss" },
+                ["zeroCountParam"] = new JObject { ["timer"] = 0, ["delayTimer"] = 0 },
+                ["timeoutParam"] = new JObject { ["timer"] = 0 },
+                ["authenticationParam"] = new JObject { ["enableUsers"] = false },
             };
 
             var locations = Enumerable.Range(1, 5).Select(n => new JObject
@@ -130,13 +138,18 @@ namespace ApexZInstrument
                     ["id"] = n, ["recipeNumber"] = n, ["name"] = n == 0 ? "Default" : "Recipe " + n,
                     ["sampleParam"] = SampleParam(sampleTime),
                     ["particleParam"] = MergeInto(new JObject { ["channelMax"] = ChannelLabels.Length, ["channelEnable"] = Repeat(true) }, AlarmParam()),
-                    ["roomParam"] = new JObject { ["roomNumber"] = 1 },
+                    ["roomParam"] = new JObject
+                    {
+                        ["area"] = 20.0, ["areaUnits"] = "m2", ["classOrGrade"] = "7", ["airflow"] = "non-unidirectional",
+                        ["roomStatus"] = "at-rest", ["roomType"] = "ISO 14644-1",
+                    },
                     ["locations"] = new JArray(1, 2, 3),
                 }).ToList();
                 items["room"] = Enumerable.Range(0, 3).Select(n => new JObject
                 {
-                    ["Id"] = n, ["roomNumber"] = n, ["name"] = n == 0 ? "No room" : "Room " + n, ["area"] = 20.0 * n, ["areaUnits"] = "m2",
-                    ["classOrGrade"] = "ISO 7", ["airflow"] = "Non-Unidirectional", ["roomStatus"] = "At Rest", ["roomType"] = "ISO 14644-1",
+                    ["Id"] = n, ["RoomNumber"] = n, ["Name"] = n == 0 ? "No room" : "Room " + n,
+                    ["Locations"] = n == 0 ? new JArray() : n == 1 ? new JArray(1, 2, 3) : new JArray(4, 5),
+                    ["Recipes"] = n == 1 ? new JArray(0, 1, 2) : new JArray(),
                 }).ToList();
                 current = new JObject { ["recipe"] = 0, ["room"] = 0, ["location"] = 1, ["batch"] = "" };
             }
@@ -173,6 +186,8 @@ namespace ApexZInstrument
             {
                 ["userNumber"] = number, ["userName"] = name, ["password"] = password, ["level"] = level,
                 ["firstName"] = name, ["lastName"] = "", ["enabled"] = true,
+                ["name"] = new JObject { ["first"] = name, ["last"] = "" }, ["locations"] = new JArray(1, 2, 3, 4, 5),
+                ["accountType"] = "local", ["type"] = "factory",
             };
             if (Generation == 2)
                 user["userGroup"] = new JArray(level);
@@ -357,6 +372,12 @@ namespace ApexZInstrument
                         changed = reply.Success;
                         break;
                     case "getConfig":
+                        if ((bool?)args["exclusive"] == true)
+                        {
+                            if (configOwner != null && configOwner != session && !configOwner.Closed)
+                                return Error("The configuration is being edited from another connection.");
+                            configOwner = session;
+                        }
                         reply = Ok(Config());
                         break;
                     case "updateConfig":
@@ -527,6 +548,8 @@ namespace ApexZInstrument
         private Reply UpdateConfig(JObject config, Session session)
         {
             if (config == null) return Error("No configuration.");
+            if (configOwner != null && configOwner != session && !configOwner.Closed)
+                return Error("The configuration is being edited from another connection.");
             if (RunningState != "IDLE") return Error("The instrument is sampling.");
             var results = new JObject();
             foreach (var part in new[] { ("Locations", "location"), ("Recipes", "recipe"), ("Rooms", "room"), ("Users", "user"), ("Presets", "preset"), ("Groups", "group") })
@@ -750,5 +773,6 @@ namespace ApexZInstrument
     public class Session
     {
         public string User { get; set; }
+        public bool Closed { get; set; }
     }
 }

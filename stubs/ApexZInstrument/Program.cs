@@ -159,6 +159,7 @@ namespace ApexZInstrument
             }
             finally
             {
+                session.Closed = true;
                 sockets.TryRemove(socket, out _);
                 socket.Dispose();
             }

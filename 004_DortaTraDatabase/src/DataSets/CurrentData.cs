@@ -3,7 +3,6 @@ using Bribelio.Core.Collections;
 using DortaTra.DataStructures.DataSets;
 using DortaTra.DataStructures.Statuses;
 using DortaTra.Core;
-using Logging = Bribelio.Instrumentation.Logging;
 
 namespace DortaTra.Database.DataSets
 {

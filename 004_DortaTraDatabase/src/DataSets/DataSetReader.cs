@@ -6,7 +6,7 @@ using DortaTra.DataStructures.DataSets;
 using DortaTra.Database.Database;
 using DortaTra.Database.Instrumentation.Devices;
 using DortaTra.Database.Properties;
-using MathMath = DortaTra.Database.Math;
+using MathMath = global::Math;
 
 namespace DortaTra.Database.DataSets
 {

@@ -1,4 +1,3 @@
-using DortaTra.Database.Instruments;
 
 namespace DortaTra.Database.DataSets
 {

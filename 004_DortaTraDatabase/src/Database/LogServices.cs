@@ -3,7 +3,6 @@ using DortaTra.Core;
 using Strings = DortaTra.Core.Strings;
 using Convert = System.Convert;
 using EventArgs = System.EventArgs;
-using Logging = DortaTra.Core.Logging;
 
 namespace DortaTra.Database.Database
 {

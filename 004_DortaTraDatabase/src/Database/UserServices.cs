@@ -4,12 +4,11 @@ using Strings = DortaTra.Core.Strings;
 using System.Linq;
 using System.Text;
 using System.Data;
-using DortaTra.Database.Security;
+using Security;
 using DortaTra.Database.Properties;
 using Convert = System.Convert;
 using Eval = DortaTra.Core.Eval;
 using EventArgs = System.EventArgs;
-using Logging = DortaTra.Core.Logging;
 
 namespace DortaTra.Database.Database {
 public class UserServices {
@@ -33,8 +32,8 @@ public class UserServices {
 
    #endregion
 
-   private static DortaTra.Database.Security.UserCollection m_colUsers;
-   private static DortaTra.Database.Security.ConfigUser m_cfgUserCurrent;
+   private static Security.UserCollection m_colUsers;
+   private static Security.ConfigUser m_cfgUserCurrent;
    private static Security.ConfigUser m_cfgUserUnknown;
    private static int m_iGodUserID = 0;
 
@@ -50,12 +49,12 @@ public class UserServices {
 
 
       // *** created the "Unknown" user ***
-      m_cfgUserUnknown = new DortaTra.Database.Security.ConfigUser();
+      m_cfgUserUnknown = new Security.ConfigUser();
       m_cfgUserUnknown.UserID = -1;
       sName = Convert.ToString(Strings.UserNameUnknown);
       m_cfgUserUnknown.NameLogin = sName;
       m_cfgUserUnknown.NameFull  = sName;
-      m_cfgUserUnknown.Authority = DortaTra.Database.Security.UserAuthorities.User;
+      m_cfgUserUnknown.Authority = Security.UserAuthorities.User;
 
 
       // *** set the "Current User" to "Unknown" ***
@@ -64,7 +63,7 @@ public class UserServices {
 
 
       // *** initialize the collection of users ***
-      m_colUsers = new DortaTra.Database.Security.UserCollection();
+      m_colUsers = new Security.UserCollection();
       m_colUsers.AddingItem += new System.EventHandler<EventArgsUser>(m_colUsers_AddingItem);
       m_colUsers.AddedItem += new System.EventHandler<Security.EventArgsUser>(m_colUsers_AddedItem);
       m_colUsers.RemovedItem  += new System.EventHandler<Security.EventArgsUser>(m_colUsers_RemovedItem);

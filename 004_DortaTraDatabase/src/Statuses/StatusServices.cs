@@ -4,10 +4,10 @@ using System.Data.SQLite;
 
 using DortaTra.Core;
 using Bribelio.Core;
-using Bribelio.Core.Diagnostics;
 using Bribelio.Instrumentation;
 
 using DortaTra.DataStructures.Alarming;
+using CurrentStatus = DortaTra.DataStructures.Statuses.CurrentStatus;
 
 
 using DortaTra.DataStructures.Statuses;

@@ -13,6 +13,43 @@ namespace LORLEDOR.Communication.Socket.Concretes
     public partial class ApexZDriverTranslator_v200 : ApexZDriverTranslator_v101
     {
         /// <summary>
+        /// From 2.0 on the sampling, channel and alarm parameters are those of the current preset (or
+        /// certification), not of a recipe, so the current-settings names are read from there; the
+        /// other groups are read as for 1.x.
+        /// </summary>
+        public override Dictionary<string, object> GetProperties(IList<string> settings)
+        {
+            var currentNames = settings.Where(setting => GetGroupNames(new[] { setting }).Contains(GroupName.CurrentSettings)).ToList();
+            var properties = base.GetProperties(settings.Except(currentNames).ToList());
+            if (currentNames.Count == 0)
+                return properties;
+
+            var currentSettings = ApexZDriver.GetCurrentSettings() as CurrentSettings;
+            dynamic parameters = (object)currentSettings?.CurrentCertification ?? currentSettings?.CurrentPreset;
+            if (parameters == null)
+                return properties;
+
+            Func<IList<int>, object> thresholds = values => values.Select(i => (double)i).ToList();
+            properties.Add("Sample Time", parameters.sampleParam.sampleTime);
+            properties.Add("Initial Delay", parameters.sampleParam.sampleDelay);
+            properties.Add("Hold Time", parameters.sampleParam.sampleHold);
+            properties.Add("Sample Cycle", parameters.sampleParam.sampleCycles);
+            properties.Add("Sample Mode", parameters.sampleParam.sampleMode);
+            properties.Add("Location Number", currentSettings.CurrentLocation.locationNumber);
+            properties.Add("Channel Max", parameters.channelParam.channelMax);
+            properties.Add("Channel Enables", parameters.channelParam.channelEnable);
+            properties.Add("Channel Alarm High Enables", parameters.alarmParam.alarmHighEnable);
+            properties.Add("Channel Alarm High Thresholds", thresholds(parameters.alarmParam.alarmHighThreshold));
+            properties.Add("Channel Alarm Low Enables", parameters.alarmParam.alarmLowEnable);
+            properties.Add("Channel Alarm Low Thresholds", thresholds(parameters.alarmParam.alarmLowThreshold));
+            properties.Add("Channel Warning High Enables", parameters.alarmParam.warningHighEnable);
+            properties.Add("Channel Warning High Thresholds", thresholds(parameters.alarmParam.warningHighThreshold));
+            properties.Add("Channel Warning Low Enables", parameters.alarmParam.warningLowEnable);
+            properties.Add("Channel Warning Low Thresholds", thresholds(parameters.alarmParam.warningLowThreshold));
+            return properties;
+        }
+
+        /// <summary>
         /// Filtering and paging are done by the driver; this method only maps the samples it gets
         /// back.
         /// </summary>

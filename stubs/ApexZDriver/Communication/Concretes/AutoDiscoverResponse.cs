@@ -4,7 +4,7 @@ using System.ComponentModel;
 
 namespace ApexZDriver.Communication.Concretes
 {
-    public class AutoDiscoverResponse
+    public class AutoDiscoverResponse : ApexZDriver.Communication.AutoDiscovery.ILorledorInstrument
     {
         public string DeviceIp { get; set; }
 

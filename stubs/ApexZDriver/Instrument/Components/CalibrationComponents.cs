@@ -11,7 +11,7 @@ namespace ApexZDriver.Instrument.Components
         public DateTime DueAt { get; set; }
         public CalibrationInstrumentParam InstrumentParam { get; set; }
         public CalibrationFlowParam FlowParam { get; set; }
-        public CalibrationChannelParam ChannelParam { get; set; }
+        public ApexZDriver.v200.Concretes.CalibrationChannelParam ChannelParam { get; set; }
     }
 
     public class CalibrationInstrumentParam
@@ -27,7 +27,13 @@ namespace ApexZDriver.Instrument.Components
         public double FlowRate { get; set; }
         public string FlowRateUnits { get; set; }
     }
+}
 
+namespace ApexZDriver.v200.Concretes
+{
+    /// <summary>
+    /// The calibrated channels (every generation reports them alike).
+    /// </summary>
     public class CalibrationChannelParam
     {
         public IList<string> ChannelLabels { get; set; }
