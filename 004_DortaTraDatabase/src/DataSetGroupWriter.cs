@@ -45,9 +45,9 @@ namespace DortaTra.Database
             }
             // Any state other than Waiting first writes a Waiting status at this point's time, so
             // a status row exists even before data is logged.
-            if (dsData.DataCollectionState != DataCollectionState.Waiting)         // Do for status start and no status.
+            if (dsData.DataCollectionState != DataCollectionState.Sampling)         // Do for status start and no status.
             {
-                WriteStatus(DataCollectionState.Waiting, dpValue.TimeStamp);   // needs to be written even if no logged data
+                WriteStatus(DataCollectionState.Sampling, dpValue.TimeStamp);   // needs to be written even if no logged data
                 // A set id of -1 means the status write did not create the set, so the
                 // current-data object is fetched again.
                 if (dsData.Config.DataSetID == -1)

@@ -231,8 +231,9 @@ namespace DortaTra.Database
         public override bool Open(string sPathFile, string sPassword)
         {
             // The path and password are concatenated into the connection string, so a ';' in
-            // either changes its meaning.
-            databaseConnection = new SQLiteConnection("Data Source=" + sPathFile + ";Version=3;Password=" + sPassword + ";");
+            // either changes its meaning. The SQLite interop outside Windows has no encryption
+            // codec (no sqlite3_key), so the password is given on Windows only.
+            databaseConnection = new SQLiteConnection("Data Source=" + sPathFile + ";Version=3;" + (Environment.OSVersion.Platform == PlatformID.Win32NT ? "Password=" + sPassword + ";" : string.Empty));
             databaseConnection.Open();
             // The result of IsValid is ignored; a file without the dortatra table still opens
             // and returns true.

@@ -79,7 +79,7 @@ namespace DortaTra.Database
 
             // Set each drivers params
             sSql = "SELECT id, driver_id, name, val FROM driver_param";
-            reader = Database.Database.DatabaseServices.DB.Main.SqlSelect(sSql);
+            reader = Database.DatabaseServices.DB.Main.SqlSelect(sSql);
             if (reader != null)
             {
                 while (reader.Read())

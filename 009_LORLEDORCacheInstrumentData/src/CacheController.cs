@@ -506,9 +506,10 @@ namespace LORLEDOR.Cache.Instrument.Data
       var updatedInstrument = dataCache.SelectInstrument(record.InstrumentSettings.SerialNumber);
       var xmlSettings = this.Serialize<DeviceSettings>(record.InstrumentSettings);
       var newXmlSettings = this.GetSettingsFromXml(instrumentSettingList, xmlSettings);
-      var xmlStatus = this.Serialize<List<KeyValuePair<string, bool>>>(record.InstrumentStatus.StatusList);
-      // A null field list keeps every element of the serialized status list.
-      var newXmlStatus = this.GetSettingsFromXml(null, xmlStatus);
+      // The status is stored as its StatusList entries, the same way UpdateInstrumentStatus stores
+      // later ones.
+      var xmlStatus = this.Serialize<DeviceStatus>(record.InstrumentStatus);
+      var newXmlStatus = this.GetSettingsFromXml(instrumentStatusList, xmlStatus);
       updatedInstrument = updatedInstrument == null
                             ? dataCache.CreateInstrument(
                                                 record.InstrumentSettings.SerialNumber,

@@ -115,11 +115,9 @@ namespace LORLEDOR.Cache.Instrument.Data
         /// </summary>
         public void BeginTransaction()
         {            
-            // On a stateless session the new transaction is not kept, so Commit and RollBack still
-            // act on the one opened in the constructor.
             if (CurrentStatelessSession != null)
             {
-                CurrentStatelessSession.BeginTransaction();
+                transaction = CurrentStatelessSession.BeginTransaction();
             }
             else if (CurrentSession != null)
             {
@@ -196,6 +194,7 @@ namespace LORLEDOR.Cache.Instrument.Data
             ChannelRecord channelRecord = new ChannelRecord
             {
                 Value = value,
+                Quality = quality,
                 AlarmStatus = alarmStatus,
                 RecordedAt = recordedAt,
                 Channel = CurrentSession.Load<Data.Channel>(channelId),

@@ -2,6 +2,8 @@ using System;
 using NH = global::NHibernate;
 using NHibernate.Event;
 using NHibernate.Persister.Entity;
+using System.Threading;
+using System.Threading.Tasks;
 
 namespace LORLEDOR.Cache.Instrument.Data
 {
@@ -37,6 +39,16 @@ namespace LORLEDOR.Cache.Instrument.Data
             Set(updateEvent.Persister, updateEvent.State, "CreatedOn", entity.CreatedOn);
             entity.ModifiedOn = now;
             return false;
+        }
+
+        public Task<bool> OnPreInsertAsync(PreInsertEvent insertEvent, CancellationToken cancellationToken)
+        {
+            return Task.FromResult(OnPreInsert(insertEvent));
+        }
+
+        public Task<bool> OnPreUpdateAsync(PreUpdateEvent updateEvent, CancellationToken cancellationToken)
+        {
+            return Task.FromResult(OnPreUpdate(updateEvent));
         }
 
         private void Set(IEntityPersister persister, object[] state, string propertyName, object value)

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 
 using NHibernate;
 using NHibernate.Collection;
+using NHibernate.Collection.Generic;
 using NHibernate.Engine;
 using NHibernate.Persister.Collection;
 using NHibernate.Type;
@@ -15,12 +16,12 @@ namespace LORLEDOR.Cache.Instrument.Data
     /// </summary>
     public class Net4CollectionTypeFactory : DefaultCollectionTypeFactory
     {
-        public override CollectionType Set<T>(string role, string propertyRef, bool embedded)
+        public override CollectionType Set<T>(string role, string propertyRef)
         {
             return new GenericSetType<T>(role, propertyRef);
         }
 
-        public override CollectionType SortedSet<T>(string role, string propertyRef, bool embedded, IComparer<T> comparer)
+        public override CollectionType SortedSet<T>(string role, string propertyRef, IComparer<T> comparer)
         {
             return new GenericSortedSetType<T>(role, propertyRef, comparer);
         }
@@ -50,9 +51,9 @@ namespace LORLEDOR.Cache.Instrument.Data
         }
     }
     [Serializable]
-    public class GenericSetType<T> : SetType
+    public class GenericSetType<T> : NHibernate.Type.GenericSetType<T>
     {
-        public GenericSetType(string role, string propertyRef) : base(role, propertyRef, false)
+        public GenericSetType(string role, string propertyRef) : base(role, propertyRef)
         {
         }
 

@@ -2,6 +2,8 @@ using System;
 using NHibernate;
 using NHibernate.Event;
 using NHibernate.Persister.Entity;
+using System.Threading;
+using System.Threading.Tasks;
 
 namespace LORLEDOR.Cache.Instrument.Setting
 {
@@ -43,6 +45,16 @@ namespace LORLEDOR.Cache.Instrument.Setting
       instance.ModifiedOn = now;
 
       return false;
+    }
+
+    public Task<bool> OnPreInsertAsync(PreInsertEvent insertEvent, CancellationToken cancellationToken)
+    {
+      return Task.FromResult(this.OnPreInsert(insertEvent));
+    }
+
+    public Task<bool> OnPreUpdateAsync(PreUpdateEvent updateEvent, CancellationToken cancellationToken)
+    {
+      return Task.FromResult(this.OnPreUpdate(updateEvent));
     }
 
     private void Set(IEntityPersister persister, object[] state, string propertyName, object value)

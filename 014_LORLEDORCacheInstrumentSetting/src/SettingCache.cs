@@ -44,15 +44,9 @@ namespace LORLEDOR.Cache.Instrument.Setting
                 throw new Exception("Error commiting transaction: The transaction was not active.");
             }
 
-            // Any exception raised by the commit is swallowed, so callers get no signal that the
-            // commit did not happen.
-            try
-            {
-                this.transaction.Commit();
-            }
-            catch (Exception)
-            {
-            }
+            // An exception raised by the commit reaches the caller, so a failed save is not taken
+            // for a kept one.
+            this.transaction.Commit();
         }
 
         public Connection CreateConnection(string name, ConnectionType type, DataCollector collector, IList<KeyValuePair<string, string>> settings)
@@ -207,10 +201,7 @@ namespace LORLEDOR.Cache.Instrument.Setting
 
                 // Commit the deleted instruments and start a new transaction
                 this.Commit();
-                // The new transaction comes from the session directly and is not stored in the
-                // transaction field, so later Commit, RollBack and Dispose still act on the
-                // committed one.
-                this.CurrentSession.BeginTransaction();
+                this.transaction = this.CurrentSession.BeginTransaction();
             }
 
             // Returns false when the connection row does not exist; any related instruments have

@@ -1,4 +1,3 @@
-using LORLEDOR.Communication.WebSocket;
 using LORLEDOR.Core;
 using System;
 using System.Configuration;

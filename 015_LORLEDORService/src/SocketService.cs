@@ -304,8 +304,8 @@ namespace LORLEDOR.Service
         protected void Send(WebSocketSession session, IServiceMessage message)
         {
             // Non-string Data is serialized to a JSON string, so clients receive Data
-            // double-encoded inside the message JSON. A null Data throws here.
-            if (!message.Data.GetType().Equals(typeof(string)))
+            // double-encoded inside the message JSON; a null Data is sent as null.
+            if (message.Data != null && !message.Data.GetType().Equals(typeof(string)))
             {
                 message.Data = JsonConvert.SerializeObject(message.Data);
             }
@@ -320,7 +320,7 @@ namespace LORLEDOR.Service
             WebSocketSession[] sessions = server.GetAllSessions().ToArray();
 
             // Data is serialized once for all recipients rather than once per session.
-            if (!message.Data.GetType().Equals(typeof(string)))
+            if (message.Data != null && !message.Data.GetType().Equals(typeof(string)))
             {
                 StringWriter sw = new StringWriter(new StringBuilder());
                 using (var jsonWriter = new JsonTextWriter(sw))

@@ -119,18 +119,18 @@ Public Class AppInfo
             Dim strProd As String = Application.ProductName
 
             'check for real time license
-            If Database.Licensing.LicenseMonitor.StartupLicense.SupportsRealTimeDataCollection Then
+            If DortaTra.Database.Licensing.LicenseMonitor.StartupLicense.SupportsRealTimeDataCollection Then
                 strProd &= " RT"
 
                 'check for infinity license
-                If Database.Licensing.LicenseMonitor.StartupLicense.SupportsUnlimitedRealTimeInstruments Then
+                If DortaTra.Database.Licensing.LicenseMonitor.StartupLicense.SupportsUnlimitedRealTimeInstruments Then
                     strProd &= " Infinity"
                 End If
             End If
 
             'check for license that is not 'registered'
-            If Database.Licensing.LicenseMonitor.StartupLicense.LicenseType.ID > Database.Licensing.LicenseTypeID.Registered Then
-                strProd &= " (" & Database.Licensing.LicenseMonitor.StartupLicense.LicenseType.ToString() & ") "
+            If DortaTra.Database.Licensing.LicenseMonitor.StartupLicense.LicenseType.ID > DortaTra.Database.Licensing.LicenseTypeID.Registered Then
+                strProd &= " (" & DortaTra.Database.Licensing.LicenseMonitor.StartupLicense.LicenseType.ToString() & ") "
             End If
 
             'check for prerelease
@@ -146,7 +146,7 @@ Public Class AppInfo
         Get
             ' This reads LicenseServices.FetchLicense rather than the StartupLicense used by
             ' ProductName, so the two can disagree.
-            If Database.Licensing.LicenseServices.FetchLicense.LicenseType.ID = Database.Licensing.LicenseTypeID.Beta Then Return "BETA"
+            If DortaTra.Database.Licensing.LicenseServices.FetchLicense.LicenseType.ID = DortaTra.Database.Licensing.LicenseTypeID.Beta Then Return "BETA"
             Return String.Empty
         End Get
     End Property

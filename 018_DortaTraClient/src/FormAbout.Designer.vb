@@ -118,8 +118,8 @@ Partial Class FormAbout
         Me.m_formBackgroundExtender.BorderColor = System.Drawing.SystemColors.InactiveCaption
         Me.m_formBackgroundExtender.BorderStyle = Bribelio.WinForms.PanelBorderStyle.None
         Me.m_formBackgroundExtender.ControlToExtend = Me.pnlMain
-        Me.m_formBackgroundExtender.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradientColor, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White)
-        Me.m_formBackgroundExtender.Theme = Bribelio.WinForms.PanelThemeStyle.None
+        Me.m_formBackgroundExtender.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+        Me.m_formBackgroundExtender.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
         '
         'pnlMain
         '
@@ -190,10 +190,10 @@ Partial Class FormAbout
         'm_licenseBackgroundExtender
         '
         Me.m_licenseBackgroundExtender.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.m_licenseBackgroundExtender.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Single
+        Me.m_licenseBackgroundExtender.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
         Me.m_licenseBackgroundExtender.ControlToExtend = Me.pnlLicense
-        Me.m_licenseBackgroundExtender.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.SolidColor, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.SystemColors.ControlLight, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.SystemColors.ControlLight)
-        Me.m_licenseBackgroundExtender.Theme = Bribelio.WinForms.PanelThemeStyle.None
+        Me.m_licenseBackgroundExtender.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.SystemColors.ControlLight, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.SystemColors.ControlLight)
+        Me.m_licenseBackgroundExtender.Theme = Bribelio.WinForms.PanelThemeStyle.Custom
         '
         'pnlLogo
         '

@@ -678,9 +678,9 @@ Public Class FormMain
 #Region " Properties "
 
     Private Sub PropertyManager_ModifiedProperty(ByVal sender As Object, ByVal e As DortaTra.Database.Properties.EventArgsProperty)
-        ' Only the "login_enable" property matters here. If it is unset, login stays disabled.
+        ' Only the "login_enable" property matters here. If it is unset, login counts as enabled.
         If e IsNot Nothing AndAlso e.Key IsNot Nothing AndAlso "login_enable".Equals(e.Key) Then
-            Me.m_menuItemLogin.Enabled = DortaTra.Database.Properties.PropertyManager.[Get](e.Key, False)
+            Me.m_menuItemLogin.Enabled = DortaTra.Database.Properties.PropertyManager.[Get](e.Key, True)
             Me.m_toolbarItemLogin.Enabled = Me.m_menuItemLogin.Enabled
         End If
     End Sub

@@ -46,30 +46,30 @@ Partial Class FormPanelAdmin
         'BackgroundExtender1
         '
         Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Flat
+        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
         Me.BackgroundExtender1.ControlToExtend = Me
-        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.BackColor1, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.FillColor6, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.FillColor7, System.Drawing.Color.White)
-        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Office2010_Silver
+        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
         '
         'TaskPanel1
         '
         Me.TaskPanel1.BackColor = System.Drawing.Color.Transparent
         Me.TaskPanel1.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.TaskPanel1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.RoundedRectangle
+        Me.TaskPanel1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Rounded
         Me.TaskPanel1.Controls.Add(Me.lblDetails)
         Me.TaskPanel1.Dock = System.Windows.Forms.DockStyle.Top
-        Me.TaskPanel1.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.BackColor1, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.FillColor2, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.FillColor3, System.Drawing.Color.White)
+        Me.TaskPanel1.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
         Me.TaskPanel1.HeaderFont = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold)
-        Me.TaskPanel1.HeaderImage = Global.DortaTra.Client.My.Resources.Images.Details_32x32
+        Me.TaskPanel1.HeaderImage = Global.DortaTra.Client.Images.Details_32x32
         Me.TaskPanel1.HeaderText = "Details"
         Me.TaskPanel1.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.TaskPanel1.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.TaskPanel1.Location = New System.Drawing.Point(0, 0)
         Me.TaskPanel1.Name = "TaskPanel1"
-        Me.TaskPanel1.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.BackColor1, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.FillColor4, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.FillColor5, System.Drawing.Color.White)
+        Me.TaskPanel1.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
         Me.TaskPanel1.Size = New System.Drawing.Size(208, 159)
         Me.TaskPanel1.TabIndex = 1
-        Me.TaskPanel1.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Office2010_Silver
+        Me.TaskPanel1.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
         '
         'FormPanelAdmin
         '

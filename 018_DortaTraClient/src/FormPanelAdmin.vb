@@ -1,8 +1,5 @@
-Imports DortaTra.Data
 Imports DortaTra.Client.Viewing
 Imports DortaTra.Core
-Imports DortaTra.WpfForms.Views
-Imports DortaTra.Components.Models
 
 Public Class FormPanelAdmin
     Implements IFormPanel

@@ -112,7 +112,7 @@ Partial Class FormPanelMain
         '
         Me.boxTasks.BackColor = System.Drawing.Color.Transparent
         Me.boxTasks.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Overline
+        Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
         Me.boxTasks.Controls.Add(Me.lnkAbout)
         Me.boxTasks.Controls.Add(Me.lnkManual)
         Me.boxTasks.Controls.Add(Me.lnkWebsiteLorledor)
@@ -126,13 +126,13 @@ Partial Class FormPanelMain
         Me.boxTasks.Name = "boxTasks"
         Me.boxTasks.Size = New System.Drawing.Size(200, 108)
         Me.boxTasks.TabIndex = 2
-        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Stack
+        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
         '
         'boxWelcome
         '
         Me.boxWelcome.BackColor = System.Drawing.Color.Transparent
         Me.boxWelcome.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.boxWelcome.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Overline
+        Me.boxWelcome.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
         Me.boxWelcome.Controls.Add(Me.lblWelcome)
         Me.boxWelcome.Dock = System.Windows.Forms.DockStyle.Top
         Me.boxWelcome.HeaderFont = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold)
@@ -144,20 +144,20 @@ Partial Class FormPanelMain
         Me.boxWelcome.Name = "boxWelcome"
         Me.boxWelcome.Size = New System.Drawing.Size(200, 123)
         Me.boxWelcome.TabIndex = 3
-        Me.boxWelcome.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Explorer
+        Me.boxWelcome.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
         '
         'BackgroundExtender1
         '
         Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Top
+        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
         Me.BackgroundExtender1.ControlToExtend = Me
-        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Explorer
+        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
         '
         'ApexPanel
         '
         Me.ApexPanel.BackColor = System.Drawing.Color.Transparent
         Me.ApexPanel.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.ApexPanel.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Overline
+        Me.ApexPanel.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
         Me.ApexPanel.Controls.Add(Me.LnkConfigManager)
         Me.ApexPanel.Controls.Add(Me.ImageLinkLabel3)
         Me.ApexPanel.Controls.Add(Me.LnkApexAuditTrail)
@@ -172,7 +172,7 @@ Partial Class FormPanelMain
         Me.ApexPanel.Name = "ApexPanel"
         Me.ApexPanel.Size = New System.Drawing.Size(200, 123)
         Me.ApexPanel.TabIndex = 4
-        Me.ApexPanel.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Explorer
+        Me.ApexPanel.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
         '
         'LnkConfigManager
         '

@@ -132,7 +132,7 @@ Public Class FormSetupDriverIcpDas7017Channel
             iLocationID = Integer.Parse(m_cfgDriver.Parameters.Param(strLocation))
         Catch
         End Try
-        Dim cfgLocation As DataStructures.Locations.ConfigLocation = Database.Locations.LocationServices.Items(iLocationID)
+        Dim cfgLocation As DataStructures.Locations.ConfigLocation = DortaTra.Database.Locations.LocationServices.Items(iLocationID)
         If (cfgLocation IsNot Nothing) Then txtLocation.Text = cfgLocation.NameLong
         ' The ID is kept even when no location matches, so OK writes it back unchanged.
         txtLocation.Tag = iLocationID
@@ -149,7 +149,7 @@ Public Class FormSetupDriverIcpDas7017Channel
             Dim item As WinForms.ComboBoxItem = CType(cmbDataType.SelectedItem, WinForms.ComboBoxItem)
             If (item.Data IsNot Nothing) Then
                 Dim dtype As DataType = CType(item.Data, DataType)
-                For Each objUnits As Object In Database.DataSets.UnitServices.DataTypeUnits(dtype)
+                For Each objUnits As Object In DortaTra.Database.DataSets.UnitServices.DataTypeUnits(dtype)
                     Dim units As Units = CType(objUnits, Units)
                     cmbDataUnits.Items.Add(New WinForms.ComboBoxItem(units.NameLong, units))
                 Next objUnits
@@ -171,7 +171,7 @@ Public Class FormSetupDriverIcpDas7017Channel
         If (dlgSelect IsNot Nothing) Then
             dlgSelect.LocationID = DirectCast(txtLocation.Tag, Integer)
             If (dlgSelect.ShowDialog = DialogResult.OK) Then
-                Dim cfgLocation As DataStructures.Locations.ConfigLocation = Database.Locations.LocationServices.Items(dlgSelect.LocationID)
+                Dim cfgLocation As DataStructures.Locations.ConfigLocation = DortaTra.Database.Locations.LocationServices.Items(dlgSelect.LocationID)
                 If (cfgLocation IsNot Nothing) Then
                     txtLocation.Text = cfgLocation.NameLong
                     txtLocation.Tag = dlgSelect.LocationID

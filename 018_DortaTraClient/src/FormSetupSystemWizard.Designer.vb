@@ -198,7 +198,7 @@ Partial Class FormSetupSystemWizard
         Me.backgroundWelcomeExtender.BorderColor = System.Drawing.SystemColors.InactiveCaption
         Me.backgroundWelcomeExtender.BorderStyle = Bribelio.WinForms.PanelBorderStyle.None
         Me.backgroundWelcomeExtender.ControlToExtend = Me.pgWelcome
-        Me.backgroundWelcomeExtender.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.PanelGradientEnd, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.PanelBorder, System.Drawing.Color.White)
+        Me.backgroundWelcomeExtender.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
         Me.backgroundWelcomeExtender.Theme = Bribelio.WinForms.PanelThemeStyle.Custom
         '
         'm_fontController

@@ -40,7 +40,7 @@ Public Class FormSetupSystemWizard
                 Dim emptyDb As String = Path.Combine(Application.StartupPath, String.Format("empty_main{0}", ".db3"))
                 DatabasePath = appRoot & ".db3"
                 File.Copy(emptyDb, DatabasePath, overwrite:=True)
-                Database.Database.DatabaseServices.ResetLocationTableRows(DatabasePath)
+                DortaTra.Database.Database.DatabaseServices.ResetLocationTableRows(DatabasePath)
             Else
                 Dim importDbFile As String = txtImportDatabaseFile.Text
                 ' An empty or missing path cancels without a message.

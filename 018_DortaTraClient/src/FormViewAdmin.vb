@@ -58,33 +58,33 @@ Public Class FormViewAdmin
         ctlLink = ViewLinkServices.Items.GetByViewID(ViewLinkServices.GetViewID(Me))
 
         'add admin views to list of views
-        ctlLink = New ViewLink(Strings.ViewAppProperties, TaskPanelCommandType.AppSettings, ViewLinkServices.GetViewID(GetType(Properties.FormViewProperties)), Nothing, ctlLink)
+        ctlLink = New ViewLink(Strings.ViewAppProperties, ImageLists.Views.ImageIndex.Properties, ViewLinkServices.GetViewID(GetType(Properties.FormViewProperties)), Nothing, ctlLink)
         ' These links are added to the shared collection on every Load of this form, not once per
         ' application run.
         ViewLinkServices.Items.Add(ctlLink)
 
-        ctlLink = New ViewLink(Strings.ViewUserAccounts, TaskPanelCommandType.UserAccounts, ViewLinkServices.GetViewID(GetType(Security.FormViewUsers)), Nothing, ctlLink)
+        ctlLink = New ViewLink(Strings.ViewUserAccounts, ImageLists.Views.ImageIndex.Users, ViewLinkServices.GetViewID(GetType(Security.FormViewUsers)), Nothing, ctlLink)
         ViewLinkServices.Items.Add(ctlLink)
 
-        ctlLink = New ViewLink(Strings.ViewInstruments, TaskPanelCommandType.Instruments, ViewLinkServices.GetViewID(GetType(FormViewInstruments)), Nothing, ctlLink)
+        ctlLink = New ViewLink(Strings.ViewInstruments, ImageLists.Views.ImageIndex.Instruments, ViewLinkServices.GetViewID(GetType(FormViewInstruments)), Nothing, ctlLink)
         ViewLinkServices.Items.Add(ctlLink)
 
-        ctlLink = New ViewLink(Strings.ViewLocations, TaskPanelCommandType.Locations, ViewLinkServices.GetViewID(GetType(FormViewLocations)), Nothing, ctlLink)
+        ctlLink = New ViewLink(Strings.ViewLocations, ImageLists.Views.ImageIndex.Locations, ViewLinkServices.GetViewID(GetType(FormViewLocations)), Nothing, ctlLink)
         ViewLinkServices.Items.Add(ctlLink)
 
-        ctlLink = New ViewLink(Strings.ViewEventLog, TaskPanelCommandType.EventLog, ViewLinkServices.GetViewID(GetType(EventLog.FormViewEventLog)), Nothing, ctlLink)
+        ctlLink = New ViewLink(Strings.ViewEventLog, ImageLists.Views.ImageIndex.EventLog, ViewLinkServices.GetViewID(GetType(EventLog.FormViewEventLog)), Nothing, ctlLink)
         ViewLinkServices.Items.Add(ctlLink)
 
-        ctlLink = New ViewLink(Strings.ViewDatabase, TaskPanelCommandType.Database, ViewLinkServices.GetViewID(GetType(FormViewDatabase)), Nothing, ctlLink)
+        ctlLink = New ViewLink(Strings.ViewDatabase, ImageLists.Views.ImageIndex.Database, ViewLinkServices.GetViewID(GetType(FormViewDatabase)), Nothing, ctlLink)
         ViewLinkServices.Items.Add(ctlLink)
 
         'add Alarm Trigger Configuration form only if the valid license exists
         'LMS-865 Conditional use of the Alarm Triggers view
-        If LicenseMonitor.StartupLicense.IsOptionLicensed(LicenseOption.AlarmTriggerConfig) Then
+        If LicenseMonitor.StartupLicense.IsOptionLicensed(LmsLicenseOptions.AlarmTriggers) Then
             ' When this view is licensed, its link is added last and chains after the database
             ' link. When it is unlicensed, the chain ends at the database link and no alarm
             ' trigger link is registered.
-            ctlLink = New ViewLink(Strings.ViewAlarmTriggers, TaskPanelCommandType.AlarmTriggers, ViewLinkServices.GetViewID(GetType(FormViewAlarmTriggers)), Nothing, ctlLink)
+            ctlLink = New ViewLink(Strings.ViewAlarmTriggers, ImageLists.Views.ImageIndex.AlarmTriggers, ViewLinkServices.GetViewID(GetType(FormViewAlarmTriggers)), Nothing, ctlLink)
             ViewLinkServices.Items.Add(ctlLink)
         Else
             'Else hide its trigger for viewing
@@ -140,7 +140,7 @@ Public Class FormViewAdmin
     Private Sub lnkAlarmTriggers_LinkClicked(sender As Object, e As System.EventArgs) Handles lnkAlarmTriggers.LinkClicked
         ' The license is checked again here because the click handler stays wired even when Load
         ' hides the link. An unlicensed click does nothing.
-        If LicenseMonitor.StartupLicense.IsOptionLicensed(LicenseOption.AlarmTriggerConfig) Then
+        If LicenseMonitor.StartupLicense.IsOptionLicensed(LmsLicenseOptions.AlarmTriggers) Then
             Dim ctlLink As New ViewLink(GetType(FormViewAlarmTriggers))
             ctlLink?.Invoke()
         End If

@@ -64,12 +64,12 @@ Public Class FormViewMain
         ' Each licensed option is registered as a child of the main menu link; an unlicensed
         ' option is not registered and its link on this form is hidden.
         If LicenseMonitor.StartupLicense.IsOptionLicensed(
-            LicenseOption.DortaTraGraphs
+            LmsLicenseOptions.Graphs
         ) Then
 
             link = New ViewLink(
                 Strings.ViewGraphs,
-                ImageIndex.GraphIcon32,
+                ImageLists.Views.ImageIndex.Graphs,
                 ViewLinkServices.GetViewID(GetType(Graphs.FormViewGraphs)),
                 Nothing,
                 linkParent
@@ -83,12 +83,12 @@ Public Class FormViewMain
         End If
 
         If LicenseMonitor.StartupLicense.IsOptionLicensed(
-            LicenseOption.DortaTraDataTables
+            LmsLicenseOptions.DataTables
         ) Then
 
             link = New ViewLink(
                 Strings.ViewDataTables,
-                ImageIndex.DataIcon32,
+                ImageLists.Views.ImageIndex.DataTables,
                 ViewLinkServices.GetViewID(GetType(DataTables.FormViewDataTables)),
                 Nothing,
                 linkParent
@@ -102,12 +102,12 @@ Public Class FormViewMain
         End If
 
         If LicenseMonitor.StartupLicense.IsOptionLicensed(
-            LicenseOption.DortaTraStandardsReports
+            LmsLicenseOptions.ParticleStdReports
         ) Then
 
             link = New ViewLink(
                 Strings.ViewParticleStandardReports,
-                ImageIndex.PartStdReportsIcon32,
+                ImageLists.Views.ImageIndex.ParticleStdReports,
                 ViewLinkServices.GetViewID(GetType(ParticleStandards.FormViewStdReports)),
                 Nothing,
                 linkParent
@@ -121,12 +121,12 @@ Public Class FormViewMain
         End If
 
         If LicenseMonitor.StartupLicense.IsOptionLicensed(
-            LicenseOption.RealTimeStatus
+            LmsLicenseOptions.RealTimeStatus
         ) Then
 
             link = New ViewLink(
                 "Real-Time Status Options",
-                ImageIndex.MonitoringIcon32,
+                ImageLists.Views.ImageIndex.RealTimeStatusOptions,
                 ViewLinkServices.GetViewID(GetType(RealTimeStatus.FormViewRtStatusOptions)),
                 Nothing,
                 linkParent
@@ -140,13 +140,13 @@ Public Class FormViewMain
         End If
 
         If LicenseMonitor.StartupLicense.IsOptionLicensed(
-            LicenseOption.Maps
+            LmsLicenseOptions.Maps
         ) Then
 
 
             link = New ViewLink(
                 "Maps",
-                ImageIndex.MapLinkIcon32x32,
+                ImageLists.Views.ImageIndex.Maps,
                 ViewLinkServices.GetViewID(GetType(Maps.FormViewMaps)),
                 Nothing,
                 linkParent
@@ -163,7 +163,7 @@ Public Class FormViewMain
         ' and their links always stay visible.
         link = New ViewLink(
             Strings.ViewDataCollection,
-            ImageIndex.DataImportIcon32,
+            ImageLists.Views.ImageIndex.DataDownload,
             ViewLinkServices.GetViewID(GetType(DataCollection.FormViewIoOptions)),
             Nothing,
             linkParent
@@ -172,7 +172,7 @@ Public Class FormViewMain
 
         link = New ViewLink(
             Strings.ViewAdminOptions,
-            ImageIndex.AdminIcon32,
+            ImageLists.Views.ImageIndex.AdminOptions,
             ViewLinkServices.GetViewID(GetType(FormViewAdmin)),
             Nothing,
             linkParent
@@ -232,7 +232,7 @@ Public Class FormViewMain
     ) Handles lnkRealTimeStatus.LinkClicked
         ' The license is checked again on click, so the view opens only when the option is
         ' licensed at startup.
-        If LicenseMonitor.StartupLicense.IsOptionLicensed(LicenseOption.RealTimeStatus) Then
+        If LicenseMonitor.StartupLicense.IsOptionLicensed(LmsLicenseOptions.RealTimeStatus) Then
             Dim link As New ViewLink(GetType(RealTimeStatus.FormViewRtStatusOptions))
             link?.Invoke()
         End If
@@ -242,7 +242,7 @@ Public Class FormViewMain
       sender As Object, e As EventArgs
     ) Handles lnkMaps.LinkClicked
         ' Same license check as at load time, repeated before the maps view is opened.
-        If LicenseMonitor.StartupLicense.IsOptionLicensed(LicenseOption.Maps) Then
+        If LicenseMonitor.StartupLicense.IsOptionLicensed(LmsLicenseOptions.Maps) Then
             Dim link As New ViewLink(GetType(Maps.FormViewMaps))
             link?.Invoke()
         End If

@@ -285,7 +285,7 @@ Public Class Main
     ' init
     If PropertyManager.Get("login_enable", True) Then
       ' if the security feature is enabled, check if we should display login
-      If PropertyManager.Get("login_on_startup", True) Then
+      If PropertyManager.Get("login_on_startup", False) Then
         ' show login window
         Dim loginForm = New FormLogin()
         If Not loginForm.ShowDialog() = DialogResult.OK Then

@@ -524,7 +524,7 @@ Public Class OpcServerConfigReader
             Dim x As XmlElement
 
             ' Get the handle.
-            Dim attribute As XmlAttribute = nodeDaItem.Attributes.Item("Handle")
+            Dim attribute As XmlAttribute = nodeDaItem.Attributes.ItemOf("Handle")
             If attribute Is Nothing Then
                 Return Nothing
             End If

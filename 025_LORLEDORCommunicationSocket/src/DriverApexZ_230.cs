@@ -5,6 +5,7 @@ using ApexZDriver.v230;
 using ApexZDriver.v200.Concretes;
 using ApexZDriver.v210.Concretes;
 using ApexZDriver.v230.Concretes;
+using CurrentSettings = ApexZDriver.v210.Concretes.CurrentSettings;
 
 namespace LORLEDOR.Communication.Socket
 {

@@ -16,7 +16,6 @@ namespace ApexZInstrument
         private readonly object sync = new object();
         private readonly Random random = new Random(7);
         private readonly Dictionary<string, List<JObject>> items = new Dictionary<string, List<JObject>>();
-        private readonly Dictionary<string, List<JObject>> defaults = new Dictionary<string, List<JObject>>();
         private readonly List<JObject> buffer = new List<JObject>();
         private readonly List<JObject> auditTrail = new List<JObject>();
         private JObject calibration;
@@ -68,8 +67,6 @@ namespace ApexZInstrument
             Model = "APEXZ3";
             SerialNumber = "Z3" + port.ToString("000000", CultureInfo.InvariantCulture);
             Build(sampleTime);
-            foreach (var pair in items)
-                defaults[pair.Key] = pair.Value.Select(i => (JObject)i.DeepClone()).ToList();
             Audit("system", "Power on", "Instrument started with firmware " + firmware);
         }
 
@@ -442,13 +439,18 @@ namespace ApexZInstrument
             return Ok(new JObject { ["success"] = true, ["user"] = user.DeepClone(), ["message"] = "" });
         }
 
+        /// <summary>
+        /// Item 0 of a collection is its default (template) item: it is only given when
+        /// includeDefault is set; defaultItem falls back to it when the number is unknown.
+        /// </summary>
         private Reply GetItem(string type, int number, bool includeDefault, bool defaultItem)
         {
             if (type == null || !items.ContainsKey(type)) return Error("Unknown item type.");
-            var source = defaultItem ? defaults[type] : items[type];
-            var found = source.FirstOrDefault(i => (int?)i[KeyFields[type]] == number);
-            if (found == null && includeDefault)
-                found = defaults[type].FirstOrDefault(i => (int?)i[KeyFields[type]] == 0);
+            var found = Find(type, number);
+            if (found == null && defaultItem)
+                found = Find(type, 0);
+            if (found != null && (int)found[KeyFields[type]] == 0 && !includeDefault && type != "location" && type != "user")
+                found = null;
             return found == null ? Error($"No {type} {number}.") : Ok(found.DeepClone());
         }
 

@@ -71,7 +71,7 @@ namespace ApexZInstrument
     public class InstrumentServer : IDisposable
     {
         private readonly InstrumentState state;
-        private readonly HttpListener listener = new HttpListener();
+        private readonly TcpListener listener;
         private readonly ConcurrentDictionary<WebSocket, SemaphoreSlim> sockets = new ConcurrentDictionary<WebSocket, SemaphoreSlim>();
         private readonly CancellationTokenSource stopping = new CancellationTokenSource();
         private UdpClient discovery;
@@ -79,7 +79,7 @@ namespace ApexZInstrument
         public InstrumentServer(InstrumentState state)
         {
             this.state = state;
-            listener.Prefixes.Add($"http://127.0.0.1:{state.Port}/");
+            listener = new TcpListener(IPAddress.Loopback, state.Port);
             state.SampleTaken += sample => Broadcast("newData", sample);
             state.StatusChanged += () => Broadcast("newStatus", state.Status());
         }
@@ -97,34 +97,76 @@ namespace ApexZInstrument
         {
             while (!stopping.IsCancellationRequested)
             {
-                HttpListenerContext context;
+                TcpClient client;
                 try
                 {
-                    context = await listener.GetContextAsync().ConfigureAwait(false);
+                    client = await listener.AcceptTcpClientAsync().ConfigureAwait(false);
                 }
                 catch (Exception)
                 {
                     return;
                 }
-                if (!context.Request.IsWebSocketRequest)
-                {
-                    context.Response.StatusCode = 400;
-                    context.Response.Close();
-                    continue;
-                }
-                var _ = Task.Run(() => Serve(context));
+                var _ = Task.Run(() => Serve(client));
             }
         }
 
-        private async Task Serve(HttpListenerContext context)
+        /// <summary>
+        /// Reads the HTTP upgrade request and answers 101 with the key's accept hash (RFC 6455);
+        /// anything else gets 400. Null when the client is not a websocket client.
+        /// </summary>
+        private static async Task<WebSocket> Handshake(TcpClient client)
+        {
+            var stream = client.GetStream();
+            var request = new StringBuilder();
+            var one = new byte[1];
+            while (!request.ToString().EndsWith("\r\n\r\n", StringComparison.Ordinal))
+            {
+                if (await stream.ReadAsync(one, 0, 1).ConfigureAwait(false) == 0 || request.Length > 16384)
+                    return null;
+                request.Append((char)one[0]);
+            }
+            string key = null;
+            var upgrade = false;
+            foreach (var line in request.ToString().Split(new[] { "\r\n" }, StringSplitOptions.RemoveEmptyEntries))
+            {
+                var colon = line.IndexOf(':');
+                if (colon < 0) continue;
+                var name = line.Substring(0, colon).Trim();
+                var value = line.Substring(colon + 1).Trim();
+                if (name.Equals("Sec-WebSocket-Key", StringComparison.OrdinalIgnoreCase)) key = value;
+                if (name.Equals("Upgrade", StringComparison.OrdinalIgnoreCase)) upgrade = value.Equals("websocket", StringComparison.OrdinalIgnoreCase);
+            }
+            string answer;
+            if (key == null || !upgrade)
+                answer = "HTTP/1.1 400 Bad Request\r\nContent-Length: 0\r\nConnection: close\r\n\r\n";
+            else
+            {
+                string accept;
+                using (var sha1 = System.Security.Cryptography.SHA1.Create())
+                    accept = Convert.ToBase64String(sha1.ComputeHash(Encoding.ASCII.GetBytes(key + "258EAFA5-E914-47DA-95CA-C5AB0DC85B11")));
+                answer = "HTTP/1.1 101 Switching Protocols\r\nUpgrade: websocket\r\nConnection: Upgrade\r\nSec-WebSocket-Accept: " + accept + "\r\n\r\n";
+            }
+            var bytes = Encoding.ASCII.GetBytes(answer);
+            await stream.WriteAsync(bytes, 0, bytes.Length).ConfigureAwait(false);
+            if (key == null || !upgrade)
+                return null;
+            return WebSocketProtocol.CreateFromStream(stream, true, null, TimeSpan.FromSeconds(30));
+        }
+
+        private async Task Serve(TcpClient client)
         {
             WebSocket socket;
             try
             {
-                socket = (await context.AcceptWebSocketAsync(null).ConfigureAwait(false)).WebSocket;
+                socket = await Handshake(client).ConfigureAwait(false);
             }
             catch (Exception)
             {
+                socket = null;
+            }
+            if (socket == null)
+            {
+                client.Close();
                 return;
             }
             var session = new Session();
@@ -162,6 +204,7 @@ namespace ApexZInstrument
                 session.Closed = true;
                 sockets.TryRemove(socket, out _);
                 socket.Dispose();
+                client.Close();
             }
         }
 

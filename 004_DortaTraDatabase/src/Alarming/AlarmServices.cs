@@ -2250,8 +2250,34 @@ namespace DortaTra.Database.Alarming
             return true;
         }
 
+        /// <summary>
+        /// After a trigger was added, changed or removed, or a data set's units changed, every
+        /// data set is evaluated again against the triggers as they are now, from its last data
+        /// point. Like the evaluation of new data, this needs the AlarmTriggers licence option.
+        /// </summary>
         private static void UpdateCurrentStatusOnAlarmTriggerChange()
         {
+            List<CurrentData> colData = new List<CurrentData>();
+
+            if (LicenseMonitor.StartupLicense == null || LicenseMonitor.StartupLicense.IsOptionLicensed(LmsLicenseOptions.AlarmTriggers) == false)
+            {
+                return;
+            }
+
+            lock (dataSetsLock)
+            {
+                foreach (object item in DataSetStatuses)
+                {
+                    colData.Add(DataSetServices.CurrentData[((CurrentStatusDataSet)item).DataSetID]);
+                }
+            }
+
+            // UpdateAlarmStatusFor passes over sets without a data point or not collecting
+            // continuously.
+            foreach (CurrentData data in colData)
+            {
+                UpdateAlarmStatusFor(data);
+            }
         }
 
         /// <summary>

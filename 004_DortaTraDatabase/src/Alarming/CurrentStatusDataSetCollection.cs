@@ -120,7 +120,7 @@ namespace DortaTra.Database.Alarming
                 oAlarmStatus = (CurrentStatusDataSet) oItem;
                 if (null == oAlarmStatus) { continue; }
                 // Statuses with no configured data set cannot match and are skipped.
-                oConfig = Database.DataSets.DataSetServices.Items[oAlarmStatus.DataSetID];
+                oConfig = DataSets.DataSetServices.Items[oAlarmStatus.DataSetID];
                 if (null != oConfig
                     && iInstrumentID == oConfig.InstrumentID
                     && iLocationID == oConfig.LocationID

@@ -104,7 +104,7 @@ namespace DortaTra.Database.DataSets
             m_typeDataCollection = DataCollectionTypes.None;
             // Starts disabled, so before any status or data arrives the colours and messages show
             // the stopped state.
-            m_iDataCollectionState = DataCollectionState.Disabled;
+            m_iDataCollectionState = DataCollectionState.Stopped;
             m_dtLastUpdated = DateTime.MinValue;
             m_sErrorMessage = String.Empty;
             m_colStatusMessages = new StringSet();
@@ -314,7 +314,7 @@ namespace DortaTra.Database.DataSets
                 {
                     colors = s_colorsFailure;
                 }
-                else if (m_iDataCollectionState == DataCollectionState.Disabled)
+                else if (m_iDataCollectionState == DataCollectionState.Stopped)
                 {
                     colors = s_colorsDisabled;
                 }
@@ -356,7 +356,7 @@ namespace DortaTra.Database.DataSets
                     {
                         m_colStatusMessages.Add(DataCollectionErrorMessage);
                     }
-                    else if (m_iDataCollectionState == DataCollectionState.Disabled)
+                    else if (m_iDataCollectionState == DataCollectionState.Stopped)
                     {
                         m_colStatusMessages.Add(Strings.DataCollectionStateStopped);
                     }
@@ -473,7 +473,7 @@ namespace DortaTra.Database.DataSets
 
 
             // Clear Data if not collecting
-            if (m_iDataCollectionState == DataCollectionState.Disabled)
+            if (m_iDataCollectionState == DataCollectionState.Stopped)
             {
                 // Disabling hides the last reading from colours and messages. m_dpValue is kept,
                 // and the next timestamped point re-enables collection.
@@ -629,11 +629,11 @@ namespace DortaTra.Database.DataSets
             // Save last recorded value
             if (dpValue.TimeStamp.Equals(DateTime.MinValue) == false)
             {
-                if (m_iDataCollectionState != DataCollectionState.Enabled)
+                if (m_iDataCollectionState != DataCollectionState.Sampling)
                 {
                     // Any real reading re-enables collection. This raises the status events first,
                     // and they clear the data flag, which is set again just below.
-                    UpdateStatus(DataCollectionState.Enabled);
+                    UpdateStatus(DataCollectionState.Sampling);
                 }
                 m_dpValue = dpValue;
                 m_dtLastUpdated = dtReceived;

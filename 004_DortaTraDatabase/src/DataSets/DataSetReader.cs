@@ -713,7 +713,7 @@ namespace DortaTra.Database.DataSets
             int iRollingSummation = PropertyManager.Get("summation_method_rolling", true) ? 0 : 1;
             double dVolCfg = PropertyManager.Get("summation_volume", 1.0);
 
-            int iIntVolumeUnit = (int)UnitTypeID.Liter;
+            int iIntVolumeUnit = (int)UnitTypeID.Liters;
             iIntVolumeUnit = PropertyManager.Get("summation_volume_unit", iIntVolumeUnit);
             Units volumeUnit = new Units(UnitServices.TypeIDToTypeString((UnitTypeID)iIntVolumeUnit));
             Summation summation = new Summation((Summation.SummationType)iRollingSummation,

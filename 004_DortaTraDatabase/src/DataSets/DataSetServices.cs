@@ -220,7 +220,7 @@ namespace DortaTra.Database.DataSets
                     currentData = s_colCurrentData[rdrData.GetInt32(0)];
                     if (currentData != null)
                     {
-                        currentData.UpdateStatus(new DataCollectionType(rdrData.GetString(1)), DataCollectionState.Idle, string.Empty, rdrData.GetInt32(2));
+                        currentData.UpdateStatus(new DataCollectionType(rdrData.GetString(1)), DataCollectionState.Stopped, string.Empty, rdrData.GetInt32(2));
                     }
                 }
                 rdrData.Close();
@@ -335,7 +335,7 @@ namespace DortaTra.Database.DataSets
                 if (data.InstrumentContactID == iInstrumentContactID)
                 {
                     writer.CopySettingsFrom(data.Config);
-                    writer.WriteStatus(DataCollectionState.Idle, string.Empty, dtStatusTime);
+                    writer.WriteStatus(DataCollectionState.Stopped, string.Empty, dtStatusTime);
                 }
             }
         }
@@ -361,7 +361,7 @@ namespace DortaTra.Database.DataSets
                 if ((data.InstrumentContactID == iInstrumentContactID) && (!colData.Contains(data)))
                 {
                     writer.CopySettingsFrom(data.Config);
-                    writer.WriteStatus(DataCollectionState.Idle, string.Empty, dtStatusTime);
+                    writer.WriteStatus(DataCollectionState.Stopped, string.Empty, dtStatusTime);
                 }
             }
         }
@@ -394,7 +394,7 @@ namespace DortaTra.Database.DataSets
             string sSQL = "";
             bool bExists = false;
 
-            sSQL = "SELECT TOP 1 1" +
+            sSQL = "SELECT 1" +
                    " FROM data_point" +
                    " WHERE data_set_id = " + iDataSetID.ToString() +
                    " AND date_time >= " + Database.DatabaseServices.DB.Data.Convert.DateTimeToSql(new DateTime(1970, 1, 1));

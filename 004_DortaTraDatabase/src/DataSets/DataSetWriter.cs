@@ -461,8 +461,8 @@ Limit 1";
             
             // Before the first value after any other state, the data set is marked as Measuring.
             // That call may also create the data set.
-            if (data.DataCollectionState!=DataCollectionState.Measuring) {
-                WriteStatus(DataCollectionState.Measuring,dpValue.TimeStamp);
+            if (data.DataCollectionState!=DataCollectionState.Sampling) {
+                WriteStatus(DataCollectionState.Sampling,dpValue.TimeStamp);
                 // -1 still means the data set has no database ID; looking it up again picks up the
                 // data set WriteStatus added to the cache.
                 if (data.Config.DataSetID==-1) {

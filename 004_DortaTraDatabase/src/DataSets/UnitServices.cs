@@ -228,7 +228,7 @@ namespace DortaTra.Database.DataSets
                                             (int)UnitTypeID.MicrogramsPerCubicMeter);
             }
             else if (typeData.IsParticleCount() || typeData.IsDifferentialParticleCount() || typeData.IsSummationParticleCount())
-                iType = (int)UnitTypeID.Particles;
+                iType = (int)UnitTypeID.Count;
             else if (typeData.Equals(DataTypes.SampleTime))
                 iType = PropertyManager.Get("units_sample_time",
                                             (int)UnitTypeID.Seconds);
@@ -247,13 +247,13 @@ namespace DortaTra.Database.DataSets
                                             (int)UnitTypeID.FeetPerMinute);
             else if (typeData.Equals(DataTypes.DiffPressure))
                     iType = PropertyManager.Get("units_diff_pressure",
-                                                (int)UnitTypeID.inchesH2O);
+                                                (int)UnitTypeID.InchesH2O);
             else if (typeData.Equals(DataTypes.Pressure))
                     iType = PropertyManager.Get("units_diff_pressure",
-                                                (int)UnitTypeID.inchesH2O);
+                                                (int)UnitTypeID.InchesH2O);
             else if (typeData.Equals(DataTypes.Vacuum))
                     iType = PropertyManager.Get("units_diff_pressure",
-                                                (int)UnitTypeID.inchesH2O);
+                                                (int)UnitTypeID.InchesH2O);
             else if (typeData.Equals(DataTypes.ESD))
                 iType = (int)UnitTypeID.Volts;
             else if (typeData.Equals(DataTypes.Voltage))
@@ -285,7 +285,7 @@ namespace DortaTra.Database.DataSets
             switch(sUnitsType)
             {
                 case "#":
-                    iType = UnitTypeID.Particles;
+                    iType = UnitTypeID.Count;
                     break;
                 case "%":
                     iType = UnitTypeID.Percent;
@@ -364,10 +364,10 @@ namespace DortaTra.Database.DataSets
                     break;
                 // The text uses a leading double quote as the inch mark.
                 case "\"H2O":
-                    iType = UnitTypeID.inchesH2O;
+                    iType = UnitTypeID.InchesH2O;
                     break;
                 case "\"Hg":
-                    iType = UnitTypeID.inchesHg;
+                    iType = UnitTypeID.InchesHg;
                     break;
                 // The text for millimetres of water is "mmWa", not "mmH2O". The reverse mapping
                 // uses the same text.
@@ -445,7 +445,7 @@ namespace DortaTra.Database.DataSets
             // Each case must stay the exact inverse of TypeStringToTypeID.
             switch (iUnitTypeID)
             {
-                case UnitTypeID.Particles:
+                case UnitTypeID.Count:
                     sUnitTypeString = "#";
                     break;
                 case UnitTypeID.Percent:
@@ -523,10 +523,10 @@ namespace DortaTra.Database.DataSets
                 case UnitTypeID.MetersPerSecond:
                     sUnitTypeString = "m/s";
                     break;
-                case UnitTypeID.inchesH2O:
+                case UnitTypeID.InchesH2O:
                     sUnitTypeString = "\"H2O";
                     break;
-                case UnitTypeID.inchesHg:
+                case UnitTypeID.InchesHg:
                     sUnitTypeString = "\"Hg";
                     break;
                 case UnitTypeID.mmH2O:

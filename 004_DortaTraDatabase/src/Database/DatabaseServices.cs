@@ -1717,10 +1717,10 @@ namespace DortaTra.Database.Database
                     dbConn.SqlExecute("ALTER TABLE port_ethernet ADD type VARCHAR(64)");
                     dbConn.SqlExecute("ALTER TABLE port_serial ADD type VARCHAR(64)");
                     dbConn.SqlExecute("UPDATE port_ethernet " +
-                                  "SET type = " + dbConn.Convert.StringToSql(ConnectionType.Ethernet.ToString())
+                                  "SET type = " + dbConn.Convert.StringToSql(ConnectionType.ModbusEthernet.ToString())
                                   );
                     dbConn.SqlExecute("UPDATE port_serial " +
-                                 "SET type = " + dbConn.Convert.StringToSql(ConnectionType.Serial.ToString())
+                                 "SET type = " + dbConn.Convert.StringToSql(ConnectionType.ModbusSerial.ToString())
                                  );
                 }
             }

@@ -166,8 +166,8 @@ namespace DortaTra.Database.Instrumentation
             ioConnCollections.ClearingItems += new EventHandler<EventArgs>(ConnectionServices.s_colIoConnX_ClearingItems);
             ioConnCollections1.ClearingItems += new EventHandler<EventArgs>(ConnectionServices.s_colIoConnX_ClearingItems);
             ConnectionServices.s_colIoConnCollections = new Dictionary<ConnectionType, IoConnCollection>();
-            ConnectionServices.s_colIoConnCollections.Add(ConnectionType.Serial, ioConnCollections);
-            ConnectionServices.s_colIoConnCollections.Add(ConnectionType.EthernetPair, ioConnCollections1);
+            ConnectionServices.s_colIoConnCollections.Add(ConnectionType.ModbusSerial, ioConnCollections);
+            ConnectionServices.s_colIoConnCollections.Add(ConnectionType.ModbusEthernet, ioConnCollections1);
         }
 
         /// <summary>
@@ -201,15 +201,15 @@ namespace DortaTra.Database.Instrumentation
             ConfigConn configConn = null;
             switch (iConnType)
             {
-                case ConnectionType.Serial:
-                case ConnectionType.EthernetModbusSerial:
+                case ConnectionType.ModbusSerial:
+                case ConnectionType.DconSerial:
                     {
                         configConn = ConnectionServices.SerialConnections[iConnID];
                         break;
                     }
-                case ConnectionType.EthernetPair:
-                case ConnectionType.EthernetDcon:
-                case ConnectionType.EthernetWebsocket:
+                case ConnectionType.ModbusEthernet:
+                case ConnectionType.DconEthernet:
+                case ConnectionType.Websocket:
                     {
                         configConn = ConnectionServices.EthernetConnections[iConnID];
                         break;
@@ -229,11 +229,11 @@ namespace DortaTra.Database.Instrumentation
         /// </summary>
         public static ConfigConnCollection GetConnectionsByType(ConnectionType iConnectionType)
         {
-            if (iConnectionType == ConnectionType.Serial || iConnectionType == ConnectionType.EthernetModbusSerial)
+            if (iConnectionType == ConnectionType.ModbusSerial || iConnectionType == ConnectionType.DconSerial)
             {
                 return ConnectionServices.SerialConnections;
             }
-            if (iConnectionType == ConnectionType.EthernetPair || iConnectionType == ConnectionType.EthernetDcon || iConnectionType == ConnectionType.EthernetWebsocket)
+            if (iConnectionType == ConnectionType.ModbusEthernet || iConnectionType == ConnectionType.DconEthernet || iConnectionType == ConnectionType.Websocket)
             {
                 return ConnectionServices.EthernetConnections;
             }
@@ -245,13 +245,13 @@ namespace DortaTra.Database.Instrumentation
             // Live connections are kept in only two buckets. Modbus-over-serial shares the Serial
             // bucket, and the DCON and websocket types share the EthernetPair bucket. Any other
             // type is looked up directly and throws KeyNotFoundException if it has no bucket.
-            if (iConnType == ConnectionType.EthernetModbusSerial)
+            if (iConnType == ConnectionType.DconSerial)
             {
-                return ConnectionServices.s_colIoConnCollections[ConnectionType.Serial];
+                return ConnectionServices.s_colIoConnCollections[ConnectionType.ModbusSerial];
             }
-            if (iConnType == ConnectionType.EthernetDcon || iConnType == ConnectionType.EthernetWebsocket)
+            if (iConnType == ConnectionType.DconEthernet || iConnType == ConnectionType.Websocket)
             {
-                return ConnectionServices.s_colIoConnCollections[ConnectionType.EthernetPair];
+                return ConnectionServices.s_colIoConnCollections[ConnectionType.ModbusEthernet];
             }
             return ConnectionServices.s_colIoConnCollections[iConnType];
         }
@@ -279,7 +279,7 @@ namespace DortaTra.Database.Instrumentation
                     while (dataReader.Read())
                     {
                         str = dataReader.GetString(0);
-                        if (str == ConnectionType.EthernetModbusSerial.ToString())
+                        if (str == ConnectionType.DconSerial.ToString())
                         {
                             configConnSerialModbu = new ConfigConnSerialDcon();
                         }
@@ -328,11 +328,11 @@ namespace DortaTra.Database.Instrumentation
                         try
                         {
                             str = dataReader.GetString(0);
-                            if (str == ConnectionType.EthernetDcon.ToString())
+                            if (str == ConnectionType.DconEthernet.ToString())
                             {
                                 configConnEthernetModbu = new ConfigConnEthernetDcon();
                             }
-                            else if (str == ConnectionType.EthernetWebsocket.ToString())
+                            else if (str == ConnectionType.Websocket.ToString())
                             {
                                 configConnEthernetModbu = new ConfigConnWebsocket();
                             }

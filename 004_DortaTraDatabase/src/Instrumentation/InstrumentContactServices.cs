@@ -636,7 +636,7 @@ namespace DortaTra.Database.Instrumentation
                         {
                             // Only RAC drivers are told to sample or pause; for any other driver
                             // type the method does nothing but raise the modified event.
-                            if (objCfgDriver.DriverType.ID == DriverTypeID.RACDriver)
+                            if (objCfgDriver.DriverType.ID == DriverTypeID.RtLorledorActiveCountSampler)
                             {
                                 // With changeSampling true the Sampling flag starts or stops
                                 // sampling; with it false the Pause flag decides, and clearing the

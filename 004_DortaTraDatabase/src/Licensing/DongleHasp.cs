@@ -244,7 +244,7 @@ namespace DortaTra.Database.Licensing
                 {
                     return (false);
                 }
-                siValue = Convert.ToInt16(ExpressConvert.IntToShorts(iRetCode2)[ExpressConvert.Index.First]);
+                siValue = Convert.ToInt16(ExpressConvert.IntToShorts(iRetCode2)[0]);
                 return (true);
             }
             catch (Exception exception)

@@ -63,6 +63,12 @@ namespace DortaTra.Database.Licensing
 
                 string sCPU_Family = string.Empty;
                 string sCPU_ID = string.Empty;
+                string sBIOS_SN = string.Empty;
+                // WMI is not implemented outside Windows (Mono throws NotImplementedException);
+                // then the CPU and BIOS values stay empty and the machine id stands in below.
+                bool bWmiFailed = false;
+                try
+                {
                 ManagementObjectSearcher managementObjectSearcher = new ManagementObjectSearcher("select * from Win32_Processor");
                 if ((object)managementObjectSearcher != null)
                 {
@@ -91,7 +97,6 @@ namespace DortaTra.Database.Licensing
                     }
                 }
 
-                string sBIOS_SN = string.Empty;
                 managementObjectSearcher = new ManagementObjectSearcher("select * from Win32_BIOS");
                 if ((object)managementObjectSearcher != null)
                 {
@@ -108,6 +113,18 @@ namespace DortaTra.Database.Licensing
                             }
                         }
                     }
+                }
+                }
+                catch (Exception ex)
+                {
+                    Logging.DiagnosticServices.Log(ex);
+                    bWmiFailed = true;
+                }
+                if (bWmiFailed)
+                {
+                    // The operating system's machine id (or, without one, the machine name) takes
+                    // the BIOS serial number's place, so the ID is still this machine's.
+                    sBIOS_SN = File.Exists("/etc/machine-id") ? File.ReadAllText("/etc/machine-id").Trim() : Environment.MachineName;
                 }
 
                 if (LogHWIds)
@@ -371,7 +388,7 @@ namespace DortaTra.Database.Licensing
 
                 settings.LicenseFilePath = licenseSettings.LicenseFileToRead;
                 settings.Product = new ProductType(foundProduct.ProductVersion);
-                settings.LicenseType = new LicenseType(((licenseSettings.ExpirationDateEnabled) ? (LicenseTypeID.DataLoggingExpires) : (LicenseTypeID.DataLoggingPermanent)));
+                settings.LicenseType = new LicenseType(((licenseSettings.ExpirationDateEnabled) ? (LicenseTypeID.Subscription) : (LicenseTypeID.Standard)));
 
                 settings.SoftwareVersion = foundProduct.SoftwareVersion;
                 foreach (Bribelio.License.Feature feature in foundProduct.Features)

@@ -475,7 +475,7 @@ namespace DortaTra.Database.Properties
 
             AddPropertyToDatabase(Keys.AlarmAckMustSelectPredefined, "0");
 
-            sql = Convert.ToInt32((UnitTypeID.LiquidNormalizedCounts)).ToString();
+            sql = Convert.ToInt32((UnitTypeID.ParticlesPerMilliliter)).ToString();
             sql = Convert.ToString(sql);
             AddPropertyToDatabase(Keys.UnitsLiquidNormalizedCounts, sql);
 
@@ -483,7 +483,7 @@ namespace DortaTra.Database.Properties
 
             AddPropertyToDatabase(Keys.WindowStartupState, WindowState.Normal.ToInvariantString());
 
-            sql = Convert.ToInt32((UnitTypeID.ConductivitySensor)).ToString();
+            sql = Convert.ToInt32((UnitTypeID.MicroSiemensPerCentimeter)).ToString();
             sql = Convert.ToString(sql);
 
             AddPropertyToDatabase(Keys.UnitsConductivitySensor, sql);
@@ -492,12 +492,12 @@ namespace DortaTra.Database.Properties
 
             AddPropertyToDatabase(Keys.ParticleDensity, (2.5).ToString("F1", CultureInfo.InvariantCulture));
             AddPropertyToDatabase(Keys.SummationVolume, (1.0).ToString("F1", CultureInfo.InvariantCulture));
-            sql = Convert.ToInt32((UnitTypeID.Cfm)).ToString();
+            sql = Convert.ToInt32((UnitTypeID.FeetCubed)).ToString();
             sql = Convert.ToString(sql);
             AddPropertyToDatabase(Keys.SummationVolumeUnit, sql);
             AddPropertyToDatabase(Keys.SummationMethodRolling, "1");
 
-            sql = Convert.ToInt32((UnitTypeID.IAQMassConcentration)).ToString();
+            sql = Convert.ToInt32((UnitTypeID.MicrogramsPerCubicMeter)).ToString();
             sql = Convert.ToString(sql);
             AddPropertyToDatabase(Keys.UnitsIAQMassConcentration, sql);
 

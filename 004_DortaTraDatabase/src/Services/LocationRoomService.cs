@@ -42,16 +42,16 @@ namespace DortaTra.Database.Services
     {
         private static string tableName = "room";
 
-        private DatabaseConnection main;
+        // Looked up on each use: opening the main database again, as CreateArchive does, puts a
+        // new connection object in place of the one passed to the constructor.
+        private DatabaseConnection main { get { return Database.DatabaseServices.DB.Main; } }
         private readonly List<LorledorRoom> rooms = new List<LorledorRoom>();
 
         public RoomServices(DatabaseConnection main)
         {
-            this.main = main;
-
             //Get all rows from room table
             var sql = "Select Id, name from " + tableName;
-            var results = this.main.SqlSelect(sql);
+            var results = main.SqlSelect(sql);
             if(results != null)
             {
                 while(results.Read())//One or more 

@@ -255,7 +255,7 @@ namespace DortaTra.Database.Statuses
 						{
 							iDataCollectionState = currDataSet.DataCollectionState;
 						}
-						else if ((iDataCollectionState == DataCollectionState.Started) && (currDataSet.DataCollectionState == DataCollectionState.Starting))
+						else if ((iDataCollectionState == DataCollectionState.Sampling) && (currDataSet.DataCollectionState == DataCollectionState.Starting))
 						{
 							// set to starting if any datasets are still starting
 							iDataCollectionState = currDataSet.DataCollectionState;

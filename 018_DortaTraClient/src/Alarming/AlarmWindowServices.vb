@@ -41,7 +41,7 @@ Namespace Alarming
         ''' </summary>
         Public Shared Function CreateAlarmTrigger(typeTrigger As AlarmTriggerType) As ConfigAlarmTrigger
 
-            Dim CurrentCredentials = Database.Database.UserServices.CurrentUser
+            Dim CurrentCredentials = DortaTra.Database.Database.UserServices.CurrentUser
             If CurrentCredentials Is Nothing Then Return Nothing
             ' A user whose UserID is -1 also gets Nothing, before any dialog opens.
             If CurrentCredentials.UserID = -1 Then
@@ -87,7 +87,7 @@ Namespace Alarming
             ' Log the event
             Dim message As String = Core.Strings.LogAlarmTriggerAdded
             message = String.Format(message, addedConfig.Name)
-            Database.Database.LogServices.Write(LogEntryType.Add, message, False)
+            DortaTra.Database.Database.LogServices.Write(LogEntryType.Add, message, False)
 
             Return addedConfig
 

@@ -48,7 +48,7 @@ Partial Class FormAddAlarmTrigger
         Me.hdrInfo.CausesValidation = False
         Me.hdrInfo.Description = " "
         resources.ApplyResources(Me.hdrInfo, "hdrInfo")
-        Me.hdrInfo.Image = Global.DortaTra.Client.My.Resources.Images.Blank_32x32
+        Me.hdrInfo.Image = Global.DortaTra.Client.Images.Blank_32x32
         Me.hdrInfo.Name = "hdrInfo"
         Me.hdrInfo.Title = "Please select the type of alarm configuration you want to create."
         '
@@ -105,14 +105,14 @@ Partial Class FormAddAlarmTrigger
         '
         'picAlarmTrigger
         '
-        Me.picAlarmTrigger.Image = Global.DortaTra.Client.My.Resources.Images.ViewAlarmTriggers_16x16
+        Me.picAlarmTrigger.Image = Global.DortaTra.Client.Images.ViewAlarmTriggers_16x16
         resources.ApplyResources(Me.picAlarmTrigger, "picAlarmTrigger")
         Me.picAlarmTrigger.Name = "picAlarmTrigger"
         Me.picAlarmTrigger.TabStop = False
         '
         'picAlarmGroup
         '
-        Me.picAlarmGroup.Image = Global.DortaTra.Client.My.Resources.Images.AlarmGroupAlarm_16x16
+        Me.picAlarmGroup.Image = Global.DortaTra.Client.Images.AlarmGroupAlarm_16x16
         resources.ApplyResources(Me.picAlarmGroup, "picAlarmGroup")
         Me.picAlarmGroup.Name = "picAlarmGroup"
         Me.picAlarmGroup.TabStop = False

@@ -33,7 +33,7 @@ Namespace Alarming
             Dim ack As AlarmAck = m_logEntry.Acknowledgements(0)
             ' May be Nothing. That only aborts when there is no acknowledgement yet, but it always
             ' disables the message box.
-            Dim user As Global.Security.ConfigUser = Database.Database.UserServices.CurrentUser
+            Dim user As Global.Security.ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
 
             ' If the relevant log entry has been acknowledged already, use it.
 

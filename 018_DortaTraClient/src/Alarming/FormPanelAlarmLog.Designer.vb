@@ -96,7 +96,7 @@ Partial Class FormPanelAlarmLog
     '
     Me.boxTasks.BackColor = System.Drawing.Color.Transparent
     Me.boxTasks.BorderColor = System.Drawing.SystemColors.InactiveCaption
-    Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Round
+    Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Rounded
     Me.boxTasks.Controls.Add(Me.lnkPrintPreview)
     Me.boxTasks.Controls.Add(Me.lnkViewAlarmsUnacked)
     Me.boxTasks.Controls.Add(Me.lnkSetup)
@@ -105,13 +105,13 @@ Partial Class FormPanelAlarmLog
     Me.boxTasks.Controls.Add(Me.lnkSaveAs)
     Me.boxTasks.Controls.Add(Me.lnkPrint)
     resources.ApplyResources(Me.boxTasks, "boxTasks")
-    Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Darkest, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.MidLevel, System.Drawing.Color.White)
+    Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
     Me.boxTasks.HeaderImage = Images.Tasks_32x32
     Me.boxTasks.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
     Me.boxTasks.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
     Me.boxTasks.Name = "boxTasks"
-    Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.LightLow3, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.LightLow2, System.Drawing.Color.White)
-    Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Theme1
+    Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+    Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
     '
     'lnkPrintPreview
     '
@@ -125,24 +125,24 @@ Partial Class FormPanelAlarmLog
     '
     Me.boxDetails.BackColor = System.Drawing.Color.Transparent
     Me.boxDetails.BorderColor = System.Drawing.SystemColors.InactiveCaption
-    Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Round
+    Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Rounded
     Me.boxDetails.Controls.Add(Me.lblDetails)
     resources.ApplyResources(Me.boxDetails, "boxDetails")
-    Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.VeryLight, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.LighterLevel1, System.Drawing.Color.White)
+    Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientEnd, System.Drawing.Color.White)
     Me.boxDetails.HeaderImage = Images.Details_32x32
     Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
     Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
     Me.boxDetails.Name = "boxDetails"
-    Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.LightLow3, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.LightLow2, System.Drawing.Color.White)
-    Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Theme2
+    Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+    Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressSpecial
     '
     'BackgroundExtender1
     '
     Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
-    Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Square
+    Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
     Me.BackgroundExtender1.ControlToExtend = Me
-    Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.LightLevel3, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.LightLevel4, System.Drawing.Color.White)
-    Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Default
+    Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+    Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
     '
     'FormPanelAlarmLog
     '

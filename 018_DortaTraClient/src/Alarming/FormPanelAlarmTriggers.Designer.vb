@@ -99,12 +99,12 @@ Partial Class FormPanelAlarmTriggers
         Me.boxTasks.Controls.Add(Me.lnkSetup)
         Me.boxTasks.Controls.Add(Me.lnkDelete)
         resources.ApplyResources(Me.boxTasks, "boxTasks")
-        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(CType(2, Bribelio.WinForms.FillStyle), CType(0, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, CType(1, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White, CType(2, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White)
+        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
         Me.boxTasks.HeaderImage = Images.Tasks_32x32
         Me.boxTasks.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxTasks.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxTasks.Name = "boxTasks"
-        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(CType(2, Bribelio.WinForms.FillStyle), CType(0, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, CType(5, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White, CType(6, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White)
+        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
         Me.boxTasks.Theme = CType(2, Bribelio.WinForms.TaskPanelThemeStyle)
         '
         'boxDetails
@@ -114,12 +114,12 @@ Partial Class FormPanelAlarmTriggers
         Me.boxDetails.BorderStyle = CType(3, Bribelio.WinForms.PanelBorderStyle)
         Me.boxDetails.Controls.Add(Me.lblDetailsName)
         resources.ApplyResources(Me.boxDetails, "boxDetails")
-        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(CType(2, Bribelio.WinForms.FillStyle), CType(0, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, CType(3, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White, CType(4, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White)
+        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientEnd, System.Drawing.Color.White)
         Me.boxDetails.HeaderImage = Images.Details_32x32
         Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxDetails.Name = "boxDetails"
-        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(CType(2, Bribelio.WinForms.FillStyle), CType(0, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, CType(5, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White, CType(6, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White)
+        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
         Me.boxDetails.Theme = CType(3, Bribelio.WinForms.TaskPanelThemeStyle)
         '
         'BackgroundExtender1
@@ -127,7 +127,7 @@ Partial Class FormPanelAlarmTriggers
         Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
         Me.BackgroundExtender1.BorderStyle = CType(1, Bribelio.WinForms.PanelBorderStyle)
         Me.BackgroundExtender1.ControlToExtend = Me
-        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(CType(2, Bribelio.WinForms.FillStyle), CType(0, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, CType(9, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White, CType(10, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White)
+        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
         Me.BackgroundExtender1.Theme = CType(4, Bribelio.WinForms.PanelThemeStyle)
         '
         'boxAcks
@@ -139,12 +139,12 @@ Partial Class FormPanelAlarmTriggers
         Me.boxAcks.Controls.Add(Me.lblAckInfo)
         Me.boxAcks.Controls.Add(Me.lblAcksEnabled)
         resources.ApplyResources(Me.boxAcks, "boxAcks")
-        Me.boxAcks.HeaderFill = New Bribelio.WinForms.FillFormat(CType(2, Bribelio.WinForms.FillStyle), CType(0, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, CType(1, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White, CType(2, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White)
+        Me.boxAcks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
         Me.boxAcks.HeaderImage = Images.AlarmAck_32x32
         Me.boxAcks.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxAcks.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxAcks.Name = "boxAcks"
-        Me.boxAcks.PanelFill = New Bribelio.WinForms.FillFormat(CType(2, Bribelio.WinForms.FillStyle), CType(0, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, CType(5, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White, CType(6, Bribelio.WinForms.ThemeComponentColorType), System.Drawing.Color.White)
+        Me.boxAcks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
         Me.boxAcks.Theme = CType(2, Bribelio.WinForms.TaskPanelThemeStyle)
         '
         'btnSetupAcks

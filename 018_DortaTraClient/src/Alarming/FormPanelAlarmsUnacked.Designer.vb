@@ -97,7 +97,7 @@ Partial Class FormPanelAlarmsUnacked
         '
         Me.boxTasks.BackColor = System.Drawing.Color.Transparent
         Me.boxTasks.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Internal3D
+        Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Etched
         Me.boxTasks.Controls.Add(Me.lnkPrintPreview)
         Me.boxTasks.Controls.Add(Me.lnkViewAlarmLog)
         Me.boxTasks.Controls.Add(Me.lnkAckAll)
@@ -105,13 +105,13 @@ Partial Class FormPanelAlarmsUnacked
         Me.boxTasks.Controls.Add(Me.lnkPrint)
         Me.boxTasks.Controls.Add(Me.lnkAck)
         resources.ApplyResources(Me.boxTasks, "boxTasks")
-        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.BackColor, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.TopColor, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.BottomColor, System.Drawing.Color.White)
+        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
         Me.boxTasks.HeaderImage = Images.Tasks_32x32
         Me.boxTasks.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxTasks.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxTasks.Name = "boxTasks"
-        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.BackColor, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.MedBrushColor, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.DarkBrushColor, System.Drawing.Color.White)
-        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Theme2010
+        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
         '
         'lnkPrintPreview
         '
@@ -125,24 +125,24 @@ Partial Class FormPanelAlarmsUnacked
         '
         Me.boxDetails.BackColor = System.Drawing.Color.Transparent
         Me.boxDetails.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Internal3D
+        Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Etched
         Me.boxDetails.Controls.Add(Me.lblDetails)
         resources.ApplyResources(Me.boxDetails, "boxDetails")
-        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.BackColor, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.LightBrushColor, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.MedLightBrushColor, System.Drawing.Color.White)
+        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientEnd, System.Drawing.Color.White)
         Me.boxDetails.HeaderImage = Images.Details_32x32
         Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxDetails.Name = "boxDetails"
-        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.BackColor, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.MedBrushColor, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.DarkBrushColor, System.Drawing.Color.White)
-        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Theme2007
+        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressSpecial
         '
         'BackgroundExtender1
         '
         Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
         Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Etched
         Me.BackgroundExtender1.ControlToExtend = Me
-        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.BackColor, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.BaseColor, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.HighlightColor, System.Drawing.Color.White)
-        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Etched
+        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
         '
         'FormPanelAlarmsUnacked
         '

@@ -46,11 +46,11 @@ Public Class FormSetupAlarmAckOptions
         '
         Dim bEnabled As Boolean
         ' If the property is unset, alerts default to on and forced selection defaults to off.
-        bEnabled = Properties.PropertyManager.Get("alarm_ack_alerts_enable", True)
+        bEnabled = DortaTra.Database.Properties.PropertyManager.Get("alarm_ack_alerts_enable", True)
         radAlertsEnabled.Checked = bEnabled
         radAlertsDisabled.Checked = Not bEnabled
 
-        bEnabled = Properties.PropertyManager.Get("alarm_ack_must_select_predefined", False)
+        bEnabled = DortaTra.Database.Properties.PropertyManager.Get("alarm_ack_must_select_predefined", False)
         chkMustSelectPredefinedMessages.Checked = bEnabled
 
         Dim ack As ConfigAlarmAckPredefined = Nothing
@@ -191,7 +191,7 @@ Public Class FormSetupAlarmAckOptions
             Dim bValue As Boolean
             ' These defaults must match the ones used in the Load handler and in the save steps
             ' below.
-            bValue = Properties.PropertyManager.Get("alarm_ack_alerts_enable", True)
+            bValue = DortaTra.Database.Properties.PropertyManager.Get("alarm_ack_alerts_enable", True)
             If (radAlertsDisabled.Checked) Then
                 ' The prompt appears only when alerts are being switched off from on while
                 ' unacknowledged alarms exist. It does not appear if alerts were already off.
@@ -209,22 +209,22 @@ Public Class FormSetupAlarmAckOptions
             ' Save - part 1 - alerts
             '
             bValue = radAlertsEnabled.Checked
-            If (bValue <> Properties.PropertyManager.Get("alarm_ack_alerts_enable", True)) Then
-                Properties.PropertyManager.Set("alarm_ack_alerts_enable", bValue)
+            If (bValue <> DortaTra.Database.Properties.PropertyManager.Get("alarm_ack_alerts_enable", True)) Then
+                DortaTra.Database.Properties.PropertyManager.Set("alarm_ack_alerts_enable", bValue)
                 strMessage = Strings.LogUnackedAlarmAlertEnableChanged
                 ' The log text receives 1 when the setting is turned on and -1 when it is turned
                 ' off.
                 strMessage = String.Format(strMessage, Eval.IIf(bValue, 1, -1))
-                Database.LogServices.Write(Logging.LogEntryType.Modify, strMessage, False)
+                DortaTra.Database.LogServices.Write(Logging.LogEntryType.Modify, strMessage, False)
 
             End If
 
             bValue = chkMustSelectPredefinedMessages.Checked
-            If (bValue <> Properties.PropertyManager.Get("alarm_ack_must_select_predefined", False)) Then
-                Properties.PropertyManager.Set("alarm_ack_must_select_predefined", bValue)
+            If (bValue <> DortaTra.Database.Properties.PropertyManager.Get("alarm_ack_must_select_predefined", False)) Then
+                DortaTra.Database.Properties.PropertyManager.Set("alarm_ack_must_select_predefined", bValue)
                 strMessage = Strings.LogPredefinedAlarmAckForcedSelectionChanged
                 strMessage = String.Format(strMessage, Eval.IIf(bValue, 1, -1))
-                Database.LogServices.Write(Logging.LogEntryType.Modify, strMessage, False)
+                DortaTra.Database.LogServices.Write(Logging.LogEntryType.Modify, strMessage, False)
 
             End If
 
@@ -256,7 +256,7 @@ Public Class FormSetupAlarmAckOptions
                         If (AlarmServices.PredefinedAlarmAcks.Remove(ack.ID)) Then
                             strMessage = Strings.LogPredefinedAlarmAckDeleted
                             strMessage = String.Format(strMessage, ack.Message)
-                            Database.LogServices.Write(Logging.LogEntryType.Delete, strMessage, False)
+                            DortaTra.Database.LogServices.Write(Logging.LogEntryType.Delete, strMessage, False)
 
                         End If
                     End If
@@ -277,7 +277,7 @@ Public Class FormSetupAlarmAckOptions
                         AlarmServices.PredefinedAlarmAcks.Add(ack)
                         strMessage = Strings.LogPredefinedAlarmAckAdded
                         strMessage = String.Format(strMessage, ack.Message)
-                        Database.LogServices.Write(Logging.LogEntryType.Add, strMessage, False)
+                        DortaTra.Database.LogServices.Write(Logging.LogEntryType.Add, strMessage, False)
 
                     End If
                 End If

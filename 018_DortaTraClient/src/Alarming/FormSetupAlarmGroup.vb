@@ -150,7 +150,7 @@ Public Class FormSetupAlarmGroup
          For Each locID In form.SelectedLocations
             If (WinForms.ListBoxItem.FindItem(locID, Me.lstLocations) < 0) Then
                ' A picked ID with no matching location is left out of the list.
-               Dim loc As DataStructures.Locations.ConfigLocation = Database.Locations.LocationServices.Items(locID)
+               Dim loc As DataStructures.Locations.ConfigLocation = DortaTra.Database.Locations.LocationServices.Items(locID)
                If (loc IsNot Nothing) Then
                   Me.lstLocations.Items.Add(New WinForms.ListBoxItem(loc.NameLong, locID))
                End If
@@ -197,7 +197,7 @@ Public Class FormSetupAlarmGroup
       End If
 
       ' Validate that the group doesn't already exist
-      Dim cfgTrigger As DataStructures.Alarming.ConfigAlarmTrigger = Database.Alarming.AlarmServices.AlarmTriggers.GetByName(Me.txtName.Text)
+      Dim cfgTrigger As DataStructures.Alarming.ConfigAlarmTrigger = DortaTra.Database.Alarming.AlarmServices.AlarmTriggers.GetByName(Me.txtName.Text)
       ' A match with the same ID is this trigger, so keeping its current name is allowed.
       If (cfgTrigger IsNot Nothing AndAlso cfgTrigger.AlarmTriggerID <> m_cfgTrigger.AlarmTriggerID) Then
          Me.tabMain.SelectedTab = Me.pgGeneral

@@ -41,24 +41,24 @@ Partial Class FormPanelIoOptions
     '
     Me.boxDetails.BackColor = System.Drawing.Color.Transparent
     Me.boxDetails.BorderColor = System.Drawing.SystemColors.InactiveCaption
-    Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.All
+    Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
     Me.boxDetails.Controls.Add(Me.lblDetails1)
     resources.ApplyResources(Me.boxDetails, "boxDetails")
-    Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Color1, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Color2, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Color3, System.Drawing.Color.White)
+    Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientEnd, System.Drawing.Color.White)
     Me.boxDetails.HeaderImage = Images.Details_32x32
     Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
     Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
     Me.boxDetails.Name = "boxDetails"
-    Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Color1, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Color6, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Color7, System.Drawing.Color.White)
-    Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Silver
+    Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+    Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressSpecial
     '
     'BackgroundExtender1
     '
     Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
-    Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Top
+    Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
     Me.BackgroundExtender1.ControlToExtend = Me
-    Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Color1, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Color10, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Color11, System.Drawing.Color.White)
-    Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Black
+    Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+    Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
     '
     'FormPanelIoOptions
     '

@@ -15,7 +15,7 @@ Public Class FormSelectDataSets
     Private m_bUpdateList As Boolean = False
     Private m_lstDataSetIDs() As Integer
 
-    Private m_colActiveDataSets As Database.DataSets.ReadOnlyConfigDataSetCollection
+    Private m_colActiveDataSets As DortaTra.Database.DataSets.ReadOnlyConfigDataSetCollection
 #End Region
 
 #Region " Private Constants "
@@ -43,7 +43,7 @@ Public Class FormSelectDataSets
         ' half-filled filters.
         m_bUpdateList = False
 
-        m_colActiveDataSets = Database.DataSets.DataSetServices.Items
+        m_colActiveDataSets = DortaTra.Database.DataSets.DataSetServices.Items
 
         lstSelected.Items.Clear()
         ' Stays Nothing unless OK succeeds, so a cancelled dialog returns Nothing from
@@ -56,7 +56,7 @@ Public Class FormSelectDataSets
         Dim textAll As String = Core.Strings.DataSetSelectAll
         cmbInstrument.SelectedIndex = cmbInstrument.Items.Add(New ComboBoxItem(textAll, SEL_INSTRUMENT_ALL))
         For Each configDataSet In m_colActiveDataSets
-            instrument = Database.Instrumentation.Devices.InstrumentServices.Items(configDataSet.InstrumentID)
+            instrument = DortaTra.Database.Instrumentation.Devices.InstrumentServices.Items(configDataSet.InstrumentID)
             ' Instruments shared by several data sets are listed once; data sets whose instrument
             ' is not found add no entry.
             If (instrument IsNot Nothing) AndAlso (ComboBoxItem.FindItem(instrument.InstrumentID, cmbInstrument) < 0) Then
@@ -69,7 +69,7 @@ Public Class FormSelectDataSets
         RoomComboBox.Items.Clear()
         textAll = Core.Strings.DataSetSelectAll
         RoomComboBox.SelectedIndex = RoomComboBox.Items.Add(New ComboBoxItem(textAll, SEL_ROOM_ALL))
-        For Each room As LorledorRoom In Database.Locations.LocationServices.Rooms
+        For Each room As LorledorRoom In DortaTra.Database.Locations.LocationServices.Rooms
             RoomComboBox.Items.Add(New ComboBoxItem(room.RoomName, room.RoomId))
         Next
         RoomComboBox.EndUpdate()
@@ -354,7 +354,7 @@ Public Class FormSelectDataSets
         cmbLocation.SelectedIndex = cmbLocation.Items.Add(New ComboBoxItem(textAll, SEL_LOCATION_ALL))
 
         For Each configDataSet As ConfigDataSet In m_colActiveDataSets
-            Dim cfgLocation As DataStructures.Locations.ConfigLocation = Database.Locations.LocationServices.Items(configDataSet.LocationID)
+            Dim cfgLocation As DataStructures.Locations.ConfigLocation = DortaTra.Database.Locations.LocationServices.Items(configDataSet.LocationID)
             If (cfgLocation IsNot Nothing) AndAlso (ComboBoxItem.FindItem(cfgLocation.ID, cmbLocation) < 0) Then
                 cmbLocation.Items.Add(New ComboBoxItem(cfgLocation.NameLong, cfgLocation.ID))
             End If
@@ -429,7 +429,7 @@ Public Class FormSelectDataSets
 
                 If configDataSet.DataType.IsSelectable AndAlso configDataSet.DataType.IsUserEnable Then
 
-                    If (filterRoom = SEL_ROOM_ALL OrElse filterRoom = Database.Locations.LocationServices.Items(configDataSet.LocationID).RoomNumber) AndAlso
+                    If (filterRoom = SEL_ROOM_ALL OrElse filterRoom = DortaTra.Database.Locations.LocationServices.Items(configDataSet.LocationID).RoomNumber) AndAlso
                        (filterInstrument = SEL_INSTRUMENT_ALL OrElse filterInstrument = configDataSet.InstrumentID) AndAlso
                        (filterLocation = SEL_LOCATION_ALL OrElse filterLocation = configDataSet.LocationID) AndAlso
                        (filterDataType.TypeString.Length <= 0 OrElse

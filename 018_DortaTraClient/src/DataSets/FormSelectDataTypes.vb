@@ -12,7 +12,7 @@ Public Class FormSelectDataTypes
         Me.lstDataTypes.LargeImageList = WinForms.ImageLists.DataTypes.ImageList_16x16
         Me.lstDataTypes.SmallImageList = WinForms.ImageLists.DataTypes.ImageList_16x16
 
-        For Each dataType As DataStructures.DataSets.DataType In Database.DataSets.DataSetServices.DataTypes
+        For Each dataType As DataStructures.DataSets.DataType In DortaTra.Database.DataSets.DataSetServices.DataTypes
             If dataType.IsSelectable AndAlso dataType.IsUserEnable Then
                 Dim item As New System.Windows.Forms.ListViewItem
                 item.Text = dataType.FullName

@@ -307,10 +307,10 @@ Namespace DataTables
 
          Dim iFrozenRows As Integer = 0
          ' The signature caption needs a real user: UserID -1 never gets a signature row.
-         Dim user As ConfigUser = Database.Database.UserServices.CurrentUser
+         Dim user As ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
 
          ' Add table header showing who created it if configured (need a valid user here)
-         If (user IsNot Nothing) AndAlso (user.UserID <> -1) AndAlso (Database.Properties.PropertyManager.Get("signature_show_line", False)) AndAlso (Database.Properties.PropertyManager.Get("signature_show_name", False)) Then
+         If (user IsNot Nothing) AndAlso (user.UserID <> -1) AndAlso (DortaTra.Database.Properties.PropertyManager.Get("signature_show_line", False)) AndAlso (DortaTra.Database.Properties.PropertyManager.Get("signature_show_name", False)) Then
             ' Inserts at the top, above the column header rows. This runs after the data and
             ' statistics are built, so every existing row moves down by one.
             m_ctrlTable.ActiveSheet.Rows.Add(iFrozenRows, 1)

@@ -29,7 +29,7 @@ Namespace DataTables
                 Return Nothing
             End If
 
-            Dim oUser As ConfigUser = Database.UserServices.CurrentUser
+            Dim oUser As ConfigUser = DortaTra.Database.UserServices.CurrentUser
             If oUser Is Nothing Then
                 Return Nothing
             ElseIf oUser.UserID = -1 Then
@@ -52,7 +52,7 @@ Namespace DataTables
             End If
 
             Dim sMsg As String = String.Format(Strings.LogDataTableAdded, DataTableServices.BuildUniqueName(oConfig))
-            Database.LogServices.Write(Logging.LogEntryType.Add, sMsg, False)
+            DortaTra.Database.LogServices.Write(Logging.LogEntryType.Add, sMsg, False)
 
             Return oConfig
         End Function
@@ -72,7 +72,7 @@ Namespace DataTables
                 Return DialogResult.None
             End If
 
-            Dim oUser As ConfigUser = Database.UserServices.CurrentUser
+            Dim oUser As ConfigUser = DortaTra.Database.UserServices.CurrentUser
             If oUser Is Nothing Then
                 Return DialogResult.Abort
             End If

@@ -114,7 +114,7 @@ Partial Public Class FormPanelDataTable
         lblDetailsAccess.Text = access
 
         ' When the owner lookup yields Nothing, the label shows the unknown-user text instead.
-        Dim userService = Database.Database.UserServices.Items.Item(m_cfgSelected.OwnerID)
+        Dim userService = DortaTra.Database.Database.UserServices.Items.Item(m_cfgSelected.OwnerID)
         If userService Is Nothing Then
             access = Strings.UserNameUnknown
         Else 

@@ -86,16 +86,16 @@ Public Class FormViewDataTables
         AddHandler DataTableServices.AddedDataTable, AddressOf DataTableServices_AddedDataTable
         AddHandler DataTableServices.ModifiedDataTable, AddressOf DataTableServices_ModifiedDataTable
         AddHandler DataTableServices.RemovedDataTable, AddressOf DataTableServices_RemovedDataTable
-        AddHandler Database.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
-        AddHandler Database.Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
+        AddHandler DortaTra.Database.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
+        AddHandler DortaTra.Database.Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
     End Sub
 
     Private Sub FormViewDataTables_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
         RemoveHandler DataTableServices.AddedDataTable, AddressOf DataTableServices_AddedDataTable
         RemoveHandler DataTableServices.ModifiedDataTable, AddressOf DataTableServices_ModifiedDataTable
         RemoveHandler DataTableServices.RemovedDataTable, AddressOf DataTableServices_RemovedDataTable
-        RemoveHandler Database.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
-        RemoveHandler Database.Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
+        RemoveHandler DortaTra.Database.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
+        RemoveHandler DortaTra.Database.Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
     End Sub
 
     Private Sub lstConfigs_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstConfigs.SelectedIndexChanged
@@ -281,7 +281,7 @@ Public Class FormViewDataTables
                         'User has write access, so invoke the deletion procedure.
 
                         Dim currentUser As ConfigUser
-                        currentUser = Database.Database.UserServices.CurrentUser
+                        currentUser = DortaTra.Database.Database.UserServices.CurrentUser
 
                         ' With no current user, nothing happens and no message is shown.
                         If currentUser IsNot Nothing Then
@@ -312,7 +312,7 @@ Public Class FormViewDataTables
 
                                         tableName = DataTableServices.BuildUniqueName(cfgTable)
                                         message = String.Format(Core.Strings.LogDataTableDeleted, tableName)
-                                        Database.Database.LogServices.Write(Logging.LogEntryType.Delete, message, False)
+                                        DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Delete, message, False)
                                     End If
                                 End If
                             End If
@@ -482,7 +482,7 @@ Public Class FormViewDataTables
         Dim parentLink As ViewLink = ViewLinkServices _
             .Items.GetByViewID(ViewLinkServices.GetViewID(Me))
 
-        Dim currentUser As ConfigUser = Database.Database.UserServices.CurrentUser
+        Dim currentUser As ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
 
         'Get the id of the current form view so we can remove all of the form view
         'links from the mdi window view link, so that they are not duplicated.
@@ -590,7 +590,7 @@ Public Class FormViewDataTables
 
             Dim ownerUser As Global.Security.ConfigUser
             ' A missing owner shows as an unknown user rather than failing.
-            ownerUser = Database.Database.UserServices.Items.Item(cfgTable.OwnerID)
+            ownerUser = DortaTra.Database.Database.UserServices.Items.Item(cfgTable.OwnerID)
 
             If ownerUser Is Nothing Then
                 str = Core.Strings.UserNameUnknown

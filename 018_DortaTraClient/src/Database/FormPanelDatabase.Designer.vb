@@ -60,41 +60,41 @@ Namespace Database
             '
             Me.boxAutoMaintenance.BackColor = System.Drawing.Color.Transparent
             Me.boxAutoMaintenance.BorderColor = System.Drawing.SystemColors.InactiveCaption
-            Me.boxAutoMaintenance.BorderStyle = Bribelio.WinForms.PanelBorderStyle.AllBorder
+            Me.boxAutoMaintenance.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
             Me.boxAutoMaintenance.Controls.Add(Me.btnSetupMaintenance)
             Me.boxAutoMaintenance.Controls.Add(Me.lblMaintenanceEnabled)
             Me.boxAutoMaintenance.Controls.Add(Me.lblMaintenanceInfo)
             resources.ApplyResources(Me.boxAutoMaintenance, "boxAutoMaintenance")
-            Me.boxAutoMaintenance.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.HeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.HeaderGradientEnd, System.Drawing.Color.White)
+            Me.boxAutoMaintenance.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
             Me.boxAutoMaintenance.HeaderImage = Images.AutomaticTask_32x32
             Me.boxAutoMaintenance.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
             Me.boxAutoMaintenance.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
             Me.boxAutoMaintenance.Name = "boxAutoMaintenance"
-            Me.boxAutoMaintenance.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.PanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.PanelGradientEnd, System.Drawing.Color.White)
-            Me.boxAutoMaintenance.Theme = Bribelio.WinForms.TaskPanelThemeStyle.OfficeXP
+            Me.boxAutoMaintenance.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+            Me.boxAutoMaintenance.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
             '
             'boxDetails
             '
             Me.boxDetails.BackColor = System.Drawing.Color.Transparent
             Me.boxDetails.BorderColor = System.Drawing.SystemColors.InactiveCaption
-            Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.AllBorder
+            Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
             Me.boxDetails.Controls.Add(Me.lblDetails)
             resources.ApplyResources(Me.boxDetails, "boxDetails")
-            Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.SpecialHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.SpecialHeaderGradientEnd, System.Drawing.Color.White)
+            Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientEnd, System.Drawing.Color.White)
             Me.boxDetails.HeaderImage = Images.Details_32x32
             Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
             Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
             Me.boxDetails.Name = "boxDetails"
-            Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.PanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.PanelGradientEnd, System.Drawing.Color.White)
-            Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Office2010Black
+            Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+            Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressSpecial
             '
             'BackgroundExtender1
             '
             Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
-            Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.RaisedBorder
+            Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Etched
             Me.BackgroundExtender1.ControlToExtend = Me
-            Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.BackgroundGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.BackgroundGradientEnd, System.Drawing.Color.White)
-            Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Native
+            Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+            Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
             '
             'FormPanelDatabase
             '

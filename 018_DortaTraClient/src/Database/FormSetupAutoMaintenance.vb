@@ -6,7 +6,6 @@ Imports DortaTra.WinForms
 Imports DortaTra.Client.Database
 Imports DortaTra.Client.Security
 
-Imports Logging = DortaTra.Instrumentation.Logging
 
 Imports Bribelio.WinForms
 Imports Bribelio.DortaTra.Service

@@ -47,10 +47,10 @@ Public Class FormDeleteLog
         Dim success As Boolean
         If radDeleteAll.Checked Then
             ' Delete all log entries in storage.
-            success = Database.Database.LogServices.DeleteAll()
+            success = DortaTra.Database.Database.LogServices.DeleteAll()
         Else ' radDeleteBefore.Checked 
             ' Delete log entries before the date chosen.
-            success = Database.Database.LogServices.Delete(dtpEndTime.Value)
+            success = DortaTra.Database.Database.LogServices.Delete(dtpEndTime.Value)
         End If
 
         If Not success Then

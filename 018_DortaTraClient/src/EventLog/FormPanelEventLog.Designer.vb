@@ -50,7 +50,7 @@ Partial Class FormPanelEventLog
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.lnkPrint.AutoEllipsis = True
         Me.lnkPrint.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkPrint.Image = Global.DortaTra.Client.My.Resources.Images.Print_16x16
+        Me.lnkPrint.Image = Global.DortaTra.Client.Images.Print_16x16
         Me.lnkPrint.Location = New System.Drawing.Point(15, 84)
         Me.lnkPrint.Margin = New System.Windows.Forms.Padding(1)
         Me.lnkPrint.Name = "lnkPrint"
@@ -65,7 +65,7 @@ Partial Class FormPanelEventLog
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.lnkPost.AutoEllipsis = True
         Me.lnkPost.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkPost.Image = Global.DortaTra.Client.My.Resources.Images.Post_16x16
+        Me.lnkPost.Image = Global.DortaTra.Client.Images.Post_16x16
         Me.lnkPost.Location = New System.Drawing.Point(15, 120)
         Me.lnkPost.Margin = New System.Windows.Forms.Padding(1)
         Me.lnkPost.Name = "lnkPost"
@@ -80,7 +80,7 @@ Partial Class FormPanelEventLog
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.lnkSaveAs.AutoEllipsis = True
         Me.lnkSaveAs.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkSaveAs.Image = Global.DortaTra.Client.My.Resources.Images.Save_16x16
+        Me.lnkSaveAs.Image = Global.DortaTra.Client.Images.Save_16x16
         Me.lnkSaveAs.Location = New System.Drawing.Point(15, 66)
         Me.lnkSaveAs.Margin = New System.Windows.Forms.Padding(1)
         Me.lnkSaveAs.Name = "lnkSaveAs"
@@ -95,7 +95,7 @@ Partial Class FormPanelEventLog
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.lnkSetup.AutoEllipsis = True
         Me.lnkSetup.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkSetup.Image = Global.DortaTra.Client.My.Resources.Images.Properties_16x16
+        Me.lnkSetup.Image = Global.DortaTra.Client.Images.Properties_16x16
         Me.lnkSetup.Location = New System.Drawing.Point(15, 48)
         Me.lnkSetup.Margin = New System.Windows.Forms.Padding(1)
         Me.lnkSetup.Name = "lnkSetup"
@@ -108,25 +108,25 @@ Partial Class FormPanelEventLog
         '
         Me.boxTasks.BackColor = System.Drawing.Color.Transparent
         Me.boxTasks.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Round
+        Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Rounded
         Me.boxTasks.Controls.Add(Me.lnkPrintPreview)
         Me.boxTasks.Controls.Add(Me.lnkPrint)
         Me.boxTasks.Controls.Add(Me.lnkPost)
         Me.boxTasks.Controls.Add(Me.lnkSetup)
         Me.boxTasks.Controls.Add(Me.lnkSaveAs)
         Me.boxTasks.Dock = System.Windows.Forms.DockStyle.Top
-        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.GradientFill, Bribelio.WinForms.ThemeComponentColorType.SystemColor, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Accent, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.AccentLight, System.Drawing.Color.White)
+        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
         Me.boxTasks.HeaderFont = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold)
-        Me.boxTasks.HeaderImage = Global.DortaTra.Client.My.Resources.Images.Tasks_32x32
+        Me.boxTasks.HeaderImage = Global.DortaTra.Client.Images.Tasks_32x32
         Me.boxTasks.HeaderText = "Tasks"
         Me.boxTasks.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxTasks.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxTasks.Location = New System.Drawing.Point(0, 0)
         Me.boxTasks.Name = "boxTasks"
-        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.GradientFill, Bribelio.WinForms.ThemeComponentColorType.SystemColor, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Background, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.BackgroundLight, System.Drawing.Color.White)
+        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
         Me.boxTasks.Size = New System.Drawing.Size(200, 163)
         Me.boxTasks.TabIndex = 0
-        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Office
+        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
         '
         'lnkPrintPreview
         '
@@ -134,7 +134,7 @@ Partial Class FormPanelEventLog
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.lnkPrintPreview.AutoEllipsis = True
         Me.lnkPrintPreview.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkPrintPreview.Image = Global.DortaTra.Client.My.Resources.Images.PrintPreview_16x16
+        Me.lnkPrintPreview.Image = Global.DortaTra.Client.Images.PrintPreview_16x16
         Me.lnkPrintPreview.Location = New System.Drawing.Point(15, 102)
         Me.lnkPrintPreview.Margin = New System.Windows.Forms.Padding(1)
         Me.lnkPrintPreview.Name = "lnkPrintPreview"
@@ -147,29 +147,29 @@ Partial Class FormPanelEventLog
         '
         Me.boxDetails.BackColor = System.Drawing.Color.Transparent
         Me.boxDetails.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Round
+        Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Rounded
         Me.boxDetails.Controls.Add(Me.lblDetails)
         Me.boxDetails.Dock = System.Windows.Forms.DockStyle.Top
-        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.GradientFill, Bribelio.WinForms.ThemeComponentColorType.SystemColor, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Foreground, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ForegroundLight, System.Drawing.Color.White)
+        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientEnd, System.Drawing.Color.White)
         Me.boxDetails.HeaderFont = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold)
-        Me.boxDetails.HeaderImage = Global.DortaTra.Client.My.Resources.Images.Details_32x32
+        Me.boxDetails.HeaderImage = Global.DortaTra.Client.Images.Details_32x32
         Me.boxDetails.HeaderText = "Details"
         Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxDetails.Location = New System.Drawing.Point(0, 163)
         Me.boxDetails.Name = "boxDetails"
-        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.GradientFill, Bribelio.WinForms.ThemeComponentColorType.SystemColor, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Background, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.BackgroundLight, System.Drawing.Color.White)
+        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
         Me.boxDetails.Size = New System.Drawing.Size(200, 99)
         Me.boxDetails.TabIndex = 1
-        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.MediaPlayerVistaStyle
+        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressSpecial
         '
         'BackgroundExtender1
         '
         Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Flat
+        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
         Me.BackgroundExtender1.ControlToExtend = Me
-        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.GradientFill, Bribelio.WinForms.ThemeComponentColorType.SystemColor, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.InactiveCaption, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.InactiveCaptionLight, System.Drawing.Color.White)
-        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Theme2013
+        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
         '
         'FormPanelEventLog
         '

@@ -78,7 +78,7 @@ Partial Class FormPanelGraphs
         resources.ApplyResources(Me.lnkDelete, "lnkDelete")
         Me.lnkDelete.AutoEllipsis = True
         Me.lnkDelete.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkDelete.Image = Global.Images.Delete_16x16
+        Me.lnkDelete.Image = Global.DortaTra.Client.Images.Delete_16x16
         Me.lnkDelete.Name = "lnkDelete"
         '
         'lnkSetup
@@ -86,7 +86,7 @@ Partial Class FormPanelGraphs
         resources.ApplyResources(Me.lnkSetup, "lnkSetup")
         Me.lnkSetup.AutoEllipsis = True
         Me.lnkSetup.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkSetup.Image = Global.Images.Properties_16x16
+        Me.lnkSetup.Image = Global.DortaTra.Client.Images.Properties_16x16
         Me.lnkSetup.Name = "lnkSetup"
         '
         'lnkDisplay
@@ -94,7 +94,7 @@ Partial Class FormPanelGraphs
         resources.ApplyResources(Me.lnkDisplay, "lnkDisplay")
         Me.lnkDisplay.AutoEllipsis = True
         Me.lnkDisplay.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkDisplay.Image = Global.Images.Display_16x16
+        Me.lnkDisplay.Image = Global.DortaTra.Client.Images.Display_16x16
         Me.lnkDisplay.Name = "lnkDisplay"
         '
         'lnkNew
@@ -102,7 +102,7 @@ Partial Class FormPanelGraphs
         resources.ApplyResources(Me.lnkNew, "lnkNew")
         Me.lnkNew.AutoEllipsis = True
         Me.lnkNew.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkNew.Image = Global.Images.ViewGraph_16x16
+        Me.lnkNew.Image = Global.DortaTra.Client.Images.ViewGraph_16x16
         Me.lnkNew.Name = "lnkNew"
         '
         'boxTasks
@@ -115,13 +115,13 @@ Partial Class FormPanelGraphs
         Me.boxTasks.Controls.Add(Me.lnkSetup)
         Me.boxTasks.Controls.Add(Me.lnkDisplay)
         resources.ApplyResources(Me.boxTasks, "boxTasks")
-        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Background1, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Background2, System.Drawing.Color.White)
-        Me.boxTasks.HeaderImage = Global.Images.Tasks_32x32
+        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
+        Me.boxTasks.HeaderImage = Global.DortaTra.Client.Images.Tasks_32x32
         Me.boxTasks.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxTasks.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxTasks.Name = "boxTasks"
-        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Background5, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Background6, System.Drawing.Color.White)
-        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Alternate 
+        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard 
         '
         'boxDetails
         '
@@ -133,21 +133,21 @@ Partial Class FormPanelGraphs
         Me.boxDetails.Controls.Add(Me.lblDetailsAccess)
         Me.boxDetails.Controls.Add(Me.lblDetailsName)
         resources.ApplyResources(Me.boxDetails, "boxDetails")
-        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Background3, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Background4, System.Drawing.Color.White)
-        Me.boxDetails.HeaderImage = Global.Images.Details_32x32
+        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientEnd, System.Drawing.Color.White)
+        Me.boxDetails.HeaderImage = Global.DortaTra.Client.Images.Details_32x32
         Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxDetails.Name = "boxDetails"
-        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Background5, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Background6, System.Drawing.Color.White)
-        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.OfficeXp
+        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressSpecial
         '
         'BackgroundExtender1
         '
         Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Straight
+        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
         Me.BackgroundExtender1.ControlToExtend = Me
-        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Background9, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Background10, System.Drawing.Color.White)
-        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Event
+        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
         '
         'FormPanelGraphs
         '

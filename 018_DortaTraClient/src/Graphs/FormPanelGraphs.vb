@@ -63,7 +63,7 @@ Public Class FormPanelGraphs
 
         ' When the owner lookup gives Nothing, the label shows the unknown-user name instead of
         ' staying blank.
-        Dim cfgUser As Global.Security.ConfigUser = Database.Database.UserServices.Items.Item(m_cfgSelected.OwnerID)
+        Dim cfgUser As Global.Security.ConfigUser = DortaTra.Database.Database.UserServices.Items.Item(m_cfgSelected.OwnerID)
         If cfgUser Is Nothing Then
             strDetails = Core.Strings.UserNameUnknown
         Else

@@ -105,8 +105,8 @@ Partial Public Class FormViewGraphs
         AddHandler GraphServices.ModifiedGraph, AddressOf GraphServices_ModifiedGraph
         AddHandler GraphServices.RemovedGraph, AddressOf GraphServices_RemovedGraph
 
-        AddHandler Database.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
-        AddHandler Database.Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
+        AddHandler DortaTra.Database.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
+        AddHandler DortaTra.Database.Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
     End Sub
 
     '
@@ -119,8 +119,8 @@ Partial Public Class FormViewGraphs
         RemoveHandler GraphServices.ModifiedGraph, AddressOf GraphServices_ModifiedGraph
         RemoveHandler GraphServices.RemovedGraph, AddressOf GraphServices_RemovedGraph
 
-        RemoveHandler Database.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
-        RemoveHandler Database.Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
+        RemoveHandler DortaTra.Database.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
+        RemoveHandler DortaTra.Database.Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
     End Sub
 
     '
@@ -350,7 +350,7 @@ Partial Public Class FormViewGraphs
                        Global.Security.UserAuthorities.User) Then
 
                         Dim user As Global.Security.ConfigUser
-                        user = Database.Database.UserServices.CurrentUser
+                        user = DortaTra.Database.Database.UserServices.CurrentUser
 
                         ' With no current user, nothing happens and no message is shown.
                         If user IsNot Nothing Then
@@ -375,7 +375,7 @@ Partial Public Class FormViewGraphs
                                             ' log it
                                             msg = String.Format(Strings.LogGraphDeleted, _
                                                                 GraphServices.BuildUniqueName(config))
-                                            Database.Database.LogServices.Write(Logging.LogEntryType.Delete, msg, False)
+                                            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Delete, msg, False)
                                         End If
 
                                     End If
@@ -556,7 +556,7 @@ Partial Public Class FormViewGraphs
         parentLink = ViewLinkServices.Items.GetByViewID(ViewLinkServices.GetViewID(Me))
 
         Dim user As Global.Security.ConfigUser
-        user = Database.Database.UserServices.CurrentUser
+        user = DortaTra.Database.Database.UserServices.CurrentUser
 
         Dim viewID As String
         viewID = ViewLinkServices.GetViewID(GetType(FormViewGraph))
@@ -652,7 +652,7 @@ Partial Public Class FormViewGraphs
             ' add the owner
             Dim owner As Global.Security.ConfigUser
             ' An OwnerID with no matching user shows as unknown instead of failing.
-            owner = Database.Database.UserServices.Items.Item(cfgGraph.OwnerID)
+            owner = DortaTra.Database.Database.UserServices.Items.Item(cfgGraph.OwnerID)
             If owner Is Nothing Then
                 info = Strings.UserNameUnknown
             Else

@@ -18,7 +18,7 @@ Public Class GraphWindowServices
 
         If Not SecurityWindowServices.ValidateCurrentUserAuthority(UserAuthorities.User) Then Return Nothing
 
-        Dim cfgUser = Database.Database.UserServices.CurrentUser
+        Dim cfgUser = DortaTra.Database.Database.UserServices.CurrentUser
         ' A missing user or a user ID of -1 gets no graph, the same as a failed rights check.
         If cfgUser Is Nothing OrElse cfgUser.UserID = -1 Then
             Return Nothing
@@ -40,7 +40,7 @@ Public Class GraphWindowServices
             Dim strLog As String = String.Format(
                 DortaTra.Core.Strings.LogGraphAdded, GraphServices.BuildUniqueName(cfgGraph))
             ' Logged only after the add succeeded.
-            Database.Database.LogServices.Write(Logging.LogEntryType.Add, strLog, False)
+            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Add, strLog, False)
 
             Return cfgGraph
         End If
@@ -62,7 +62,7 @@ Public Class GraphWindowServices
 
         If Not SecurityWindowServices.ValidateCurrentUserAuthority(UserAuthorities.User) Then Return DialogResult.None
 
-        Dim cfgUser = Database.Database.UserServices.CurrentUser
+        Dim cfgUser = DortaTra.Database.Database.UserServices.CurrentUser
         If cfgUser Is Nothing Then Return DialogResult.Abort
 
         ' Disallow if user trying to modify a configuration that he or she does not own

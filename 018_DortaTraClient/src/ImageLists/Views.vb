@@ -1,5 +1,5 @@
 Imports System.Drawing
-Imports DortaTra.Client.ImageLists.Images
+Imports DortaTra.Client.Images
 Imports DortaTra.Core
 
 Namespace ImageLists

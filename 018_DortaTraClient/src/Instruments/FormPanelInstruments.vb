@@ -77,7 +77,7 @@ Public Class FormPanelInstruments
             strLastDownload = Strings.InstrumentLastDownloadNever
         End If
         calDueDate = cfgInstrument.CalDueDate
-        Dim strFirmwareVersion As String = Database.Instrumentation.Devices.InstrumentServices.GetFirmwareVersion(cfgInstrument.FirmwareVersion, Short.MinValue, Strings.VersionUnknown)
+        Dim strFirmwareVersion As String = DortaTra.Database.Instrumentation.Devices.InstrumentServices.GetFirmwareVersion(cfgInstrument.FirmwareVersion, Short.MinValue, Strings.VersionUnknown)
         ' Argument order must match the placeholders in the format resource.
         msgDetails = String.Format(DortaTra.Core.Strings.InstrumentPanelDetails, _
                                    cfgInstrument.Name, cfgInstrument.Model, cfgInstrument.SerialNumber, _

@@ -64,8 +64,8 @@ Public Class FormViewInstruments
             .BeginUpdate()
             .Items.Clear()
             ' Both views use the 48x48 images, so the details view also shows large icons.
-            .LargeImageList = ImageLists.Instruments.ImageList_48x48
-            .SmallImageList = ImageLists.Instruments.ImageList_48x48
+            .LargeImageList = DortaTra.WinForms.ImageLists.Instruments.ImageList_48x48
+            .SmallImageList = DortaTra.WinForms.ImageLists.Instruments.ImageList_48x48
 
             ' Populate the list view
             For Each cfgInstrument As DortaTra.DataStructures.Instrumentation.Devices.ConfigInstrument In InstrumentServices.Items
@@ -405,7 +405,7 @@ Public Class FormViewInstruments
                 ' instrument through this Tag.
                 item.Tag = cfgInstrument
                 ' The icon is chosen from the model.
-                item.ImageIndex = ImageLists.Instruments.GetImageIndexFrom(cfgInstrument.Model)
+                item.ImageIndex = DortaTra.WinForms.ImageLists.Instruments.GetImageIndexFrom(cfgInstrument.Model)
 
                 ' Create the sub items.
                 item.SubItems.Add(cfgInstrument.Model)

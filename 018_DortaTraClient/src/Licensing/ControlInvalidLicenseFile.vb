@@ -9,7 +9,7 @@ Public Class ControlInvalidLicenseFile
     ''' changes, not only on load.
     ''' </summary>
     Private Sub ControlInvalidLicenseFile_Load(sender As Object, e As EventArgs) Handles Me.Load
-        AddHandler Database.Licensing.LicenseMonitor.UpdatedLicense, AddressOf LicenseMonitor_UpdatedLicense
+        AddHandler DortaTra.Database.Licensing.LicenseMonitor.UpdatedLicense, AddressOf LicenseMonitor_UpdatedLicense
         UpdateFields()
     End Sub
 
@@ -23,7 +23,7 @@ Public Class ControlInvalidLicenseFile
 
 #Region "LicenseMonitor Events"
 
-    Private Sub LicenseMonitor_UpdatedLicense(sender As Object, e As Database.Licensing.EventArgsLicenseStatus)
+    Private Sub LicenseMonitor_UpdatedLicense(sender As Object, e As DortaTra.Database.Licensing.EventArgsLicenseStatus)
         UpdateFields()
     End Sub
 
@@ -33,7 +33,7 @@ Public Class ControlInvalidLicenseFile
     ''' Shows the default licence folder, where a replacement licence file is expected.
     ''' </summary>
     Private Sub UpdateFields()
-        Dim status = Database.Licensing.LicenseMonitor.CurrentLicense
+        Dim status = DortaTra.Database.Licensing.LicenseMonitor.CurrentLicense
         lblLicenseFileDir.Text = Bribelio.DortaTra.Service.Deployment.DeploymentServices.DefaultApplicationLicensePath
     End Sub
 

@@ -6,7 +6,7 @@ Public Class ControlLicenseExpired
     ''' licence changes.
     ''' </summary>
     Private Sub ControlLicenseExpired_Load(sender As Object, e As EventArgs) Handles Me.Load
-        AddHandler Database.Licensing.LicenseMonitor.UpdatedLicense, AddressOf LicenseMonitor_UpdatedLicense
+        AddHandler DortaTra.Database.Licensing.LicenseMonitor.UpdatedLicense, AddressOf LicenseMonitor_UpdatedLicense
         UpdateFields()
     End Sub
 
@@ -21,7 +21,7 @@ Public Class ControlLicenseExpired
 
 #Region "LicenseMonitor Events"
 
-    Private Sub LicenseMonitor_UpdatedLicense(sender As Object, e As Database.Licensing.EventArgsLicenseStatus)
+    Private Sub LicenseMonitor_UpdatedLicense(sender As Object, e As DortaTra.Database.Licensing.EventArgsLicenseStatus)
         UpdateFields()
     End Sub
 
@@ -29,7 +29,7 @@ Public Class ControlLicenseExpired
 
     Private Sub UpdateFields()
         Dim MyOperatorName As String
-        Dim status = Database.Licensing.LicenseMonitor.CurrentLicense
+        Dim status = DortaTra.Database.Licensing.LicenseMonitor.CurrentLicense
         ' AndAlso skips reading License when no licence is present. A missing licence or a
         ' disabled expiry date both show the "never" text, and dates use the current culture's
         ' short format.

@@ -88,10 +88,10 @@ Partial Class ControlLicenseInfo
         'BackgroundExtender1
         '
         Me.BackgroundExtender1.BorderColor = System.Drawing.Color.DarkKhaki
-        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.[Single]
+        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
         Me.BackgroundExtender1.ControlToExtend = Me
-        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Primary, System.Drawing.Color.LightYellow, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Primary, System.Drawing.Color.LightYellow, Bribelio.WinForms.ThemeComponentColorType.Primary, System.Drawing.Color.LightYellow)
-        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.OfficeSilver
+        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.LightYellow, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.LightYellow, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.LightYellow)
+        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
         '
         'grpFeatures
         '

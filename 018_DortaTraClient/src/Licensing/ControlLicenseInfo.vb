@@ -143,25 +143,25 @@ Public Class ControlLicenseInfo
                 IIf(status.License.SupportsRealTimeDataCollection(), yes, no)
 
             lblOpcServerEnabled.Text =
-                IIf(status.License.IsOptionLicensed(DortaTra.Database.Licensing.LicenseOption.OPC_Server), yes, no)
+                IIf(status.License.IsOptionLicensed(DortaTra.Database.Licensing.LmsLicenseOptions.OPCDaServerOutput), yes, no)
 
             lblDataTablesEnabled.Text =
-                IIf(status.License.IsOptionLicensed(DortaTra.Database.Licensing.LicenseOption.TableView), yes, no)
+                IIf(status.License.IsOptionLicensed(DortaTra.Database.Licensing.LmsLicenseOptions.DataTables), yes, no)
 
             lblGraphsEnabled.Text =
-                IIf(status.License.IsOptionLicensed(DortaTra.Database.Licensing.LicenseOption.GridView), yes, no)
+                IIf(status.License.IsOptionLicensed(DortaTra.Database.Licensing.LmsLicenseOptions.Graphs), yes, no)
 
             lblParticleStdReportsEnabled.Text =
-                IIf(status.License.IsOptionLicensed(DortaTra.Database.Licensing.LicenseOption.Standard_Reports), yes, no)
+                IIf(status.License.IsOptionLicensed(DortaTra.Database.Licensing.LmsLicenseOptions.ParticleStdReports), yes, no)
 
             lblMapsEnabled.Text =
-                IIf(status.License.IsOptionLicensed(DortaTra.Database.Licensing.LicenseOption.Geo_Map), yes, no)
+                IIf(status.License.IsOptionLicensed(DortaTra.Database.Licensing.LmsLicenseOptions.Maps), yes, no)
 
             lblRealTimeStatusEnabled.Text =
-                IIf(status.License.IsOptionLicensed(DortaTra.Database.Licensing.LicenseOption.Instrument_Status), yes, no)
+                IIf(status.License.IsOptionLicensed(DortaTra.Database.Licensing.LmsLicenseOptions.RealTimeStatus), yes, no)
 
             lblAlarmTriggersEnabled.Text =
-                IIf(status.License.IsOptionLicensed(DortaTra.Database.Licensing.LicenseOption.Alarm_Triggers), yes, no)
+                IIf(status.License.IsOptionLicensed(DortaTra.Database.Licensing.LmsLicenseOptions.AlarmTriggers), yes, no)
 
         End If
 

@@ -75,10 +75,10 @@ Partial Class ControlWrongLicense
         'BackgroundExtender1
         '
         Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.ButtonShadow
-        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.RaisedOutset
+        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Etched
         Me.BackgroundExtender1.ControlToExtend = Me
-        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(CType((Bribelio.WinForms.FillStyle.RoundedGradient Or Bribelio.WinForms.FillStyle.Surrounding), Bribelio.WinForms.FillStyle), Bribelio.WinForms.ThemeComponentColorType.CustomColor, System.Drawing.SystemColors.ControlLight, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.CustomColor, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.CustomColor, System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(192, Byte), Integer), CType(CType(192, Byte), Integer)))
-        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.[Default]
+        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.SystemColors.ControlLight, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(192, Byte), Integer), CType(CType(192, Byte), Integer)))
+        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
         '
         'btnShowLicense
         '

@@ -246,7 +246,7 @@ Public Class DriverLocationUploadLorledorStar
                         If m_cfgInstrument IsNot Nothing Then
                             strLog = Strings.LogLocationUploadStarted
                             strLog = String.Format(strLog, m_cfgInstrument.Name)
-                            Database.Database.LogServices.Write(Logging.LogEntryType.InstrumentUpload, strLog, False)
+                            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.InstrumentUpload, strLog, False)
                         End If
 
                         'delete everything and then add name
@@ -267,7 +267,7 @@ Public Class DriverLocationUploadLorledorStar
                         If m_colLocationNames IsNot Nothing Then
                             strLog = Strings.LogLocationUploadFinished
                             strLog = String.Format(strLog, m_colLocationNames.Count.ToString)
-                            Database.Database.LogServices.Write(Logging.LogEntryType.InstrumentUpload, strLog, False)
+                            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.InstrumentUpload, strLog, False)
                         End If
                         OnFinished()
                         Me.Stop()

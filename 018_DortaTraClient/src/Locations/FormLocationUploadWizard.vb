@@ -58,7 +58,7 @@ Partial Public Class FormLocationUploadWizard
     Private Sub FormLocationUploadWizard_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' If the connection, its driver stack or either driver cannot be created, the form returns
         ' Abort without setting anything else up.
-        m_ioConn = New IoConnSerialModbus(New Database.Instrumentation.IO.ConfigConnSerialModbus)
+        m_ioConn = New IoConnSerialModbus(New DortaTra.Database.Instrumentation.IO.ConfigConnSerialModbus)
         m_driverDetect = DriverFactory.MakeDriver(DriverTypeID.LightningStar1001)
         m_driverUpload = New InstrumentDriverLocationUpload()
         If (m_ioConn Is Nothing) OrElse (m_ioConn.Drivers Is Nothing) OrElse (m_driverDetect Is Nothing) OrElse (m_driverUpload Is Nothing) Then
@@ -91,7 +91,7 @@ Partial Public Class FormLocationUploadWizard
         Next
         ' The port saved from the last run is preselected, defaulting to 1. FindItem returns an
         ' item index by its data, and the first port is used when it is missing.
-        Dim iSelect As Integer = Properties.PropertyManager.Get("download_port", 1)
+        Dim iSelect As Integer = DortaTra.Database.Properties.PropertyManager.Get("download_port", 1)
         iSelect = ComboBoxItem.FindItem(iSelect, cmbConnSetupSerialPort)
         If iSelect < 0 Then iSelect = 0
 
@@ -110,7 +110,7 @@ Partial Public Class FormLocationUploadWizard
             cmbConnSetupAddress.Items.Add(New ComboBoxItem(iAddress.ToString, iAddress))
         Next
         ' The saved address defaults to 0, the auto-detect entry.
-        iSelect = Properties.PropertyManager.Get("download_address", 0)
+        iSelect = DortaTra.Database.Properties.PropertyManager.Get("download_address", 0)
         iSelect = ComboBoxItem.FindItem(iSelect, cmbConnSetupAddress)
         If iSelect < 0 Then iSelect = 0
         If (cmbConnSetupAddress.Items.Count > 0) Then
@@ -157,12 +157,12 @@ Partial Public Class FormLocationUploadWizard
         ' The chosen port and address are saved on every close, so the next run starts with them.
         If cmbConnSetupSerialPort.SelectedIndex >= 0 Then
             iVal = CInt(CType(cmbConnSetupSerialPort.SelectedItem, ComboBoxItem).Data)
-            Properties.PropertyManager.Set("download_port", iVal)
+            DortaTra.Database.Properties.PropertyManager.Set("download_port", iVal)
         End If
 
         If cmbConnSetupAddress.SelectedIndex >= 0 Then
             iVal = CInt(CType(cmbConnSetupAddress.SelectedItem, ComboBoxItem).Data)
-            Properties.PropertyManager.Set("download_address", iVal)
+            DortaTra.Database.Properties.PropertyManager.Set("download_address", iVal)
         End If
 
         ' The timer is stopped before the connection is disposed so no further tick calls Service
@@ -306,7 +306,7 @@ Partial Public Class FormLocationUploadWizard
         Dim iPort As Integer = CInt(CType(cmbConnSetupSerialPort.SelectedItem, ComboBoxItem).Data)
         ' The port is set on the serial configuration and written back through Config.
         If (m_ioConn IsNot Nothing) AndAlso (m_ioConn.Config IsNot Nothing) Then
-            Dim cfg As Database.Instrumentation.IO.ConfigConnSerial = CType(m_ioConn.Config, Database.Instrumentation.IO.ConfigConnSerial)
+            Dim cfg As DortaTra.Database.Instrumentation.IO.ConfigConnSerial = CType(m_ioConn.Config, DortaTra.Database.Instrumentation.IO.ConfigConnSerial)
             cfg.ComPort = iPort
             m_ioConn.Config = cfg
         End If
@@ -526,8 +526,8 @@ Partial Public Class FormLocationUploadWizard
         lblConnectingProgressHeader.Visible = False
 
         ' The picture is chosen by the instrument model from the 48x48 image list.
-        Dim iImage As Integer = ImageLists.Instruments.GetImageIndexFrom(e.InstrumentConfig.Model)
-        picConnectingInstrument.Image = ImageLists.Instruments.ImageList_48x48.Images(iImage)
+        Dim iImage As Integer = DortaTra.WinForms.ImageLists.Instruments.GetImageIndexFrom(e.InstrumentConfig.Model)
+        picConnectingInstrument.Image = DortaTra.WinForms.ImageLists.Instruments.ImageList_48x48.Images(iImage)
         lblConnectingInstrument.Text = e.InstrumentConfig.Name
         lblConnectingSerialNumber.Text = e.InstrumentConfig.SerialNumber
         lblConnectingAddress.Text = e.InstrumentAddress.ToString()
@@ -623,7 +623,7 @@ Partial Public Class FormLocationUploadWizard
         ' The timeout is logged as an error before the user is warned, then the wizard returns to
         ' connection setup.
         Dim sMessage As String = Strings.LogLocationUploadTimeout
-        Database.Database.LogServices.Write(Logging.LogEntryType.Error, sMessage, False)
+        DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Error, sMessage, False)
 
         ' Warn the user about the error
         sMessage = Strings.ErrorLocationUploadWizardTimeout
@@ -698,7 +698,7 @@ Partial Public Class FormLocationUploadWizard
         If (dlgResult = Windows.Forms.DialogResult.Yes) Then Return False
 
         sMessage = Strings.LogLocationUploadCanceled
-        Database.Database.LogServices.Write(Logging.LogEntryType.Error, sMessage, False)
+        DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Error, sMessage, False)
         Return True
     End Function
 

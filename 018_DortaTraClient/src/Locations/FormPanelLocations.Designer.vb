@@ -52,7 +52,7 @@ Partial Class FormPanelLocations
         resources.ApplyResources(Me.lnkUpload, "lnkUpload")
         Me.lnkUpload.AutoEllipsis = True
         Me.lnkUpload.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkUpload.Image = Global.DortaTra.Client.My.Resources.Images.ViewUpload_16x16
+        Me.lnkUpload.Image = Global.DortaTra.Client.Images.ViewUpload_16x16
         Me.lnkUpload.Name = "lnkUpload"
         '
         'lnkPrint
@@ -60,7 +60,7 @@ Partial Class FormPanelLocations
         resources.ApplyResources(Me.lnkPrint, "lnkPrint")
         Me.lnkPrint.AutoEllipsis = True
         Me.lnkPrint.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkPrint.Image = Global.DortaTra.Client.My.Resources.Images.Print_16x16
+        Me.lnkPrint.Image = Global.DortaTra.Client.Images.Print_16x16
         Me.lnkPrint.Name = "lnkPrint"
         '
         'lnkSaveAs
@@ -68,7 +68,7 @@ Partial Class FormPanelLocations
         resources.ApplyResources(Me.lnkSaveAs, "lnkSaveAs")
         Me.lnkSaveAs.AutoEllipsis = True
         Me.lnkSaveAs.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkSaveAs.Image = Global.DortaTra.Client.My.Resources.Images.Save_16x16
+        Me.lnkSaveAs.Image = Global.DortaTra.Client.Images.Save_16x16
         Me.lnkSaveAs.Name = "lnkSaveAs"
         '
         'lnkSetup
@@ -76,57 +76,57 @@ Partial Class FormPanelLocations
         resources.ApplyResources(Me.lnkSetup, "lnkSetup")
         Me.lnkSetup.AutoEllipsis = True
         Me.lnkSetup.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkSetup.Image = Global.DortaTra.Client.My.Resources.Images.Properties_16x16
+        Me.lnkSetup.Image = Global.DortaTra.Client.Images.Properties_16x16
         Me.lnkSetup.Name = "lnkSetup"
         '
         'boxTasks
         '
         Me.boxTasks.BackColor = System.Drawing.Color.Transparent
         Me.boxTasks.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Outset
+        Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Etched
         Me.boxTasks.Controls.Add(Me.lnkPrintPreview)
         Me.boxTasks.Controls.Add(Me.lnkUpload)
         Me.boxTasks.Controls.Add(Me.lnkSetup)
         Me.boxTasks.Controls.Add(Me.lnkPrint)
         Me.boxTasks.Controls.Add(Me.lnkSaveAs)
         resources.ApplyResources(Me.boxTasks, "boxTasks")
-        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.TaskPanelHeaderBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.TaskPanelHeaderEnd, System.Drawing.Color.White)
-        Me.boxTasks.HeaderImage = Global.DortaTra.Client.My.Resources.Images.Tasks_32x32
+        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
+        Me.boxTasks.HeaderImage = Global.DortaTra.Client.Images.Tasks_32x32
         Me.boxTasks.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxTasks.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxTasks.Name = "boxTasks"
-        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.TaskPanelBackgroundBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.TaskPanelBackgroundEnd, System.Drawing.Color.White)
-        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Office2003Blue
+        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
         '
         'boxDetails
         '
         Me.boxDetails.BackColor = System.Drawing.Color.Transparent
         Me.boxDetails.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Outset
+        Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Etched
         Me.boxDetails.Controls.Add(Me.lblDetailsGeneral)
         resources.ApplyResources(Me.boxDetails, "boxDetails")
-        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.TaskPanelSpecialHeaderBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.TaskPanelSpecialHeaderEnd, System.Drawing.Color.White)
-        Me.boxDetails.HeaderImage = Global.DortaTra.Client.My.Resources.Images.Details_32x32
+        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientEnd, System.Drawing.Color.White)
+        Me.boxDetails.HeaderImage = Global.DortaTra.Client.Images.Details_32x32
         Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxDetails.Name = "boxDetails"
-        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.TaskPanelBackgroundBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.TaskPanelBackgroundEnd, System.Drawing.Color.White)
-        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Office2007Black
+        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressSpecial
         '
         'BackgroundExtender1
         '
         Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Inset
+        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Etched
         Me.BackgroundExtender1.ControlToExtend = Me
-        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.PanelBackgroundBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.PanelBackgroundEnd, System.Drawing.Color.White)
-        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Office2010Blue
+        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
         '
         'lnkPrintPreview
         '
         resources.ApplyResources(Me.lnkPrintPreview, "lnkPrintPreview")
         Me.lnkPrintPreview.AutoEllipsis = True
         Me.lnkPrintPreview.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkPrintPreview.Image = Global.DortaTra.Client.My.Resources.Images.PrintPreview_16x16
+        Me.lnkPrintPreview.Image = Global.DortaTra.Client.Images.PrintPreview_16x16
         Me.lnkPrintPreview.Name = "lnkPrintPreview"
         '
         'FormPanelLocations

@@ -34,13 +34,13 @@ Public Class FormSelectLocation
     Private Sub LoadLocations()
         ' get location number using contact list and contact interface list
         Dim cc As List(Of DataStructures.Instrumentation.Drivers.ConfigInstrumentContact) = _
-            Database.Instrumentation.InstrumentContactServices.InstrumentContacts.OfType(Of DataStructures.Instrumentation.Drivers.ConfigInstrumentContact).ToList()
+            DortaTra.Database.Instrumentation.InstrumentContactServices.InstrumentContacts.OfType(Of DataStructures.Instrumentation.Drivers.ConfigInstrumentContact).ToList()
         ' Each contact is paired with a matching connection and driver. DefaultIfEmpty makes this
         ' an outer join, so Connection or Driver can be Nothing.
         Dim ccl As List(Of LocationDetails) = _
-            cc.SelectMany(Function(cts) cc.Select(Function(contact) Database.Instrumentation.ConnectionServices.GetConnection(contact.ConnectionType, contact.ConnectionID)).Where(Function(connection) connection.ConnectionID.Equals(cts.ConnectionID)).DefaultIfEmpty(),
+            cc.SelectMany(Function(cts) cc.Select(Function(contact) DortaTra.Database.Instrumentation.ConnectionServices.GetConnection(contact.ConnectionType, contact.ConnectionID)).Where(Function(connection) connection.ConnectionID.Equals(cts.ConnectionID)).DefaultIfEmpty(),
             Function(cts As DataStructures.Instrumentation.Drivers.ConfigInstrumentContact, con As DataStructures.Instrumentation.IO.ConfigConn) New With {.cts = cts, .con = con}).
-            SelectMany(Function(join) Database.DriverServices.Drivers.OfType(Of DataStructures.Instrumentation.Drivers.ConfigDriver).Where(Function(driver) driver.DriverID.Equals(join.cts.DriverID)).DefaultIfEmpty(),
+            SelectMany(Function(join) DortaTra.Database.DriverServices.Drivers.OfType(Of DataStructures.Instrumentation.Drivers.ConfigDriver).Where(Function(driver) driver.DriverID.Equals(join.cts.DriverID)).DefaultIfEmpty(),
             Function(join, driver) New LocationDetails With {.Contact = join.cts, .Connection = join.con, .Driver = driver}).ToList()
 
         Dim locDict As New Dictionary(Of Integer, List(Of LocationDetails))
@@ -78,7 +78,7 @@ Public Class FormSelectLocation
             Dim sAssignedFormat As String = "Type: {0} Conn: {1} Address: {2}"
             Dim sAss As String = ""
             For i As Integer = 1 To 999
-                Dim loc As DataStructures.Locations.ConfigLocation = Database.Locations.LocationServices.Items(i)
+                Dim loc As DataStructures.Locations.ConfigLocation = DortaTra.Database.Locations.LocationServices.Items(i)
                 ' And binds tighter than Or, so this skips numbers with no location, and skips
                 ' used numbers unless used locations are both shown and allowed.
                 If loc Is Nothing Or locDict.ContainsKey(i) And (Me.m_showUsedLocations = False Or Me.m_allowUsedLocations = False) Then
@@ -93,14 +93,14 @@ Public Class FormSelectLocation
                 If locDict.ContainsKey(i) Then
                     ' Only the first contact on a location is described.
                     locDet = locDict(i).First
-                    Dim status = Database.Instrumentation.InstrumentContactServices.GetInstrumentContactStatus(locDet.Contact.ContactID)
+                    Dim status = DortaTra.Database.Instrumentation.InstrumentContactServices.GetInstrumentContactStatus(locDet.Contact.ContactID)
                     ' Driver or Connection may be Nothing from the outer join. Any failure falls
                     ' back to a plain "Assigned" label.
                     Try
                         ' A known instrument shows its name. Without a status, or with a negative
                         ' InstrumentID, the contact's type, connection and address are shown
                         ' instead.
-                        sAss = If(status Is Nothing OrElse status.InstrumentID < 0, String.Format(sAssignedFormat, locDet.Driver.DriverType.Name, locDet.Connection.Name, locDet.Contact.InstrumentAddress), Database.Instrumentation.Devices.InstrumentServices.Items(status.InstrumentID).Name)
+                        sAss = If(status Is Nothing OrElse status.InstrumentID < 0, String.Format(sAssignedFormat, locDet.Driver.DriverType.Name, locDet.Connection.Name, locDet.Contact.InstrumentAddress), DortaTra.Database.Instrumentation.Devices.InstrumentServices.Items(status.InstrumentID).Name)
                     Catch ex As Exception
                         sAss = "Assigned"
                     End Try

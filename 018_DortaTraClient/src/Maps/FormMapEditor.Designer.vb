@@ -190,34 +190,34 @@ Partial Class FormMapEditor
     '
     Me.boxMapItems.BackColor = System.Drawing.Color.Transparent
     Me.boxMapItems.BorderColor = System.Drawing.SystemColors.InactiveCaption
-    Me.boxMapItems.BorderStyle = Bribelio.WinForms.PanelBorderStyle.DottedLine
+    Me.boxMapItems.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
     Me.boxMapItems.Controls.Add(Me.lnkDeleteItem)
     Me.boxMapItems.Controls.Add(Me.lnkAddItem)
     Me.boxMapItems.Controls.Add(Me.lnkSetupItem)
     resources.ApplyResources(Me.boxMapItems, "boxMapItems")
-    Me.boxMapItems.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Color, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Color1, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Color2, System.Drawing.Color.White)
+    Me.boxMapItems.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
     Me.boxMapItems.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
     Me.boxMapItems.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
     Me.boxMapItems.Name = "boxMapItems"
-    Me.boxMapItems.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Color, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Color5, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Color6, System.Drawing.Color.White)
-    Me.boxMapItems.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Office2007
+    Me.boxMapItems.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+    Me.boxMapItems.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
     '
     'boxBackground
     '
     Me.boxBackground.BackColor = System.Drawing.Color.Transparent
     Me.boxBackground.BorderColor = System.Drawing.SystemColors.InactiveCaption
-    Me.boxBackground.BorderStyle = Bribelio.WinForms.PanelBorderStyle.DottedLine
+    Me.boxBackground.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
     Me.boxBackground.Controls.Add(Me.lblBackground)
     Me.boxBackground.Controls.Add(Me.linBackground)
     Me.boxBackground.Controls.Add(Me.lnkSetBackground)
     Me.boxBackground.Controls.Add(Me.lnkRemoveBackground)
     resources.ApplyResources(Me.boxBackground, "boxBackground")
-    Me.boxBackground.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Color, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Color1, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Color2, System.Drawing.Color.White)
+    Me.boxBackground.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
     Me.boxBackground.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
     Me.boxBackground.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
     Me.boxBackground.Name = "boxBackground"
-    Me.boxBackground.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Color, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Color5, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Color6, System.Drawing.Color.White)
-    Me.boxBackground.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Office2007
+    Me.boxBackground.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+    Me.boxBackground.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
     '
     'linBackground
     '
@@ -235,8 +235,8 @@ Partial Class FormMapEditor
     Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
     Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
     Me.BackgroundExtender1.ControlToExtend = Me.pnlTasks
-    Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Color, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Color4RightEdge, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Color5RightEdge, System.Drawing.Color.White)
-    Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Office2007
+    Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+    Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
     '
     'm_fontController
     '

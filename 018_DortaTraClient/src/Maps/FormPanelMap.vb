@@ -87,7 +87,7 @@ Public Class FormPanelMap
 
             ' When the owner lookup yields Nothing, the label shows the unknown-user text rather
             ' than a blank owner.
-            Dim user As Global.Security.ConfigUser = Database.Database.UserServices.Items.Item(m_cfgSelected.OwnerID)
+            Dim user As Global.Security.ConfigUser = DortaTra.Database.Database.UserServices.Items.Item(m_cfgSelected.OwnerID)
             Dim sUser As String
             If user Is Nothing Then
                 sUser = Core.Strings.UserNameUnknown

@@ -95,7 +95,7 @@ Public Class FormPanelMaps
 
             ' If no user is found for the owner ID, the label shows the unknown-user text instead
             ' of failing.
-            Dim user As Global.Security.ConfigUser = Database.Database.UserServices.Items.Item(m_cfgSelected.OwnerID)
+            Dim user As Global.Security.ConfigUser = DortaTra.Database.Database.UserServices.Items.Item(m_cfgSelected.OwnerID)
             Dim strOwner As String
             If user Is Nothing Then
                 strOwner = Strings.UserNameUnknown

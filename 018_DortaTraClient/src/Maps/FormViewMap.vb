@@ -92,7 +92,7 @@ Public Class FormViewMap
             ' show data set chart
             Dim di As ConfigMapItemDataSet = DirectCast(e.MapItem, ConfigMapItemDataSet)
             ' If no data set has this ID, nothing opens.
-            Dim cdi As ConfigDataSet = Database.DataSets.DataSetServices.Items(di.DataSetID)
+            Dim cdi As ConfigDataSet = DortaTra.Database.DataSets.DataSetServices.Items(di.DataSetID)
             If cdi IsNot Nothing Then
                 Dim strViewID As String = ViewLinkServices.GetViewID(GetType(DortaTra.Client.RealTimeStatus.FormViewRtStatusDataSets))
                 Dim ddl As ViewLink = ViewLinkServices.Items.GetByViewID(strViewID)
@@ -202,8 +202,8 @@ Public Class FormViewMap
             Dim strName As String
             ' With CurrentUserID at -1, or the name option off, a blank underscore line is printed
             ' instead of a name.
-            If PropertyManager.Get("signature_show_name", False) AndAlso Database.Database.UserServices.CurrentUserID <> -1 Then
-                strName = Database.Database.UserServices.CurrentUser.NameFull
+            If PropertyManager.Get("signature_show_name", False) AndAlso DortaTra.Database.Database.UserServices.CurrentUserID <> -1 Then
+                strName = DortaTra.Database.Database.UserServices.CurrentUser.NameFull
                 oFont = New Font(Me.Font, FontStyle.Underline)
             Else
                 strName = "__________________________________________________"
@@ -298,7 +298,7 @@ Public Class FormViewMap
         ' Users below User authority cannot delete at all.
         If Not SecurityWindowServices.ValidateCurrentUserAuthority(UserAuthorities.User) Then Exit Sub
 
-        Dim user As Global.Security.ConfigUser = Database.Database.UserServices.CurrentUser
+        Dim user As Global.Security.ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
         If user Is Nothing Then Exit Sub
 
         'check for not owner and not admin
@@ -332,7 +332,7 @@ Public Class FormViewMap
         If MapServices.Items.Remove(m_mapController.MapConfig.MapID) Then
             'success
             strMsg = String.Format(Strings.LogMapDeleted, MapServices.BuildUniqueName(m_mapController.MapConfig))
-            Database.Database.LogServices.Write(LogEntryType.Delete, strMsg, False)
+            DortaTra.Database.Database.LogServices.Write(LogEntryType.Delete, strMsg, False)
         End If
     End Sub
 

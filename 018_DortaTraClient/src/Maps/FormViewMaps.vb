@@ -96,8 +96,8 @@ Namespace Maps
             AddHandler MapServices.AddedMap, AddressOf MapServices_AddedMap
             AddHandler MapServices.ModifiedMap, AddressOf MapServices_ModifiedMap
             AddHandler MapServices.RemovedMap, AddressOf MapServices_RemovedMap
-            AddHandler Database.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
-            AddHandler Database.Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
+            AddHandler DortaTra.Database.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
+            AddHandler DortaTra.Database.Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
         End Sub
 
         Private Sub FormViewMaps_Disposed(sender As Object, e As EventArgs) _
@@ -107,8 +107,8 @@ Namespace Maps
             RemoveHandler MapServices.AddedMap, AddressOf MapServices_AddedMap
             RemoveHandler MapServices.ModifiedMap, AddressOf MapServices_ModifiedMap
             RemoveHandler MapServices.RemovedMap, AddressOf MapServices_RemovedMap
-            RemoveHandler Database.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
-            RemoveHandler Database.Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
+            RemoveHandler DortaTra.Database.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
+            RemoveHandler DortaTra.Database.Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
         End Sub
 
 #End Region
@@ -317,7 +317,7 @@ Namespace Maps
                         Security.SecurityWindowServices.ValidateCurrentUserAuthority(Global.Security.UserAuthorities.User) Then
 
                         'Validate the user has authority to delete the map.
-                        Dim userConfig As Global.Security.ConfigUser = Database.Database.UserServices.CurrentUser
+                        Dim userConfig As Global.Security.ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
                         If userConfig IsNot Nothing Then
                             Dim strMsg As String
                             ' CompareTo below zero means an authority lower than Admin.
@@ -337,7 +337,7 @@ Namespace Maps
 
                                     'Log the event.
                                     strMsg = String.Format(Strings.LogMapDeleted, MapServices.BuildUniqueName(cfgMap))
-                                    Database.Database.LogServices.Write(Logging.LogEntryType.Delete, strMsg, False)
+                                    DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Delete, strMsg, False)
                                 End If
                             End If
                         End If
@@ -537,7 +537,7 @@ Namespace Maps
 
             'Populate the view.
             lstConfigs.BeginUpdate()
-            Dim currentUser As Global.Security.ConfigUser = Database.Database.UserServices.CurrentUser
+            Dim currentUser As Global.Security.ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
             For Each config As ConfigMap In MapServices.Items
 
                 'Roll on if user not authorized for map.
@@ -619,7 +619,7 @@ Namespace Maps
                 End If
 
                 'Setup the user column.
-                Dim userConfig As Global.Security.ConfigUser = Database.Database.UserServices.Items.Item(cfgMap.OwnerID)
+                Dim userConfig As Global.Security.ConfigUser = DortaTra.Database.Database.UserServices.Items.Item(cfgMap.OwnerID)
                 Dim strUser As String
                 If userConfig Is Nothing Then
                     strUser = Strings.UserNameUnknown

@@ -32,7 +32,7 @@ Public Class MapWindowServices
         '   Logged In?
         '-------------------------------------------------------------------------------------
 
-        Dim its As Global.Security.ConfigUser = Database.Database.UserServices.CurrentUser
+        Dim its As Global.Security.ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
 
         ' A UserID of -1 counts as not signed in, the same as having no current user.
         If its Is Nothing OrElse its.UserID = -1 Then
@@ -72,7 +72,7 @@ Public Class MapWindowServices
         '   Log It
         '-------------------------------------------------------------------------------------
 
-        Database.Database.LogServices.Write(Logging.LogEntryType.Add, String.Format(Strings.LogMapAdded, MapServices.BuildUniqueName(itsConfig)), False)
+        DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Add, String.Format(Strings.LogMapAdded, MapServices.BuildUniqueName(itsConfig)), False)
 
         '-------------------------------------------------------------------------------------
         '   Return
@@ -106,7 +106,7 @@ Public Class MapWindowServices
         '   Logged In?
         '-------------------------------------------------------------------------------------
 
-        Dim its As Global.Security.ConfigUser = Database.Database.UserServices.CurrentUser
+        Dim its As Global.Security.ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
 
         If its Is Nothing Then Return DialogResult.Abort
 

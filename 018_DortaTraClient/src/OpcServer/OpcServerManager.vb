@@ -96,8 +96,8 @@ Namespace OpcServer
 
       ' Running the added-data-set path for every current data set creates or refreshes its items
       ' before the config is written.
-      For Each cd As Database.DataSets.CurrentData In Database.DataSets.DataSetServices.CurrentData
-        DataSetServices_AddedDataSet(Nothing, New Database.DataSets.EventArgsCurrentData(cd))
+      For Each cd As DortaTra.Database.DataSets.CurrentData In DortaTra.Database.DataSets.DataSetServices.CurrentData
+        DataSetServices_AddedDataSet(Nothing, New DortaTra.Database.DataSets.EventArgsCurrentData(cd))
       Next
 
       ' This write is synchronous, so the file on disk matches the config before the timer starts.
@@ -204,7 +204,7 @@ Namespace OpcServer
 
     Private Shared Sub UpdateDaItemLimits(cfgDataSet As DataStructures.DataSets.ConfigDataSet)
 
-      Dim cd As Database.DataSets.CurrentData
+      Dim cd As DortaTra.Database.DataSets.CurrentData
       Dim itemData As Opc.OpcDaItemData
 
       Dim limitTrigger As DataStructures.Alarming.ConfigAlarmTrigger
@@ -233,7 +233,7 @@ Namespace OpcServer
       dataSetItemGroup = New OpcDaItemNameGroupDataSet(cfgDataSet)
       If dataSetItemGroup Is Nothing Then Exit Sub
 
-      cd = Database.DataSets.DataSetServices.CurrentData(cfgDataSet.DataSetID)
+      cd = DortaTra.Database.DataSets.DataSetServices.CurrentData(cfgDataSet.DataSetID)
 
       If cd Is Nothing Then Exit Sub
 
@@ -250,18 +250,18 @@ Namespace OpcServer
       ' limit keeps the lowest value and each low limit keeps the highest, so the tightest band is
       ' published. For example, high alarms of 50 and 40 give 40, and low alarms of 5 and 10 give
       ' 10.
-      For Each limitTrigger In Database.Alarming.AlarmServices.AlarmTriggers
+      For Each limitTrigger In DortaTra.Database.Alarming.AlarmServices.AlarmTriggers
         If limitTrigger IsNot Nothing AndAlso
            limitTrigger.Enabled = True AndAlso
            limitTrigger.Limits IsNot Nothing AndAlso
-           Database.Alarming.AlarmServices.DoesAlarmTriggerApply(limitTrigger, cfgDataSet, cd.Units) Then
+           DortaTra.Database.Alarming.AlarmServices.DoesAlarmTriggerApply(limitTrigger, cfgDataSet, cd.Units) Then
 
           'High Alarm
           limitLevel = limitTrigger.Limits(DataStructures.Alarming.AlarmLimitTypes.AlarmHigh)
           If limitLevel IsNot Nothing AndAlso limitLevel.Enabled = True Then
             ' Trigger limits are converted from the trigger's units into the data set's units
             ' before being compared. Triggers in different units can then be combined.
-            dLimit = Database.DataSets.UnitServices.Convert(limitLevel.Value, limitTrigger.Units, units)
+            dLimit = DortaTra.Database.DataSets.UnitServices.Convert(limitLevel.Value, limitTrigger.Units, units)
             If bInstHighAlarmLimitEnabled = False Then
               bInstHighAlarmLimitEnabled = True
               dInstHighAlarmLimit = dLimit
@@ -275,7 +275,7 @@ Namespace OpcServer
           'Low Alarm
           limitLevel = limitTrigger.Limits(DataStructures.Alarming.AlarmLimitTypes.AlarmLow)
           If limitLevel IsNot Nothing AndAlso limitLevel.Enabled = True Then
-            dLimit = Database.DataSets.UnitServices.Convert(limitLevel.Value, limitTrigger.Units, units)
+            dLimit = DortaTra.Database.DataSets.UnitServices.Convert(limitLevel.Value, limitTrigger.Units, units)
             If bInstLowAlarmLimitEnabled = False Then
               bInstLowAlarmLimitEnabled = True
               dInstLowAlarmLimit = dLimit
@@ -289,7 +289,7 @@ Namespace OpcServer
           'High Warning
           limitLevel = limitTrigger.Limits(DataStructures.Alarming.AlarmLimitTypes.WarningHigh)
           If limitLevel IsNot Nothing AndAlso limitLevel.Enabled Then
-            dLimit = Database.DataSets.UnitServices.Convert(limitLevel.Value, limitTrigger.Units, units)
+            dLimit = DortaTra.Database.DataSets.UnitServices.Convert(limitLevel.Value, limitTrigger.Units, units)
             If bInstHighWarnLimitEnabled = False Then
               bInstHighWarnLimitEnabled = True
               dInstHighWarnLimit = dLimit
@@ -303,7 +303,7 @@ Namespace OpcServer
           'Low Warning
           limitLevel = limitTrigger.Limits(DataStructures.Alarming.AlarmLimitTypes.WarningLow)
           If limitLevel IsNot Nothing AndAlso limitLevel.Enabled Then
-            dLimit = Database.DataSets.UnitServices.Convert(limitLevel.Value, limitTrigger.Units, units)
+            dLimit = DortaTra.Database.DataSets.UnitServices.Convert(limitLevel.Value, limitTrigger.Units, units)
             If bInstLowWarnLimitEnabled = False Then
               bInstLowWarnLimitEnabled = True
               dInstLowWarnLimit = dLimit
@@ -456,7 +456,7 @@ Namespace OpcServer
 
 #Region " DortaTra Local Service Event Handlers "
 
-    Private Shared Sub DataSetServices_AddedDataSet(sender As Object, e As Database.DataSets.EventArgsCurrentData)
+    Private Shared Sub DataSetServices_AddedDataSet(sender As Object, e As DortaTra.Database.DataSets.EventArgsCurrentData)
 
       Dim dtmNow As DateTime = DateTime.Now
       Dim timeStamp As DateTime
@@ -475,9 +475,9 @@ Namespace OpcServer
         Exit Sub
       End If
 
-      dataSetStatus = Database.Alarming.AlarmServices.DataSetStatuses.Item(e.CurrentData.Config.DataSetID)
-      instrument = Database.Instrumentation.Devices.InstrumentServices.Items.Item(e.CurrentData.Config.InstrumentID)
-      location = Database.Locations.LocationServices.Items.Item(e.CurrentData.Config.LocationID)
+      dataSetStatus = DortaTra.Database.Alarming.AlarmServices.DataSetStatuses.Item(e.CurrentData.Config.DataSetID)
+      instrument = DortaTra.Database.Instrumentation.Devices.InstrumentServices.Items.Item(e.CurrentData.Config.InstrumentID)
+      location = DortaTra.Database.Locations.LocationServices.Items.Item(e.CurrentData.Config.LocationID)
 
       'only do this once
       If e.CurrentData.Config.DataType.IsSelectable = True Then
@@ -638,7 +638,7 @@ Namespace OpcServer
 
     End Sub
 
-    Private Shared Sub DataSetServices_ReceivedCurrentData(sender As Object, e As Database.DataSets.EventArgsCurrentData)
+    Private Shared Sub DataSetServices_ReceivedCurrentData(sender As Object, e As DortaTra.Database.DataSets.EventArgsCurrentData)
 
       If e Is Nothing OrElse s_cfgOpcServer Is Nothing OrElse e.CurrentData Is Nothing OrElse e.CurrentData.Config Is Nothing Then
         Exit Sub
@@ -673,7 +673,7 @@ Namespace OpcServer
           End With
         End If
 
-        instrument = Database.Instrumentation.Devices.InstrumentServices.Items(e.CurrentData.Config.InstrumentID)
+        instrument = DortaTra.Database.Instrumentation.Devices.InstrumentServices.Items(e.CurrentData.Config.InstrumentID)
 
         If e.CurrentData.DataPoint.Status.IsGood Then
           ' Bad point status is published as Uncertain rather than Bad quality, so the value is

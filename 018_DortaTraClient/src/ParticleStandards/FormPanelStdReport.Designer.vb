@@ -85,7 +85,7 @@ Partial Class FormPanelStdReport
         resources.ApplyResources(Me.lnkPrint, "lnkPrint")
         Me.lnkPrint.AutoEllipsis = True
         Me.lnkPrint.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkPrint.Image = Global.DortaTra.Client.My.Resources.Images.Print_16x16
+        Me.lnkPrint.Image = Global.DortaTra.Client.Images.Print_16x16
         Me.lnkPrint.Name = "lnkPrint"
         '
         'lnkSaveAs
@@ -93,7 +93,7 @@ Partial Class FormPanelStdReport
         resources.ApplyResources(Me.lnkSaveAs, "lnkSaveAs")
         Me.lnkSaveAs.AutoEllipsis = True
         Me.lnkSaveAs.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkSaveAs.Image = Global.DortaTra.Client.My.Resources.Images.Save_16x16
+        Me.lnkSaveAs.Image = Global.DortaTra.Client.Images.Save_16x16
         Me.lnkSaveAs.Name = "lnkSaveAs"
         '
         'lnkDelete
@@ -101,7 +101,7 @@ Partial Class FormPanelStdReport
         resources.ApplyResources(Me.lnkDelete, "lnkDelete")
         Me.lnkDelete.AutoEllipsis = True
         Me.lnkDelete.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkDelete.Image = Global.DortaTra.Client.My.Resources.Images.Delete_16x16
+        Me.lnkDelete.Image = Global.DortaTra.Client.Images.Delete_16x16
         Me.lnkDelete.Name = "lnkDelete"
         '
         'lnkSetup
@@ -109,7 +109,7 @@ Partial Class FormPanelStdReport
         resources.ApplyResources(Me.lnkSetup, "lnkSetup")
         Me.lnkSetup.AutoEllipsis = True
         Me.lnkSetup.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkSetup.Image = Global.DortaTra.Client.My.Resources.Images.Properties_16x16
+        Me.lnkSetup.Image = Global.DortaTra.Client.Images.Properties_16x16
         Me.lnkSetup.Name = "lnkSetup"
         '
         'lnkNew
@@ -117,14 +117,14 @@ Partial Class FormPanelStdReport
         resources.ApplyResources(Me.lnkNew, "lnkNew")
         Me.lnkNew.AutoEllipsis = True
         Me.lnkNew.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkNew.Image = Global.DortaTra.Client.My.Resources.Images.ViewParticlesStdReport_16x16
+        Me.lnkNew.Image = Global.DortaTra.Client.Images.ViewParticlesStdReport_16x16
         Me.lnkNew.Name = "lnkNew"
         '
         'boxTasks
         '
         Me.boxTasks.BackColor = System.Drawing.Color.Transparent
         Me.boxTasks.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.RaisedInner
+        Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Etched
         Me.boxTasks.Controls.Add(Me.lnkPrintPreview)
         Me.boxTasks.Controls.Add(Me.lnkPrint)
         Me.boxTasks.Controls.Add(Me.lnkNew)
@@ -132,46 +132,46 @@ Partial Class FormPanelStdReport
         Me.boxTasks.Controls.Add(Me.lnkSetup)
         Me.boxTasks.Controls.Add(Me.lnkDelete)
         resources.ApplyResources(Me.boxTasks, "boxTasks")
-        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.PrimaryHeaderBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.PrimaryHeaderEnd, System.Drawing.Color.White)
-        Me.boxTasks.HeaderImage = Global.DortaTra.Client.My.Resources.Images.Tasks_32x32
+        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
+        Me.boxTasks.HeaderImage = Global.DortaTra.Client.Images.Tasks_32x32
         Me.boxTasks.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxTasks.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxTasks.Name = "boxTasks"
-        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.PanelBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.PanelEnd, System.Drawing.Color.White)
-        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Metallic
+        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
         '
         'boxDetails
         '
         Me.boxDetails.BackColor = System.Drawing.Color.Transparent
         Me.boxDetails.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.RaisedInner
+        Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Etched
         Me.boxDetails.Controls.Add(Me.lblDetailsDuration)
         Me.boxDetails.Controls.Add(Me.lblDetailsOwner)
         Me.boxDetails.Controls.Add(Me.lblDetailsAccess)
         Me.boxDetails.Controls.Add(Me.lblDetailsName)
         resources.ApplyResources(Me.boxDetails, "boxDetails")
-        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.SecondaryHeaderBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.SecondaryHeaderEnd, System.Drawing.Color.White)
-        Me.boxDetails.HeaderImage = Global.DortaTra.Client.My.Resources.Images.Details_32x32
+        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientEnd, System.Drawing.Color.White)
+        Me.boxDetails.HeaderImage = Global.DortaTra.Client.Images.Details_32x32
         Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxDetails.Name = "boxDetails"
-        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.PanelBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.PanelEnd, System.Drawing.Color.White)
-        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Green
+        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressSpecial
         '
         'BackgroundExtender1
         '
         Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.RaisedOuter
+        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Etched
         Me.BackgroundExtender1.ControlToExtend = Me
-        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.BackgroundBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.BackgroundEnd, System.Drawing.Color.White)
-        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.WhiteBlue
+        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
         '
         'lnkPrintPreview
         '
         resources.ApplyResources(Me.lnkPrintPreview, "lnkPrintPreview")
         Me.lnkPrintPreview.AutoEllipsis = True
         Me.lnkPrintPreview.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkPrintPreview.Image = Global.DortaTra.Client.My.Resources.Images.PrintPreview_16x16
+        Me.lnkPrintPreview.Image = Global.DortaTra.Client.Images.PrintPreview_16x16
         Me.lnkPrintPreview.Name = "lnkPrintPreview"
         '
         'FormPanelStdReport

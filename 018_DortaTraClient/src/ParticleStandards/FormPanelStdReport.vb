@@ -93,7 +93,7 @@ Public Class FormPanelStdReport
         lblDetailsAccess.Text = sTextAccess
 
         'configuration owner
-        Dim userOwner As ConfigUser = Database.Database.UserServices.Items.Item(m_cfgSelected.OwnerID)
+        Dim userOwner As ConfigUser = DortaTra.Database.Database.UserServices.Items.Item(m_cfgSelected.OwnerID)
         Dim sTextOwner As String
         ' When the owner lookup yields Nothing, the unknown-user text is shown instead of failing.
         If (userOwner Is Nothing) Then

@@ -71,7 +71,7 @@ Namespace ParticleStandards
             resources.ApplyResources(Me.lnkDelete, "lnkDelete")
             Me.lnkDelete.AutoEllipsis = True
             Me.lnkDelete.Cursor = System.Windows.Forms.Cursors.Hand
-            Me.lnkDelete.Image = Global.DortaTra.Client.My.Resources.Images.Delete_16x16
+            Me.lnkDelete.Image = Global.DortaTra.Client.Images.Delete_16x16
             Me.lnkDelete.Name = "lnkDelete"
             '
             'lnkSetup
@@ -79,7 +79,7 @@ Namespace ParticleStandards
             resources.ApplyResources(Me.lnkSetup, "lnkSetup")
             Me.lnkSetup.AutoEllipsis = True
             Me.lnkSetup.Cursor = System.Windows.Forms.Cursors.Hand
-            Me.lnkSetup.Image = Global.DortaTra.Client.My.Resources.Images.Properties_16x16
+            Me.lnkSetup.Image = Global.DortaTra.Client.Images.Properties_16x16
             Me.lnkSetup.Name = "lnkSetup"
             '
             'lnkDisplay
@@ -87,7 +87,7 @@ Namespace ParticleStandards
             resources.ApplyResources(Me.lnkDisplay, "lnkDisplay")
             Me.lnkDisplay.AutoEllipsis = True
             Me.lnkDisplay.Cursor = System.Windows.Forms.Cursors.Hand
-            Me.lnkDisplay.Image = Global.DortaTra.Client.My.Resources.Images.Display_16x16
+            Me.lnkDisplay.Image = Global.DortaTra.Client.Images.Display_16x16
             Me.lnkDisplay.Name = "lnkDisplay"
             '
             'lnkNew
@@ -95,52 +95,52 @@ Namespace ParticleStandards
             resources.ApplyResources(Me.lnkNew, "lnkNew")
             Me.lnkNew.AutoEllipsis = True
             Me.lnkNew.Cursor = System.Windows.Forms.Cursors.Hand
-            Me.lnkNew.Image = Global.DortaTra.Client.My.Resources.Images.ViewParticlesStdReport_16x16
+            Me.lnkNew.Image = Global.DortaTra.Client.Images.ViewParticlesStdReport_16x16
             Me.lnkNew.Name = "lnkNew"
             '
             'boxTasks
             '
             Me.boxTasks.BackColor = System.Drawing.Color.Transparent
             Me.boxTasks.BorderColor = System.Drawing.SystemColors.InactiveCaption
-            Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Round
+            Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Rounded
             Me.boxTasks.Controls.Add(Me.lnkDelete)
             Me.boxTasks.Controls.Add(Me.lnkNew)
             Me.boxTasks.Controls.Add(Me.lnkSetup)
             Me.boxTasks.Controls.Add(Me.lnkDisplay)
             resources.ApplyResources(Me.boxTasks, "boxTasks")
-            Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Light, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Base, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Index2, System.Drawing.Color.White)
-            Me.boxTasks.HeaderImage = Global.DortaTra.Client.My.Resources.Images.Tasks_32x32
+            Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
+            Me.boxTasks.HeaderImage = Global.DortaTra.Client.Images.Tasks_32x32
             Me.boxTasks.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
             Me.boxTasks.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
             Me.boxTasks.Name = "boxTasks"
-            Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Light, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Index5, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Index6, System.Drawing.Color.White)
-            Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Classic2
+            Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+            Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
             '
             'boxDetails
             '
             Me.boxDetails.BackColor = System.Drawing.Color.Transparent
             Me.boxDetails.BorderColor = System.Drawing.SystemColors.InactiveCaption
-            Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Round
+            Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Rounded
             Me.boxDetails.Controls.Add(Me.lblDetailsDuration)
             Me.boxDetails.Controls.Add(Me.lblDetailsOwner)
             Me.boxDetails.Controls.Add(Me.lblDetailsAccess)
             Me.boxDetails.Controls.Add(Me.lblDetailsName)
             resources.ApplyResources(Me.boxDetails, "boxDetails")
-            Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Light, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Index3, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Index4, System.Drawing.Color.White)
-            Me.boxDetails.HeaderImage = Global.DortaTra.Client.My.Resources.Images.Details_32x32
+            Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientEnd, System.Drawing.Color.White)
+            Me.boxDetails.HeaderImage = Global.DortaTra.Client.Images.Details_32x32
             Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
             Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
             Me.boxDetails.Name = "boxDetails"
-            Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Light, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Index5, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Index6, System.Drawing.Color.White)
-            Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Classic3
+            Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+            Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressSpecial
             '
             'BackgroundExtender1
             '
             Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
             Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
             Me.BackgroundExtender1.ControlToExtend = Me
-            Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Light, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Index9, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Index10, System.Drawing.Color.White)
-            Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Classic2007
+            Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+            Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
             '
             'FormPanelStdReports
             '

@@ -60,7 +60,7 @@ Public Class FormViewStdReport
         End If
 
         'Save As Filter
-        dlgSaveAs.Filter = DataTableSaveAsFilter
+        dlgSaveAs.Filter = Strings.DataTableSaveAsFilter
 
         'Listen for changes to Std Report
         AddHandler StdReportServices.ModifiedStdReport, AddressOf StdReportServices_ModifiedDataTable
@@ -155,18 +155,18 @@ Public Class FormViewStdReport
             SecurityWindowServices.ValidateCurrentUserAuthority(UserAuthorities.User) Then
 
             'Config user 
-            Dim cfgUser As ConfigUser = Database.UserServices.CurrentUser
+            Dim cfgUser As ConfigUser = DortaTra.Database.UserServices.CurrentUser
             If Not cfgUser Is Nothing Then
 
                 'Verify current user can delete a report it doesn't own
                 If cfgUser.Authority < UserAuthorities.Admin AndAlso
                     m_reportBuilder.Config.OwnerID <> cfgUser.UserID Then
-                    MessageBox.Show(ErrorStdReportCantDeleteConfigYouDontOwn, MessageBoxType.Error)
+                    MessageBox.Show(Strings.ErrorStdReportCantDeleteConfigYouDontOwn, MessageBoxType.Error)
                     Return
                 End If
 
                 'Check with the user
-                If MessageBox.Show(MessageStdReportOkToDelete, MessageBoxType.Question) =
+                If MessageBox.Show(Strings.MessageStdReportOkToDelete, MessageBoxType.Question) =
                     DialogResult.Yes Then
 
                     'Only delete on user validation
@@ -184,7 +184,7 @@ Public Class FormViewStdReport
 
                         'Delete report
                         If StdReportServices.Items.Remove(m_reportBuilder.Config.StdReportID) Then
-                            Database.LogServices.Write(Logging.LogEntryType.Delete, String.Format(LogStdReportDeleted, StdReportServices.BuildUniqueName(m_reportBuilder.Config)), False)
+                            DortaTra.Database.LogServices.Write(Logging.LogEntryType.Delete, String.Format(Strings.LogStdReportDeleted, StdReportServices.BuildUniqueName(m_reportBuilder.Config)), False)
                         End If
                     End If
                 End If
@@ -213,7 +213,7 @@ Public Class FormViewStdReport
 
                     'Save spreadsheet as csv file
                     Try
-                        sprReport.ActiveSheet.SaveTextFile(dlgSaveAs.FileName, True, IncludeHeaders.None, Environment.NewLine, separator, ControlChars.Quote)
+                        sprReport.ActiveSheet.SaveTextFile(dlgSaveAs.FileName, True, Model.IncludeHeaders.None, Environment.NewLine, separator, ControlChars.Quote)
                     Catch ex As Exception
                         MessageBox.Show(ex.Message, MessageBoxType.Exception)
                     End Try
@@ -293,7 +293,7 @@ Public Class FormViewStdReport
         Else
             ' The preview needs a valid printer for page sizes. Without one the user gets an error
             ' and nothing is cloned.
-            MessageBox.Show(PrintingNoPrinterInstalled, MessageBoxType.Error)
+            MessageBox.Show(Strings.PrintingNoPrinterInstalled, MessageBoxType.Error)
         End If
 
     End Sub

@@ -161,8 +161,8 @@ Namespace ParticleStandards
             AddHandler StdReportServices.ModifiedStdReport, AddressOf StdReportServices_ModifiedDataTable
             AddHandler StdReportServices.RemovedStdReport, AddressOf StdReportServices_RemovedDataTable
 
-            AddHandler Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
-            AddHandler Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
+            AddHandler DortaTra.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
+            AddHandler DortaTra.Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
         End Sub
 
         ''' <summary>
@@ -176,8 +176,8 @@ Namespace ParticleStandards
             RemoveHandler StdReportServices.ModifiedStdReport, AddressOf StdReportServices_ModifiedDataTable
             RemoveHandler StdReportServices.RemovedStdReport, AddressOf StdReportServices_RemovedDataTable
 
-            RemoveHandler Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
-            RemoveHandler Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
+            RemoveHandler DortaTra.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
+            RemoveHandler DortaTra.Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
         End Sub
 
 #End Region
@@ -426,7 +426,7 @@ Namespace ParticleStandards
                     If cfgReport IsNot Nothing AndAlso _
                        SecurityWindowServices.ValidateCurrentUserAuthority(UserAuthorities.User) Then
 
-                        cfgUser = Database.UserServices.CurrentUser()
+                        cfgUser = DortaTra.Database.UserServices.CurrentUser()
 
                         If cfgUser IsNot Nothing Then
 
@@ -460,7 +460,7 @@ Namespace ParticleStandards
                                         Core.Strings.LogStdReportDeleted, _
                                         StdReportServices.BuildUniqueName(cfgReport))
 
-                                    Database.LogServices.Write(Logging.LogEntryType.Delete, strMessage, False)
+                                    DortaTra.Database.LogServices.Write(Logging.LogEntryType.Delete, strMessage, False)
                                 End If
                             End If
                         End If
@@ -680,7 +680,7 @@ Namespace ParticleStandards
             Dim viewLinkContainer As ViewLink
             Dim viewLink As ViewLink
             Dim cfgReport As ConfigStdReport
-            Dim cfgUser As ConfigUser = Database.UserServices.CurrentUser()
+            Dim cfgUser As ConfigUser = DortaTra.Database.UserServices.CurrentUser()
             ' This identifies the window list entries of single-setup views. All of them are
             ' removed, then re-added only for the setups that pass the visibility check, so the
             ' window list matches this list.
@@ -821,7 +821,7 @@ Namespace ParticleStandards
                 Dim strOwner As String
 
                 ' An owner ID with no matching user shows the unknown-user text.
-                cfgUser = Database.UserServices.Items.Item(cfgReport.OwnerID)
+                cfgUser = DortaTra.Database.UserServices.Items.Item(cfgReport.OwnerID)
 
                 If cfgUser Is Nothing Then
                     strOwner = Core.Strings.UserNameUnknown

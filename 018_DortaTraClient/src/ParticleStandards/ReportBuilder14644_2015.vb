@@ -212,7 +212,7 @@ Public Class ReportBuilder14644_2015
             End With
 
             'check signature
-            If Database.Properties.PropertyManager.Get("signature_show_line", False) AndAlso Database.Properties.PropertyManager.Get("signature_show_name", False) Then
+            If DortaTra.Database.Properties.PropertyManager.Get("signature_show_line", False) AndAlso DortaTra.Database.Properties.PropertyManager.Get("signature_show_name", False) Then
                 ' User
                 ' ../6 Columns (Merged)
                 .RowCount += 1
@@ -227,7 +227,7 @@ Public Class ReportBuilder14644_2015
                     .VerticalAlignment = FarPoint.Win.Spread.CellVerticalAlignment.Center
                     .ColumnSpan = m_ctrlTable.ActiveSheet.ColumnCount
                     Dim strFormat = Strings.StandardReportHeaderCreatedBy
-                    .Text = String.Format(strFormat, Database.Database.UserServices.CurrentUser.NameFull)
+                    .Text = String.Format(strFormat, DortaTra.Database.Database.UserServices.CurrentUser.NameFull)
                 End With
             End If
 
@@ -345,7 +345,7 @@ Public Class ReportBuilder14644_2015
 
             ' Area is shown in square metres or square feet, depending on the rules, to three
             ' decimals. For example, 10 m² under imperial rules shows as 107.639 ft².
-            Dim dValue = Database.DataSets.UnitServices.Convert(m_cfgReport.RoomArea, m_cfgReport.RoomAreaUnits, unit)
+            Dim dValue = DortaTra.Database.DataSets.UnitServices.Convert(m_cfgReport.RoomArea, m_cfgReport.RoomAreaUnits, unit)
 
             Dim strText As String = ""
             strText = Strings.StandardReportCleanroomFloorArea
@@ -612,7 +612,7 @@ Public Class ReportBuilder14644_2015
         roomAreaMetersSq = m_cfgReport.RoomArea
         ' The room area is always converted to square metres for the location and sample-count
         ' rules, whatever units the report uses.
-        roomAreaMetersSq = Database.DataSets.UnitServices.Convert(roomAreaMetersSq, m_cfgReport.RoomAreaUnits, UnitTypes.MetersSquared)
+        roomAreaMetersSq = DortaTra.Database.DataSets.UnitServices.Convert(roomAreaMetersSq, m_cfgReport.RoomAreaUnits, UnitTypes.MetersSquared)
 
         reportDataReader = New Bribelio.DortaTra.Service.ParticleStandards.StdReportDataReader
         If reportDataReader Is Nothing Then
@@ -713,7 +713,7 @@ Public Class ReportBuilder14644_2015
                     End If
 
                     'get the instrument at this point
-                    instrument = Database.Instrumentation.Devices.InstrumentServices.Items(dataSetPar.Config.InstrumentID)
+                    instrument = DortaTra.Database.Instrumentation.Devices.InstrumentServices.Items(dataSetPar.Config.InstrumentID)
 
                     If instrument Is Nothing Then
                         Continue For
@@ -770,7 +770,7 @@ Public Class ReportBuilder14644_2015
                                 dReading = dataPoint.Value
 
                                 'convert the sample time to seconds
-                                dReading = Database.DataSets.UnitServices.Convert(dReading, dataSetSampleTime.Units, UnitTypes.Seconds)
+                                dReading = DortaTra.Database.DataSets.UnitServices.Convert(dReading, dataSetSampleTime.Units, UnitTypes.Seconds)
 
                                 'check the sample time
                                 If CInt(dReading) < rules.MinSampleTime Then
@@ -786,7 +786,7 @@ Public Class ReportBuilder14644_2015
                                         dataPoint = dataSetSampleTime(dataSetPar.StoredIndex.Index)
                                         dReading = dataPoint.Value
                                         'normalize the volume to feet3 for the comparison
-                                        dReading = Database.DataSets.UnitServices.Convert(dReading, dataSetSampleTime.Units, UnitTypes.FeetCubed)
+                                        dReading = DortaTra.Database.DataSets.UnitServices.Convert(dReading, dataSetSampleTime.Units, UnitTypes.FeetCubed)
 
                                         'get the minimum sample volume for the class level and the largest particle size
                                         dMinVolumelimitFt3 = rules.MinSampleVolume(m_cfgReport.ClassLevel, m_cfgReport.RoomStatus, largestParticleSize)
@@ -806,7 +806,7 @@ Public Class ReportBuilder14644_2015
                                             dAccumulatedTimes += dReading
 
                                             'convert volume to the report sample volume units
-                                            dReading = Database.DataSets.UnitServices.Convert(dReading, UnitTypes.FeetCubed, rules.SampleVolumeUnits)
+                                            dReading = DortaTra.Database.DataSets.UnitServices.Convert(dReading, UnitTypes.FeetCubed, rules.SampleVolumeUnits)
 
                                             'set the dMinSampleVolume or (-1 if not set yet, else)
                                             If dMinSampleVolume < -0.5 OrElse dReading < dMinSampleVolume Then
@@ -832,7 +832,7 @@ Public Class ReportBuilder14644_2015
                                                 dataPoint = dataSetPar(dataSetPar.StoredIndex.Index)
                                                 dReading = dataPoint.Value
 
-                                                dReading = Database.DataSets.UnitServices.Convert(dReading, dataSetPar.Units, rules.ConcentrationUnits)
+                                                dReading = DortaTra.Database.DataSets.UnitServices.Convert(dReading, dataSetPar.Units, rules.ConcentrationUnits)
                                                 dAvgConc += dReading
 
                                                 dataPoint = dataSetCount(dataSetPar.StoredIndex.Index)
@@ -1013,7 +1013,7 @@ Public Class ReportBuilder14644_2015
                 ' dMinSampleVolume now holds the limit for the message. The per-location values
                 ' were already written to the sheet.
                 dMinSampleVolume = rules.MinSampleVolume(m_cfgReport.ClassLevel, m_cfgReport.RoomStatus, largestParticleSize)
-                dMinSampleVolume = Database.DataSets.UnitServices.Convert(dMinSampleVolume, UnitTypes.FeetCubed, rules.SampleVolumeUnits)
+                dMinSampleVolume = DortaTra.Database.DataSets.UnitServices.Convert(dMinSampleVolume, UnitTypes.FeetCubed, rules.SampleVolumeUnits)
 
                 sExplanation = Strings.StandardReportExcludedSamplesWithTooSmallSampleVolumes
                 sExplanation = String.Format(sExplanation, dMinSampleVolume.ToString(decFormat), rules.SampleVolumeUnits.NameShort)
@@ -1175,7 +1175,7 @@ Public Class ReportBuilder14644_2015
                 With .Cells(iRowDClass, .ColumnCount - 1)
 
                     Dim dMinSampleVolume = rules.MinSampleVolume(m_cfgReport.ClassLevel, m_cfgReport.RoomStatus, largestParticleSize)
-                    dMinSampleVolume = Database.DataSets.UnitServices.Convert(dMinSampleVolume, UnitTypes.FeetCubed, rules.SampleVolumeUnits)
+                    dMinSampleVolume = DortaTra.Database.DataSets.UnitServices.Convert(dMinSampleVolume, UnitTypes.FeetCubed, rules.SampleVolumeUnits)
                     ' The volume is shown only when the size has a defined limit; otherwise the
                     ' "none" text appears.
                     If dClassLimit >= 0 Then

@@ -188,7 +188,7 @@ Partial Class FormViewProperties
         '
         Me.pnlUnits.BackColor = System.Drawing.Color.Transparent
         Me.pnlUnits.BorderColor = System.Drawing.SystemColors.ButtonShadow
-        Me.pnlUnits.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Sunken
+        Me.pnlUnits.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Etched
         Me.pnlUnits.Collapsible = False
         Me.pnlUnits.Controls.Add(Me.cmbUnitsIAQMassConcentration)
         Me.pnlUnits.Controls.Add(Me.lblUnitsIAQMassConcentration)
@@ -210,13 +210,13 @@ Partial Class FormViewProperties
         Me.pnlUnits.Controls.Add(Me.cmbUnitsSampVolume)
         Me.pnlUnits.Controls.Add(Me.cmbUnitsSampTime)
         Me.pnlUnits.Controls.Add(Me.linUnits)
-        Me.pnlUnits.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.GradientActiveCaption, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.GradientActiveCaption, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.ActiveCaption)
+        Me.pnlUnits.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.SystemColors.GradientActiveCaption, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.SystemColors.GradientActiveCaption, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.SystemColors.ActiveCaption)
         resources.ApplyResources(Me.pnlUnits, "pnlUnits")
         Me.pnlUnits.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.pnlUnits.HoverHeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.pnlUnits.Name = "pnlUnits"
-        Me.pnlUnits.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.Info, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.Info, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.Info)
-        Me.pnlUnits.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Light
+        Me.pnlUnits.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.SystemColors.Info, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.SystemColors.Info, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.SystemColors.Info)
+        Me.pnlUnits.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
         '
         'cmbUnitsIAQMassConcentration
         '
@@ -249,19 +249,19 @@ Partial Class FormViewProperties
         '
         Me.pnlSign.BackColor = System.Drawing.Color.Transparent
         Me.pnlSign.BorderColor = System.Drawing.SystemColors.ButtonShadow
-        Me.pnlSign.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Sunken
+        Me.pnlSign.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Etched
         Me.pnlSign.Collapsible = False
         Me.pnlSign.Controls.Add(Me.chkSignPrintName)
         Me.pnlSign.Controls.Add(Me.linSign)
         Me.pnlSign.Controls.Add(Me.lblSignatureInfo)
         Me.pnlSign.Controls.Add(Me.chkSignEnable)
-        Me.pnlSign.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.GradientActiveCaption, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.GradientActiveCaption, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.ActiveCaption)
+        Me.pnlSign.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.SystemColors.GradientActiveCaption, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.SystemColors.GradientActiveCaption, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.SystemColors.ActiveCaption)
         resources.ApplyResources(Me.pnlSign, "pnlSign")
         Me.pnlSign.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.pnlSign.HoverHeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.pnlSign.Name = "pnlSign"
-        Me.pnlSign.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.Info, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.Info, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.Info)
-        Me.pnlSign.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Light
+        Me.pnlSign.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.SystemColors.Info, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.SystemColors.Info, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.SystemColors.Info)
+        Me.pnlSign.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
         '
         'linSign
         '
@@ -272,20 +272,20 @@ Partial Class FormViewProperties
         '
         Me.pnlOther.BackColor = System.Drawing.Color.Transparent
         Me.pnlOther.BorderColor = System.Drawing.SystemColors.ButtonShadow
-        Me.pnlOther.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Sunken
+        Me.pnlOther.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Etched
         Me.pnlOther.Collapsible = False
         Me.pnlOther.Controls.Add(Me.chkPromptOnExit)
         Me.pnlOther.Controls.Add(Me.cmbWindowStartupState)
         Me.pnlOther.Controls.Add(Me.lblWindowStartupState)
         Me.pnlOther.Controls.Add(Me.chkHideWhenMinimized)
         Me.pnlOther.Controls.Add(Me.chkRunOnStartup)
-        Me.pnlOther.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.GradientActiveCaption, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.GradientActiveCaption, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.ActiveCaption)
+        Me.pnlOther.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.SystemColors.GradientActiveCaption, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.SystemColors.GradientActiveCaption, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.SystemColors.ActiveCaption)
         resources.ApplyResources(Me.pnlOther, "pnlOther")
         Me.pnlOther.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.pnlOther.HoverHeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.pnlOther.Name = "pnlOther"
-        Me.pnlOther.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.Info, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.Info, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.Info)
-        Me.pnlOther.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Light
+        Me.pnlOther.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.SystemColors.Info, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.SystemColors.Info, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.SystemColors.Info)
+        Me.pnlOther.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
         '
         'chkPromptOnExit
         '
@@ -320,7 +320,7 @@ Partial Class FormViewProperties
         '
         Me.pnlCalculations.BackColor = System.Drawing.Color.Transparent
         Me.pnlCalculations.BorderColor = System.Drawing.SystemColors.ButtonShadow
-        Me.pnlCalculations.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Sunken
+        Me.pnlCalculations.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Etched
         Me.pnlCalculations.Collapsible = False
         Me.pnlCalculations.Controls.Add(Me.DividerLabel2)
         Me.pnlCalculations.Controls.Add(Me.chkIAQMassConcentration)
@@ -339,13 +339,13 @@ Partial Class FormViewProperties
         Me.pnlCalculations.Controls.Add(Me.lblCalcParticleDensity)
         Me.pnlCalculations.Controls.Add(Me.lblCalcSummationVolume)
         Me.pnlCalculations.Controls.Add(Me.lblCalcSummationMethod)
-        Me.pnlCalculations.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.GradientActiveCaption, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.GradientActiveCaption, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.ActiveCaption)
+        Me.pnlCalculations.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.SystemColors.GradientActiveCaption, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.SystemColors.GradientActiveCaption, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.SystemColors.ActiveCaption)
         resources.ApplyResources(Me.pnlCalculations, "pnlCalculations")
         Me.pnlCalculations.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.pnlCalculations.HoverHeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.pnlCalculations.Name = "pnlCalculations"
-        Me.pnlCalculations.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.Info, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.Info, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.Info)
-        Me.pnlCalculations.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Light
+        Me.pnlCalculations.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.SystemColors.Info, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.SystemColors.Info, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.SystemColors.Info)
+        Me.pnlCalculations.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
         '
         'DividerLabel2
         '
@@ -439,18 +439,18 @@ Partial Class FormViewProperties
         '
         Me.WebServerPanel.BackColor = System.Drawing.Color.Transparent
         Me.WebServerPanel.BorderColor = System.Drawing.SystemColors.ButtonShadow
-        Me.WebServerPanel.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Sunken
+        Me.WebServerPanel.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Etched
         Me.WebServerPanel.Collapsible = False
         Me.WebServerPanel.Controls.Add(Me.txtboxWebServerPort)
         Me.WebServerPanel.Controls.Add(Me.Label1)
         Me.WebServerPanel.Controls.Add(Me.chkWebServerEnabled)
-        Me.WebServerPanel.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.GradientActiveCaption, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.GradientActiveCaption, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.ActiveCaption)
+        Me.WebServerPanel.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.SystemColors.GradientActiveCaption, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.SystemColors.GradientActiveCaption, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.SystemColors.ActiveCaption)
         resources.ApplyResources(Me.WebServerPanel, "WebServerPanel")
         Me.WebServerPanel.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.WebServerPanel.HoverHeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.WebServerPanel.Name = "WebServerPanel"
-        Me.WebServerPanel.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.Info, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.Info, Bribelio.WinForms.ThemeComponentColorType.Dark, System.Drawing.SystemColors.Info)
-        Me.WebServerPanel.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Light
+        Me.WebServerPanel.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.SystemColors.Info, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.SystemColors.Info, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.SystemColors.Info)
+        Me.WebServerPanel.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
         '
         'txtboxWebServerPort
         '

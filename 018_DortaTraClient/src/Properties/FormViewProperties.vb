@@ -56,24 +56,24 @@ Namespace Properties
             ' Initialize controls
             InitUnitsCombo(cmbUnitsAirborneNormCounts, DortaTra.DataStructures.DataSets.DataType.CreateAirborneNormalizedParticleCountType(1.0), True)
             InitUnitsCombo(cmbUnitsLiquidNormCounts, DortaTra.DataStructures.DataSets.DataType.CreateLiquidNormalizedParticleCountType(1.0), True)
-            InitUnitsCombo(cmbUnitsSampVolume, DataSets.DataTypes.SampleVolume, True)
-            InitUnitsCombo(cmbUnitsSampTime, DataSets.DataTypes.SampleTime, True)
-            InitUnitsCombo(cmbUnitsTemperature, DataSets.DataTypes.Temperature, True)
+            InitUnitsCombo(cmbUnitsSampVolume, DortaTra.DataStructures.DataSets.DataTypes.SampleVolume, True)
+            InitUnitsCombo(cmbUnitsSampTime, DortaTra.DataStructures.DataSets.DataTypes.SampleTime, True)
+            InitUnitsCombo(cmbUnitsTemperature, DortaTra.DataStructures.DataSets.DataTypes.Temperature, True)
             ' Air velocity is the only combo that lists short unit names.
-            InitUnitsCombo(cmbUnitsAirVelocity, DataSets.DataTypes.AirVelocity, False)
-            InitUnitsCombo(cmbUnitsDiffPressure, DataSets.DataTypes.DiffPressure, True)
-            InitUnitsCombo(cmbUnitsConductivitySensor, DataSets.DataTypes.Conductivity, True)
+            InitUnitsCombo(cmbUnitsAirVelocity, DortaTra.DataStructures.DataSets.DataTypes.AirVelocity, False)
+            InitUnitsCombo(cmbUnitsDiffPressure, DortaTra.DataStructures.DataSets.DataTypes.DiffPressure, True)
+            InitUnitsCombo(cmbUnitsConductivitySensor, DortaTra.DataStructures.DataSets.DataTypes.Conductivity, True)
             ' Shares the sample volume unit list, but its selection is stored under its own key
             ' rather than following the sample volume default.
-            InitUnitsCombo(cmbUnitsSummationVolume, DataSets.DataTypes.SampleVolume, True)
-            InitUnitsCombo(cmbUnitsIAQMassConcentration, DataSets.DataType.CreateIAQMassConcentrationType(1.0), True)
+            InitUnitsCombo(cmbUnitsSummationVolume, DortaTra.DataStructures.DataSets.DataTypes.SampleVolume, True)
+            InitUnitsCombo(cmbUnitsIAQMassConcentration, DortaTra.DataStructures.DataSets.DataType.CreateIAQMassConcentrationType(1.0), True)
 
             ' Window startup state
             cmbWindowStartupState.BeginUpdate()
             cmbWindowStartupState.Items.Clear()
             ' Items are WindowState objects, so later IndexOf lookups depend on WindowState
             ' equality, not on the displayed text.
-            For Each state As Database.WindowState In Database.WindowState.Collection
+            For Each state As DortaTra.Database.WindowState In DortaTra.Database.WindowState.Collection
                 cmbWindowStartupState.Items.Add(state)
             Next
             cmbWindowStartupState.EndUpdate()
@@ -316,7 +316,7 @@ Namespace Properties
             ' Nothing is stored through PropertyManager; the registry value is the only record of
             ' this setting.
             sReason = String.Format(sReason, Eval.IIf(chkRunOnStartup.Checked, 1, -1))
-            Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sReason, False)
+            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sReason, False)
 
         End Sub
 
@@ -408,10 +408,10 @@ Namespace Properties
         ''' which ComboBoxItem.FindItem later matches on. A Nothing unit collection leaves the combo
         ''' empty.
         ''' </summary>
-        Private Sub InitUnitsCombo(ByVal ctrl As ComboBox, ByVal typeData As DataSets.DataType, ByVal bShowLongName As Boolean)
+        Private Sub InitUnitsCombo(ByVal ctrl As ComboBox, ByVal typeData As DortaTra.DataStructures.DataSets.DataType, ByVal bShowLongName As Boolean)
 
-            Dim units As DataSets.UnitCollection
-            Dim u As DataSets.Units
+            Dim units As DortaTra.DataStructures.DataSets.UnitCollection
+            Dim u As DortaTra.DataStructures.DataSets.Units
             Dim name As String
 
             If ctrl Is Nothing Then Return
@@ -422,11 +422,11 @@ Namespace Properties
             ctrl.Items.Clear()
 
             ' Load units
-            units = Database.DataSets.UnitServices.DataTypeUnits(typeData)
+            units = DortaTra.Database.DataSets.UnitServices.DataTypeUnits(typeData)
 
             If units IsNot Nothing Then
                 For Each unit As Object In units
-                    u = DirectCast(unit, DataSets.Units)
+                    u = DirectCast(unit, DortaTra.DataStructures.DataSets.Units)
                     name = If(bShowLongName, u.NameLong, u.NameShort)
                     ctrl.Items.Add(New ComboBoxItem(name, u.TypeID))
                 Next
@@ -459,7 +459,7 @@ Namespace Properties
             ReadUnitsProperty(cmbUnitsIAQMassConcentration)
             ' Only this combo reads a stored unit; the others show the unit UnitServices reports
             ' as default for their data type.
-            ReadUnitsProperty(cmbUnitsSummationVolume, "summation_volume_unit", DataSets.UnitTypeID.SampleVolumeL)
+            ReadUnitsProperty(cmbUnitsSummationVolume, "summation_volume_unit", DortaTra.DataStructures.DataSets.UnitTypeID.SampleVolumeL)
 
             ' Display most recent saved summation volume
             Dim summationVolume As String = PropertyManager.Get("summation_volume", 1.0).ToString(DoubleFormat)
@@ -501,13 +501,13 @@ Namespace Properties
             chkHideWhenMinimized.Checked = PropertyManager.Get("window_hide_when_minimized", False)
             chkPromptOnExit.Checked = PropertyManager.Get("prompt_user_on_exit", True)
 
-            Dim windowStartupState As Database.WindowState = Database.WindowState.Normal
+            Dim windowStartupState As DortaTra.Database.WindowState = DortaTra.Database.WindowState.Normal
             ' Stored as an invariant string; if it does not parse or is not in the list, the combo
             ' keeps no selection.
             Dim startupState As String = PropertyManager.Get("window_startup_state", windowStartupState.ToInvariantString())
 
 
-            If Database.WindowState.TryParseInvariant(startupState, windowStartupState) Then
+            If DortaTra.Database.WindowState.TryParseInvariant(startupState, windowStartupState) Then
                 Dim index As Integer = cmbWindowStartupState.Items.IndexOf(windowStartupState)
 
                 If index >= 0 Then cmbWindowStartupState.SelectedIndex = index
@@ -529,17 +529,17 @@ Namespace Properties
         ''' propertyKey defaults to an empty string, not Nothing, so the Equals call below always
         ''' has an instance to run on.
         ''' </summary>
-        Private Sub ReadUnitsProperty(ByVal ctrl As ComboBox, Optional ByVal propertyKey As String = "", Optional ByVal defaultUnit As DataSets.UnitTypeID = 0)
+        Private Sub ReadUnitsProperty(ByVal ctrl As ComboBox, Optional ByVal propertyKey As String = "", Optional ByVal defaultUnit As DortaTra.DataStructures.DataSets.UnitTypeID = 0)
 
-            Dim typeData As DataSets.DataType
-            Dim defUnit As DataSets.Units
+            Dim typeData As DortaTra.DataStructures.DataSets.DataType
+            Dim defUnit As DortaTra.DataStructures.DataSets.Units
             Dim idx As Integer
 
             ' Validate control exists
             If ctrl Is Nothing Then Return
 
             ' Get control's data type
-            typeData = DirectCast(ctrl.Tag, DataSets.DataType)
+            typeData = DirectCast(ctrl.Tag, DortaTra.DataStructures.DataSets.DataType)
 
             ' Get unit
             If propertyKey.Equals("summation_volume_unit") Then
@@ -548,10 +548,10 @@ Namespace Properties
                 ' together.
                 Dim unitvalue As Integer = 14
                 unitvalue = PropertyManager.Get(propertyKey, unitvalue)
-                defUnit = New DataSets.Units(Database.DataSets.UnitServices.TypeIDToTypeString(CType(unitvalue, DataSets.UnitTypeID)))
+                defUnit = New DortaTra.DataStructures.DataSets.Units(DortaTra.Database.DataSets.UnitServices.TypeIDToTypeString(CType(unitvalue, DortaTra.DataStructures.DataSets.UnitTypeID)))
             Else
                 ' Get default unit
-                defUnit = Database.DataSets.UnitServices.GetDefault(typeData)
+                defUnit = DortaTra.Database.DataSets.UnitServices.GetDefault(typeData)
 
             End If
 
@@ -607,7 +607,7 @@ Namespace Properties
             ' Log
             sReason = String.Format(sLogFormatMessage, Eval.IIf(bNewValue, 1, -1))
             ' Logged only after PropertyManager.Set reports success.
-            Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sReason, False)
+            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sReason, False)
 
         End Sub
 
@@ -647,9 +647,9 @@ Namespace Properties
         Private Sub SavePropertyUnits(ByVal sPropKey As String, ByVal ctrl As ComboBox, ByVal sLogFormatMessage As String)
 
             Dim selUnit As ComboBoxItem
-            Dim selTypeID As DataSets.UnitTypeID
-            Dim newUnit As DataSets.Units
-            Dim curUnit As DataSets.Units
+            Dim selTypeID As DortaTra.DataStructures.DataSets.UnitTypeID
+            Dim newUnit As DortaTra.DataStructures.DataSets.Units
+            Dim curUnit As DortaTra.DataStructures.DataSets.Units
             Dim sReason As String
 
             ' Check fields
@@ -665,10 +665,10 @@ Namespace Properties
             ' Validate selected unit
             If selUnit Is Nothing Then Exit Sub
             ' Item data holds the UnitTypeID set in InitUnitsCombo.
-            selTypeID = DirectCast(selUnit.Data, DataSets.UnitTypeID)
+            selTypeID = DirectCast(selUnit.Data, DortaTra.DataStructures.DataSets.UnitTypeID)
 
             ' Get selected unit
-            newUnit = New DataSets.Units(Database.DataSets.UnitServices.TypeIDToTypeString(selTypeID))
+            newUnit = New DortaTra.DataStructures.DataSets.Units(DortaTra.Database.DataSets.UnitServices.TypeIDToTypeString(selTypeID))
 
             ' Get current unit
             Dim sumVolumeUnit As Integer
@@ -676,11 +676,11 @@ Namespace Properties
             If sPropKey.Equals("summation_volume_unit") Then
                 sumVolumeUnit = 14
                 sumVolumeUnit = PropertyManager.Get(sPropKey, sumVolumeUnit)
-                curUnit = New DataSets.Units(Database.DataSets.UnitServices.TypeIDToTypeString(CType(sumVolumeUnit, DataSets.UnitTypeID)))
+                curUnit = New DortaTra.DataStructures.DataSets.Units(DortaTra.Database.DataSets.UnitServices.TypeIDToTypeString(CType(sumVolumeUnit, DortaTra.DataStructures.DataSets.UnitTypeID)))
             Else
                 ' For every key except summation volume, the current unit is the data type's
                 ' default from UnitServices, not a value read under sPropKey.
-                curUnit = Database.DataSets.UnitServices.GetDefault(DirectCast(ctrl.Tag, DataSets.DataType))
+                curUnit = DortaTra.Database.DataSets.UnitServices.GetDefault(DirectCast(ctrl.Tag, DortaTra.DataStructures.DataSets.DataType))
             End If
 
             ' Check for new value
@@ -704,15 +704,15 @@ Namespace Properties
                 ' Log
                 sReason = String.Format(sLogFormatMessage, curUnit.NameShort, newUnit.NameShort)
                 ' The log format receives the old and new short unit names.
-                Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sReason, False)
+                DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sReason, False)
             End If
 
         End Sub
 
         Private Sub SavePropertyWindowState(ByVal sPropKey As String, ByVal ctrl As ComboBox, ByVal sLogResKey As String)
 
-            Dim newValue As Database.WindowState
-            Dim oldValue As Database.WindowState
+            Dim newValue As DortaTra.Database.WindowState
+            Dim oldValue As DortaTra.Database.WindowState
             Dim strCurrentValue As String
 
             ' Check fields
@@ -725,13 +725,13 @@ Namespace Properties
             If ctrl.SelectedItem Is Nothing Then Exit Sub
 
             ' Selected value
-            newValue = DirectCast(cmbWindowStartupState.SelectedItem, Database.WindowState)
+            newValue = DirectCast(cmbWindowStartupState.SelectedItem, DortaTra.Database.WindowState)
 
             ' Current value
-            oldValue = Database.WindowState.Normal
+            oldValue = DortaTra.Database.WindowState.Normal
             ' A missing or unparseable stored value leaves oldValue as Normal.
             strCurrentValue = PropertyManager.Get(sPropKey, oldValue.ToInvariantString())
-            Database.WindowState.TryParseInvariant(strCurrentValue, oldValue)
+            DortaTra.Database.WindowState.TryParseInvariant(strCurrentValue, oldValue)
 
             ' Check for new value
             If Not newValue.Equals(oldValue) Then
@@ -754,7 +754,7 @@ Namespace Properties
 
                 ' Log
                 strCurrentValue = String.Format(sLogResKey, oldValue.ToString(), newValue.ToString())
-                Database.Database.LogServices.Write(Logging.LogEntryType.Modify, strCurrentValue, False)
+                DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Modify, strCurrentValue, False)
             End If
 
         End Sub
@@ -827,7 +827,7 @@ Namespace Properties
                 ' Log
                 sReason = String.Format(sLogFormatMessage, oldVal, newVal)
                 ' The log shows the formatted old text and the raw new text.
-                Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sReason, False)
+                DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sReason, False)
             End If
 
         End Sub
@@ -864,7 +864,7 @@ Namespace Properties
 
                 ' Log
                 sReason = String.Format(sLogFormatMessage, oldVal.ToString(), newVal.ToString())
-                Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sReason, False)
+                DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sReason, False)
 
             End If
 

@@ -107,23 +107,23 @@ Partial Class FormPanelRtStatusDataSets
 		'
 		Me.boxTasks.BackColor = System.Drawing.Color.Transparent
 		Me.boxTasks.BorderColor = System.Drawing.SystemColors.InactiveCaption
-		Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.BottomLine
+		Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
 		Me.boxTasks.Controls.Add(Me.lnkViewAlarmLog)
 		Me.boxTasks.Controls.Add(Me.lnkViewAlarmTriggers)
 		resources.ApplyResources(Me.boxTasks, "boxTasks")
-		Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Common_BackgroundTop, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Common_ShadowBackground, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Common_BackgroundBottom, System.Drawing.Color.White)
+		Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
 		Me.boxTasks.HeaderImage = Images.Tasks_32x32
 		Me.boxTasks.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
 		Me.boxTasks.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
 		Me.boxTasks.Name = "boxTasks"
-		Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Common_BackgroundTop, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.TaskPanel_HeaderBorder, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.TaskPanel_HeaderGradient, System.Drawing.Color.White)
-		Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Classic
+		Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+		Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
 		'
 		'boxFilter
 		'
 		Me.boxFilter.BackColor = System.Drawing.Color.Transparent
 		Me.boxFilter.BorderColor = System.Drawing.SystemColors.InactiveCaption
-		Me.boxFilter.BorderStyle = Bribelio.WinForms.PanelBorderStyle.BottomLine
+		Me.boxFilter.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
 		Me.boxFilter.Controls.Add(Me.cmbFilterAlarmGroup)
 		Me.boxFilter.Controls.Add(Me.lblFilterAlarmGroup)
 		Me.boxFilter.Controls.Add(Me.cmbFilterDataType)
@@ -133,13 +133,13 @@ Partial Class FormPanelRtStatusDataSets
 		Me.boxFilter.Controls.Add(Me.cmbFilterInstrument)
 		Me.boxFilter.Controls.Add(Me.lblFilterInstrument)
 		resources.ApplyResources(Me.boxFilter, "boxFilter")
-		Me.boxFilter.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Common_BackgroundTop, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Common_ShadowBackground, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Common_BackgroundBottom, System.Drawing.Color.White)
+		Me.boxFilter.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
 		Me.boxFilter.HeaderImage = Images.Filter_32x32
 		Me.boxFilter.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
 		Me.boxFilter.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
 		Me.boxFilter.Name = "boxFilter"
-		Me.boxFilter.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Common_BackgroundTop, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.TaskPanel_HeaderBorder, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.TaskPanel_HeaderGradient, System.Drawing.Color.White)
-		Me.boxFilter.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Classic
+		Me.boxFilter.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+		Me.boxFilter.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
 		'
 		'cmbFilterAlarmGroup
 		'
@@ -157,10 +157,10 @@ Partial Class FormPanelRtStatusDataSets
 		'BackgroundExtender1
 		'
 		Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
-		Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.All
+		Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
 		Me.BackgroundExtender1.ControlToExtend = Me
-		Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Common_BackgroundTop, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.TaskList_ItemSelectedBorder, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.TaskList_ItemSelectedGradient, System.Drawing.Color.White)
-		Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Markup
+		Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+		Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
 		'
 		'FormPanelRtStatusDataSets
 		'

@@ -3,7 +3,7 @@ Imports DortaTra.Database
 Imports DortaTra.Database.Extensions
 Imports DortaTra.DataStructures
 Imports DortaTra.WinForms
-Imports Strings = DortaTra.Client.My.Resources.Strings
+Imports Strings = DortaTra.Core.Strings
 
 Namespace RealTimeStatus
 ''' <remarks>
@@ -185,7 +185,7 @@ Public Class FormPanelRtStatusDataSets
 
             ' Locations are taken from DataSetServices, not LocationServices; AddedDataSet adds
             ' further locations later by name.
-            For Each location As DataStructures.Locations.ConfigLocation In Database.DataSets.DataSetServices.Locations
+            For Each location As DataStructures.Locations.ConfigLocation In DortaTra.Database.DataSets.DataSetServices.Locations
                 If location IsNot Nothing Then
                     .Items.Add(New ComboBoxItem(location.NameLong, location))
                 End If
@@ -202,7 +202,7 @@ Public Class FormPanelRtStatusDataSets
             Dim index As Int32 = .Items.Add(New ComboBoxItem(name, Nothing))
             .SelectedIndex = index
 
-            For Each config As DataStructures.Instrumentation.Devices.ConfigInstrument In Database.Instrumentation.Devices.InstrumentServices.Items
+            For Each config As DataStructures.Instrumentation.Devices.ConfigInstrument In DortaTra.Database.Instrumentation.Devices.InstrumentServices.Items
                 If config IsNot Nothing Then
                     .Items.Add(New ComboBoxItem(config.Name, config))
                 End If
@@ -221,7 +221,7 @@ Public Class FormPanelRtStatusDataSets
             Dim index As Int32 = .Items.Add(New ComboBoxItem(name, DataStructures.DataSets.DataTypes.None))
             .SelectedIndex = index
 
-            For Each dataSet As DataStructures.DataSets.ConfigDataSet In Database.DataSets.DataSetServices.Items
+            For Each dataSet As DataStructures.DataSets.ConfigDataSet In DortaTra.Database.DataSets.DataSetServices.Items
                 If dataSet IsNot Nothing Then
                     If dataSet.DataType.IsParticleCount Then
                         name = Core.Strings.DataSetSelectParticleCounts
@@ -255,23 +255,23 @@ Public Class FormPanelRtStatusDataSets
         ' Handlers are attached only after the lists are filled, so service events cannot change a
         ' list that is still being built. Each must be removed in Disposed, because the service
         ' events keep a reference to this form until then.
-        AddHandler Database.Locations.LocationServices.ModifiedLocation, AddressOf LocationServices_ModifiedLocation
-        AddHandler Database.Instrumentation.Devices.InstrumentServices.AddedInstrument, AddressOf InstrumentServices_AddedInstrument
-        AddHandler Database.Instrumentation.Devices.InstrumentServices.ModifiedInstrumentName, AddressOf InstrumentServices_ModifiedInstrumentName
-        AddHandler Database.DataSets.DataSetServices.AddedDataSet, AddressOf DataSetServices_AddedDataSet
-        AddHandler Database.Alarming.AlarmServices.AddedAlarmTrigger, AddressOf AlarmServices_AddedAlarmTrigger
-        AddHandler Database.Alarming.AlarmServices.ModifiedAlarmTrigger, AddressOf AlarmServices_ModifiedAlarmTrigger
-        AddHandler Database.Alarming.AlarmServices.RemovedAlarmTrigger, AddressOf AlarmServices_RemovedAlarmTrigger
+        AddHandler DortaTra.Database.Locations.LocationServices.ModifiedLocation, AddressOf LocationServices_ModifiedLocation
+        AddHandler DortaTra.Database.Instrumentation.Devices.InstrumentServices.AddedInstrument, AddressOf InstrumentServices_AddedInstrument
+        AddHandler DortaTra.Database.Instrumentation.Devices.InstrumentServices.ModifiedInstrumentName, AddressOf InstrumentServices_ModifiedInstrumentName
+        AddHandler DortaTra.Database.DataSets.DataSetServices.AddedDataSet, AddressOf DataSetServices_AddedDataSet
+        AddHandler DortaTra.Database.Alarming.AlarmServices.AddedAlarmTrigger, AddressOf AlarmServices_AddedAlarmTrigger
+        AddHandler DortaTra.Database.Alarming.AlarmServices.ModifiedAlarmTrigger, AddressOf AlarmServices_ModifiedAlarmTrigger
+        AddHandler DortaTra.Database.Alarming.AlarmServices.RemovedAlarmTrigger, AddressOf AlarmServices_RemovedAlarmTrigger
     End Sub
 
     Private Sub FormPanelRtStatusDataSets_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
-        RemoveHandler Database.Locations.LocationServices.ModifiedLocation, AddressOf LocationServices_ModifiedLocation
-        RemoveHandler Database.Instrumentation.Devices.InstrumentServices.AddedInstrument, AddressOf InstrumentServices_AddedInstrument
-        RemoveHandler Database.Instrumentation.Devices.InstrumentServices.ModifiedInstrumentName, AddressOf InstrumentServices_ModifiedInstrumentName
-        RemoveHandler Database.DataSets.DataSetServices.AddedDataSet, AddressOf DataSetServices_AddedDataSet
-        RemoveHandler Database.Alarming.AlarmServices.AddedAlarmTrigger, AddressOf AlarmServices_AddedAlarmTrigger
-        RemoveHandler Database.Alarming.AlarmServices.ModifiedAlarmTrigger, AddressOf AlarmServices_ModifiedAlarmTrigger
-        RemoveHandler Database.Alarming.AlarmServices.RemovedAlarmTrigger, AddressOf AlarmServices_RemovedAlarmTrigger
+        RemoveHandler DortaTra.Database.Locations.LocationServices.ModifiedLocation, AddressOf LocationServices_ModifiedLocation
+        RemoveHandler DortaTra.Database.Instrumentation.Devices.InstrumentServices.AddedInstrument, AddressOf InstrumentServices_AddedInstrument
+        RemoveHandler DortaTra.Database.Instrumentation.Devices.InstrumentServices.ModifiedInstrumentName, AddressOf InstrumentServices_ModifiedInstrumentName
+        RemoveHandler DortaTra.Database.DataSets.DataSetServices.AddedDataSet, AddressOf DataSetServices_AddedDataSet
+        RemoveHandler DortaTra.Database.Alarming.AlarmServices.AddedAlarmTrigger, AddressOf AlarmServices_AddedAlarmTrigger
+        RemoveHandler DortaTra.Database.Alarming.AlarmServices.ModifiedAlarmTrigger, AddressOf AlarmServices_ModifiedAlarmTrigger
+        RemoveHandler DortaTra.Database.Alarming.AlarmServices.RemovedAlarmTrigger, AddressOf AlarmServices_RemovedAlarmTrigger
     End Sub
 
 #End Region
@@ -401,7 +401,7 @@ Public Class FormPanelRtStatusDataSets
         End If
     End Sub
 
-    Private Sub DataSetServices_AddedDataSet(ByVal sender As Object, ByVal e As Database.DataSets.EventArgsCurrentData)
+    Private Sub DataSetServices_AddedDataSet(ByVal sender As Object, ByVal e As DortaTra.Database.DataSets.EventArgsCurrentData)
         If e Is Nothing Then Exit Sub
         If e.CurrentData Is Nothing Then Exit Sub
         If e.CurrentData.Config Is Nothing Then Exit Sub
@@ -434,7 +434,7 @@ Public Class FormPanelRtStatusDataSets
         ' Add the location to the list
         If cmbFilterLocation.FindStringExact(e.CurrentData.Config.LocationName) < 0 Then
             cmbFilterLocation.Items.Add( _
-             New ComboBoxItem(e.CurrentData.Config.LocationName, Database.Locations.LocationServices.Items.Item(e.CurrentData.Config.LocationID)))
+             New ComboBoxItem(e.CurrentData.Config.LocationName, DortaTra.Database.Locations.LocationServices.Items.Item(e.CurrentData.Config.LocationID)))
         End If
     End Sub
 
@@ -517,8 +517,8 @@ Public Class FormPanelRtStatusDataSets
             .Items.Add(New ComboBoxItem(name, filterAlarmGroup))
 
             ' Add each configured alarm trigger that is a group type
-            For Each statusAlarmGroupItem As Database.Statuses.CurrentAlarmGroupStatus In Database.Statuses.StatusServices.AlarmGroupStatuses
-                Dim cfgTrigger As DataStructures.Alarming.ConfigAlarmTrigger = Database.Alarming.AlarmServices.AlarmTriggers(statusAlarmGroupItem.AlarmGroupID)
+            For Each statusAlarmGroupItem As DortaTra.Database.Statuses.CurrentAlarmGroupStatus In DortaTra.Database.Statuses.StatusServices.AlarmGroupStatuses
+                Dim cfgTrigger As DataStructures.Alarming.ConfigAlarmTrigger = DortaTra.Database.Alarming.AlarmServices.AlarmTriggers(statusAlarmGroupItem.AlarmGroupID)
                 AddAlarmGroupToList(cfgTrigger)
             Next
 

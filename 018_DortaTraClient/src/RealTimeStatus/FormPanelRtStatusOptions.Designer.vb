@@ -43,39 +43,39 @@ Partial Class FormPanelRtStatusOptions
         '
         Me.boxDetails.BackColor = System.Drawing.Color.Transparent
         Me.boxDetails.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Thick
+        Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
         Me.boxDetails.Controls.Add(Me.lblInfo)
         resources.ApplyResources(Me.boxDetails, "boxDetails")
         Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(
-            Bribelio.WinForms.FillStyle.Gradient,
-            Bribelio.WinForms.ThemeComponentColorType.Font, System.Drawing.Color.White,
+            Bribelio.WinForms.FillStyle.LinearGradient,
+            Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White,
             System.Drawing.Drawing2D.LinearGradientMode.Vertical,
-            Bribelio.WinForms.ThemeComponentColorType.ToolBorderHot, System.Drawing.Color.White,
-            Bribelio.WinForms.ThemeComponentColorType.ToolWindowNcActive, System.Drawing.Color.White)
+            Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientBegin, System.Drawing.Color.White,
+            Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientEnd, System.Drawing.Color.White)
         Me.boxDetails.HeaderImage = CType(Images.Details_32x32, System.Drawing.Image)
         Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxDetails.Name = "boxDetails"
         Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(
-            Bribelio.WinForms.FillStyle.Gradient,
-            Bribelio.WinForms.ThemeComponentColorType.Font, System.Drawing.Color.White,
+            Bribelio.WinForms.FillStyle.LinearGradient,
+            Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White,
             System.Drawing.Drawing2D.LinearGradientMode.Vertical,
-            Bribelio.WinForms.ThemeComponentColorType.ToolFloatHot, System.Drawing.Color.White,
-            Bribelio.WinForms.ThemeComponentColorType.ToolFloatPaneActive, System.Drawing.Color.White)
-        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Office2007
+            Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White,
+            Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressSpecial
         '
         'BackgroundExtender1
         '
         Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Single
+        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
         Me.BackgroundExtender1.ControlToExtend = Me
         Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(
-            Bribelio.WinForms.FillStyle.Gradient,
-            Bribelio.WinForms.ThemeComponentColorType.Font, System.Drawing.Color.White,
+            Bribelio.WinForms.FillStyle.LinearGradient,
+            Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White,
             System.Drawing.Drawing2D.LinearGradientMode.Vertical,
-            Bribelio.WinForms.ThemeComponentColorType.ToolGripLight, System.Drawing.Color.White,
-            Bribelio.WinForms.ThemeComponentColorType.ToolGripDark, System.Drawing.Color.White)
-        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Office2003
+            Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White,
+            Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
         '
         'FormPanelRtStatusOptions
         '

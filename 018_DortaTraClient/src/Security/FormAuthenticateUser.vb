@@ -48,9 +48,9 @@ Namespace Security
             Me.DialogResult = Windows.Forms.DialogResult.Cancel
 
          Else
-            Dim iIndex As Integer = ImageLists.Users.GetImageIndexFrom(m_cfgUser)
+            Dim iIndex As Integer = DortaTra.WinForms.ImageLists.Users.GetImageIndexFrom(m_cfgUser)
 
-            Me.picUser.Image = ImageLists.Users.ImageList_32x32.Images(iIndex)
+            Me.picUser.Image = DortaTra.WinForms.ImageLists.Users.ImageList_32x32.Images(iIndex)
             Me.lblName.Text = m_cfgUser.NameFull
 
             ' The password box accepts at most 32 characters.

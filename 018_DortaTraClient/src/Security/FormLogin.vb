@@ -14,7 +14,7 @@ Public Class FormLogin
 
     Private Sub FormLogin_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         ' Read property to determine if user must enter name or select from list
-        m_bPropEnterName = Database.Properties.PropertyManager.Get("login_enter_name", False)
+        m_bPropEnterName = DortaTra.Database.Properties.PropertyManager.Get("login_enter_name", False)
 
         ' Adjust UI
         txtUser.Visible = m_bPropEnterName
@@ -29,7 +29,7 @@ Public Class FormLogin
 
         ' Only enabled users at or above m_minAuthority are listed. The filter runs once at load,
         ' so MinAuthority must be set before the dialog is shown.
-        For Each cfgUser In Database.Database.UserServices.Items
+        For Each cfgUser In DortaTra.Database.Database.UserServices.Items
             If cfgUser IsNot Nothing AndAlso cfgUser.Enabled Then
                 ' User is valid: check whether entry meets minimum authority level
                 If cfgUser.Authority.CompareTo(m_minAuthority) >= 0 Then
@@ -76,7 +76,7 @@ Public Class FormLogin
         Dim sPassword As String
         If txtPassword.Visible Then
             ' Encrypt entered password for comparison
-            sPassword = Database.Database.UserServices.EncryptPassword(txtPassword.Text)
+            sPassword = DortaTra.Database.Database.UserServices.EncryptPassword(txtPassword.Text)
         Else
             ' A hidden field means the selected user has no password enabled or an empty one, so
             ' the lookup uses an empty string.
@@ -84,7 +84,7 @@ Public Class FormLogin
         End If
 
         ' Now, attempt to find a matching login and password.
-        Dim cfgUser As ConfigUser = Database.Database.UserServices.Items.GetByLogin(sNameLogin, sPassword)
+        Dim cfgUser As ConfigUser = DortaTra.Database.Database.UserServices.Items.GetByLogin(sNameLogin, sPassword)
 
         ' If the login is disabled, it's dropped from the list.
         If cfgUser IsNot Nothing AndAlso Not cfgUser.Enabled Then cfgUser = Nothing
@@ -109,7 +109,7 @@ Public Class FormLogin
                 Me.DialogResult = Windows.Forms.DialogResult.None
             Else
                 ' Maximum number of retries exceeded.
-                Database.Database.LogServices.Write(Logging.LogEntryType.Alert, Core.Strings.LogLoginMaxRetriesExceeded, False)
+                DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Alert, Core.Strings.LogLoginMaxRetriesExceeded, False)
                 Me.DialogResult = Windows.Forms.DialogResult.Abort
             End If
         ElseIf cfgUser.Authority.CompareTo(m_minAuthority) < 0 Then
@@ -156,12 +156,12 @@ Public Class FormLogin
             End If
 
             ' Set user login
-            Database.Database.UserServices.CurrentUser = cfgUser
+            DortaTra.Database.Database.UserServices.CurrentUser = cfgUser
 
             ' Write entries to system log: for successful login and where present, password change
-            Database.Database.LogServices.Write(Logging.LogEntryType.Login, String.Empty, False)
+            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Login, String.Empty, False)
             ' sMessage is non-empty only after a successful forced or expiry change.
-            If sMessage.Length > 0 Then Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sMessage, False)
+            If sMessage.Length > 0 Then DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Modify, sMessage, False)
 
             Me.DialogResult = Windows.Forms.DialogResult.OK
         End If
@@ -240,7 +240,7 @@ Public Class FormLogin
         ' Resetting the modify date restarts the expiry period from now.
         cfgUser.PasswordModifyDate = Date.Now
         ' The result decides the login: False from Update makes the caller abort.
-        Return Database.Database.UserServices.Update(cfgUser.UserID)
+        Return DortaTra.Database.Database.UserServices.Update(cfgUser.UserID)
     End Function
 End Class
 End Namespace

@@ -62,8 +62,8 @@ Partial Class FormPanelUsers
         Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
         Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.None
         Me.BackgroundExtender1.ControlToExtend = Me
-        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.CustomGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.CustomBg1, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.CustomBg2, System.Drawing.Color.White)
-        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Custom2003
+        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
         '
         'boxLogins
         '
@@ -74,13 +74,13 @@ Partial Class FormPanelUsers
         Me.boxLogins.Controls.Add(Me.lblLoginsEnabled)
         Me.boxLogins.Controls.Add(Me.lblLoginInfo)
         resources.ApplyResources(Me.boxLogins, "boxLogins")
-        Me.boxLogins.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.CustomGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.CustomHeader1, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.CustomHeader2, System.Drawing.Color.White)
-        Me.boxLogins.HeaderImage = Global.Images.Logon_32x32
+        Me.boxLogins.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
+        Me.boxLogins.HeaderImage = Global.DortaTra.Client.Images.Logon_32x32
         Me.boxLogins.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxLogins.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxLogins.Name = "boxLogins"
-        Me.boxLogins.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.CustomGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.CustomPanel1, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.CustomPanel2, System.Drawing.Color.White)
-        Me.boxLogins.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Custom2003
+        Me.boxLogins.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+        Me.boxLogins.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
         '
         'btnSetupLogins
         '
@@ -108,20 +108,20 @@ Partial Class FormPanelUsers
         Me.boxTasks.Controls.Add(Me.lnkAdd)
         Me.boxTasks.Controls.Add(Me.lnkSetup)
         resources.ApplyResources(Me.boxTasks, "boxTasks")
-        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.CustomGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.CustomHeader1, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.CustomHeader2, System.Drawing.Color.White)
-        Me.boxTasks.HeaderImage = Global.Images.Tasks_32x32
+        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
+        Me.boxTasks.HeaderImage = Global.DortaTra.Client.Images.Tasks_32x32
         Me.boxTasks.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxTasks.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxTasks.Name = "boxTasks"
-        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.CustomGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.CustomPanel1, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.CustomPanel2, System.Drawing.Color.White)
-        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Custom2003
+        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
         '
         'lnkDelete
         '
         resources.ApplyResources(Me.lnkDelete, "lnkDelete")
         Me.lnkDelete.AutoEllipsis = True
         Me.lnkDelete.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkDelete.Image = Global.Images.Delete_16x16
+        Me.lnkDelete.Image = Global.DortaTra.Client.Images.Delete_16x16
         Me.lnkDelete.Name = "lnkDelete"
         '
         'lnkAdd
@@ -129,7 +129,7 @@ Partial Class FormPanelUsers
         resources.ApplyResources(Me.lnkAdd, "lnkAdd")
         Me.lnkAdd.AutoEllipsis = True
         Me.lnkAdd.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkAdd.Image = Global.Images.User_16x16
+        Me.lnkAdd.Image = Global.DortaTra.Client.Images.User_16x16
         Me.lnkAdd.Name = "lnkAdd"
         '
         'lnkSetup
@@ -137,7 +137,7 @@ Partial Class FormPanelUsers
         resources.ApplyResources(Me.lnkSetup, "lnkSetup")
         Me.lnkSetup.AutoEllipsis = True
         Me.lnkSetup.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkSetup.Image = Global.Images.Properties_16x16
+        Me.lnkSetup.Image = Global.DortaTra.Client.Images.Properties_16x16
         Me.lnkSetup.Name = "lnkSetup"
         '
         'TaskPanel1
@@ -148,20 +148,20 @@ Partial Class FormPanelUsers
         Me.TaskPanel1.Controls.Add(Me.lnkEmailSetup)
         Me.TaskPanel1.Controls.Add(Me.lnkSmsSetup)
         resources.ApplyResources(Me.TaskPanel1, "TaskPanel1")
-        Me.TaskPanel1.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.CustomGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.CustomHeader1, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.CustomHeader2, System.Drawing.Color.White)
-        Me.TaskPanel1.HeaderImage = Global.Images.ViewProperties_32x32
+        Me.TaskPanel1.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
+        Me.TaskPanel1.HeaderImage = Global.DortaTra.Client.Images.ViewProperties_32x32
         Me.TaskPanel1.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.TaskPanel1.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.TaskPanel1.Name = "TaskPanel1"
-        Me.TaskPanel1.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.CustomGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.CustomPanel1, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.CustomPanel2, System.Drawing.Color.White)
-        Me.TaskPanel1.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Custom2003
+        Me.TaskPanel1.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+        Me.TaskPanel1.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
         '
         'lnkEmailSetup
         '
         resources.ApplyResources(Me.lnkEmailSetup, "lnkEmailSetup")
         Me.lnkEmailSetup.AutoEllipsis = True
         Me.lnkEmailSetup.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkEmailSetup.Image = Global.Images.Website_16x16
+        Me.lnkEmailSetup.Image = Global.DortaTra.Client.Images.Website_16x16
         Me.lnkEmailSetup.Name = "lnkEmailSetup"
         '
         'lnkSmsSetup
@@ -169,7 +169,7 @@ Partial Class FormPanelUsers
         resources.ApplyResources(Me.lnkSmsSetup, "lnkSmsSetup")
         Me.lnkSmsSetup.AutoEllipsis = True
         Me.lnkSmsSetup.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.lnkSmsSetup.Image = Global.Images.Portrait_16x16
+        Me.lnkSmsSetup.Image = Global.DortaTra.Client.Images.Portrait_16x16
         Me.lnkSmsSetup.Name = "lnkSmsSetup"
         '
         'boxDetails
@@ -179,13 +179,13 @@ Partial Class FormPanelUsers
         Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
         Me.boxDetails.Controls.Add(Me.lblDetails)
         resources.ApplyResources(Me.boxDetails, "boxDetails")
-        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.CustomGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.CustomSpecialHeader1, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.CustomSpecialHeader2, System.Drawing.Color.White)
-        Me.boxDetails.HeaderImage = Global.Images.Details_32x32
+        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientEnd, System.Drawing.Color.White)
+        Me.boxDetails.HeaderImage = Global.DortaTra.Client.Images.Details_32x32
         Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxDetails.Name = "boxDetails"
-        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.CustomGradient, Bribelio.WinForms.ThemeComponentColorType.Custom, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.CustomPanel1, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.CustomPanel2, System.Drawing.Color.White)
-        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Custom2003Special
+        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressSpecial
         '
         'lblDetails
         '

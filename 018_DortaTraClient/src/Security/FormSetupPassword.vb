@@ -27,7 +27,7 @@ Public Class FormSetupPassword
         Dim sPassword = Me.txtPassword.Text
 
         ' Ensure password is long enough.
-        Dim nMinimumSize = Properties.PropertyManager.Get("login_minimum_password_length", 6)
+        Dim nMinimumSize = DortaTra.Database.Properties.PropertyManager.Get("login_minimum_password_length", 6)
         ' The minimum length defaults to 6 when the property is not set.
         If (sPassword.Length < nMinimumSize) Then
             MessageBox.Show(String.Format(Strings.ErrorPasswordTooSmall, nMinimumSize), MessageBoxType.Warning)
@@ -37,7 +37,7 @@ Public Class FormSetupPassword
         End If
 
         ' Ensure password doesn't have bad characters.
-        If Not Database.Database.UserServices.IsLoginPasswordValid(sPassword) Then
+        If Not DortaTra.Database.Database.UserServices.IsLoginPasswordValid(sPassword) Then
             MessageBox.Show(Strings.ErrorPasswordHasBadCharacters, MessageBoxType.Warning)
             ClearFields()
             Return
@@ -52,7 +52,7 @@ Public Class FormSetupPassword
 
         ' The previous-password check below runs on this encrypted text, so SetLastPassword must
         ' receive the old password in the same encrypted form.
-        sPassword = Database.Database.UserServices.EncryptPassword(sPassword)
+        sPassword = DortaTra.Database.Database.UserServices.EncryptPassword(sPassword)
 
         ' Ensure password not matching previous one.
         If sPassword.Equals(m_sLastPassword) Then

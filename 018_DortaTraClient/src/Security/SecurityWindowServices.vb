@@ -19,8 +19,8 @@ Public Class SecurityWindowServices
     Public Shared Function AuthenticateCurrentUser() As Boolean
         ' Prompting only happens when both login and authentication are switched on; otherwise the
         ' check passes without asking.
-        If Not Database.Properties.PropertyManager.Get("login_enable", False) Then Return True
-        If Not Database.Properties.PropertyManager.Get("login_authenticate", False) Then Return True
+        If Not DortaTra.Database.Properties.PropertyManager.Get("login_enable", True) Then Return True
+        If Not DortaTra.Database.Properties.PropertyManager.Get("login_authenticate", False) Then Return True
 
         Dim config As Global.Security.ConfigUser = UserServices.CurrentUser
         If config Is Nothing Then Return False

@@ -1,6 +1,5 @@
 Imports DortaTra.Client.Viewing
 
-Imports Bribelio.DortaTra.Service.Collections
 
 Namespace Viewing
 

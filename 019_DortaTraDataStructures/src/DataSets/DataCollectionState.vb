@@ -7,6 +7,7 @@ Namespace DataSets
     Stopped = 0
     Sampling = 1
     Suspended = 2
+    Starting = 3
   End Enum 'DataCollectionState
 
 End Namespace

@@ -13,7 +13,7 @@ Namespace DataSets
 
 #Region " Constructor "
 
-		Public Sub New(lstUnits As Units())
+		Public Sub New(ParamArray lstUnits As Units())
 			' AddRange copies the array's slots, so later changes to the caller's array do not
 			' show here. Passing Nothing throws ArgumentNullException.
 			m_lstUnits = New ArrayList

@@ -20,20 +20,18 @@ namespace DortaTra.Reports.DataTransforms
         /// normalStates
         /// </summary>
         protected AlarmStatusID[] normalStates = {
-                AlarmStatusID.HighNormal,
-                AlarmStatusID.HighHighNormal,
-                AlarmStatusID.LowNormal,
-                AlarmStatusID.LowLowNormal
+                AlarmStatusID.Normal,
+                AlarmStatusID.FaultNormal
             };
 
         /// <summary>
         /// alarmStates
         /// </summary>
         protected AlarmStatusID[] alarmStates = {
-                AlarmStatusID.High,
-                AlarmStatusID.HighHigh,
-                AlarmStatusID.Low,
-                AlarmStatusID.LowLow
+                AlarmStatusID.Warning,
+                AlarmStatusID.Alarm,
+                AlarmStatusID.FaultWarning,
+                AlarmStatusID.FaultAlarm
             };
 
         /// <summary>

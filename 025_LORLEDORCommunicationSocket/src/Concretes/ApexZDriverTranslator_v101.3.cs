@@ -10,6 +10,7 @@ using LORLEDOR.DataStructures;
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using SimplifiedSample = ApexZDriver.v101.Concretes.SimplifiedSample;
 
 namespace LORLEDOR.Communication.Socket.Concretes
 {

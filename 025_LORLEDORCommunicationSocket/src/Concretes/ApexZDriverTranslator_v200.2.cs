@@ -7,6 +7,9 @@ using LORLEDOR.DataStructures;
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using CurrentSettings = ApexZDriver.v200.Concretes.CurrentSettings;
+using Location = ApexZDriver.v200.Concretes.Location;
+using SimplifiedSample = ApexZDriver.v200.Concretes.SimplifiedSample;
 
 namespace LORLEDOR.Communication.Socket.Concretes
 {

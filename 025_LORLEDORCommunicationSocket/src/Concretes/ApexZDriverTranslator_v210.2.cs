@@ -5,6 +5,7 @@ using LORLEDOR.DataStructures;
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using CurrentSettings = ApexZDriver.v210.Concretes.CurrentSettings;
 
 namespace LORLEDOR.Communication.Socket.Concretes
 {

@@ -86,8 +86,8 @@ namespace ApexZDriver.Instrument
         }
 
         /// <summary>
-        /// One item of a collection by number. includeDefault falls back to the default item when the
-        /// number is unknown; defaultItem asks for the factory default of that number.
+        /// One item of a collection by number. Item 0 is the collection's default (template) item:
+        /// includeDefault allows it, defaultItem falls back to it when the number is unknown.
         /// </summary>
         protected Task<T> GetItem<T>(string type, int number, bool includeDefault, bool defaultItem, int? timeout, bool enableJsonExceptions)
         {

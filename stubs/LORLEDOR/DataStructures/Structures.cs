@@ -83,7 +83,7 @@ namespace LORLEDOR.DataStructures
         string From { get; set; }
         string To { get; set; }
         string Origin { get; set; }
-        Guid Id { get; set; }
+        string Id { get; set; }
     }
 
     [DataContract]
@@ -96,6 +96,6 @@ namespace LORLEDOR.DataStructures
         [DataMember] public string From { get; set; }
         [DataMember] public string To { get; set; }
         [DataMember] public string Origin { get; set; }
-        [DataMember] public Guid Id { get; set; } = Guid.NewGuid();
+        [DataMember] public string Id { get; set; }
     }
 }

@@ -1,4 +1,4 @@
-// Stands in for IInstrument of the absent LORLEDOR.DataStructures library, written from its callers
+// Stands in for IInstrument of the absent LORLEDOR library, written from its callers
 // (017's DriverManager reads the instrument's "DataCollector Driver" setting; 009, 011 and 014 pass
 // instruments by id): an instrument as the setting cache keeps it. It sits in the root namespace,
 // where each caller's code finds it (014's SettingCache and 017's IDriverManager import nothing

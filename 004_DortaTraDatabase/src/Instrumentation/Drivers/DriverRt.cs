@@ -155,7 +155,7 @@ namespace DortaTra.Database.Instrumentation.Drivers
       // Clear all the contact statuses for all current real-time data.
       DataSetServices.UpdateInstrumentContactStatuses(m_statusContact.ContactID,
                                                       DataCollectionTypes.Continuous,
-                                                      DataCollectionState.Unknown, string.Empty);
+                                                      DataCollectionState.Stopped, string.Empty);
       // Clear the contact alarm status.
       UpdateInstrumentAlarmStatus();
 

@@ -31,7 +31,7 @@ namespace DortaTra.Database.Instrumentation.IO
         // ConfigConn methods
         public override ConnectionType ConnectionType
         {
-            get { return ConnectionType.Ethernet_DCON; }
+            get { return ConnectionType.DconEthernet; }
         }
 
         public override ushort MaxInstruments

@@ -13,7 +13,7 @@ namespace DortaTra.Database.Instrumentation.IO
         // ConfigConn methods
         public override ConnectionType ConnectionType
         {
-            get { return ConnectionType.Ethernet_MODBUS; }
+            get { return ConnectionType.ModbusEthernet; }
         }
 
         #endregion Public

@@ -14,7 +14,7 @@ namespace DortaTra.Database.Instrumentation.IO
         // ConfigConn methods
         public override ConnectionType ConnectionType
         {
-            get { return ConnectionType.Serial_DCON; }
+            get { return ConnectionType.DconSerial; }
         }
 
         public override ushort MaxInstruments

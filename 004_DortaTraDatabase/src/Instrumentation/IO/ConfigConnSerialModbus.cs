@@ -12,7 +12,7 @@ namespace DortaTra.Database.Instrumentation.IO
         // ConfigConn methods
         public override ConnectionType ConnectionType
         {
-            get { return ConnectionType.Serial_MODBUS; }
+            get { return ConnectionType.ModbusSerial; }
         }
 
         #endregion Public

@@ -154,7 +154,7 @@ Partial Class FormDataImportWizard
         Me.hdrDeleteFile.Description = "Now that you have finished importing data, what would you like to do next with th"& _
     "e data file?"
         resources.ApplyResources(Me.hdrDeleteFile, "hdrDeleteFile")
-        Me.hdrDeleteFile.Image = Global.DortaTra.Client.My.Resources.Images.WizardIconImport_49x49
+        Me.hdrDeleteFile.Image = Global.DortaTra.Client.Images.WizardIconImport_49x49
         Me.hdrDeleteFile.Name = "hdrDeleteFile"
         Me.hdrDeleteFile.Title = "Step 4 :  Final Options"
         '
@@ -228,7 +228,7 @@ Partial Class FormDataImportWizard
         Me.hdrImport.CausesValidation = False
         Me.hdrImport.Description = "Imports data from the selected file into this application's database."
         resources.ApplyResources(Me.hdrImport, "hdrImport")
-        Me.hdrImport.Image = Global.DortaTra.Client.My.Resources.Images.WizardIconImport_49x49
+        Me.hdrImport.Image = Global.DortaTra.Client.Images.WizardIconImport_49x49
         Me.hdrImport.Name = "hdrImport"
         Me.hdrImport.Title = "Step 3 :  Import Data"
         '
@@ -338,7 +338,7 @@ Partial Class FormDataImportWizard
         Me.hdrIdentify.Description = "Checks if the file is of the correct format and identifies the instrument that th"& _
     "e file belongs to."
         resources.ApplyResources(Me.hdrIdentify, "hdrIdentify")
-        Me.hdrIdentify.Image = Global.DortaTra.Client.My.Resources.Images.WizardIconImport_49x49
+        Me.hdrIdentify.Image = Global.DortaTra.Client.Images.WizardIconImport_49x49
         Me.hdrIdentify.Name = "hdrIdentify"
         Me.hdrIdentify.Title = "Step 2 :  Identify File Information"
         '
@@ -361,7 +361,7 @@ Partial Class FormDataImportWizard
         'picSelectFile
         '
         Me.picSelectFile.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
-        Me.picSelectFile.Image = Global.DortaTra.Client.My.Resources.Images.LorledorFlashDrive_100x75
+        Me.picSelectFile.Image = Global.DortaTra.Client.Images.LorledorFlashDrive_100x75
         resources.ApplyResources(Me.picSelectFile, "picSelectFile")
         Me.picSelectFile.Name = "picSelectFile"
         Me.picSelectFile.TabStop = False
@@ -389,7 +389,7 @@ Partial Class FormDataImportWizard
         Me.hdrSelectFile.CausesValidation = False
         Me.hdrSelectFile.Description = "Select the data file that you want to import into this application's database."
         resources.ApplyResources(Me.hdrSelectFile, "hdrSelectFile")
-        Me.hdrSelectFile.Image = Global.DortaTra.Client.My.Resources.Images.WizardIconImport_49x49
+        Me.hdrSelectFile.Image = Global.DortaTra.Client.Images.WizardIconImport_49x49
         Me.hdrSelectFile.Name = "hdrSelectFile"
         Me.hdrSelectFile.Title = "Step 1 :  Select Data File"
         '

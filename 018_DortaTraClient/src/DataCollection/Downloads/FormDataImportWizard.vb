@@ -322,8 +322,8 @@ Public Class FormDataImportWizard
 
         If Result.HasSucceeded Then
             ' Update our identification information
-            Dim imageIndex As Integer = ImageLists.Instruments.GetImageIndexFrom(m_importer.InstrumentConfig.Model)
-            picIdentifyInstrument.Image = ImageLists.Instruments.ImageList_48x48.Images(imageIndex)
+            Dim imageIndex As Integer = DortaTra.WinForms.ImageLists.Instruments.GetImageIndexFrom(m_importer.InstrumentConfig.Model)
+            picIdentifyInstrument.Image = DortaTra.WinForms.ImageLists.Instruments.ImageList_48x48.Images(imageIndex)
             lblIdentifyInstrumentName.Text = m_importer.InstrumentConfig.Name
             lblIdentifySerialNumber.Text = m_importer.InstrumentConfig.SerialNumber
             Dim sDataRecordCount As String = m_importer.RecordCount.ToString(Globalization.CultureInfo.CurrentCulture)

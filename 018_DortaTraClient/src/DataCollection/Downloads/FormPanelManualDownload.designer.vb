@@ -58,18 +58,18 @@ Partial Class FormPanelManualDownload
         '
         Me.boxTasks.BackColor = System.Drawing.Color.Transparent
         Me.boxTasks.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.RoundedRectangle
+        Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Rounded
         Me.boxTasks.Controls.Add(Me.ImageLinkLabel1)
         Me.boxTasks.Controls.Add(Me.lnkImport)
         Me.boxTasks.Controls.Add(Me.lnkDownload)
         resources.ApplyResources(Me.boxTasks, "boxTasks")
-        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.GradientFill, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Base, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Overlay, System.Drawing.Color.White)
+        Me.boxTasks.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelStandardHeaderGradientEnd, System.Drawing.Color.White)
         Me.boxTasks.HeaderImage = Images.Tasks_32x32
         Me.boxTasks.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxTasks.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxTasks.Name = "boxTasks"
-        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.GradientFill, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Region, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.GeneralText, System.Drawing.Color.White)
-        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Office2007
+        Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+        Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
         '
         'lnkImport
         '
@@ -83,24 +83,24 @@ Partial Class FormPanelManualDownload
         '
         Me.boxDetails.BackColor = System.Drawing.Color.Transparent
         Me.boxDetails.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.RoundedRectangle
+        Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Rounded
         Me.boxDetails.Controls.Add(Me.lblDetails)
         resources.ApplyResources(Me.boxDetails, "boxDetails")
-        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.GradientFill, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Highlight, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.HyperlinkText, System.Drawing.Color.White)
+        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientEnd, System.Drawing.Color.White)
         Me.boxDetails.HeaderImage = Images.Details_32x32
         Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxDetails.Name = "boxDetails"
-        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.GradientFill, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Region, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.GeneralText, System.Drawing.Color.White)
-        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.WindowsVista
+        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressSpecial
         '
         'BackgroundExtender1
         '
         Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
         Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.None
         Me.BackgroundExtender1.ControlToExtend = Me
-        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.GradientFill, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.Accent1, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.Accent2, System.Drawing.Color.White)
-        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.HelpBar
+        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
         '
         'ImageLinkLabel1
         '

@@ -95,16 +95,16 @@ Partial Class FormViewManualDownload
         Me.m_downloadPanelExtender.BorderColor = System.Drawing.Color.Gray
         Me.m_downloadPanelExtender.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Rounded
         Me.m_downloadPanelExtender.ControlToExtend = Me.pnlDownload
-        Me.m_downloadPanelExtender.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White)
-        Me.m_downloadPanelExtender.Theme = Bribelio.WinForms.PanelThemeStyle.None
+        Me.m_downloadPanelExtender.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+        Me.m_downloadPanelExtender.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
         '
         'ApexPanelExtender
         '
         Me.ApexPanelExtender.BorderColor = System.Drawing.Color.Gray
         Me.ApexPanelExtender.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Rounded
         Me.ApexPanelExtender.ControlToExtend = Me.ApexPanel
-        Me.ApexPanelExtender.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White)
-        Me.ApexPanelExtender.Theme = Bribelio.WinForms.PanelThemeStyle.None
+        Me.ApexPanelExtender.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+        Me.ApexPanelExtender.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
         '
         'ApexPanel
         '
@@ -176,8 +176,8 @@ Partial Class FormViewManualDownload
         Me.m_importPanelExtender.BorderColor = System.Drawing.Color.Gray
         Me.m_importPanelExtender.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Rounded
         Me.m_importPanelExtender.ControlToExtend = Me.pnlImport
-        Me.m_importPanelExtender.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.None, System.Drawing.Color.White)
-        Me.m_importPanelExtender.Theme = Bribelio.WinForms.PanelThemeStyle.None
+        Me.m_importPanelExtender.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Solid, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+        Me.m_importPanelExtender.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
         '
         'FormViewManualDownload
         '

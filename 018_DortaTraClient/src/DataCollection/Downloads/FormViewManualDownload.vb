@@ -141,7 +141,7 @@ Public Class FormViewManualDownload
         ' Both checks must pass before the wizard opens. AndAlso short-circuits, so the
         ' user-authority check runs only when the licence is valid; if either fails, nothing
         ' happens.
-        If (Database.Licensing.LicenseMonitor.Validate AndAlso _
+        If (DortaTra.Database.Licensing.LicenseMonitor.Validate AndAlso _
            Security.SecurityWindowServices.ValidateCurrentUserAuthority(Global.Security.UserAuthorities.User)) Then
 
             Dim frmDownloadData As New FormDataDownloadWizard
@@ -155,7 +155,7 @@ Public Class FormViewManualDownload
     Private Sub OnImportData()
 
         ' Same licence and authority gate as OnDownloadData; keep the two in step.
-        If (Database.Licensing.LicenseMonitor.Validate AndAlso _
+        If (DortaTra.Database.Licensing.LicenseMonitor.Validate AndAlso _
            Security.SecurityWindowServices.ValidateCurrentUserAuthority(Global.Security.UserAuthorities.User)) Then
 
             Dim frmImportData As New FormDataImportWizard

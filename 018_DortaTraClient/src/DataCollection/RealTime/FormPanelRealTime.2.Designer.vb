@@ -1,22 +1,6 @@
 Namespace DataCollection.RealTime
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class FormPanelRealTime
     Inherits System.Windows.Forms.Form
-
-    'Form overrides dispose to clean up the component list.
-    <System.Diagnostics.DebuggerNonUserCode()> _
-    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        If disposing AndAlso components IsNot Nothing Then
-            components.Dispose()
-        End If
-        MyBase.Dispose(disposing)
-    End Sub
-
-    <System.Diagnostics.DebuggerStepThrough()> _
-    Private Sub InitializeComponent()
-        Me.components = New System.ComponentModel.Container()
-        Me.Name = "FormPanelRealTime"
-    End Sub
 
     Friend WithEvents btnAddSerialConn As System.Windows.Forms.Button
     Friend WithEvents textHeader1 As Bribelio.WinForms.TextBoxExt

@@ -24,118 +24,76 @@ Partial Public Class FormPanelRealTime
     ''' <summary>
     ''' Event raised when user clicks button to add a serial connection.
     ''' </summary>
-    Public Event CommandAddSerialConnection As EventHandler(Of EventArgs) _
-        Implements IFormPanel.CommandAddSerialConnection
+    Public Event CommandAddSerialConnection As EventHandler(Of EventArgs)
     ''' <summary>
     ''' Event raised when user clicks button to add a ethernet connection.
     ''' </summary>
-    Public Event CommandAddEthernetConnection As EventHandler(Of EventArgs) _
-        Implements IFormPanel.CommandAddEthernetConnection
+    Public Event CommandAddEthernetConnection As EventHandler(Of EventArgs)
     ''' <summary>
     ''' Event raised when user clicks button to discover apexs.
     ''' </summary>
-    Public Event CommandDiscoverApexs As EventHandler(Of EventArgs) _
-        Implements IFormPanel.CommandDiscoverApexs
+    Public Event CommandDiscoverApexs As EventHandler(Of EventArgs)
     ''' <summary>
     ''' Event raised when user clicks button to setup the selected connection.
     ''' </summary>
-    Public Event CommandSetupConnection As EventHandler(Of EventArgs) _
-        Implements IFormPanel.CommandSetupConnection
+    Public Event CommandSetupConnection As EventHandler(Of EventArgs)
     ''' <summary>
     ''' Event raised when user clicks button to remove the selected connection.
     ''' </summary>
-    Public Event CommandRemoveConnection As EventHandler(Of EventArgs) _
-        Implements IFormPanel.CommandRemoveConnection
+    Public Event CommandRemoveConnection As EventHandler(Of EventArgs)
     ''' <summary>
     ''' Event raised when user clicks button to enable the selected connection.
     ''' </summary>
-    Public Event CommandEnableConnection As EventHandler(Of EventArgs) _
-        Implements IFormPanel.CommandEnableConnection
+    Public Event CommandEnableConnection As EventHandler(Of EventArgs)
     ''' <summary>
     ''' Event raised when user clicks button to disable the selected connection.
     ''' </summary>
-    Public Event CommandDisableConnection As EventHandler(Of EventArgs) _
-        Implements IFormPanel.CommandDisableConnection
+    Public Event CommandDisableConnection As EventHandler(Of EventArgs)
     ''' <summary>
     ''' Event raised when user clicks button to add a new instrument to the selected connection.
     ''' </summary>
-    Public Event CommandAddInstrument As EventHandler(Of EventArgs) _
-        Implements IFormPanel.CommandAddInstrument
+    Public Event CommandAddInstrument As EventHandler(Of EventArgs)
     ''' <summary>
     ''' Event raised when user clicks button to setup the selected instrument/connection.
     ''' </summary>
-    Public Event CommandSetupInstrument As EventHandler(Of EventArgs) _
-        Implements IFormPanel.CommandSetupInstrument
+    Public Event CommandSetupInstrument As EventHandler(Of EventArgs)
     ''' <summary>
     ''' Event raised when user clicks button to remove the selected instrument.
     ''' </summary>
-    Public Event CommandRemoveInstrument As EventHandler(Of EventArgs) _
-        Implements IFormPanel.CommandRemoveInstrument
+    Public Event CommandRemoveInstrument As EventHandler(Of EventArgs)
     ''' <summary>
     ''' Event raised when user clicks button to enable the selected instrument.
     ''' </summary>
-    Public Event CommandEnableInstrument As EventHandler(Of EventArgs) _
-        Implements IFormPanel.CommandEnableInstrument
+    Public Event CommandEnableInstrument As EventHandler(Of EventArgs)
     ''' <summary>
     ''' Event raised when user clicks button to disable the selected instrument.
     ''' </summary>
-    Public Event CommandDisableInstrument As EventHandler(Of EventArgs) _
-        Implements IFormPanel.CommandDisableInstrument
+    Public Event CommandDisableInstrument As EventHandler(Of EventArgs)
     ''' <summary>
     ''' Event raised when user clicks button to start sampling the selected instrument.
     ''' </summary>
-    Public Event CommandStartSampling As EventHandler(Of EventArgs) _
-        Implements IFormPanel.CommandStartSampling
+    Public Event CommandStartSampling As EventHandler(Of EventArgs)
     ''' <summary>
     ''' Event raised when user clicks button to stop sampling the selected instrument.
     ''' </summary>
-    Public Event CommandStopSampling As EventHandler(Of EventArgs) _
-        Implements IFormPanel.CommandStopSampling
+    Public Event CommandStopSampling As EventHandler(Of EventArgs)
     ''' <summary>
     ''' Event raised when user clicks button to pause sampling the selected instrument.
     ''' </summary>
-    Public Event CommandPauseSampling As EventHandler(Of EventArgs) _
-        Implements IFormPanel.CommandPauseSampling
+    Public Event CommandPauseSampling As EventHandler(Of EventArgs)
     ''' <summary>
     ''' Event raised when user clicks button to resume sampling the selected instrument.
     ''' </summary>
-    Public Event CommandResumeSampling As EventHandler(Of EventArgs) _
-        Implements IFormPanel.CommandResumeSampling
+    Public Event CommandResumeSampling As EventHandler(Of EventArgs)
     ''' <summary>
     ''' Event raised when user clicks button to start validating the selected instrument.
     ''' </summary>
-    Public Event CommandStartValidating As EventHandler(Of EventArgs) _
-        Implements IFormPanel.CommandStartValidating
+    Public Event CommandStartValidating As EventHandler(Of EventArgs)
     ''' <summary>
     ''' Event raised when user clicks button to stop validating the selected instrument.
     ''' </summary>
-    Public Event CommandStopValidating As EventHandler(Of EventArgs) _
-        Implements IFormPanel.CommandStopValidating
+    Public Event CommandStopValidating As EventHandler(Of EventArgs)
 
-
-    ''' <summary>
-    ''' InitializeComponent here sets only the form name and the component container.
-    ''' </summary>
-    Public Sub New()
-
-        ' This call is required by the Windows Form Designer.
-        InitializeComponent()
-
-        ' Add any initialization after the InitializeComponent() call.
-
-    End Sub
-
-    ''' <summary>
-    ''' FormViewRealTime sets these when the tree selection changes. An instrument node fills both,
-    ''' a connection node only SelectedConnection, and the root clears both. Nothing in this class
-    ''' reads them.
-    ''' </summary>
-    Public Property SelectedConnection() As ConfigConn Implements IFormPanel.SelectedConnection
-    ''' <summary>
-    ''' Holds Nothing unless an instrument node is selected. Commands that act on an instrument
-    ''' check for Nothing in the view and return without doing anything.
-    ''' </summary>
-    Public Property SelectedInstrumentContact() As ConfigInstrumentContact Implements IFormPanel.SelectedInstrumentContact
 
     Private Sub FormTaskPanel_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
 

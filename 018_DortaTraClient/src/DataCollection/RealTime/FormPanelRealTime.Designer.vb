@@ -58,25 +58,25 @@ Partial Class FormPanelRealTime
         'BackgroundExtender1
         '
         Me.BackgroundExtender1.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Line
+        Me.BackgroundExtender1.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
         Me.BackgroundExtender1.ControlToExtend = Me
-        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Default, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.BackgroundStart, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.BackgroundEnd, System.Drawing.Color.White)
-        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.Ivory
+        Me.BackgroundExtender1.FillFormat = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressSidePanelGradientEnd, System.Drawing.Color.White)
+        Me.BackgroundExtender1.Theme = Bribelio.WinForms.PanelThemeStyle.ExpressSidePanel
         '
         'boxDetails
         '
         Me.boxDetails.BackColor = System.Drawing.Color.Transparent
         Me.boxDetails.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Shadow
+        Me.boxDetails.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
         Me.boxDetails.Controls.Add(Me.lblDetails)
         resources.ApplyResources(Me.boxDetails, "boxDetails")
-        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Default, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.GradientStart1, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.GradientEnd1, System.Drawing.Color.White)
+        Me.boxDetails.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientEnd, System.Drawing.Color.White)
         Me.boxDetails.HeaderImage = Images.Details_32x32
         Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxDetails.Name = "boxDetails"
-        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Default, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.GradientStart2, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.GradientEnd2, System.Drawing.Color.White)
-        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Normal
+        Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+        Me.boxDetails.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressSpecial
         '
         'lblDetails
         '
@@ -88,7 +88,7 @@ Partial Class FormPanelRealTime
         '
         Me.boxInstrument.BackColor = System.Drawing.Color.Transparent
         Me.boxInstrument.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.boxInstrument.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Shadow
+        Me.boxInstrument.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
         Me.boxInstrument.Controls.Add(Me.lnkStopValidationMode)
         Me.boxInstrument.Controls.Add(Me.lnkStartValidationMode)
         Me.boxInstrument.Controls.Add(Me.lnkResumeSamplingInstrument)
@@ -101,13 +101,13 @@ Partial Class FormPanelRealTime
         Me.boxInstrument.Controls.Add(Me.lnkSetupInstrument)
         Me.boxInstrument.Controls.Add(Me.lnkAddInstrument)
         resources.ApplyResources(Me.boxInstrument, "boxInstrument")
-        Me.boxInstrument.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Default, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.SolidBorder1, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.SolidBorder2, System.Drawing.Color.White)
+        Me.boxInstrument.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientEnd, System.Drawing.Color.White)
         Me.boxInstrument.HeaderImage = Images.ViewInstruments_32x32
         Me.boxInstrument.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxInstrument.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxInstrument.Name = "boxInstrument"
-        Me.boxInstrument.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Default, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.GradientStart2, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.GradientEnd2, System.Drawing.Color.White)
-        Me.boxInstrument.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Detail
+        Me.boxInstrument.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+        Me.boxInstrument.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressSpecial
         '
         'lnkStopValidationMode
         '
@@ -212,7 +212,7 @@ Partial Class FormPanelRealTime
         '
         Me.boxConnection.BackColor = System.Drawing.Color.Transparent
         Me.boxConnection.BorderColor = System.Drawing.SystemColors.InactiveCaption
-        Me.boxConnection.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Shadow
+        Me.boxConnection.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Solid
         Me.boxConnection.Controls.Add(Me.lnkRemoveConn)
         Me.boxConnection.Controls.Add(Me.lnkDisableConn)
         Me.boxConnection.Controls.Add(Me.lnkEnableConn)
@@ -221,13 +221,13 @@ Partial Class FormPanelRealTime
         Me.boxConnection.Controls.Add(Me.lnkAddConnEthernet)
         Me.boxConnection.Controls.Add(Me.lnkAddConnSerial)
         resources.ApplyResources(Me.boxConnection, "boxConnection")
-        Me.boxConnection.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Default, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.SolidBorder1, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.SolidBorder2, System.Drawing.Color.White)
+        Me.boxConnection.HeaderFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelSpecialHeaderGradientEnd, System.Drawing.Color.White)
         Me.boxConnection.HeaderImage = Images.SerialPort_32x32
         Me.boxConnection.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxConnection.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
         Me.boxConnection.Name = "boxConnection"
-        Me.boxConnection.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.Gradient, Bribelio.WinForms.ThemeComponentColorType.Default, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.GradientStart2, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.GradientEnd2, System.Drawing.Color.White)
-        Me.boxConnection.Theme = Bribelio.WinForms.TaskPanelThemeStyle.Detail
+        Me.boxConnection.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
+        Me.boxConnection.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressSpecial
         '
         'lnkRemoveConn
         '

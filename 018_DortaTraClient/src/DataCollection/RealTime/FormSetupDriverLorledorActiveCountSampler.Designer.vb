@@ -132,7 +132,7 @@ Partial Class FormSetupDriverLorledorActiveCountSampler
         '
         'picNumberOfCycles
         '
-        Me.picNumberOfCycles.Image = Global.DortaTra.Client.My.Resources.Images.AutomaticTask_32x32
+        Me.picNumberOfCycles.Image = Global.DortaTra.Client.Images.AutomaticTask_32x32
         resources.ApplyResources(Me.picNumberOfCycles, "picNumberOfCycles")
         Me.picNumberOfCycles.Name = "picNumberOfCycles"
         Me.picNumberOfCycles.TabStop = False

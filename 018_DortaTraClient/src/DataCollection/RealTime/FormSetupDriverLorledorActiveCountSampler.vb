@@ -123,7 +123,7 @@ Public Class FormSetupDriverLorledorActiveCountSampler
                 End If
                 Dim sampleVolumeUnit As String = cmbBoxSampleVolumeUnits.Text
                 Dim sampleVolumeUnitInt As Integer = cmbBoxSampleVolumeUnits.SelectedIndex ' get the unit
-                Dim conversionValue = Database.DataSets.UnitServices _
+                Dim conversionValue = DortaTra.Database.DataSets.UnitServices _
                                       .Convert(1.0, DataStructures.DataSets.UnitTypes.MetersCubed, DataStructures.DataSets.UnitTypes.FeetCubed)
                 Dim sampleTime As Double
 
@@ -240,7 +240,7 @@ Public Class FormSetupDriverLorledorActiveCountSampler
             sampleVolume = 1.0F
         End If
 
-        Dim conversionValue = Database.DataSets.UnitServices _
+        Dim conversionValue = DortaTra.Database.DataSets.UnitServices _
                               .Convert(1.0, DataStructures.DataSets.UnitTypes.MetersCubed, DataStructures.DataSets.UnitTypes.FeetCubed)
 
 

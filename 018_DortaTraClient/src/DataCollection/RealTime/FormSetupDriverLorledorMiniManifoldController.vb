@@ -131,12 +131,12 @@ Public Class FormSetupDriverLorledorMiniManifoldController
         End If
 
         'set the location name code
-        cfgLocation = Database.Locations.LocationServices.Items(iLocationID)
+        cfgLocation = DortaTra.Database.Locations.LocationServices.Items(iLocationID)
         If Not cfgLocation Is Nothing Then
           sValue = cfgLocation.NameLong
         Else
           ' An ID with no known location still gets a display name built from the ID.
-          sValue = Database.Locations.LocationServices.BuildNameLong(iLocationID)
+          sValue = DortaTra.Database.Locations.LocationServices.BuildNameLong(iLocationID)
         End If
 
         itmPosition.SubItems.Add(sValue)
@@ -336,7 +336,7 @@ Public Class FormSetupDriverLorledorMiniManifoldController
     If frm.LocationID = iLocationID Then Return
 
     iLocationID = frm.LocationID
-    Dim cfgLocation As DataStructures.Locations.ConfigLocation = Database.Locations.LocationServices.Items(iLocationID)
+    Dim cfgLocation As DataStructures.Locations.ConfigLocation = DortaTra.Database.Locations.LocationServices.Items(iLocationID)
     ' An ID with no known location leaves the mapping unchanged.
     If cfgLocation Is Nothing Then Return
 

@@ -194,7 +194,7 @@ Partial Public Class FormViewRealTime
     Private Sub FormViewRealTime_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ' setup tree view
-        treeSetup.ImageList = ImageLists.RealTimeStatuses.ImageList_16x16
+        treeSetup.ImageList = DortaTra.WinForms.ImageLists.RealTimeStatuses.ImageList_16x16
         ' The sorter is set before UpdateTree so that the first fill and every later SortTree call
         ' use the same order.
         treeSetup.TreeViewNodeSorter = New TreeNodeComparer()
@@ -717,20 +717,20 @@ Partial Public Class FormViewRealTime
     ''' connection gets the Disabled overlay on top.
     ''' </summary>
     Private Function GetConnectionImageIndex(ByVal cfgConn As ConfigConn) As Integer
-        Dim idx As Integer = ImageLists.RealTimeStatuses.SS_ImageIndex.SerialPort
+        Dim idx As Integer = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.SerialPort
 
         If cfgConn Is Nothing Then
             Return idx
         End If
 
         If TypeOf cfgConn Is ConfigConnEthernet Then
-            idx = ImageLists.RealTimeStatuses.SS_ImageIndex.Ethernet
+            idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.Ethernet
         Else
-            idx = ImageLists.RealTimeStatuses.SS_ImageIndex.SerialPort
+            idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.SerialPort
         End If
 
         If cfgConn.Enabled = False Then
-            idx = ImageLists.RealTimeStatuses.GetOverlayedImageIndex(idx, ImageLists.RealTimeStatuses.Overlay.Disabled)
+            idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.GetOverlayedImageIndex(idx, DortaTra.WinForms.ImageLists.RealTimeStatuses.Overlay.Disabled)
         End If
 
         Return idx
@@ -743,7 +743,7 @@ Partial Public Class FormViewRealTime
     ''' status, no instrument record or no matching text, the icon stays Unassigned.
     ''' </summary>
     Private Function GetInstrumentImageIndex(ByVal cfgContact As ConfigInstrumentContact) As Integer
-        Dim idx As Integer = ImageLists.RealTimeStatuses.SS_ImageIndex.Unassigned
+        Dim idx As Integer = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.Unassigned
         Dim cfgInstrument As ConfigInstrument = Nothing
         Dim status As InstrumentContactStatus = Nothing
 
@@ -759,90 +759,90 @@ Partial Public Class FormViewRealTime
         If Not cfgInstrument Is Nothing Then
             Dim modelName As String = cfgInstrument.Model.ToLower()
             If modelName.IndexOf("handheld") >= 0 OrElse modelName.IndexOf("hh") >= 0 Then
-                idx = ImageLists.RealTimeStatuses.SS_ImageIndex.Handheld
+                idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.Handheld
             ElseIf modelName.IndexOf("solair") >= 0 Then
                 ' "110" is tested before "200" and "350", so a name containing both takes the
                 ' Solair110 icon.
                 If modelName.IndexOf("110") >= 0 Then
-                    idx = ImageLists.RealTimeStatuses.SS_ImageIndex.Solair110
+                    idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.Solair110
                 ElseIf modelName.IndexOf("200") >= 0 OrElse modelName.IndexOf("350") >= 0 Then
-                    idx = ImageLists.RealTimeStatuses.SS_ImageIndex.Solair350
+                    idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.Solair350
                 Else
-                    idx = ImageLists.RealTimeStatuses.SS_ImageIndex.Solair
+                    idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.Solair
                 End If
             ElseIf modelName.IndexOf("boulder") >= 0 Then
-                idx = ImageLists.RealTimeStatuses.SS_ImageIndex.Solair
+                idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.Solair
             ElseIf modelName.IndexOf("nanocount") >= 0 OrElse modelName.IndexOf("nc") >= 0 Then
                 If modelName.IndexOf("+") >= 0 Then
-                    idx = ImageLists.RealTimeStatuses.SS_ImageIndex.NCPlus
+                    idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.NCPlus
                 Else
-                    idx = ImageLists.RealTimeStatuses.SS_ImageIndex.NC
+                    idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.NC
                 End If
             ElseIf modelName.IndexOf("remote") >= 0 Then
                 ' Inside "remote", the substring tests for lpc, ld and 110 run before the suffix
                 ' tests. "4pn" is tested before "4p", and a bare "4" suffix last.
                 If modelName.IndexOf("lpc") >= 0 Then
-                    idx = ImageLists.RealTimeStatuses.SS_ImageIndex.RemoteLPC
+                    idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.RemoteLPC
                 ElseIf modelName.IndexOf("ld") >= 0 Then
-                    idx = ImageLists.RealTimeStatuses.SS_ImageIndex.RemoteLD
+                    idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.RemoteLD
                 ElseIf modelName.IndexOf("110") >= 0 Then
-                    idx = ImageLists.RealTimeStatuses.SS_ImageIndex.Remote110
+                    idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.Remote110
                 ElseIf modelName.EndsWith("4pn") Then
-                    idx = ImageLists.RealTimeStatuses.SS_ImageIndex.Remote4PN
+                    idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.Remote4PN
                 ElseIf modelName.EndsWith("4p") Then
-                    idx = ImageLists.RealTimeStatuses.SS_ImageIndex.Remote4P
+                    idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.Remote4P
                 ElseIf modelName.EndsWith("4v") Then
-                    idx = ImageLists.RealTimeStatuses.SS_ImageIndex.Remote4V
+                    idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.Remote4V
                 ElseIf modelName.EndsWith("4i") OrElse modelName.EndsWith("cems") Then
-                    idx = ImageLists.RealTimeStatuses.SS_ImageIndex.Remote4V
+                    idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.Remote4V
                 ElseIf modelName.EndsWith("4") Then
-                    idx = ImageLists.RealTimeStatuses.SS_ImageIndex.Remote4
+                    idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.Remote4
                 End If
             ElseIf modelName.IndexOf("amc") >= 0 Then
-                idx = ImageLists.RealTimeStatuses.SS_ImageIndex.AMC
+                idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.AMC
             ElseIf modelName.IndexOf("manifold") >= 0 Then
                 If modelName.IndexOf("mini") >= 0 OrElse modelName.IndexOf("6pt") >= 0 Then
-                    idx = ImageLists.RealTimeStatuses.SS_ImageIndex.ManifoldMini
+                    idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.ManifoldMini
                 Else
-                    idx = ImageLists.RealTimeStatuses.SS_ImageIndex.Manifold
+                    idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.Manifold
                 End If
             ElseIf modelName.IndexOf("multiplexer") >= 0 OrElse modelName.IndexOf("mux") >= 0 Then
-                idx = ImageLists.RealTimeStatuses.SS_ImageIndex.Multiplexer
+                idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.Multiplexer
             ElseIf modelName.IndexOf("rac") >= 0 Then
-                idx = ImageLists.RealTimeStatuses.SS_ImageIndex.Rac
+                idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.Rac
             ElseIf modelName.IndexOf("neptune") >= 0 Then
-                idx = ImageLists.RealTimeStatuses.SS_ImageIndex.Neptune
+                idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.Neptune
             ElseIf modelName.IndexOf("apexr") >= 0 Then
                 ' An apexr model whose name ends in "p" gets the ApexRp icon. The name cannot be
                 ' empty here, because it contains "apexr".
                 If modelName.Chars(modelName.Length - 1) = "p" Then
-                    idx = ImageLists.RealTimeStatuses.SS_ImageIndex.ApexRp
+                    idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.ApexRp
                 Else
-                    idx = ImageLists.RealTimeStatuses.SS_ImageIndex.ApexR
+                    idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.ApexR
                 End If
             ElseIf modelName.IndexOf("apexz") >= 0 Then
-                idx = ImageLists.RealTimeStatuses.SS_ImageIndex.ApexZ
+                idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.ApexZ
             ElseIf modelName.IndexOf("apexp") >= 0 Then
-                idx = ImageLists.RealTimeStatuses.SS_ImageIndex.ApexP
+                idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.ApexP
             ElseIf modelName.IndexOf("vertex") >= 0 Then
-                idx = ImageLists.RealTimeStatuses.SS_ImageIndex.Vertex
+                idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.Vertex
             ElseIf modelName.IndexOf("7017") >= 0 Then
-                idx = ImageLists.RealTimeStatuses.SS_ImageIndex.LD7017
+                idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.LD7017
             ElseIf modelName.IndexOf("7045") >= 0 Then
-                idx = ImageLists.RealTimeStatuses.SS_ImageIndex.LD7045
+                idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.SS_ImageIndex.LD7045
             End If
         End If
 
-        Dim overlay As ImageLists.RealTimeStatuses.Overlay = ImageLists.RealTimeStatuses.Overlay.None
+        Dim overlay As DortaTra.WinForms.ImageLists.RealTimeStatuses.Overlay = DortaTra.WinForms.ImageLists.RealTimeStatuses.Overlay.None
         ' Disabled takes precedence over Error. An enabled contact with no status, or with no
         ' error, gets Overlay.None.
         If cfgContact.Enabled = False Then
-            overlay = ImageLists.RealTimeStatuses.Overlay.Disabled
+            overlay = DortaTra.WinForms.ImageLists.RealTimeStatuses.Overlay.Disabled
 
         ElseIf status IsNot Nothing AndAlso status.InError() Then
-            overlay = ImageLists.RealTimeStatuses.Overlay.Error
+            overlay = DortaTra.WinForms.ImageLists.RealTimeStatuses.Overlay.Error
         End If
-        idx = ImageLists.RealTimeStatuses.GetOverlayedImageIndex(idx, overlay)
+        idx = DortaTra.WinForms.ImageLists.RealTimeStatuses.GetOverlayedImageIndex(idx, overlay)
 
         Return idx
     End Function

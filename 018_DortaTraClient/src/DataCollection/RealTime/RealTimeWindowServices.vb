@@ -21,14 +21,14 @@ Namespace DataCollection.RealTime
             AppInfo_MainFormChanged(Nothing, EventArgs.Empty)
         End Sub
 
-        Public Shared Function CreateSerialConnection() As Database.Instrumentation.IO.ConfigConnSerial
+        Public Shared Function CreateSerialConnection() As DortaTra.Database.Instrumentation.IO.ConfigConnSerial
             If Not SecurityWindowServices.ValidateCurrentUserAuthority(UserAuthorities.Admin) Then Return Nothing
-            Dim curUser As ConfigUser = Database.Database.UserServices.CurrentUser
+            Dim curUser As ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
             If curUser Is Nothing Then Return Nothing
             ' A current user whose UserID is -1 is rejected in the same way as having no user.
             If curUser.UserID = -1 Then Return Nothing
 
-            Dim cfg As Database.Instrumentation.IO.ConfigConnSerial = New Database.Instrumentation.IO.ConfigConnSerialModbus
+            Dim cfg As DortaTra.Database.Instrumentation.IO.ConfigConnSerial = New DortaTra.Database.Instrumentation.IO.ConfigConnSerialModbus
             Dim frm As FormSetupConnSerial = New FormSetupConnSerial
             If cfg Is Nothing OrElse frm Is Nothing Then Return Nothing
             frm.Config = cfg
@@ -39,17 +39,17 @@ Namespace DataCollection.RealTime
             cfg = frm.Config
 
             'Add a new connection
-            cfg.ConnectionID = Database.Instrumentation.ConnectionServices.NewConnectionID(DataStructures.Instrumentation.IO.ConnectionType.Serial)
+            cfg.ConnectionID = DortaTra.Database.Instrumentation.ConnectionServices.NewConnectionID(DataStructures.Instrumentation.IO.ConnectionType.Serial)
             ' The ID is requested only after OK, so a cancelled dialog asks for none. If Add
             ' fails, nothing is synced or logged.
-            If Not Database.Instrumentation.ConnectionServices.SerialConnections.Add(cfg) Then Return Nothing
+            If Not DortaTra.Database.Instrumentation.ConnectionServices.SerialConnections.Add(cfg) Then Return Nothing
 
             'Sync to collection thread
             Instrumentation.RealTimeServices.Update()
 
             'Add to the log
             Dim sLog As String = String.Format(DortaTra.Core.Strings.LogRTConnectionAdded, cfg.Name)
-            Database.Database.LogServices.Write(Logging.LogEntryType.Add, sLog, False)
+            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Add, sLog, False)
 
             Return cfg
         End Function
@@ -61,11 +61,11 @@ Namespace DataCollection.RealTime
             If Not SecurityWindowServices.ValidateCurrentUserAuthority(UserAuthorities.Admin) Then Return DialogResult.None
 
             'Get Config
-            Dim cfgConn As Database.Instrumentation.IO.ConfigConnSerial = Database.Instrumentation.ConnectionServices.SerialConnections(iConnID)
+            Dim cfgConn As DortaTra.Database.Instrumentation.IO.ConfigConnSerial = DortaTra.Database.Instrumentation.ConnectionServices.SerialConnections(iConnID)
             If cfgConn Is Nothing Then Return DialogResult.Abort
             ' The form is given the stored object, and nothing here writes it back. The clone is
             ' the only record of the earlier values that LogChanges compares against.
-            Dim cfgConnOriginal As Database.Instrumentation.IO.ConfigConnSerial = cfgConn.Clone
+            Dim cfgConnOriginal As DortaTra.Database.Instrumentation.IO.ConfigConnSerial = cfgConn.Clone
             If cfgConnOriginal Is Nothing Then Return DialogResult.Abort
 
             'Setup Config
@@ -84,13 +84,13 @@ Namespace DataCollection.RealTime
             Return result
         End Function
 
-        Public Shared Function CreateEthernetConnection() As Database.Instrumentation.IO.ConfigConnEthernet
+        Public Shared Function CreateEthernetConnection() As DortaTra.Database.Instrumentation.IO.ConfigConnEthernet
             If Not SecurityWindowServices.ValidateCurrentUserAuthority(UserAuthorities.Admin) Then Return Nothing
-            Dim curUser As ConfigUser = Database.Database.UserServices.CurrentUser
+            Dim curUser As ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
             If curUser Is Nothing Then Return Nothing
             If curUser.UserID = -1 Then Return Nothing
 
-            Dim cfg As Database.Instrumentation.IO.ConfigConnEthernet = New Database.Instrumentation.IO.ConfigConnEthernetModbus
+            Dim cfg As DortaTra.Database.Instrumentation.IO.ConfigConnEthernet = New DortaTra.Database.Instrumentation.IO.ConfigConnEthernetModbus
             Dim frm As FormSetupConnEthernet = New FormSetupConnEthernet
             If cfg Is Nothing OrElse frm Is Nothing Then Return Nothing
             frm.Config = cfg
@@ -99,20 +99,20 @@ Namespace DataCollection.RealTime
             cfg = frm.Config
 
             'Add the connection
-            cfg.ConnectionID = Database.Instrumentation.ConnectionServices.NewConnectionID(DataStructures.Instrumentation.IO.ConnectionType.Ethernet)
-            If Not Database.Instrumentation.ConnectionServices.EthernetConnections.Add(cfg) Then Return Nothing
+            cfg.ConnectionID = DortaTra.Database.Instrumentation.ConnectionServices.NewConnectionID(DataStructures.Instrumentation.IO.ConnectionType.Ethernet)
+            If Not DortaTra.Database.Instrumentation.ConnectionServices.EthernetConnections.Add(cfg) Then Return Nothing
 
             'Sync to collection thread
             Instrumentation.RealTimeServices.Update()
 
             'Add to the log
             Dim sLog As String = String.Format(DortaTra.Core.Strings.LogRTConnectionAdded, cfg.Name)
-            Database.Database.LogServices.Write(Logging.LogEntryType.Add, sLog, False)
+            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Add, sLog, False)
 
             Return cfg
         End Function
 
-        Public Shared Function CreateDiscoveredEthernetConncection(apex As WpfForms.ApexZ.ApexDiscoveryInfo) As Database.Instrumentation.IO.ConfigConnEthernet
+        Public Shared Function CreateDiscoveredEthernetConncection(apex As WpfForms.ApexZ.ApexDiscoveryInfo) As DortaTra.Database.Instrumentation.IO.ConfigConnEthernet
 
             'Parse IP Address
             Dim discoveredIPAddress As Net.IPAddress = Net.IPAddress.Parse(apex.IpAddress)
@@ -121,7 +121,7 @@ Namespace DataCollection.RealTime
             Dim discoveredPort As Integer = CUShort(apex.IpPort)
 
             'Check if we already have an Ethernet Connection with this IP Address
-            For Each cfgEthernet As Database.Instrumentation.IO.ConfigConnEthernet In Database.Instrumentation.ConnectionServices.EthernetConnections
+            For Each cfgEthernet As DortaTra.Database.Instrumentation.IO.ConfigConnEthernet In DortaTra.Database.Instrumentation.ConnectionServices.EthernetConnections
                 If cfgEthernet Is Nothing Then Continue For
                 ' Uniqueness is checked on the IP address alone. A second device at the same
                 ' address is refused even if it uses a different port.
@@ -132,36 +132,36 @@ Namespace DataCollection.RealTime
             Next
 
             'Create local variable to newly connection
-            Dim cfg As Database.Instrumentation.IO.ConfigConnEthernet = Nothing
+            Dim cfg As DortaTra.Database.Instrumentation.IO.ConfigConnEthernet = Nothing
             Dim apexType As String = apex.ApexType.ToLower
             ' The type match ignores case and matches any substring. "json" is tested first, so a
             ' type containing both words becomes a websocket connection. Any other type returns
             ' Nothing without a message.
             If apexType.Contains("json") Then
-                cfg = New Database.ConfigConnWebsocket
+                cfg = New DortaTra.Database.ConfigConnWebsocket
             ElseIf apexType.Contains("modbus") Then
                 ' Modbus devices always use port 502, whatever port discovery reported.
                 discoveredPort = 502
-                cfg = New Database.Instrumentation.IO.ConfigConnEthernetModbus
+                cfg = New DortaTra.Database.Instrumentation.IO.ConfigConnEthernetModbus
             Else
                 Return Nothing
             End If
 
             'Set default values
-            cfg.ConnectionID = Database.Instrumentation.ConnectionServices.NewConnectionID(DataStructures.Instrumentation.IO.ConnectionType.Auto)
+            cfg.ConnectionID = DortaTra.Database.Instrumentation.ConnectionServices.NewConnectionID(DataStructures.Instrumentation.IO.ConnectionType.Auto)
             cfg.Enabled = True
             cfg.IPAddress = discoveredIPAddress
             cfg.Port = discoveredPort
 
             'Add the connection
-            If Not Database.Instrumentation.ConnectionServices.EthernetConnections.Add(cfg) Then Return Nothing
+            If Not DortaTra.Database.Instrumentation.ConnectionServices.EthernetConnections.Add(cfg) Then Return Nothing
 
             'Sync to collection thread
             Instrumentation.RealTimeServices.Update()
 
             'Add to the log
             Dim sLog As String = String.Format(DortaTra.Core.Strings.LogRTConnectionAdded, cfg.Name)
-            Database.Database.LogServices.Write(Logging.LogEntryType.Add, sLog, False)
+            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Add, sLog, False)
 
             Return cfg
         End Function
@@ -170,9 +170,9 @@ Namespace DataCollection.RealTime
             If Not SecurityWindowServices.ValidateCurrentUserAuthority(UserAuthorities.Admin) Then Return DialogResult.None
 
             'Get Config
-            Dim cfgConn As Database.Instrumentation.IO.ConfigConnEthernet = Database.Instrumentation.ConnectionServices.EthernetConnections(iConnID)
+            Dim cfgConn As DortaTra.Database.Instrumentation.IO.ConfigConnEthernet = DortaTra.Database.Instrumentation.ConnectionServices.EthernetConnections(iConnID)
             If cfgConn Is Nothing Then Return DialogResult.Abort
-            Dim cfgConnOriginal As Database.Instrumentation.IO.ConfigConnEthernet = cfgConn.Clone
+            Dim cfgConnOriginal As DortaTra.Database.Instrumentation.IO.ConfigConnEthernet = cfgConn.Clone
             If cfgConnOriginal Is Nothing Then Return DialogResult.Abort
 
             'Setup Config
@@ -194,7 +194,7 @@ Namespace DataCollection.RealTime
         Public Shared Function CreateInstrumentContact(cfgConn As DataStructures.Instrumentation.IO.ConfigConn) As DataStructures.Instrumentation.Drivers.ConfigInstrumentContact
             If cfgConn Is Nothing Then Return Nothing
             If Not SecurityWindowServices.ValidateCurrentUserAuthority(UserAuthorities.Admin) Then Return Nothing
-            Dim curUser As ConfigUser = Database.Database.UserServices.CurrentUser
+            Dim curUser As ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
             If curUser Is Nothing Then Return Nothing
             If curUser.UserID = -1 Then Return Nothing
 
@@ -203,7 +203,7 @@ Namespace DataCollection.RealTime
                 ' The limit counts contacts across all connections, and the check is ">=".
                 ' Example: with MaxInstruments = 10 and 10 contacts already stored, the 11th is
                 ' refused.
-                If Database.Instrumentation.InstrumentContactServices.InstrumentContacts.Count >= Instrumentation.RealTimeServices.MaxInstruments Then
+                If DortaTra.Database.Instrumentation.InstrumentContactServices.InstrumentContacts.Count >= Instrumentation.RealTimeServices.MaxInstruments Then
                     'Report error and exit
                     Dim sInfo As String = Core.Strings.ErrorRTInstrumentContactCantAddMore
                     sInfo = String.Format(sInfo, Instrumentation.RealTimeServices.MaxInstruments.ToString)
@@ -213,7 +213,7 @@ Namespace DataCollection.RealTime
             End If
 
             'Check if we have Exceeded the number of instruments that can be attached to a connection
-            Dim ioConn As DataStructures.Instrumentation.IO.IoConn = Database.Instrumentation.ConnectionServices.GetIoConnectionsByType(cfgConn.ConnectionType)(cfgConn.ConnectionID)
+            Dim ioConn As DataStructures.Instrumentation.IO.IoConn = DortaTra.Database.Instrumentation.ConnectionServices.GetIoConnectionsByType(cfgConn.ConnectionType)(cfgConn.ConnectionID)
             ' When the connection has no live IoConn, the per-connection limit is skipped.
             If ioConn IsNot Nothing Then
                 If ioConn.Drivers.Count >= cfgConn.MaxInstruments Then
@@ -232,8 +232,8 @@ Namespace DataCollection.RealTime
             ' stored if the dialog returns OK and both Adds succeed.
             Dim cfgDriver As DataStructures.Instrumentation.Drivers.ConfigDriver = Instrumentation.Drivers.DriverFactory.MakeConfig(DataStructures.Instrumentation.Drivers.DriverTypeID.Modbus)
             If cfgContact Is Nothing OrElse cfgDriver Is Nothing Then Return Nothing
-            cfgDriver.DriverID = Database.DriverServices.NewDriverID
-            cfgContact.ContactID = Database.Instrumentation.InstrumentContactServices.NewInstrumentContactID
+            cfgDriver.DriverID = DortaTra.Database.DriverServices.NewDriverID
+            cfgContact.ContactID = DortaTra.Database.Instrumentation.InstrumentContactServices.NewInstrumentContactID
             cfgContact.ConnectionID = cfgConn.ConnectionID
             cfgContact.ConnectionType = cfgConn.ConnectionType
             cfgContact.DriverID = cfgDriver.DriverID
@@ -248,17 +248,17 @@ Namespace DataCollection.RealTime
             If frm.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Return Nothing
 
             'Add to the Data Stores
-            If Not Database.DriverServices.Drivers.Add(cfgDriver) Then Return Nothing
+            If Not DortaTra.Database.DriverServices.Drivers.Add(cfgDriver) Then Return Nothing
             ' The driver is stored before the contact, so the DriverID the contact refers to is
             ' already present in Drivers when the contact is added.
-            If Not Database.Instrumentation.InstrumentContactServices.InstrumentContacts.Add(cfgContact) Then Return Nothing
+            If Not DortaTra.Database.Instrumentation.InstrumentContactServices.InstrumentContacts.Add(cfgContact) Then Return Nothing
 
             'Sync to collection thread
             Instrumentation.RealTimeServices.Update()
 
             'Add to the log
             Dim sLog As String = String.Format(DortaTra.Core.Strings.LogRTInstrumentContactAdded, cfgContact.InstrumentAddress.ToString, cfgConn.Name)
-            Database.Database.LogServices.Write(Logging.LogEntryType.Add, sLog, False)
+            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Add, sLog, False)
 
             'Return new config to calling routine
             Return cfgContact
@@ -279,8 +279,8 @@ Namespace DataCollection.RealTime
             Dim cfgContact As DataStructures.Instrumentation.Drivers.ConfigInstrumentContact = New DataStructures.Instrumentation.Drivers.ConfigInstrumentContact
             Dim cfgDriver As DataStructures.Instrumentation.Drivers.ConfigDriver = Instrumentation.Drivers.DriverFactory.MakeConfig(DataStructures.Instrumentation.Drivers.DriverTypeID.ApexHandler)
             If cfgContact Is Nothing OrElse cfgDriver Is Nothing Then Return Nothing
-            cfgDriver.DriverID = Database.DriverServices.NewDriverID
-            cfgContact.ContactID = Database.Instrumentation.InstrumentContactServices.NewInstrumentContactID
+            cfgDriver.DriverID = DortaTra.Database.DriverServices.NewDriverID
+            cfgContact.ContactID = DortaTra.Database.Instrumentation.InstrumentContactServices.NewInstrumentContactID
             cfgContact.ConnectionID = cfgConn.ConnectionID
             cfgContact.ConnectionType = cfgConn.ConnectionType
             cfgContact.DriverID = cfgDriver.DriverID
@@ -290,7 +290,7 @@ Namespace DataCollection.RealTime
             ' 1 and 2 return contacts and 3 does not, the location is 3.
             For locationNum As Integer = 1 To 999
                 Dim existingContact As DataStructures.Instrumentation.Drivers.ConfigInstrumentContact
-                existingContact = Database.Instrumentation.InstrumentContactServices.InstrumentContacts(locationNum)
+                existingContact = DortaTra.Database.Instrumentation.InstrumentContactServices.InstrumentContacts(locationNum)
 
                 If existingContact Is Nothing Then
                     'break when existing contact is nothing 
@@ -313,15 +313,15 @@ Namespace DataCollection.RealTime
             cfgContact.DataBufferDownloadEnabled = False
 
             'Add to the Data Stores
-            If Not Database.DriverServices.Drivers.Add(cfgDriver) Then Return Nothing
-            If Not Database.Instrumentation.InstrumentContactServices.InstrumentContacts.Add(cfgContact) Then Return Nothing
+            If Not DortaTra.Database.DriverServices.Drivers.Add(cfgDriver) Then Return Nothing
+            If Not DortaTra.Database.Instrumentation.InstrumentContactServices.InstrumentContacts.Add(cfgContact) Then Return Nothing
 
             'Sync to collection thread
             Instrumentation.RealTimeServices.Update()
 
             'Add to the log
             Dim sLog As String = String.Format(DortaTra.Core.Strings.LogRTInstrumentContactAdded, cfgContact.InstrumentAddress.ToString, cfgConn.Name)
-            Database.Database.LogServices.Write(Logging.LogEntryType.Add, sLog, False)
+            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Add, sLog, False)
 
             'Return new config to calling routine
             Return cfgContact
@@ -356,8 +356,8 @@ Namespace DataCollection.RealTime
             If cfgContact Is Nothing OrElse cfgDriver Is Nothing Then Return Nothing
 
             'Set default values
-            cfgDriver.DriverID = Database.DriverServices.NewDriverID
-            cfgContact.ContactID = Database.Instrumentation.InstrumentContactServices.NewInstrumentContactID
+            cfgDriver.DriverID = DortaTra.Database.DriverServices.NewDriverID
+            cfgContact.ContactID = DortaTra.Database.Instrumentation.InstrumentContactServices.NewInstrumentContactID
             cfgContact.ConnectionID = cfgConn.ConnectionID
             cfgContact.ConnectionType = cfgConn.ConnectionType
             cfgContact.DriverID = cfgDriver.DriverID
@@ -439,15 +439,15 @@ Namespace DataCollection.RealTime
             cfgContact.DataBufferDownloadEnabled = instrumentProp.DataBufferEnable
             cfgContact.DeleteDataBufferEnabled = False
             'Add to the Data Stores
-            If Not Database.DriverServices.Drivers.Add(cfgDriver) Then Return Nothing
-            If Not Database.Instrumentation.InstrumentContactServices.InstrumentContacts.Add(cfgContact) Then Return Nothing
+            If Not DortaTra.Database.DriverServices.Drivers.Add(cfgDriver) Then Return Nothing
+            If Not DortaTra.Database.Instrumentation.InstrumentContactServices.InstrumentContacts.Add(cfgContact) Then Return Nothing
 
             'Sync to collection thread
             Instrumentation.RealTimeServices.Update()
 
             'Add to the log
             Dim sLog As String = String.Format(DortaTra.Core.Strings.LogRTInstrumentContactAdded, cfgContact.InstrumentAddress.ToString, cfgConn.Name)
-            Database.Database.LogServices.Write(Logging.LogEntryType.Add, sLog, False)
+            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Add, sLog, False)
 
             'Return new config to calling routine
             Return cfgContact
@@ -457,10 +457,10 @@ Namespace DataCollection.RealTime
             If Not SecurityWindowServices.ValidateCurrentUserAuthority(UserAuthorities.Admin) Then Return DialogResult.None
 
             'Make copies of the original config value in case we need to log any changes
-            Dim cfgContact As DataStructures.Instrumentation.Drivers.ConfigInstrumentContact = Database.Instrumentation.InstrumentContactServices.InstrumentContacts(iContactID)
+            Dim cfgContact As DataStructures.Instrumentation.Drivers.ConfigInstrumentContact = DortaTra.Database.Instrumentation.InstrumentContactServices.InstrumentContacts(iContactID)
             If cfgContact Is Nothing Then Return DialogResult.Abort
             ' A contact whose DriverID has no driver cannot be edited and returns Abort.
-            Dim cfgDriver As DataStructures.Instrumentation.Drivers.ConfigDriver = Database.DriverServices.Drivers(cfgContact.DriverID)
+            Dim cfgDriver As DataStructures.Instrumentation.Drivers.ConfigDriver = DortaTra.Database.DriverServices.Drivers(cfgContact.DriverID)
             If cfgDriver Is Nothing Then Return DialogResult.Abort
             ' Both the contact and its driver are cloned before editing, because the form can
             ' change either one, and each is logged against its own snapshot.

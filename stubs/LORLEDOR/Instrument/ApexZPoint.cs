@@ -1,0 +1,188 @@
+// Stands in for ApexZPoint of the absent LORLEDOR.Instrument.Class library, written from its caller
+// (005's DriverRtApexZ): an ApexZ unit served by the driver plug-in that 017's DriverManager found
+// for it (026's SocketDriver). The driver's type lives in a plug-in assembly, so it is called late
+// bound; its samples and status changes arrive through its OnNewSample and OnStatusChanged events.
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Reflection;
+using LORLEDOR.Communication;
+using LORLEDOR.Core;
+using LORLEDOR.DataStructures;
+
+namespace LORLEDOR.Instrument.Class.ApexZPoint
+{
+    public class ApexZPoint : InstrumentPoint
+    {
+        private static readonly string[] InformationSettings =
+        {
+            "Serial Number", "Model Name", "Product Name", "Firmware Version", "Flow Rate", "Flow Unit",
+            "Sample Time", "Hold Time", "Initial Delay", "Sample Cycle", "Calibration Due Date", "Location Number",
+        };
+
+        private readonly dynamic driver;
+
+        public ApexZPoint(Guid id, IConnectionPoint connectionPoint, int location, IEnumerable<KeyValuePair<string, string>> settings, object driver)
+            : base(id, connectionPoint, location, settings)
+        {
+            this.driver = driver;
+            Structure.Status = new ApexZDeviceStatus();
+            Subscribe("OnNewSample", nameof(DriverSample));
+            Subscribe("OnStatusChanged", nameof(DriverStatus));
+        }
+
+        public object Driver => driver;
+
+        public ApexZDeviceStatus ApexZDeviceStatus => Structure.Status as ApexZDeviceStatus;
+
+        private void Subscribe(string eventName, string handlerName)
+        {
+            EventInfo info = ((object)driver).GetType().GetEvent(eventName);
+            if (info == null)
+            {
+                return;
+            }
+            MethodInfo handler = typeof(ApexZPoint).GetMethod(handlerName, BindingFlags.Instance | BindingFlags.NonPublic);
+            info.AddEventHandler(driver, Delegate.CreateDelegate(info.EventHandlerType, this, handler));
+        }
+
+        private void DriverSample(IDeviceRecord record)
+        {
+            if (record == null || !Structure.Status.Running)
+            {
+                return;
+            }
+            Structure.Status.Communicating = true;
+            Structure.Status.LastContact = DateTimeOffset.Now;
+            RaiseSample(record);
+        }
+
+        private void DriverStatus(Dictionary<string, object> status)
+        {
+            var list = new List<KeyValuePair<string, bool>>();
+            foreach (var item in status ?? new Dictionary<string, object>())
+            {
+                bool flag;
+                if (item.Value != null && bool.TryParse(item.Value.ToString(), out flag))
+                {
+                    list.Add(new KeyValuePair<string, bool>(item.Key, flag));
+                }
+            }
+            Structure.Status.StatusList = list;
+            bool? usersEnabled = list.Where(s => string.Equals(s.Key, "Users Enabled", StringComparison.OrdinalIgnoreCase)).Select(s => (bool?)s.Value).FirstOrDefault();
+            if (usersEnabled.HasValue)
+            {
+                ApexZDeviceStatus.UsersEnabled = usersEnabled;
+            }
+            RaiseMessage(MessageType.UpdateStatus, Structure);
+        }
+
+        /// <summary>
+        /// Reads the unit's identity and timing settings.
+        /// </summary>
+        public override bool Initialize()
+        {
+            if (!(bool)driver.Initialize(false, null))
+            {
+                return false;
+            }
+            IDictionary<string, ISetting> read = driver.Read((IEnumerable<string>)InformationSettings, null);
+            Func<string, string> text = name => read != null && read.ContainsKey(name) && read[name]?.Data != null ? read[name].Data.ToString() : null;
+            int number;
+            DateTime date;
+            IDeviceSettings settings = Structure.Settings;
+            settings.SerialNumber = text("Serial Number") ?? settings.SerialNumber;
+            settings.ModelName = text("Model Name") ?? settings.ModelName;
+            settings.ProductName = text("Product Name") ?? settings.ProductName;
+            settings.FirmwareVersion = text("Firmware Version") ?? settings.FirmwareVersion;
+            settings.FlowRate = text("Flow Rate") == null ? settings.FlowRate : (text("Flow Rate") + " " + text("Flow Unit")).Trim();
+            if (int.TryParse(text("Sample Time"), out number)) settings.SampleTime = number;
+            if (int.TryParse(text("Hold Time"), out number)) settings.HoldTime = number;
+            if (int.TryParse(text("Initial Delay"), out number)) settings.InitialDelay = number;
+            if (int.TryParse(text("Sample Cycle"), out number)) settings.SampleCycles = number;
+            if (DateTime.TryParse(text("Calibration Due Date"), out date)) settings.CalibrationDueDate = date;
+            Structure.Status.Initialized = true;
+            Structure.Status.Communicating = true;
+            RaiseMessage(MessageType.UpdateSettings, Structure);
+            return true;
+        }
+
+        public override bool Start()
+        {
+            Structure.Status.Running = true;
+            bool started = (bool)driver.Start(false, null);
+            Structure.Status.Sampling = started;
+            RaiseMessage(MessageType.UpdateStatus, Structure);
+            return started;
+        }
+
+        public override bool Stop()
+        {
+            bool stopped = (bool)driver.Stop(false, null);
+            Structure.Status.Running = !stopped && Structure.Status.Running;
+            Structure.Status.Sampling = !stopped && Structure.Status.Sampling;
+            RaiseMessage(MessageType.UpdateStatus, Structure);
+            return stopped;
+        }
+
+        protected override IDeviceRecord Poll()
+        {
+            // Samples are pushed by the unit.
+            return null;
+        }
+
+        public override bool ProcessCommand(string command, IEnumerable<KeyValuePair<string, string>> settings)
+        {
+            return (bool)driver.ProcessCommand(command, settings ?? Enumerable.Empty<KeyValuePair<string, string>>(), null);
+        }
+
+        protected override bool ApplySetting(string key, string value)
+        {
+            ISetting setting = driver.GetSetting(key);
+            if (setting == null)
+            {
+                return false;
+            }
+            setting.Data = value;
+            // A location the unit does not have raises InvalidLocationException to the caller.
+            if (!(bool)driver.Write(setting, null))
+            {
+                return false;
+            }
+            return base.ApplySetting(key, value);
+        }
+
+        public override bool UpdateClock(DateTimeOffset? time = null)
+        {
+            DateTimeOffset? set = time.HasValue ? driver.SetClock(time.Value, null) : driver.UpdateClock(null);
+            return set.HasValue;
+        }
+
+        public List<IDeviceRecord> GetHistoricData(int page = 1, int pageSize = 1000, DateTime? startDateTime = null, DateTime? endDateTime = null)
+        {
+            return driver.GetHistoricData(page, pageSize, startDateTime, endDateTime, new List<int> { Structure.Settings.Location }, false);
+        }
+
+        public int GetHistoricDataCount(DateTime? startDateTime = null, DateTime? endDateTime = null)
+        {
+            return driver.GetHistoricDataCount(startDateTime, endDateTime, new List<int> { Structure.Settings.Location }, false);
+        }
+
+        public Dictionary<string, object> GetDataBufferStats()
+        {
+            return driver.GetDataBufferStats(false);
+        }
+
+        public override void Dispose()
+        {
+            base.Dispose();
+            try
+            {
+                ((IDisposable)driver).Dispose();
+            }
+            catch (Exception)
+            {
+            }
+        }
+    }
+}
