@@ -1,7 +1,9 @@
 using System.ComponentModel;
 
+namespace QuaveTix.Helpers
+{
 // A file that contains PropertyChangedEventArgs for string literals in the UI Controls.
-static class dx
+internal static class EventArgsCache
 {
     internal static readonly PropertyChangedEventArgs Apex = new PropertyChangedEventArgs("Apex");
     internal static readonly PropertyChangedEventArgs AuditLogs = new PropertyChangedEventArgs("AuditLogs");
@@ -37,4 +39,5 @@ static class dx
     internal static readonly PropertyChangedEventArgs SerialNumber = new PropertyChangedEventArgs("SerialNumber");
     internal static readonly PropertyChangedEventArgs TotalRecords = new PropertyChangedEventArgs("TotalRecords");
     internal static readonly PropertyChangedEventArgs User = new PropertyChangedEventArgs("User");
+}
 }

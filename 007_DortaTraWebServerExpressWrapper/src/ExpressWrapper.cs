@@ -15,7 +15,7 @@ using DortaTra.WebServer.ExpressWrapper.Services.Log;
 using DortaTra.WebServer.ExpressWrapper.Services.Status;
 using DortaTra.WebServer.ExpressWrapper.Services.User;
 using Security;
-using DortaTra.Database.Database.DatabaseServices;
+using static DortaTra.Database.Database.DatabaseServices;
 using Logging;
 
 namespace DortaTra.WebServer.ExpressWrapper

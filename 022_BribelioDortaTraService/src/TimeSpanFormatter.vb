@@ -10,6 +10,7 @@ Public Class TimeSpanFormatter
         Approximate = 0
         ShortTime
         LongDaysShortTime
+        LocalizedDays = Approximate
     End Enum
 
     Public Sub New()

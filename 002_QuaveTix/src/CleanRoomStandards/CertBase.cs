@@ -1,4 +1,4 @@
-using GalriNorDriver.v101.Concretes;
+using ApexZDriver.v101.Concretes;
 using System;
 using System.Collections.Generic;
 using System.Linq;

@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using GalriNorDriver.v101.Concretes;
+using ApexZDriver.v101.Concretes;
 
 namespace QuaveTix.CleanRoomStandards
 {

@@ -6,7 +6,6 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Data;
 using System.Windows.Input;
-using QuaveTix.Models;
 using QuaveTix.ViewModels;
 using Telerik.Windows.Controls;
 

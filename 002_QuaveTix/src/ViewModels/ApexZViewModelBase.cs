@@ -156,6 +156,18 @@ namespace QuaveTix.ViewModels
             return vm;
         }
 
+        /// <summary>
+        /// Null when no location is left in NO ROOM or the room limit is reached; otherwise the
+        /// room is numbered, takes the first free location and is added.
+        /// </summary>
+        public Room CreateRoom(string name)
+        {
+            var newRoom = this.Rooms.CreateRoom();
+            if (newRoom == null) return null;
+            newRoom.Name = name;
+            return this.Rooms.InsertRoom(newRoom)?.Room;
+        }
+
         public QuaveTix.ViewModels.Users.UserViewModel CreateUser(QuaveTix.ViewModels.Users.UserViewModel user)
         {
             this.Users.Add(user);
@@ -169,6 +181,9 @@ namespace QuaveTix.ViewModels
         /// </summary>
         public bool DeleteRecipe(RecipeViewModel recipe)
         {
+            // Its room drops the number first, so the rooms' renumbering below cannot leave a
+            // stale entry that now names the next recipe.
+            recipe.MoveToNoRoom(this.Rooms.NoRoom);
             this.Recipes.Remove(recipe);
             foreach (var recip in this.Recipes)
             {
@@ -208,6 +223,8 @@ namespace QuaveTix.ViewModels
                 Rooms = this.Rooms.GetRooms(),
                 Users = this.Users.Where(u => u is QuaveTix.ViewModels.Users.UserViewModel).Select(u => ((QuaveTix.ViewModels.Users.UserViewModel)u).User).ToList(),
                 Locations = this.Locations.GetLocations(),
+                // Without the settings an uploaded file can never be taken whole by an instrument.
+                Settings = this.Settings,
                 Validation = this.Validation
             };
             return config;

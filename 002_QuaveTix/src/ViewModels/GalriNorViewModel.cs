@@ -1,8 +1,6 @@
-using GalriNorDriver.Communication;
-using GalriNorDriver.Concretes.ParameterTypes;
-using GalriNorDriver.v101;
-using GalriNorDriver.v101.Concretes;
-using GalriNorDriver.v200;
+using ApexZDriver.Communication;
+using ApexZDriver.v101;
+using ApexZDriver.v101.Concretes;
 using QuaveTix.Helpers;
 using QuaveTix.ViewModels.Locations;
 using QuaveTix.ViewModels.Rooms;
@@ -12,8 +10,8 @@ using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Linq;
 using System.Threading.Tasks;
-using Location = GalriNorDriver.v101.Concretes.Location;
-using Room = GalriNorDriver.v101.Concretes.Room;
+using Location = ApexZDriver.v101.Concretes.Location;
+using Room = ApexZDriver.v101.Concretes.Room;
 
 namespace QuaveTix.ViewModels
 {
@@ -21,26 +19,26 @@ namespace QuaveTix.ViewModels
   /// View model for one instrument. It loads calibration, config, settings and status, and writes
   /// edited config and settings back.
   /// </summary>
-  public class GalriNorViewModel : GalriNorViewModelBase
+  public class ApexZViewModel : ApexZViewModelBase
   {
-    public GalriNorViewModel(GalriNorInstrument instrument)
+    public ApexZViewModel(ApexZInstrument instrument)
     {
       Instrument = instrument;
       Recipes = new ObservableCollection<RecipeViewModel>();
       Users = new ObservableCollection<IUserViewModel>();
-      GalriNorSettingsViewModel = new GalriNorSettingsViewModel();
+      ApexZSettingsViewModel = new ApexZSettingsViewModel();
     }
 
-    private GalriNorSettingsViewModel _GalriNorSettingsViewModel;
-    public GalriNorSettingsViewModel GalriNorSettingsViewModel
+    private ApexZSettingsViewModel _ApexZSettingsViewModel;
+    public ApexZSettingsViewModel ApexZSettingsViewModel
     {
-      get => _GalriNorSettingsViewModel;
+      get => _ApexZSettingsViewModel;
       set
       {
-        if (Equals(_GalriNorSettingsViewModel, value))
+        if (Equals(_ApexZSettingsViewModel, value))
           return;
-        _GalriNorSettingsViewModel = value;
-        OnPropertyChanged(nameof(GalriNorSettingsViewModel));
+        _ApexZSettingsViewModel = value;
+        OnPropertyChanged(nameof(ApexZSettingsViewModel));
       }
     }
 
@@ -57,8 +55,8 @@ namespace QuaveTix.ViewModels
       }
     }
 
-    private GalriNorInstrument _Instrument;
-    public GalriNorInstrument Instrument
+    private ApexZInstrument _Instrument;
+    public ApexZInstrument Instrument
     {
       get => _Instrument;
       set
@@ -97,7 +95,11 @@ namespace QuaveTix.ViewModels
       }
     }
 
-    public override async Task<bool> Close() => await Instrument.Close();
+    public override async Task<bool> Close()
+    {
+      await Instrument.Close();
+      return true;
+    }
     public async Task<CurrentSettings> GetCurrentSettings() => await Instrument.GetCurrentSettings().ConfigureAwait(true);
 
 

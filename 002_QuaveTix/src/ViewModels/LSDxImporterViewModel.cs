@@ -1,6 +1,5 @@
-using GalriNorDriver.v101;
-using GalriNorDriver.v101.Concretes;
-using GalriNorDriver.v101.LSDxFileFormat;
+using ApexZDriver.v200.Concretes;
+using ApexZDriver.v200.LSDxFileFormat;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -136,14 +135,14 @@ namespace QuaveTix.ViewModels
 
       // The Progress is created on the thread that calls Init. It posts NewRecord back to that
       // thread's context, so bindings update there. Parse exceptions are not caught.
-      return await file.ParseFile(new Progress<LSDxFile.ProgressReport>(NewRecord));
+      return await file.ParseFile(new Progress<ProgressReport>(NewRecord));
     }
 
     /// <summary>
     /// Each report carries running totals, not increments. Setters skip values that have not
     /// changed, so those raise no event.
     /// </summary>
-    private void NewRecord(LSDxFile.ProgressReport update)
+    private void NewRecord(ProgressReport update)
     {
       ModelName = update.ModelName;
       SerialNumber = update.SerialNumber;

@@ -6,7 +6,7 @@ using System.Linq;
 using System.Threading;
 using System.Threading.Tasks;
 using System.Timers;
-using System.Windows.Threading;
+using System.ComponentModel;
 using ExpressDconTester.ExpressWrappers;
 using Bribelio.Core;
 using Logging;
@@ -125,6 +125,11 @@ namespace Instrumentation
             };
             s_timRecordDateTime.Elapsed += (object sender, ElapsedEventArgs args) =>
             {
+                // SystemEvents.TimeChanged is raised on Windows only; elsewhere a jump between two
+                // ticks stands in for it.
+                if (Environment.OSVersion.Platform != PlatformID.Win32NT
+                    && (DateTime.Now - s_dtRecentSystemTime).Duration() > s_clockChangeDetector.TimeThreshold)
+                    SystemEvents_TimeChanged(sender, args);
                 s_dtRecentSystemTime = DateTime.Now;
             };
             InstrumentServices.ModifiedInstrument += ConnectionServices.InstrumentServices_ModifiedInstrument;
@@ -242,7 +247,7 @@ namespace Instrumentation
                         foreach (Driver driver in ioConn.Drivers)
                         {
                             if (driver is DortaTra.Database.Instrumentation.Drivers.DriverRt
-                                && (driver.DriverState != DriverState.STOPPED)
+                                && (driver.DriverState != DriverState.Stopped)
                                 )
                                 return true;
                         }
@@ -487,7 +492,7 @@ namespace Instrumentation
             {
                 if (configDriverParam == null) continue;
 
-                text2 = cfgOld.Parameters[configDriverParam.Key];
+                text2 = cfgOld.Parameters.get_Param(configDriverParam.Key);
                 text2 = Drivers.DriverFactory.GetParamValueName(configDriverParam.Key, text2);
                 text3 = configDriverParam.Value;
                 text3 = Drivers.DriverFactory.GetParamValueName(configDriverParam.Key, text3);
@@ -506,7 +511,7 @@ namespace Instrumentation
 
                 text2 = configDriverParam.Value;
                 text2 = Drivers.DriverFactory.GetParamValueName(configDriverParam.Key, text2);
-                text3 = cfgNew.Parameters[configDriverParam.Key];
+                text3 = cfgNew.Parameters.get_Param(configDriverParam.Key);
                 text3 = Drivers.DriverFactory.GetParamValueName(configDriverParam.Key, text3);
 
                 if (text2.Length > 0 && text3.Length <= 0)
@@ -521,7 +526,7 @@ namespace Instrumentation
             {
                 if (configDriverParam == null) continue;
 
-                text2 = cfgOld.Parameters[configDriverParam.Key];
+                text2 = cfgOld.Parameters.get_Param(configDriverParam.Key);
                 text2 = Drivers.DriverFactory.GetParamValueName(configDriverParam.Key, text2);
                 text3 = configDriverParam.Value;
                 text3 = Drivers.DriverFactory.GetParamValueName(configDriverParam.Key, text3);
@@ -560,11 +565,11 @@ namespace Instrumentation
                     ConfigDriver configDriver = DriverServices.Drivers[ic.DriverID];
                     if (configDriver != null && configDriver.Parameters != null)
                     {
-                        if (configDriver.DriverType.ID == DriverTypeID.LORLEDOR_DCBASE)
+                        if (configDriver.DriverType.ID == DriverTypeID.RtLorledorApc)
                         {
                             var val = string.Empty;
                             var lorledor1SecondDataUpdate = false;
-                            val = configDriver.Parameters["one_sec_data_update"];
+                            val = configDriver.Parameters.get_Param("one_sec_data_update");
                             if (val.Length > 0)
                             {
                                 // The parameter is stored as a number string, so "0" means false
@@ -577,13 +582,13 @@ namespace Instrumentation
                                 lorledor1SecondDataUpdate = false;
                             }
 
-                            if (lorledor1SecondDataUpdate && checkType == SampleTimeTypeToCheck.SampleTimeTypeTo1Sec)
+                            if (lorledor1SecondDataUpdate && checkType == SampleTimeTypeToCheck.OneSecDataUpdate)
                             {
                                 count++;
                             }
-                            else if (!lorledor1SecondDataUpdate && SampleTimeTypeToCheck.SampleTimeTypeTo30Sec == checkType)
+                            else if (!lorledor1SecondDataUpdate && SampleTimeTypeToCheck.Sub30SecSampleTime == checkType)
                             {
-                                val = configDriver.Parameters["sample_time"];
+                                val = configDriver.Parameters.get_Param("sample_time");
                                 // sample_time must hold an integer here, otherwise int.Parse
                                 // throws.
                                 if (int.Parse(val) < 30) count++;
@@ -594,9 +599,9 @@ namespace Instrumentation
             }
             switch (checkType)
             {
-                case SampleTimeTypeToCheck.SampleTimeTypeTo1Sec:
+                case SampleTimeTypeToCheck.OneSecDataUpdate:
                     return count < 1;
-                case SampleTimeTypeToCheck.SampleTimeTypeTo30Sec:
+                case SampleTimeTypeToCheck.Sub30SecSampleTime:
                     return count < 10;
             }
             return true;
@@ -631,8 +636,8 @@ namespace Instrumentation
             if (!ConnectionServices.RemoveConnectionsWithoutConfig()) return false;
             if (!ConnectionServices.RemoveConnectionsWithoutDrivers()) return false;
             if (!DriverServices.StopDisabledDrivers()) return false;
-            IoConnCollection colIoConnSerial = ConnectionServices.GetIoConnectionsByType(ConnectionType.SERIAL);
-            IoConnCollection colIoConnEthernet = ConnectionServices.GetIoConnectionsByType(ConnectionType.ETHERNET);
+            IoConnCollection colIoConnSerial = ConnectionServices.GetIoConnectionsByType(ConnectionType.ModbusSerial);
+            IoConnCollection colIoConnEthernet = ConnectionServices.GetIoConnectionsByType(ConnectionType.ModbusEthernet);
             // Only one rebuild may run at a time. A caller waits in 100 ms steps until the
             // previous background task clears the flag in its finally block.
             while (s_bUpdatingDrivers)
@@ -640,10 +645,15 @@ namespace Instrumentation
                 Thread.Sleep(TimeSpan.FromSeconds(0.1));
             }
             s_bUpdatingDrivers = true;
-            // Captured on the calling thread so that driver starts, instrument ID changes and the
-            // status update are sent back to that thread's dispatcher rather than run on the
-            // worker.
-            var dispatcher = Dispatcher.CurrentDispatcher;
+            // Driver starts, instrument ID changes and the status update are sent to the thread
+            // that services the connections (the service timer's synchronizing object, the main
+            // form); without one they run on the worker.
+            ISynchronizeInvoke synchronizer = s_timService?.SynchronizingObject;
+            Action<Action> dispatch = (Action action) =>
+            {
+                if (synchronizer != null) synchronizer.BeginInvoke(action, null);
+                else action();
+            };
             Task.Run(() =>
             {
                 try
@@ -678,22 +688,22 @@ namespace Instrumentation
                             // connection and the contact are enabled.
                             if (ioConn == null && cfgConn != null)
                             {
-                                if (configInstrumentContact.ConnectionType == ConnectionType.SERIAL)
+                                if (configInstrumentContact.ConnectionType == ConnectionType.ModbusSerial)
                                 {
                                     ioConn = new Instrumentation.IO.IoConnSerialModbus(cfgConn.Clone() as ConfigConnSerial);
                                     colIoConnSerial.Add(ioConn);
                                 }
-                                else if (configInstrumentContact.ConnectionType == ConnectionType.ETHERNET)
+                                else if (configInstrumentContact.ConnectionType == ConnectionType.ModbusEthernet)
                                 {
                                     ioConn = new Instrumentation.IO.IoConnEthernetModbus(cfgConn.Clone() as ConfigConnEthernet);
                                     colIoConnEthernet.Add(ioConn);
                                 }
-                                else if (configInstrumentContact.ConnectionType == ConnectionType.SERIAL_DCON)
+                                else if (configInstrumentContact.ConnectionType == ConnectionType.DconSerial)
                                 {
                                     ioConn = new IoConnDconSerial(cfgConn.Clone() as ConfigConnSerial);
                                     colIoConnSerial.Add(ioConn);
                                 }
-                                else if (configInstrumentContact.ConnectionType == ConnectionType.ETHERNET_DCON)
+                                else if (configInstrumentContact.ConnectionType == ConnectionType.DconEthernet)
                                 {
                                     ioConn = new IoConnDconEthernet(cfgConn.Clone() as ConfigConnEthernet);
                                     colIoConnEthernet.Add(ioConn);
@@ -761,7 +771,7 @@ namespace Instrumentation
                                     // A driver gets fresh config clones when it is stopped, or
                                     // when its driver, contact or parameter config was changed or
                                     // extended.
-                                    if (drv.DriverState == DriverState.STOPPED || config.WasModified || configInstrumentContact.WasModified || config.Parameters != null && (config.Parameters.HasModified || config.Parameters.HasNew))
+                                    if (drv.DriverState == DriverState.Stopped || config.WasModified || configInstrumentContact.WasModified || config.Parameters != null && (config.Parameters.HasModified || config.Parameters.HasNew))
                                     {
                                         // When a DCON contact moves to another location, the
                                         // instrument is re-keyed under the ID its data-collector
@@ -770,8 +780,8 @@ namespace Instrumentation
                                         // on the owning thread.
                                         if (!configInstrumentContact.PreviousLocationID.Equals(configInstrumentContact.LocationID))
                                         {
-                                            if (configInstrumentContact.ConnectionType.Equals(ConnectionType.ETHERNET_DCON)
-                                                || configInstrumentContact.ConnectionType.Equals(ConnectionType.SERIAL_DCON))
+                                            if (configInstrumentContact.ConnectionType.Equals(ConnectionType.DconEthernet)
+                                                || configInstrumentContact.ConnectionType.Equals(ConnectionType.DconSerial))
                                             {
                                                 var instrumentStatus = InstrumentContactServices.GetInstrumentContactStatus(configInstrumentContact.ContactID);
                                                 var dcHandler = InstrumentContactServices.GetInstrumentDriver(instrumentStatus.InstrumentID);
@@ -780,7 +790,7 @@ namespace Instrumentation
                                                 {
                                                     var instrument = InstrumentServices.Items[instrumentStatus.InstrumentID];
 
-                                                    dispatcher?.BeginInvoke(DispatcherPriority.Normal,
+                                                    dispatch(
                                                         (Action)(() =>
                                                         {
                                                             InstrumentServices.Items.Remove(instrument.InstrumentID);
@@ -797,7 +807,7 @@ namespace Instrumentation
                                         drv.InstrumentContactConfig = configInstrumentContact.Clone() as ConfigInstrumentContact;
                                         bValue = true;
                                     }
-                                    if (drv.DriverState == DriverState.STOPPED)
+                                    if (drv.DriverState == DriverState.Stopped)
                                     {
                                         // Always attempt to start a driver that hasn't been started yet
                                         bValue = true;
@@ -811,7 +821,7 @@ namespace Instrumentation
                                         // driver and not the shared drv variable, which later loop
                                         // steps overwrite.
                                         var driver = drv;
-                                        dispatcher?.BeginInvoke(DispatcherPriority.Normal,
+                                        dispatch(
                                             (Action)(() => driver.Start()));
                                     }
                                 }
@@ -819,7 +829,7 @@ namespace Instrumentation
                         }
                     }
 
-                    dispatcher?.BeginInvoke(DispatcherPriority.Normal,
+                    dispatch(
                         (Action)(() =>
                         {
                             UpdateDataCollectionStatus();
@@ -859,8 +869,8 @@ namespace Instrumentation
                     foreach (Driver driver in ioConn.Drivers)
                     {
                         if (driver is DriverRt
-                            && (driver.DriverState != DriverState.STOPPED)
-                            && (driver.DriverState != DriverState.ERROR)
+                            && (driver.DriverState != DriverState.Stopped)
+                            && (driver.DriverState != DriverState.Stopped)
                             && ((DriverRt)driver).InstrumentContactStatus.InError()
                         )
                         {

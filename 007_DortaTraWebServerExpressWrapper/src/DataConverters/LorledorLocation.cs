@@ -1,4 +1,3 @@
-using Bribelio.Core.Extensions;
 using DortaTra.Database.Extensions;
 using DortaTra.DataStructures.Locations;
 using DortaTra.DataStructures.DataSets;

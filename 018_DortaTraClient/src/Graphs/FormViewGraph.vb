@@ -119,6 +119,20 @@ Public Class FormViewGraph
         Return False
     End Function
 
+    ''' <summary>
+    ''' The tool tip of a plotted point: the curve's label, the time and the value with the units
+    ''' of the data set held in the curve's Tag.
+    ''' </summary>
+    Private Function chtMain_PointValueEvent(sender As ZedGraph.ZedGraphControl, pane As ZedGraph.GraphPane, curve As ZedGraph.CurveItem, iPt As Integer) As String
+        If curve Is Nothing OrElse iPt < 0 OrElse iPt >= curve.Points.Count Then Return String.Empty
+        Dim pt As ZedGraph.PointPair = curve.Points(iPt)
+        Dim strTime As String = ZedGraph.XDate.XLDateToDateTime(pt.X).ToString("G")
+        Dim strValue As String = pt.Y.ToString("G6")
+        Dim dsPlot As DortaTra.DataStructures.DataSets.DataSet = TryCast(curve.Tag, DortaTra.DataStructures.DataSets.DataSet)
+        If dsPlot IsNot Nothing AndAlso dsPlot.Units IsNot Nothing Then strValue &= " " & dsPlot.Units.NameShort
+        Return curve.Label.Text & Environment.NewLine & strTime & Environment.NewLine & strValue
+    End Function
+
     Private Sub docPrinter_PrintPage(sender As Object, e As PrintPageEventArgs) Handles docPrinter.PrintPage
         If e IsNot Nothing Then
             If e.Graphics IsNot Nothing Then

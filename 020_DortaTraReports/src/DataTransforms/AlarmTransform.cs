@@ -42,6 +42,14 @@ namespace DortaTra.Reports.DataTransforms
         #endregion
 
         /// <summary>
+        /// AlarmTransform
+        /// </summary>
+        public AlarmTransform(DatabaseConnection dbConn)
+        {
+            dbService = dbConn;
+        }
+
+        /// <summary>
         /// Alarm Log Entries
         /// </summary>
         public IEnumerable<ReportAlarmLogEntry> AlarmLogEntries(DateTime startDate, DateTime endDate,

@@ -5,6 +5,7 @@ using System.Linq;
 using DortaTra.DataStructures.DataSets;
 using DortaTra.Database;
 using DortaTra.Database.DataSets;
+using HistoricRecordStatus = DortaTra.DataStructures.Alarming.AlarmStatusID;
 
 namespace DortaTra.Reports.DataTransforms {
     /// <summary>
@@ -262,7 +263,7 @@ namespace DortaTra.Reports.DataTransforms {
 
         /// <summary>
         /// Columns are read by position: id, date_time, alarm_status, alarm_status_last, message.
-        /// Both select * on alarm_log and GetRawAlarmLogs depend on this layout.
+        /// Every alarm_log query here and GetRawAlarmLogs select these columns in this order.
         /// </summary>
         private List<LorledorAlarmLog> GetConcreteAlarmLogs(IDataReader results) {
             var alarmLogs = new List<LorledorAlarmLog>();
@@ -320,8 +321,8 @@ namespace DortaTra.Reports.DataTransforms {
 
         private string GetPreviousOrPostRecord(string tableName, int datasetId, DateTime timestamp, bool previous) {
             return previous
-                ? $"select * from {tableName} where data_set_id = {datasetId} and date_time < {Database.Convert.DateTimeToSql(timestamp)} ORDER BY date_time DESC LIMIT 1"
-                : $"select * from {tableName} where data_set_id = {datasetId} and date_time > {Database.Convert.DateTimeToSql(timestamp)} ORDER BY date_time ASC LIMIT 1";
+                ? $"select id, date_time, alarm_status, alarm_status_last, message from {tableName} where data_set_id = {datasetId} and date_time < {Database.Convert.DateTimeToSql(timestamp)} ORDER BY date_time DESC LIMIT 1"
+                : $"select id, date_time, alarm_status, alarm_status_last, message from {tableName} where data_set_id = {datasetId} and date_time > {Database.Convert.DateTimeToSql(timestamp)} ORDER BY date_time ASC LIMIT 1";
         }
 
         /// <summary>
@@ -369,7 +370,7 @@ namespace DortaTra.Reports.DataTransforms {
         /// <param name="dataType">dataType of the datapoint</param>
         /// <returns></returns>
         private IEnumerable<LorledorRecord> GetRawRecords(DateTime startDate, DateTime endDate, int location, string dataType) {
-            var selectStatement = "Select data_point.id, data_point.data_set_id, data_point.val, data_point.date_time, data_point.status, data_set.data_type, data_set.units";
+            var selectStatement = "Select data_point.rowid, data_point.data_set_id, data_point.val, data_point.date_time, data_point.status, data_set.data_type, data_set.units";
             var from = "from data_point join data_set on data_point.data_set_id = data_set.id";
             var dataRange = $"where data_point.date_time {GetDateFilter(startDate, endDate)}";
             var locationDataTypeFilter = $"and {GetLocationTypeFilter(location, dataType)}";
@@ -380,11 +381,11 @@ namespace DortaTra.Reports.DataTransforms {
         }
 
         private string GetRecordsQuery(string tableName, int datasetId, DateTime startDateTime, DateTime endDateTime) {
-            return $"select * from {tableName} where data_set_id = {datasetId} and date_time >= {Database.Convert.DateTimeToSql(startDateTime)} and date_time <= {Database.Convert.DateTimeToSql(endDateTime)} ORDER BY date_time ASC";
+            return $"select id, date_time, alarm_status, alarm_status_last, message from {tableName} where data_set_id = {datasetId} and date_time >= {Database.Convert.DateTimeToSql(startDateTime)} and date_time <= {Database.Convert.DateTimeToSql(endDateTime)} ORDER BY date_time ASC";
         }
 
         private string GetRecordsQuerySkipPages(string tableName, int datasetId, DateTime startDateTime, DateTime endDateTime, int pageSize, int skipCount) {
-            return $"select * from {tableName} where data_set_id = {datasetId} and date_time >= {Database.Convert.DateTimeToSql(startDateTime)} and date_time <= {Database.Convert.DateTimeToSql(endDateTime)} ORDER BY date_time ASC LIMIT {pageSize} OFFSET {skipCount}";
+            return $"select {tableName}.rowid, data_set_id, val, date_time, status, data_set.data_type, data_set.units from {tableName} join data_set on data_set_id = data_set.id where data_set_id = {datasetId} and date_time >= {Database.Convert.DateTimeToSql(startDateTime)} and date_time <= {Database.Convert.DateTimeToSql(endDateTime)} ORDER BY date_time ASC LIMIT {pageSize} OFFSET {skipCount}";
         }
 
         private void SetChannel(LorledorDataReportRecord x, LorledorRecord t, List<string> dataTypesArray) {

@@ -1,8 +1,7 @@
 using System;
 
 using DortaTra.Core;
-using DortaTra.Database.Configuration;
-using DortaTra.Database.Security;
+using Security;
 
 namespace DortaTra.Reports.Models
 {
@@ -83,7 +82,7 @@ namespace DortaTra.Reports.Models
             {
                 switch (Level)
                 {
-                    case UserAuthorityID.SuperAdmin:
+                    case UserAuthorityID.God:
                         return Strings.UserAuthoritySuperAdmin;
                     case UserAuthorityID.Admin:
                         return Strings.UserAuthorityAdmin;

@@ -2,9 +2,6 @@ Option Explicit On
 Option Strict On
 
 Imports System.Collections
-Imports DortaTra.Core.Container
-Imports DortaTra.Core.Event
-Imports DortaTra.Service.InMemory
 
 
 Namespace DataTables

@@ -6,5 +6,6 @@ Namespace DataTables
     Public Enum DurationType
         [Static] = 1
         Rolling
+        RollingDuration = Rolling
     End Enum
 End Namespace

@@ -5,5 +5,6 @@ Namespace Graphs
     Public Enum AxisScale
         Linear = 1
         Log
+        Logarithmic = Log
     End Enum
 End Namespace

@@ -8,5 +8,11 @@ Namespace Graphs
         WarnHigh
         WarnLow
         Target
+        ' Names the client uses for the same lines, by their colours
+        RedHigh = AlarmHigh
+        RedLow = AlarmLow
+        YellowHigh = WarnHigh
+        YellowLow = WarnLow
+        GreenNormal = Target
     End Enum
 End Namespace

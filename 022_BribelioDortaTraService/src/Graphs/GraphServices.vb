@@ -28,19 +28,19 @@ Namespace Graphs
 
       ' TEMPORARY CODE
       ' Add the new columns to the existing table (if necessary)
-      If Not Database.DB.Main.HasColumn("graph", "right_axis_scale") Then
+      If Not Database.DatabaseServices.DB.Main.HasColumn("graph", "right_axis_scale") Then
         ' ALTER TABLE ADD fills existing rows with NULL in the new column. This is why the readers
         ' check IsDBNull for right_axis_scale, right_data_set_list_id, line_style and line_width.
-        Database.DB.Main.SqlExecute("ALTER TABLE graph ADD right_axis_scale BYTE")
+        Database.DatabaseServices.DB.Main.SqlExecute("ALTER TABLE graph ADD right_axis_scale BYTE")
       End If
-      If Not Database.DB.Main.HasColumn("graph", "right_data_set_list_id") Then
-        Database.DB.Main.SqlExecute("ALTER TABLE graph ADD right_data_set_list_id INTEGER")
+      If Not Database.DatabaseServices.DB.Main.HasColumn("graph", "right_data_set_list_id") Then
+        Database.DatabaseServices.DB.Main.SqlExecute("ALTER TABLE graph ADD right_data_set_list_id INTEGER")
       End If
-      If Not Database.DB.Main.HasColumn("graph_line", "line_style") Then
-        Database.DB.Main.SqlExecute("ALTER TABLE graph_line ADD line_style BYTE")
+      If Not Database.DatabaseServices.DB.Main.HasColumn("graph_line", "line_style") Then
+        Database.DatabaseServices.DB.Main.SqlExecute("ALTER TABLE graph_line ADD line_style BYTE")
       End If
-      If Not Database.DB.Main.HasColumn("graph_line", "line_width") Then
-        Database.DB.Main.SqlExecute("ALTER TABLE graph_line ADD line_width BYTE")
+      If Not Database.DatabaseServices.DB.Main.HasColumn("graph_line", "line_width") Then
+        Database.DatabaseServices.DB.Main.SqlExecute("ALTER TABLE graph_line ADD line_width BYTE")
       End If
 
       ' reset to a new/empty collection of items
@@ -54,7 +54,7 @@ Namespace Graphs
                            "FROM graph ORDER BY name"
 
       ' execute sql statement
-      Dim datReader As System.Data.IDataReader = Database.DB.Main.SqlSelect(sSql)
+      Dim datReader As System.Data.IDataReader = Database.DatabaseServices.DB.Main.SqlSelect(sSql)
       ' On a failed select, the cache stays as the empty collection assigned above, so Items is
       ' empty rather than stale.
       If datReader Is Nothing Then Exit Sub                ' simple error check
@@ -201,14 +201,14 @@ Namespace Graphs
           ' logged and no SQL runs.
           sSql = "UPDATE graph SET" & _
                  " owner_id = " & cfgGraph.OwnerID.ToString & "," & _
-                 " is_public = " & Database.DB.Main.Convert.BoolToSql(cfgGraph.IsPublic) & "," & _
-                 " name = " & Database.DB.Main.Convert.StringToSql(cfgGraph.Name) & "," & _
-                 " show_instrument = " & Database.DB.Main.Convert.BoolToSql(cfgGraph.ShowInstrument) & "," & _
-                 " show_location = " & Database.DB.Main.Convert.BoolToSql(cfgGraph.ShowLocation) & "," & _
-                 " show_channel = " & Database.DB.Main.Convert.BoolToSql(cfgGraph.ShowChannel) & "," & _
+                 " is_public = " & Database.DatabaseServices.DB.Main.Convert.BoolToSql(cfgGraph.IsPublic) & "," & _
+                 " name = " & Database.DatabaseServices.DB.Main.Convert.StringToSql(cfgGraph.Name) & "," & _
+                 " show_instrument = " & Database.DatabaseServices.DB.Main.Convert.BoolToSql(cfgGraph.ShowInstrument) & "," & _
+                 " show_location = " & Database.DatabaseServices.DB.Main.Convert.BoolToSql(cfgGraph.ShowLocation) & "," & _
+                 " show_channel = " & Database.DatabaseServices.DB.Main.Convert.BoolToSql(cfgGraph.ShowChannel) & "," & _
                  " duration_type = " & CInt(cfgGraph.DurationType).ToString & "," & _
-                 " static_start_time = " & Database.DB.Main.Convert.DateTimeToSql(cfgGraph.StartTime) & "," & _
-                 " static_end_time = " & Database.DB.Main.Convert.DateTimeToSql(cfgGraph.EndTime) & "," & _
+                 " static_start_time = " & Database.DatabaseServices.DB.Main.Convert.DateTimeToSql(cfgGraph.StartTime) & "," & _
+                 " static_end_time = " & Database.DatabaseServices.DB.Main.Convert.DateTimeToSql(cfgGraph.EndTime) & "," & _
                  " rolling_duration = " & CInt(cfgGraph.RollingDuration.TotalSeconds).ToString & "," & _
                  " left_axis_scale = " & CInt(cfgGraph.Axes(Graphs.AxisPosition.Left).Scale).ToString & "," & _
                  " right_axis_scale = " & CInt(cfgGraph.Axes(Graphs.AxisPosition.Right).Scale).ToString & "," & _
@@ -223,7 +223,7 @@ Namespace Graphs
         End Try
 
         ' try to update the item to the database
-        If Database.DB.Main.SqlExecute(sSql) > 0 Then
+        If Database.DatabaseServices.DB.Main.SqlExecute(sSql) > 0 Then
 
           ' save data set items (since we just saved the axis, we should have data set list ids to use as foreign keys
           SaveLines(cfgGraph)
@@ -622,7 +622,7 @@ Namespace Graphs
       Dim sSql As String = "SELECT id, enable, axis, type, line_style, line_width, line_value, param1 FROM graph_line WHERE graph_id = " & cfgGraph.GraphID.ToString
 
       ' execute sql statement
-      Dim datReader As System.Data.IDataReader = Database.DB.Main.SqlSelect(sSql)
+      Dim datReader As System.Data.IDataReader = Database.DatabaseServices.DB.Main.SqlSelect(sSql)
       If datReader Is Nothing Then Return False    ' simple error check
 
       While datReader.Read
@@ -689,7 +689,7 @@ Namespace Graphs
 
       ' first, purge any lines from the database that don't exist anymore
       sSql = "SELECT id FROM graph_line WHERE graph_id = " & cfgGraph.GraphID.ToString
-      datReader = Database.DB.Main.SqlSelect(sSql)
+      datReader = Database.DatabaseServices.DB.Main.SqlSelect(sSql)
       If datReader IsNot Nothing Then
         While datReader.Read
           ' check each id in the database to make sure it still exists in this graph
@@ -706,7 +706,7 @@ Namespace Graphs
           ' if it still exists, don't do anything, if it isn't found, delete it...
           If bFound = False Then
             sSql = "DELETE FROM graph_line WHERE id = " & iLineID.ToString
-            Database.DB.Main.SqlExecute(sSql)
+            Database.DatabaseServices.DB.Main.SqlExecute(sSql)
           End If
         End While
         datReader.Close()
@@ -726,19 +726,19 @@ Namespace Graphs
                        "(graph_id, enable, axis, type, line_style, line_width, line_value, param1) " & _
                        "VALUES (" & _
                        cfgLine.GraphID.ToString & ", " & _
-                       Database.DB.Main.Convert.BoolToSql(cfgLine.Visible) & ", " & _
+                       Database.DatabaseServices.DB.Main.Convert.BoolToSql(cfgLine.Visible) & ", " & _
                        CInt(cfgLine.Axis).ToString & ", " & _
                        CInt(cfgLine.LineType).ToString & ", " & _
                        CInt(cfgLine.LineStyle).ToString & ", " & _
                        CInt(cfgLine.LineWidth).ToString & ", " & _
-                       Database.DB.Main.Convert.FloatToSql(cfgLine.LineValue) & ", " & _
-                       Database.DB.Main.Convert.StringToSql(cfgLine.Param1) & ")"
-                Database.DB.Main.SqlExecute(sSql)
+                       Database.DatabaseServices.DB.Main.Convert.FloatToSql(cfgLine.LineValue) & ", " & _
+                       Database.DatabaseServices.DB.Main.Convert.StringToSql(cfgLine.Param1) & ")"
+                Database.DatabaseServices.DB.Main.SqlExecute(sSql)
                 ' The new row's id is read back by graph, type and axis, so each axis may hold
                 ' only one line of a given type. Stale rows were purged above, so this lookup
                 ' returns the new row and not a removed line of the same type.
                 sSql = "SELECT id FROM graph_line WHERE graph_id = " & cfgLine.GraphID.ToString & " AND type = " & CInt(cfgLine.LineType).ToString & " AND axis = " & CInt(cfgLine.Axis).ToString
-                datReader = Database.DB.Main.SqlSelect(sSql)
+                datReader = Database.DatabaseServices.DB.Main.SqlSelect(sSql)
                 If datReader IsNot Nothing Then
                   If datReader.Read Then
                     cfgLine.ID = datReader.GetInt32(0)
@@ -750,16 +750,16 @@ Namespace Graphs
                 ' update line...
                 sSql = "UPDATE graph_line SET" & _
                        " graph_id = " & cfgLine.GraphID.ToString & "," & _
-                       " enable = " & Database.DB.Main.Convert.BoolToSql(cfgLine.Visible) & "," & _
+                       " enable = " & Database.DatabaseServices.DB.Main.Convert.BoolToSql(cfgLine.Visible) & "," & _
                        " axis = " & CInt(cfgLine.Axis).ToString & "," & _
                        " type = " & CInt(cfgLine.LineType).ToString & "," & _
                        " line_style = " & CInt(cfgLine.LineStyle).ToString & "," & _
                        " line_width = " & CInt(cfgLine.LineWidth).ToString & "," & _
-                       " line_value = " & Database.DB.Main.Convert.FloatToSql(cfgLine.LineValue) & "," & _
-                       " param1 = " & Database.DB.Main.Convert.StringToSql(cfgLine.Param1) & _
+                       " line_value = " & Database.DatabaseServices.DB.Main.Convert.FloatToSql(cfgLine.LineValue) & "," & _
+                       " param1 = " & Database.DatabaseServices.DB.Main.Convert.StringToSql(cfgLine.Param1) & _
                        " WHERE" & _
                        " id = " & cfgLine.ID.ToString
-                Database.DB.Main.SqlExecute(sSql)
+                Database.DatabaseServices.DB.Main.SqlExecute(sSql)
               End If
 
               ' mark it as unmodified since we just saved it
@@ -840,14 +840,14 @@ Namespace Graphs
                "right_data_set_list_id) " & _
                "VALUES (" & _
                cfgGraph.OwnerID.ToString & ", " & _
-               Database.DB.Main.Convert.BoolToSql(cfgGraph.IsPublic) & ", " & _
-               Database.DB.Main.Convert.StringToSql(cfgGraph.Name) & ", " & _
-               Database.DB.Main.Convert.BoolToSql(cfgGraph.ShowInstrument) & ", " & _
-               Database.DB.Main.Convert.BoolToSql(cfgGraph.ShowLocation) & ", " & _
-               Database.DB.Main.Convert.BoolToSql(cfgGraph.ShowChannel) & ", " & _
+               Database.DatabaseServices.DB.Main.Convert.BoolToSql(cfgGraph.IsPublic) & ", " & _
+               Database.DatabaseServices.DB.Main.Convert.StringToSql(cfgGraph.Name) & ", " & _
+               Database.DatabaseServices.DB.Main.Convert.BoolToSql(cfgGraph.ShowInstrument) & ", " & _
+               Database.DatabaseServices.DB.Main.Convert.BoolToSql(cfgGraph.ShowLocation) & ", " & _
+               Database.DatabaseServices.DB.Main.Convert.BoolToSql(cfgGraph.ShowChannel) & ", " & _
                CInt(cfgGraph.DurationType).ToString & ", " & _
-               Database.DB.Main.Convert.DateTimeToSql(cfgGraph.StartTime) & ", " & _
-               Database.DB.Main.Convert.DateTimeToSql(cfgGraph.EndTime) & ", " & _
+               Database.DatabaseServices.DB.Main.Convert.DateTimeToSql(cfgGraph.StartTime) & ", " & _
+               Database.DatabaseServices.DB.Main.Convert.DateTimeToSql(cfgGraph.EndTime) & ", " & _
                CInt(cfgGraph.RollingDuration.TotalSeconds).ToString & ", " & _
                CInt(cfgGraph.Axes(Graphs.AxisPosition.Left).Scale).ToString & ", " & _
                CInt(cfgGraph.Axes(Graphs.AxisPosition.Right).Scale).ToString & ", " & _
@@ -860,11 +860,11 @@ Namespace Graphs
       End Try
 
       ' try to add the item to the database
-      If Database.DB.Main.SqlExecute(sSql) > 0 Then
+      If Database.DatabaseServices.DB.Main.SqlExecute(sSql) > 0 Then
 
         ' query newly added row to get id value (hack since we want to avoid separate method/property in IDataReader interface)
-        sSql = "SELECT id FROM graph WHERE owner_id = " & cfgGraph.OwnerID.ToString & " AND name = " & Database.DB.Main.Convert.StringToSql(cfgGraph.Name)
-        datReader = Database.DB.Main.SqlSelect(sSql)
+        sSql = "SELECT id FROM graph WHERE owner_id = " & cfgGraph.OwnerID.ToString & " AND name = " & Database.DatabaseServices.DB.Main.Convert.StringToSql(cfgGraph.Name)
+        datReader = Database.DatabaseServices.DB.Main.SqlSelect(sSql)
         If datReader IsNot Nothing Then
           If datReader.Read Then
             cfgGraph.GraphID = datReader.GetInt32(0)
@@ -933,11 +933,11 @@ Namespace Graphs
 
         ' delete from graph database
         sSql = "DELETE FROM graph WHERE id = " & cfgGraph.GraphID.ToString
-        Database.DB.Main.SqlExecute(sSql)
+        Database.DatabaseServices.DB.Main.SqlExecute(sSql)
 
         ' delete from graph_line table
         sSql = "DELETE FROM graph_line WHERE graph_id = " & cfgGraph.GraphID.ToString
-        Database.DB.Main.SqlExecute(sSql)
+        Database.DatabaseServices.DB.Main.SqlExecute(sSql)
 
         ' notify other components
         RaiseEvent RemovedGraph(Nothing, e)

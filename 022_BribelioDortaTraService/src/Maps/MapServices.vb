@@ -1,9 +1,7 @@
 Imports DortaTra.Core
 Imports DortaTra.Database.Database
 Imports DortaTra.DataStructures.Statuses
-Imports Bribelio.DortaTra.Service.Security
 Imports DortaTra.Database.Statuses
-Imports Bribelio.DortaTra.Service.Logging
 
 Namespace Maps
 
@@ -369,7 +367,8 @@ Namespace Maps
             '' make sure the map item colleciton is not nothing
             If cfgMap.Items Is Nothing Then Return False
 
-            '' empty the map collection
+            '' keep the current items, then empty the map collection
+            colOldItems.CopyFrom(cfgMap.Items)
             cfgMap.Items.Clear()
 
             '' select all the records from the databse
@@ -431,6 +430,9 @@ Namespace Maps
             reader.Dispose()
 
             '' delete all those items that are in the old collection but not in the new one
+            For Each cfgMapItemNew In cfgMap.Items
+                colOldItems.Remove(cfgMapItemNew.ID)
+            Next
             DeleteMapItems(colOldItems)
 
             Return True

@@ -1,7 +1,6 @@
 Imports DortaTra.Core
 Imports DortaTra.DataStructures.DataSets
 Imports DortaTra.Database
-Imports DortaTra.Database.Repositories
 Imports System.Collections.ObjectModel
 Imports System.ComponentModel
 

@@ -5,5 +5,8 @@ Namespace ParticleStandards
     Public Enum RoomAirFlow
         Unidirectional = 1
         Nonunidirectional
+        ' Names the client's room air flow list uses, in the same order
+        Detailed = Unidirectional
+        Summary = Nonunidirectional
     End Enum
 End Namespace

@@ -149,22 +149,24 @@ Public Class StdReportDataReader
                 If Not rdr.Load(ci.DataSetID) Then Return False
 
                 'The normalized particle count gets precedence over the cumulative particle count
-                Dim ds As DataSet = rdr.DataSet(ci.DataSetID)
+                Dim ds As DataSet = rdr.get_DataSet(ci.DataSetID)
                 If ds IsNot Nothing AndAlso ds.Count > 0 Then
-                    colNormDataSets.Add(rdr.DataSet(ci.DataSetID))
+                    colNormDataSets.Add(rdr.get_DataSet(ci.DataSetID))
 
                     Dim ciCount As ConfigDataSet = DataSetServices.Items.GetByParameters(ci.InstrumentID, ci.LocationID, ci.Channel, dtType_Count)
                     If ciCount IsNot Nothing Then
                         rdr.Load(ciCount.DataSetID)
-                        colCountDataSets.Add(rdr.DataSet(ciCount.DataSetID))
+                        colCountDataSets.Add(rdr.get_DataSet(ciCount.DataSetID))
                     End If
                     Dim ciST As ConfigDataSet = DataSetServices.Items.GetByParameters(ci.InstrumentID, ci.LocationID, ci.Channel, DataTypes.SampleTime)
                     If ciST IsNot Nothing Then
-                        colSampleTimeDataSets.Add(rdr.DataSet(ciST.DataSetID))
+                        rdr.Load(ciST.DataSetID)
+                        colSampleTimeDataSets.Add(rdr.get_DataSet(ciST.DataSetID))
                     End If
                     Dim ciSV As ConfigDataSet = DataSetServices.Items.GetByParameters(ci.InstrumentID, ci.LocationID, ci.Channel, DataTypes.SampleVolume)
                     If ciSV IsNot Nothing Then
-                        colSampleVolumeDataSets.Add(rdr.DataSet(ciSV.DataSetID))
+                        rdr.Load(ciSV.DataSetID)
+                        colSampleVolumeDataSets.Add(rdr.get_DataSet(ciSV.DataSetID))
                     End If
                 End If
             End If

@@ -8,8 +8,6 @@ Imports DortaTra.Core.Strings
 Imports DortaTra.Database.Database
 Imports DortaTra.Database.Database.DatabaseServices
 Imports DortaTra.DataStructures.DataSets
-Imports Bribelio.DortaTra.Service.Logging
-Imports Bribelio.DortaTra.Service.Security
 Imports Bribelio.DortaTra.Service.ParticleStandards.StdServices
 
 Namespace ParticleStandards

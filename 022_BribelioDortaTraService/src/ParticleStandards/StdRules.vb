@@ -185,11 +185,12 @@ Namespace ParticleStandards
                 ByVal typeParticleSize As DataStructures.DataSets.DataType) _
                 As Double
             Get
-                ' The volume is the one that would collect 20 particles at the limit. The limit is
-                ' per m³, and × 1000 turns m³ into liters: a limit of 3520 gives 20 / 3520 × 1000
-                ' = 5.68 L. A limit of 0 gives infinity, because this is Double division and does
-                ' not throw.
-                Return 20 / Me.ConcentrationLimit(clsLevel, iRoomStatus, typeParticleSize) * 1000
+                ' The volume is the one that would collect 20 particles at the limit, in cubic feet
+                ' as the reports compare it. The limit is per m³, × 1000 turns m³ into liters and
+                ' × 0.03531466672 liters into ft³: a limit of 3520 gives 20 / 3520 × 1000 = 5.68 L
+                ' = 0.2007 ft³. A limit of 0 gives infinity, because this is Double division and
+                ' does not throw.
+                Return 20 / Me.ConcentrationLimit(clsLevel, iRoomStatus, typeParticleSize) * 1000 * 0.03531466672
             End Get
         End Property
 

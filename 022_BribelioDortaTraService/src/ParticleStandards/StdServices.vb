@@ -42,19 +42,19 @@ Namespace ParticleStandards
             Next
 
             If colStdTypeString Is Nothing = False Then
-                m_colStdTypeStrings = New Collections.ReadOnlyStringCollection(colStdTypeString)
+                m_colStdTypeStrings = New ObjectModel.ReadOnlyCollection(Of String)(colStdTypeString.Cast(Of String).ToList)
             End If
             If colStdRules Is Nothing = False Then
                 m_colStdRules = New StdRulesCollection(colStdRules)
             End If
         End Sub
 
-        Public Shared ReadOnly Property StandardTypeStrings() As Collections.ReadOnlyStringCollection
+        Public Shared ReadOnly Property StandardTypeStrings() As ObjectModel.ReadOnlyCollection(Of String)
             Get
                 Return m_colStdTypeStrings
             End Get
         End Property
-        Private Shared m_colStdTypeStrings As Collections.ReadOnlyStringCollection
+        Private Shared m_colStdTypeStrings As ObjectModel.ReadOnlyCollection(Of String)
 
         Public Shared ReadOnly Property StandardRules() As StdRulesCollection
             Get
@@ -115,9 +115,9 @@ Namespace ParticleStandards
             If sClassLevelType Is Nothing = True Then Return Nothing
             If sClassLevelType.Length <= 0 Then Return Nothing
 
-            If ClassLevel.CannotClassify.Equals(sClassLevelType) = True Then _
+            If ClassLevel.CannotClassify.Type.Equals(sClassLevelType) = True Then _
                     Return ClassLevel.CannotClassify
-            If ClassLevel.OutOfRange.Equals(sClassLevelType) = True Then _
+            If ClassLevel.OutOfRange.Type.Equals(sClassLevelType) = True Then _
                     Return ClassLevel.OutOfRange
 
             Dim rules As StdRules = StdServices.StandardRules(sStandardType)

@@ -55,10 +55,10 @@ namespace LORLEDOR.DataStructures
         string SlaveAddress { get; set; }
         string FlowRate { get; set; }
         int Location { get; set; }
-        int? SampleTime { get; set; }
-        int? HoldTime { get; set; }
-        int? InitialDelay { get; set; }
-        int? SampleCycles { get; set; }
+        uint? SampleTime { get; set; }
+        uint? HoldTime { get; set; }
+        uint? InitialDelay { get; set; }
+        uint? SampleCycles { get; set; }
         DateTime? CalibrationDueDate { get; set; }
     }
 
@@ -72,10 +72,10 @@ namespace LORLEDOR.DataStructures
         [DataMember] public string SlaveAddress { get; set; }
         [DataMember] public string FlowRate { get; set; }
         [DataMember] public int Location { get; set; }
-        [DataMember] public int? SampleTime { get; set; }
-        [DataMember] public int? HoldTime { get; set; }
-        [DataMember] public int? InitialDelay { get; set; }
-        [DataMember] public int? SampleCycles { get; set; }
+        [DataMember] public uint? SampleTime { get; set; }
+        [DataMember] public uint? HoldTime { get; set; }
+        [DataMember] public uint? InitialDelay { get; set; }
+        [DataMember] public uint? SampleCycles { get; set; }
         [DataMember] public DateTime? CalibrationDueDate { get; set; }
     }
 

@@ -18,6 +18,7 @@ namespace LORLEDOR.Instrument.Class.ApexZPoint
         {
             "Serial Number", "Model Name", "Product Name", "Firmware Version", "Flow Rate", "Flow Unit",
             "Sample Time", "Hold Time", "Initial Delay", "Sample Cycle", "Calibration Due Date", "Location Number",
+            "Users Enabled",
         };
 
         private readonly dynamic driver;
@@ -26,6 +27,8 @@ namespace LORLEDOR.Instrument.Class.ApexZPoint
             : base(id, connectionPoint, location, settings)
         {
             this.driver = driver;
+            // The driver resets the unit to its defaults at this location when it initializes.
+            this.driver.SetLocation(location);
             Structure.Status = new ApexZDeviceStatus();
             Subscribe("OnNewSample", nameof(DriverSample));
             Subscribe("OnStatusChanged", nameof(DriverStatus));
@@ -57,23 +60,46 @@ namespace LORLEDOR.Instrument.Class.ApexZPoint
             RaiseSample(record);
         }
 
+        /// <summary>
+        /// The unit's fault flags (group of InstrumentStatus, flag) under the names 005's
+        /// DriverRtApexZ looks for.
+        /// </summary>
+        private static readonly Dictionary<string, string> FaultNames = new Dictionary<string, string>
+        {
+            { "flowError/all", "All Flow" }, { "flowError/badFlow", "Bad Flow" }, { "flowError/noFlow", "No Flow" },
+            { "laserError/all", "Laser All" }, { "laserError/laserCurrent", "Laser Current" }, { "laserError/laserPower", "Laser Power" },
+            { "laserError/laserSupply", "Laser Supply" }, { "laserError/laserLife", "Laser Life" },
+            { "photoampError/all", "Photoamp All" }, { "photoampError/photoampBackground", "Photoamp Background" },
+            { "photoampError/photoampSupply", "Photoamp Supply" }, { "serviceError/calDue", "Calibration Due Date" },
+        };
+
+        /// <summary>
+        /// A status from the unit: the status list holds the faults that are set (the data
+        /// collector counts any flow entry as a flow fault), Sampling follows its running state.
+        /// </summary>
         private void DriverStatus(Dictionary<string, object> status)
         {
             var list = new List<KeyValuePair<string, bool>>();
-            foreach (var item in status ?? new Dictionary<string, object>())
+            object value;
+            var groups = status != null && status.TryGetValue("InstrumentStatus", out value) ? value as IDictionary<string, object> : null;
+            foreach (var group in groups ?? new Dictionary<string, object>())
             {
-                bool flag;
-                if (item.Value != null && bool.TryParse(item.Value.ToString(), out flag))
+                foreach (var flag in (group.Value as IDictionary<string, object>) ?? new Dictionary<string, object>())
                 {
-                    list.Add(new KeyValuePair<string, bool>(item.Key, flag));
+                    string name;
+                    if (FaultNames.TryGetValue(group.Key + "/" + flag.Key, out name) && flag.Value is bool && (bool)flag.Value)
+                    {
+                        list.Add(new KeyValuePair<string, bool>(name, true));
+                    }
                 }
             }
             Structure.Status.StatusList = list;
-            bool? usersEnabled = list.Where(s => string.Equals(s.Key, "Users Enabled", StringComparison.OrdinalIgnoreCase)).Select(s => (bool?)s.Value).FirstOrDefault();
-            if (usersEnabled.HasValue)
+            if (status != null && status.TryGetValue("runningState", out value) && value != null)
             {
-                ApexZDeviceStatus.UsersEnabled = usersEnabled;
+                Structure.Status.Sampling = !string.Equals(value.ToString(), "IDLE", StringComparison.OrdinalIgnoreCase);
             }
+            Structure.Status.Communicating = true;
+            Structure.Status.LastContact = DateTimeOffset.Now;
             RaiseMessage(MessageType.UpdateStatus, Structure);
         }
 
@@ -96,11 +122,13 @@ namespace LORLEDOR.Instrument.Class.ApexZPoint
             settings.ProductName = text("Product Name") ?? settings.ProductName;
             settings.FirmwareVersion = text("Firmware Version") ?? settings.FirmwareVersion;
             settings.FlowRate = text("Flow Rate") == null ? settings.FlowRate : (text("Flow Rate") + " " + text("Flow Unit")).Trim();
-            if (int.TryParse(text("Sample Time"), out number)) settings.SampleTime = number;
-            if (int.TryParse(text("Hold Time"), out number)) settings.HoldTime = number;
-            if (int.TryParse(text("Initial Delay"), out number)) settings.InitialDelay = number;
-            if (int.TryParse(text("Sample Cycle"), out number)) settings.SampleCycles = number;
+            if (int.TryParse(text("Sample Time"), out number)) settings.SampleTime = (uint)number;
+            if (int.TryParse(text("Hold Time"), out number)) settings.HoldTime = (uint)number;
+            if (int.TryParse(text("Initial Delay"), out number)) settings.InitialDelay = (uint)number;
+            if (int.TryParse(text("Sample Cycle"), out number)) settings.SampleCycles = (uint)number;
             if (DateTime.TryParse(text("Calibration Due Date"), out date)) settings.CalibrationDueDate = date;
+            bool usersEnabled;
+            if (bool.TryParse(text("Users Enabled"), out usersEnabled)) ApexZDeviceStatus.UsersEnabled = usersEnabled;
             Structure.Status.Initialized = true;
             Structure.Status.Communicating = true;
             RaiseMessage(MessageType.UpdateSettings, Structure);
@@ -145,9 +173,15 @@ namespace LORLEDOR.Instrument.Class.ApexZPoint
             }
             setting.Data = value;
             // A location the unit does not have raises InvalidLocationException to the caller.
-            if (!(bool)driver.Write(setting, null))
+            IDictionary<ISetting, bool> written = driver.Write((IEnumerable<ISetting>)new[] { setting }, null);
+            if (written == null || written.Count == 0 || written.Values.Any(w => !w))
             {
                 return false;
+            }
+            int number;
+            if (string.Equals(key, LocationSettingKey, StringComparison.OrdinalIgnoreCase) && int.TryParse(value, out number))
+            {
+                driver.SetLocation(number);
             }
             return base.ApplySetting(key, value);
         }

@@ -67,7 +67,7 @@ namespace LORLEDOR.Instrument.Class
             {
                 Location = location,
                 SlaveAddress = GetSetting(SlaveAddressSettingKey),
-                SampleTime = int.TryParse(GetSetting(SampleTimeSettingKey), out sampleTime) && sampleTime > 0 ? sampleTime : DefaultSampleTime,
+                SampleTime = (uint)(int.TryParse(GetSetting(SampleTimeSettingKey), out sampleTime) && sampleTime > 0 ? sampleTime : DefaultSampleTime),
             };
             Structure = new InstrumentStructure
             {
@@ -129,7 +129,7 @@ namespace LORLEDOR.Instrument.Class
             {
                 Structure.Status.Running = true;
                 Structure.Status.Sampling = true;
-                int period = (Structure.Settings.SampleTime ?? DefaultSampleTime) * 1000;
+                int period = (int)(Structure.Settings.SampleTime ?? DefaultSampleTime) * 1000;
                 pollTimer?.Dispose();
                 pollTimer = new Timer(_ => PollOnce(), null, 0, period);
             }
@@ -222,7 +222,7 @@ namespace LORLEDOR.Instrument.Class
             return new DeviceRecord
             {
                 TimeStamp = DateTimeOffset.Now,
-                SampleTime = (uint?)Structure.Settings.SampleTime,
+                SampleTime = Structure.Settings.SampleTime,
                 Location = Structure.Settings.Location,
                 InstrumentSettings = (DeviceSettings)Structure.Settings,
                 InstrumentStatus = (DeviceStatus)Structure.Status,
@@ -285,7 +285,7 @@ namespace LORLEDOR.Instrument.Class
                 {
                     return false;
                 }
-                Structure.Settings.SampleTime = number;
+                Structure.Settings.SampleTime = (uint)number;
                 lock (pollLock)
                 {
                     pollTimer?.Change(number * 1000, number * 1000);

@@ -2,10 +2,10 @@ using System;
 using System.ComponentModel;
 using System.Windows;
 using System.Windows.Forms;
-using GalriNorDriver.Communication;
-using GalriNorDriver.Communication.Concretes;
-using GalriNorDriver.Instrument.JsonInterfaces;
-using GalriNorDriver.v210.Concretes;
+using ApexZDriver.Communication;
+using ApexZDriver.Communication.Concretes;
+using ApexZDriver.Instrument.JsonInterfaces;
+using ApexZDriver.v210.Concretes;
 using QuaveTix.Helpers;
 using Telerik.Windows.Controls;
 
@@ -14,7 +14,7 @@ namespace QuaveTix.ViewModels.Instrument
     /// <summary>
     /// Login dialog state; the window is used only to look up message resources.
     /// </summary>
-    public class GalriNorUserLoginViewModel : INotifyPropertyChanged
+    public class ApexZUserLoginViewModel : INotifyPropertyChanged
     {
         private readonly RadWindow window;
         private string user;
@@ -29,7 +29,7 @@ namespace QuaveTix.ViewModels.Instrument
         private AutoDiscoverResponse instrument;
         private string errorMessage;
 
-        public GalriNorUserLoginViewModel(AutoDiscoverResponse instrument, RadWindow window)
+        public ApexZUserLoginViewModel(AutoDiscoverResponse instrument, RadWindow window)
         {
             this.window = window;
 
@@ -228,7 +228,7 @@ namespace QuaveTix.ViewModels.Instrument
                 var instrument = await ApexFactory.Connect(this.Instrument, false, 20000).ConfigureAwait(true);
 
                 // A null group means the instrument did not accept the user name and password.
-                this.LoggedInUserPermissions = await GalriNorPermissionLevelHelper.GetPermissionLevel(instrument, this.User, this.Password, null);
+                this.LoggedInUserPermissions = await ApexZPermissionLevelHelper.GetPermissionLevel(instrument, this.User, this.Password, null);
 
                 // The connection is closed after the permission lookup; no session is kept open.
                 await instrument.Close(true, false, false);

@@ -2,7 +2,7 @@ using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.ComponentModel;
 using System.Linq;
-using GalriNorDriver.v101.Concretes;
+using ApexZDriver.v101.Concretes;
 
 namespace QuaveTix.ViewModels.Locations
 {

@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows;
-using GalriNorDriver.v210.Concretes;
+using ApexZDriver.v210.Concretes;
 using QuaveTix.Helpers;
 
 namespace QuaveTix.ViewModels.Users

@@ -4,7 +4,6 @@ using System.Windows.Input;
 using ApexZDriver.v101;
 using ApexZDriver.Communication.Concretes;
 using ApexZDriver.Instrument.JsonInterfaces;
-using QuaveTix.Models;
 using QuaveTix.ViewModels;
 using QuaveTix.ViewModels.ConfigFiles;
 using QuaveTix.Views.ApexConfigView;

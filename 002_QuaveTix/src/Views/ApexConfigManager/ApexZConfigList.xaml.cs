@@ -12,7 +12,6 @@ using ApexZDriver.Communication.Concretes;
 using ApexZDriver.Instrument;
 using ApexZDriver.Instrument.JsonInterfaces;
 using QuaveTix.Helpers;
-using QuaveTix.Models;
 using QuaveTix.ViewModels;
 using QuaveTix.ViewModels.ConfigFiles;
 using Newtonsoft.Json;

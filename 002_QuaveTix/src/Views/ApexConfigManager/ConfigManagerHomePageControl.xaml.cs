@@ -261,11 +261,11 @@ namespace QuaveTix.Views.ApexConfigManager
                 // contains "3" but not "50".
                 if (selectedItem.Content.ToString().Contains("50"))
                 {
-                    ConfigFileList.CreateNewConfig(ApexZDriver.Instrument.ApexConfigType.ApexConfigTypG);
+                    ConfigFileList.CreateNewConfig(ApexZDriver.Instrument.ApexConfigType.ApexZ50);
                 }
                 else if(selectedItem.Content.ToString().Contains("3"))
                 {
-                    ConfigFileList.CreateNewConfig(ApexZDriver.Instrument.ApexConfigType.ApexConfigTypC);
+                    ConfigFileList.CreateNewConfig(ApexZDriver.Instrument.ApexConfigType.ApexZ3);
                 }
                 // Clearing the selection lets the same entry be picked again. The SelectionChanged
                 // this raises has no selected item, so it does nothing.

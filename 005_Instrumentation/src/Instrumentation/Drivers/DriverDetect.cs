@@ -111,10 +111,10 @@ namespace Instrumentation.Drivers
         {
             // This method halts detection.
 
-            if (DriverState == DriverState.Idle)
+            if (DriverState == DriverState.Stopped)
                 return;
 
-            UpdateDriverState(DriverState.Idle);
+            UpdateDriverState(DriverState.Stopped);
         }
 
         public override bool Service()

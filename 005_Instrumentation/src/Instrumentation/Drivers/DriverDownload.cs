@@ -102,10 +102,10 @@ namespace Instrumentation.Drivers
 
             // Stoping leads to Idle in Service once the queue is empty, and Stopped is raised
             // there, not here.
-            if (DriverState == DriverState.Idle || DriverState == DriverState.Stoping)
+            if (DriverState == DriverState.Stopped || DriverState == DriverState.Stopping)
                 return;
 
-            UpdateDriverState(DriverState.Stoping);
+            UpdateDriverState(DriverState.Stopping);
 
             DriverMsg msg = m_qMessages.Top;
             
@@ -145,9 +145,9 @@ namespace Instrumentation.Drivers
             // raises Stopped.
             if (m_qMessages.Count <= 0)
             {
-                if (DriverState == DriverState.Stoping)
+                if (DriverState == DriverState.Stopping)
                 {
-                    UpdateDriverState(DriverState.Idle);
+                    UpdateDriverState(DriverState.Stopped);
 
                     if (Stopped != null)
                         Stopped(this, EventArgs.Empty);
@@ -277,7 +277,7 @@ namespace Instrumentation.Drivers
                 m_qMessages.Clear();
 
                 // Stop trying to communicate and notify the user.
-                UpdateDriverState(DriverState.Stoping);
+                UpdateDriverState(DriverState.Stopping);
                 if (TimedOut != null)
                     TimedOut(this, EventArgs.Empty);
 
@@ -293,7 +293,7 @@ namespace Instrumentation.Drivers
             m_qMessages.Clear();
 
             // Stop trying to communicate and notify the user.
-            UpdateDriverState(DriverState.Stoping);
+            UpdateDriverState(DriverState.Stopping);
             if (TimedOut != null)
                 TimedOut(this, EventArgs.Empty);
 

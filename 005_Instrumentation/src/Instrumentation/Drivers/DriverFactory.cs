@@ -76,29 +76,29 @@ namespace Instrumentation.Drivers
             string sName = "";
             switch (iDriverTypeID)
             {
-                case DriverTypeID.Lorledor1:
+                case DriverTypeID.RtLorledorApc:
                     sName = Strings.DriverTypeLorledorApc;
                     break;
 
-                case DriverTypeID.Lfi1: 
+                case DriverTypeID.RtLorledorApcCEMS: 
                     sName = Strings.DriverTypeLorledorApcCEMS;
                     break;
-                case DriverTypeID.Lorledor32: 
+                case DriverTypeID.RtLorledorManifoldController: 
                     sName = Strings.DriverTypeLorledorManifold32Controller;   
                     break;
-                case DriverTypeID.Lorledor6: 
+                case DriverTypeID.RtLorledorMiniManifoldController: 
                     sName = Strings.DriverTypeLorledorManifold6Controller;
                     break;
-                case DriverTypeID.LorledorMM: 
+                case DriverTypeID.RtLorledorMiniMultiplexer: 
                     sName = Strings.DriverTypeLorledorMiniMultiplexer;
                     break;
-                case DriverTypeID.LorledorAmcMultiplexer: 
+                case DriverTypeID.RtLorledorAmcManifoldController: 
                     sName = Strings.DriverTypeLorledorAmcManifoldController;
                     break;
-                case DriverTypeID.LorledorActiveCountSampler: 
+                case DriverTypeID.RtLorledorActiveCountSampler: 
                     sName = Strings.DriverTypeLorledorActiveCountSampler;
                     break;
-                case DriverTypeID.LorledorTimeOfCollection:
+                case DriverTypeID.RtLorledorToc:
                     sName = Strings.DriverTypeLorledorToc;
                     break;
                 default: 
@@ -144,8 +144,8 @@ namespace Instrumentation.Drivers
 
             switch (iDriverTypeID)
             {
-                case DriverTypeID.Lorledor1:
-                case DriverTypeID.Lfi1:
+                case DriverTypeID.RtLorledorApc:
+                case DriverTypeID.RtLorledorApcCEMS:
 
                     colParams.set_Param("hold_time", 0.ToString());
                     colParams.set_Param("sample_time", 60.ToString());
@@ -154,7 +154,7 @@ namespace Instrumentation.Drivers
                     colParams.set_Param("one_sec_data_update", Convert.ToByte(false).ToString());
                     break;
 
-                case DriverTypeID.LorledorActiveCountSampler:
+                case DriverTypeID.RtLorledorActiveCountSampler:
                     colParams.set_Param("hold_time", 0.ToString());
                     colParams.set_Param("sample_time", 60.ToString());
                     colParams.set_Param("remote_cems_flow_rate", (0.ToString()));
@@ -163,7 +163,7 @@ namespace Instrumentation.Drivers
                     colParams.set_Param("one_sec_data_update", Convert.ToByte(false).ToString());
                     break;
 
-                case DriverTypeID.LorledorAmcMultiplexer:
+                case DriverTypeID.RtLorledorAmcManifoldController:
                     for (i = 1; i <= 32; i++)
                     {
                         // Example: position 1 gives "position_01_location" with value "1", so each
@@ -173,7 +173,7 @@ namespace Instrumentation.Drivers
                     }
                     break;
 
-                case DriverTypeID.Lorledor32:
+                case DriverTypeID.RtLorledorManifoldController:
                     for (i = 1; i <= 32; i++)
                     {
                         sParamKey = String.Format("position_{0:00}_location", i);
@@ -181,7 +181,7 @@ namespace Instrumentation.Drivers
                     }
                     break;
 
-                case DriverTypeID.Lorledor6:
+                case DriverTypeID.RtLorledorMiniManifoldController:
                     colParams.set_Param("purge_time", 15.ToString());
                     colParams.set_Param("hold_time", 0.ToString());
                     // 600 seconds, ten minutes.
@@ -195,7 +195,7 @@ namespace Instrumentation.Drivers
                     }
                     break;
 
-                case DriverTypeID.LorledorMM:
+                case DriverTypeID.RtLorledorMiniMultiplexer:
                     colParams.set_Param("sample_time", 60.ToString());
                     for (i = 1; i <= 4; i++)
                     {
@@ -227,18 +227,18 @@ namespace Instrumentation.Drivers
                     colParams.set_Param(sParamKey, StatusServices.StateEmpty);
                     break;
 
-                case DriverTypeID.LorledorTimeOfCollection:
+                case DriverTypeID.RtLorledorToc:
                     colParams.set_Param("hold_time", 0.ToString());
                     colParams.set_Param("portable_enable", Convert.ToByte(false).ToString());
                     break;
 
-                case DriverTypeID.LorledorStarDetect:
+                case DriverTypeID.DetectLorledorStar:
                     break;
 
-                case DriverTypeID.LorledorStarDownload:
+                case DriverTypeID.DownloadLorledorStar:
                     break;
 
-                case DriverTypeID.IcpDas7017:
+                case DriverTypeID.RtIcpDas7017:
                     colParams.set_Param("sample_time", 60.ToString());
                     // The loop runs from 1, so analog parameter keys begin at "analog_01".
                     for (i = 1; i <= IcpDas7017.AnalogInputCount; i++)
@@ -258,7 +258,7 @@ namespace Instrumentation.Drivers
                     }
                     break;
 
-                case DriverTypeID.IcpDas7045:
+                case DriverTypeID.RtIcpDas7045:
                     colParams.set_Param("sample_time", 60.ToString());
                     // This loop starts at 0, so relay keys begin at "relay_00_status", unlike the
                     // LorledorMM relays, which start at 01.
@@ -268,7 +268,7 @@ namespace Instrumentation.Drivers
                         colParams.set_Param(sParamKey, String.Empty);
                     }
                     break;
-                case DriverTypeID.ApexZ:
+                case DriverTypeID.RtLorledorApexZ:
                     colParams.set_Param("sample_time", 60.ToString());
                     colParams.set_Param("hold_time", 0.ToString());
                     break;
@@ -292,43 +292,43 @@ namespace Instrumentation.Drivers
 
             switch (iDriverTypeID)
             {
-                case DriverTypeID.Lorledor1:
+                case DriverTypeID.RtLorledorApc:
                     return new DriverRtLorledorApc();
 
-                case DriverTypeID.Lfi1:
+                case DriverTypeID.RtLorledorApcCEMS:
                     return new DriverRtLorledorApc();
 
-                case DriverTypeID.LorledorAmcMultiplexer:
+                case DriverTypeID.RtLorledorAmcManifoldController:
                     return new DriverRtLorledorAmcManifoldController();
 
-                case DriverTypeID.Lorledor32:
+                case DriverTypeID.RtLorledorManifoldController:
                     return new DriverRtLorledorManifoldController();
 
-                case DriverTypeID.Lorledor6:
+                case DriverTypeID.RtLorledorMiniManifoldController:
                     return new DriverRtLorledorMiniManifoldController();
 
-                case DriverTypeID.LorledorMM:
+                case DriverTypeID.RtLorledorMiniMultiplexer:
                     return new DriverRtLorledorMiniMultiplexer();
 
-                case DriverTypeID.LorledorActiveCountSampler:
+                case DriverTypeID.RtLorledorActiveCountSampler:
                     return new DriverRtLorledorActiveCountSampler();
 
-                case DriverTypeID.LorledorTimeOfCollection:
+                case DriverTypeID.RtLorledorToc:
                     return new DriverRtLorledorToc();
 
-                case DriverTypeID.LorledorStarDetect:
+                case DriverTypeID.DetectLorledorStar:
                     return new DriverDetectLorledorStar();
 
-                case DriverTypeID.LorledorStarDownload:
+                case DriverTypeID.DownloadLorledorStar:
                     return new DriverDownloadLorledorStar();
 
-                case DriverTypeID.IcpDas7017:
+                case DriverTypeID.RtIcpDas7017:
                     return new DriverRtIcpDas7017();
 
-                case DriverTypeID.IcpDas7045:
+                case DriverTypeID.RtIcpDas7045:
                     return new DriverRtIcpDas7045();
 
-                case DriverTypeID.ApexZ:
+                case DriverTypeID.RtLorledorApexZ:
                     return new DriverRtApexZ();
 
                 default:

@@ -1,16 +1,12 @@
 using System;
 using System.Collections;
 
-using DortaTra.Core.Settings;
 using Logging;
 
 
-using DortaTra.DataStructures.Settings;
-using DortaTra.DataStructures.Logging;
 using DortaTra.DataStructures.Instrumentation.Drivers;
 
 
-using DortaTra.Database.Settings;
 
 namespace Instrumentation.Drivers
 {

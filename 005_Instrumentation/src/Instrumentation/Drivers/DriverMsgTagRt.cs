@@ -1,4 +1,3 @@
-using DortaTra.DataStructures.Settings;
 using DortaTra.DataStructures.Instrumentation.Drivers;
 
 namespace Instrumentation.Drivers

@@ -1,9 +1,6 @@
 using System;
 
-using DortaTra.DataStructures.Settings;
-using DortaTra.DataStructures.Logging;
 using DortaTra.DataStructures.Instrumentation.Devices;
-using DortaTra.Core.Instrumentation.Drivers;
 
 namespace Instrumentation.Drivers
 {

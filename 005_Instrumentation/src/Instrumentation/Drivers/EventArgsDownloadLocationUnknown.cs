@@ -1,7 +1,5 @@
 using System;
 
-using DortaTra.DataStructures.Settings;
-using DortaTra.DataStructures.Logging;
 
 namespace Instrumentation.Drivers
 {

@@ -1,10 +1,6 @@
 using DortaTra.DataStructures.DataSets;
-using DortaTra.DataStructures.Settings;
-using DortaTra.DataStructures.Logging;
-using DortaTra.DataStructures.Instrumentation.CaptureDatas;
 
 using DortaTra.Database.DataSets;
-using DortaTra.Database.Views.DataSets;
 
 namespace Instrumentation.Drivers
 {

@@ -3,7 +3,6 @@ using System.Net;
 using DortaTra.Core;
 using DortaTra.Database.Instrumentation.IO;
 using Bribelio.Core;
-using Bribelio.Core.Memory;
 using Bribelio.Core.Multitasking;
 using Bribelio.Core.Operations;
 using Bribelio.Core.Transactions;

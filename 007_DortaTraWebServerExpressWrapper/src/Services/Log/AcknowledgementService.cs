@@ -8,7 +8,7 @@ using DortaTra.DataStructures.Alarming;
 using DortaTra.WebServer.ExpressWrapper.Services.Configuration;
 using DortaTra.WebServer.ExpressWrapper.Services.User;
 using DortaTra.WebServer.ExpressWrapper.DataConverters;
-using DortaTra.WebServer.Security;
+using Security;
 
 namespace DortaTra.WebServer.ExpressWrapper.Services.Log
 {

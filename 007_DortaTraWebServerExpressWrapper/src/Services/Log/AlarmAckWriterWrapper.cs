@@ -1,5 +1,5 @@
 using System;
-using DortaTra.WebServer.Security;
+using Security;
 using DortaTra.Database.Alarming;
 using DortaTra.DataStructures.Alarming;
 

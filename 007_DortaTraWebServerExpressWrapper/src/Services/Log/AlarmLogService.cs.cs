@@ -3,7 +3,6 @@ using DortaTra.Database.DataSets;
 using DortaTra.Database.Extensions;
 using DortaTra.DataStructures;
 using DortaTra.DataStructures.Alarming;
-using DortaTra.RuntimeInfo;
 using DortaTra.WebServer.ExpressWrapper.DataConverters;
 using DortaTra.WebServer.ExpressWrapper.Services.Data;
 using System;

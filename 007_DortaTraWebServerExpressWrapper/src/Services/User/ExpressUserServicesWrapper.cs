@@ -1,5 +1,5 @@
 using DortaTra.Database.Database;
-using DortaTra.Database.Database.DatabaseServices;
+using static DortaTra.Database.Database.DatabaseServices;
 using System;
 using System.Collections.Generic;
 using System.Data;

@@ -112,7 +112,7 @@ Namespace ParticleStandards.EU
         ''' <summary>
         ''' Any status other than Operational maps to the at-rest table.
         ''' </summary>
-        Public Overloads ReadOnly Property ConcentrationLimitTable(ByVal iRoomStatus As RoomStatus) As ConcentrationLimitTable
+        Public Overrides ReadOnly Property ConcentrationLimitTable(ByVal iRoomStatus As RoomStatus) As ConcentrationLimitTable
             Get
                 If (iRoomStatus = RoomStatus.Operational) Then
                     Return (m_tblLimitsInOperation)

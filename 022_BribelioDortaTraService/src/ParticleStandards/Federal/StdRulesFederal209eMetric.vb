@@ -180,7 +180,7 @@ Public Class StdRulesFederal209eMetric
             Dim dVolume = (20 / dConcentration) 'the air volume to sample so that you expect 20 hits
             ' All limits above about 7063 (200 * 35.31466672) land on this floor of 0.1.
             If dVolume < 0.1 Then dVolume = 0.1
-            Return dVolume 'in units of m^3 (eg. 0.1m^3, rather than 100 liters)
+            Return dVolume 'in units of ft^3, as the reports compare it
         End Get
     End Property
 

@@ -28,7 +28,7 @@ Namespace ParticleStandards.ISO
         Protected Overrides Function OnCompareTo(ByVal cls As ClassLevel) As Integer
             If (cls Is Nothing) Then Return (1)
             If (cls.Type.Length <= 0) Then Return (1)
-            If Not (TypeOf (cls) Is ClassLevelIso14644_1_2015) Then Return (1)
+            If Not (TypeOf (cls) Is ClassLevelIso14644_1) Then Return (1)
 
             Dim dThis As Double = ExpressConvert.StringToFloat(m_sType, False)
             Dim dThat As Double = ExpressConvert.StringToFloat(cls.Type, False)
@@ -43,14 +43,14 @@ Namespace ParticleStandards.ISO
         ''' <summary>
         ''' Whole class numbers from 2 to 9.
         ''' </summary>
-        Public Shared ReadOnly Class2 As ClassLevelIso14644_1_2015 = New ClassLevelIso14644_1_2015("2")
-        Public Shared ReadOnly Class3 As ClassLevelIso14644_1_2015 = New ClassLevelIso14644_1_2015("3")
-        Public Shared ReadOnly Class4 As ClassLevelIso14644_1_2015 = New ClassLevelIso14644_1_2015("4")
-        Public Shared ReadOnly Class5 As ClassLevelIso14644_1_2015 = New ClassLevelIso14644_1_2015("5")
-        Public Shared ReadOnly Class6 As ClassLevelIso14644_1_2015 = New ClassLevelIso14644_1_2015("6")
-        Public Shared ReadOnly Class7 As ClassLevelIso14644_1_2015 = New ClassLevelIso14644_1_2015("7")
-        Public Shared ReadOnly Class8 As ClassLevelIso14644_1_2015 = New ClassLevelIso14644_1_2015("8")
-        Public Shared ReadOnly Class9 As ClassLevelIso14644_1_2015 = New ClassLevelIso14644_1_2015("9")
+        Public Shared ReadOnly Class2 As ClassLevelIso14644_1 = New ClassLevelIso14644_1("2")
+        Public Shared ReadOnly Class3 As ClassLevelIso14644_1 = New ClassLevelIso14644_1("3")
+        Public Shared ReadOnly Class4 As ClassLevelIso14644_1 = New ClassLevelIso14644_1("4")
+        Public Shared ReadOnly Class5 As ClassLevelIso14644_1 = New ClassLevelIso14644_1("5")
+        Public Shared ReadOnly Class6 As ClassLevelIso14644_1 = New ClassLevelIso14644_1("6")
+        Public Shared ReadOnly Class7 As ClassLevelIso14644_1 = New ClassLevelIso14644_1("7")
+        Public Shared ReadOnly Class8 As ClassLevelIso14644_1 = New ClassLevelIso14644_1("8")
+        Public Shared ReadOnly Class9 As ClassLevelIso14644_1 = New ClassLevelIso14644_1("9")
 
     End Class
 End Namespace

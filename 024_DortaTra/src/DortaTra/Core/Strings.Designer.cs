@@ -9280,5 +9280,122 @@ namespace DortaTra.Core {
                 return ResourceManager.GetString("Yes", resourceCulture);
             }
         }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Page {0} of {1}.
+        /// </summary>
+        public static string PrintingPageNumber {
+            get {
+                return ResourceManager.GetString("PrintingPageNumber", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Printing page {0} of {1}.
+        /// </summary>
+        public static string PrintingProgress {
+            get {
+                return ResourceManager.GetString("PrintingProgress", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Printing.
+        /// </summary>
+        public static string PrintingTitle {
+            get {
+                return ResourceManager.GetString("PrintingTitle", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Cancel.
+        /// </summary>
+        public static string PrintingCancel {
+            get {
+                return ResourceManager.GetString("PrintingCancel", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Print Preview.
+        /// </summary>
+        public static string PrintPreviewTitle {
+            get {
+                return ResourceManager.GetString("PrintPreviewTitle", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to &amp;Print....
+        /// </summary>
+        public static string PrintPreviewPrint {
+            get {
+                return ResourceManager.GetString("PrintPreviewPrint", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Page Set&amp;up....
+        /// </summary>
+        public static string PrintPreviewPageSetup {
+            get {
+                return ResourceManager.GetString("PrintPreviewPageSetup", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to &amp;Close.
+        /// </summary>
+        public static string PrintPreviewClose {
+            get {
+                return ResourceManager.GetString("PrintPreviewClose", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to View.
+        /// </summary>
+        public static string GraphPanelCamera {
+            get {
+                return ResourceManager.GetString("GraphPanelCamera", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Zoom.
+        /// </summary>
+        public static string GraphPanelCameraZoom {
+            get {
+                return ResourceManager.GetString("GraphPanelCameraZoom", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Pan.
+        /// </summary>
+        public static string GraphPanelCameraPan {
+            get {
+                return ResourceManager.GetString("GraphPanelCameraPan", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Undo Last Zoom or Pan.
+        /// </summary>
+        public static string GraphPanelCameraUndo {
+            get {
+                return ResourceManager.GetString("GraphPanelCameraUndo", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Undo All Zooms and Pans.
+        /// </summary>
+        public static string GraphPanelCameraUndoAll {
+            get {
+                return ResourceManager.GetString("GraphPanelCameraUndoAll", resourceCulture);
+            }
+        }
     }
 }

@@ -79,19 +79,7 @@ namespace QuaveTix.Views.ApexConfigView.Settings
             // Daylight saving is judged for the current moment and sent as a separate flag,
             // because BaseUtcOffset never includes it.
             bool isDst = TimeZoneInfo.Local.IsDaylightSavingTime(newTime);
-            TimeSpan offet = TimeZoneInfo.Local.BaseUtcOffset;
-            int newTimezoneSetting;
-
-            // The offset is encoded as hours*100 plus minutes with the sign carried through.
-            // UTC-03:30 gives -330, and UTC+05:30 gives 530.
-            if (offet.Hours < 0)
-            {
-                newTimezoneSetting = offet.Hours * 100 - Math.Abs(offet.Minutes);
-            }
-            else
-            {
-                newTimezoneSetting = offet.Hours * 100 + offet.Minutes;
-            }
+            int newTimezoneSetting = vm.ApexZSettingsViewModel.TimeZoneInfoToApexZTimeZone(TimeZoneInfo.Local);
 
             // The settings are updated before the instrument call, so they hold the new values
             // even if the awaited call fails.

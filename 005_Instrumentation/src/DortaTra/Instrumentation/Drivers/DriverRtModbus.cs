@@ -5,25 +5,22 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
 
-using Bribelio.Core.Logging;
 using Bribelio.Core.Collections;
 
 using DortaTra.Core;
 using DortaTra.DataStructures.DataSets;
 using DortaTra.DataStructures.Instrumentation.Devices;
 using DortaTra.DataStructures.Instrumentation.Drivers;
-using DortaTra.DataStructures.Instrumentation.InstrumentControl;
 using DortaTra.DataStructures.Locations;
 
 using DortaTra.Database;
 using DortaTra.Database.DataSets;
 using DortaTra.Database.Instrumentation;
 using DortaTra.Database.Instrumentation.Devices;
+using DortaTra.Database.Instrumentation.Drivers;
 using DortaTra.Database.Locations;
 
 using Instrumentation;
-using Instrumentation.Communication;
-using Instrumentation.Data;
 using Instrumentation.Drivers;
 using Instrumentation.Protocols.Lorledor;
 using Instrumentation.Protocols.Modbus;
@@ -523,7 +520,7 @@ namespace DortaTra.Instrumentation.Drivers
             }
             UpdateDriverState(DriverState.Stopping);
 
-            DataSetServices.UpdateInstrumentContactStatuses(m_statusContact.ContactID, DataCollectionTypes.Continuous, DataCollectionState.Unknown, string.Empty);
+            DataSetServices.UpdateInstrumentContactStatuses(m_statusContact.ContactID, DataCollectionTypes.Continuous, DataCollectionState.Stopped, string.Empty);
             UpdateInstrumentAlarmStatus();
             ClearAlarmDelayHistory();
 
@@ -738,7 +735,7 @@ namespace DortaTra.Instrumentation.Drivers
 
                     if (DriverState != DriverState.Stopping && DriverState != DriverState.Stopped)
                     {
-                        DataSetServices.UpdateInstrumentContactStatuses(m_statusContact.ContactID, DataCollectionTypes.Continuous, DataCollectionState.Unknown, Strings.LogRTDriverInstrumentTimeout);
+                        DataSetServices.UpdateInstrumentContactStatuses(m_statusContact.ContactID, DataCollectionTypes.Continuous, DataCollectionState.Stopped, Strings.LogRTDriverInstrumentTimeout);
                         UpdateInstrumentAlarmStatus();
                         m_statusContact.DataCollectionErrorOccurred = true;
                         m_statusContact.MeasurementErrorOccurred = false;
@@ -810,7 +807,7 @@ namespace DortaTra.Instrumentation.Drivers
             m_statusContact.ErrorMessages.Add(msgConnFailure.ErrorMessage);
             UpdateDriverStatus();
 
-            DataSetServices.UpdateInstrumentContactStatuses(m_cfgContact.ContactID, DataCollectionTypes.Continuous, DataCollectionState.Unknown, msgConnFailure.ErrorMessage);
+            DataSetServices.UpdateInstrumentContactStatuses(m_cfgContact.ContactID, DataCollectionTypes.Continuous, DataCollectionState.Stopped, msgConnFailure.ErrorMessage);
             UpdateInstrumentAlarmStatus();
         }
 
@@ -1362,10 +1359,10 @@ namespace DortaTra.Instrumentation.Drivers
             writer.InstrumentChannel = 0;
 
             m_inputSampleTime.CopySettingsTo(writer);
-            writer.WriteStatus(DataCollectionState.Enabled, ts);
+            writer.WriteStatus(DataCollectionState.Sampling, ts);
 
             m_inputSampleVolume.CopySettingsTo(writer);
-            writer.WriteStatus(DataCollectionState.Enabled, ts);
+            writer.WriteStatus(DataCollectionState.Sampling, ts);
 
             // The five particle arrays are written together only for enabled channels, matching
             // how GetDataEnables sets them as a group.
@@ -1374,19 +1371,19 @@ namespace DortaTra.Instrumentation.Drivers
                 if (m_inputCumulativeParticleChannels[i].Enabled)
                 {
                     m_inputCumulativeParticleChannels[i].CopySettingsTo(writer);
-                    writer.WriteStatus(DataCollectionState.Enabled, ts);
+                    writer.WriteStatus(DataCollectionState.Sampling, ts);
 
                     m_inputCumulativeNormalizedParticleChannels[i].CopySettingsTo(writer);
-                    writer.WriteStatus(DataCollectionState.Enabled, ts);
+                    writer.WriteStatus(DataCollectionState.Sampling, ts);
 
                     m_inputDifferentialParticleChannels[i].CopySettingsTo(writer);
-                    writer.WriteStatus(DataCollectionState.Enabled, ts);
+                    writer.WriteStatus(DataCollectionState.Sampling, ts);
 
                     m_inputIAQMassConcentrationChannels[i].CopySettingsTo(writer);
-                    writer.WriteStatus(DataCollectionState.Enabled, ts);
+                    writer.WriteStatus(DataCollectionState.Sampling, ts);
 
                     m_inputSummationParticleChannels[i].CopySettingsTo(writer);
-                    writer.WriteStatus(DataCollectionState.Enabled, ts);
+                    writer.WriteStatus(DataCollectionState.Sampling, ts);
                 }
             }
             for (int i = 0; i < m_inputAnalogChannels.Length; i++)
@@ -1394,7 +1391,7 @@ namespace DortaTra.Instrumentation.Drivers
                 if (m_inputAnalogChannels[i].Enabled)
                 {
                     m_inputAnalogChannels[i].CopySettingsTo(writer);
-                    writer.WriteStatus(DataCollectionState.Enabled, ts);
+                    writer.WriteStatus(DataCollectionState.Sampling, ts);
                 }
             }
 
@@ -1525,7 +1522,7 @@ namespace DortaTra.Instrumentation.Drivers
             }
             // The state is set after Start so the restarted driver reports that it is
             // initializing.
-            UpdateDriverState(DriverState.Initializing);
+            UpdateDriverState(DriverState.Starting);
         }
 
         /// <summary>

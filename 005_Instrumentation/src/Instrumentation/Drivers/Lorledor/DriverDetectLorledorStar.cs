@@ -1,21 +1,16 @@
 using System;
 
 using DortaTra.Core;
-using DortaTra.Core.Settings;
 using Logging;
 
 
 
 using DortaTra.DataStructures.DataSets;
-using DortaTra.DataStructures.Settings;
-using DortaTra.DataStructures.Logging;
 using DortaTra.DataStructures.Instrumentation.Drivers;
 using DortaTra.DataStructures.Instrumentation.Devices;
-using DortaTra.DataStructures.Instrumentation.ManuModels;
 using Instrumentation.Protocols.Modbus;
 
 
-using DortaTra.Database.Settings;
 using DortaTra.Database.Instrumentation.Devices;
 
 namespace Instrumentation.Drivers.Lorledor

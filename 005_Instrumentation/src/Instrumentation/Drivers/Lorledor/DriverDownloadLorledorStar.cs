@@ -152,10 +152,10 @@ namespace Instrumentation.Drivers.Lorledor
         {
             base.Stop();
 
-            if (DriverState == DriverState.NotInitialized)
+            if (DriverState == DriverState.Stopped)
                 return;
 
-            UpdateDriverState(DriverState.NotInitialized);
+            UpdateDriverState(DriverState.Stopped);
 
             // Data sets still open from an interrupted download are closed with a NotWritten
             // status at the last downloaded timestamp.
@@ -165,7 +165,7 @@ namespace Instrumentation.Drivers.Lorledor
                 foreach (CurrentData data in m_dataSetWriter.DataSetsLastWrittenTo)
                 {
                     writer.CopySettingsFrom(data);
-                    writer.WriteStatus(DataCollectionState.NotWritten, m_dtLastDownloadedTimeStamp);
+                    writer.WriteStatus(DataCollectionState.Stopped, m_dtLastDownloadedTimeStamp);
                 }
                 m_dataSetWriter.DataSetsLastWrittenTo.Clear();
             }
@@ -528,8 +528,8 @@ namespace Instrumentation.Drivers.Lorledor
                             PropertyManager.Get(
                                 "summation_method_rolling",
                                 true),
-                            (short) Summation.SummationType.RollingHour,
-                            (short) Summation.SummationType.FixedPeriod);
+                            (short) Summation.SummationType.Rolling,
+                            (short) Summation.SummationType.Block);
 
                         // the volume
                         double dSummationVolume = PropertyManager.Get(
@@ -856,7 +856,7 @@ namespace Instrumentation.Drivers.Lorledor
             if (m_msgBuilder == null)
                 return;
 
-            UpdateDriverState(DriverState.Downloading);
+            UpdateDriverState(DriverState.Running);
 
             var cmdIDStop = LorledorStarModbusMsgCommandID.InstrumentStop;
             QueueMessage(m_msgBuilder.BuildMessage(cmdIDStop), Convert.ToInt32(cmdIDStop), 0, MaxRetries, TimeoutMedium, null, null);
@@ -1103,7 +1103,7 @@ namespace Instrumentation.Drivers.Lorledor
                     foreach (CurrentData data in m_dataSetWriter.DataSetsLastWrittenTo)
                     {
                         defer.CopySettingsFrom(data);
-                        defer.WriteStatus(DataCollectionState.NotWritten, m_dtLastDownloadedTimeStamp);
+                        defer.WriteStatus(DataCollectionState.Stopped, m_dtLastDownloadedTimeStamp);
                     }
                     m_dataSetWriter.DataSetsLastWrittenTo.Clear();
                 }
@@ -1178,8 +1178,8 @@ namespace Instrumentation.Drivers.Lorledor
                     m_SummationObj.SumType = PropertyManager.Get(
                                                 "summation_method_rolling",
                                                 true)
-                        ? Summation.SummationType.RollingHour
-                        : Summation.SummationType.FixedPeriod;
+                        ? Summation.SummationType.Rolling
+                        : Summation.SummationType.Block;
                     m_SummationObj.VolumeToCheck = PropertyManager.Get(
                                                     "summation_volume",
                                                     1.0);
@@ -1263,7 +1263,7 @@ namespace Instrumentation.Drivers.Lorledor
                             // the normalized value below is marked as not written instead of being
                             // computed.
                             nTemp = 0;
-                            m_dataSetWriter.WriteStatus(DataCollectionState.NotWritten,
+                            m_dataSetWriter.WriteStatus(DataCollectionState.Suspended,
                                 Strings.DataCollectionErrorSensorFailure, dtToken);
                         }
                         
@@ -1290,7 +1290,7 @@ namespace Instrumentation.Drivers.Lorledor
                         }
                         else
                         {
-                            m_dataSetWriter.WriteStatus(DataCollectionState.NotWritten,
+                            m_dataSetWriter.WriteStatus(DataCollectionState.Suspended,
                                 Strings.DataCollectionErrorSensorFailure, dtToken);
                         }
                     }
@@ -1350,7 +1350,7 @@ namespace Instrumentation.Drivers.Lorledor
                         }
                         else
                         {
-                            m_dataSetWriter.WriteStatus(DataCollectionState.NotWritten,
+                            m_dataSetWriter.WriteStatus(DataCollectionState.Suspended,
                                 Strings.DataCollectionErrorSensorFailure, dtToken);
                         }
                     }

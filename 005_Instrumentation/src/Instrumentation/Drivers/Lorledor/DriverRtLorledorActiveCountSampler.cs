@@ -1208,7 +1208,7 @@ namespace Instrumentation.Drivers.Lorledor
                         {
                             // A channel whose type bit is clear gets a sensor failure status
                             // instead of a value.
-                            writer.WriteStatus(DataCollectionState.DataCollectionError, Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
+                            writer.WriteStatus(DataCollectionState.Suspended, Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
                         }
 
                     }

@@ -13,7 +13,6 @@ using DortaTra.DataStructures.Instrumentation.Devices;
 using DortaTra.DataStructures.Instrumentation.Drivers;
 using DortaTra.Instrumentation.Drivers;
 using Logging;
-using DortaTra.DataStructures.DataSets.Constants;
 using Instrumentation.Protocols.Modbus;
 
 namespace Instrumentation.Drivers.Lorledor
@@ -849,7 +848,7 @@ namespace Instrumentation.Drivers.Lorledor
                   {
                      // A channel that is enabled but has its mask bit clear is recorded as a
                      // sensor failure at this timestamp rather than as a value.
-                     writer.WriteStatus(DataCollectionState.Recording, Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
+                     writer.WriteStatus(DataCollectionState.Suspended, Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
                   }
                }
                iIndx++;
@@ -891,7 +890,7 @@ namespace Instrumentation.Drivers.Lorledor
                   }
                   else
                   {
-                     writer.WriteStatus(DataCollectionState.Recording, Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
+                     writer.WriteStatus(DataCollectionState.Suspended, Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
                   }
                }
                iIndx++;
@@ -937,7 +936,7 @@ namespace Instrumentation.Drivers.Lorledor
             // sample time
             m_inputSampleTime.CopySettingsTo(writer);
             writer.LocationID = iResult;
-            writer.WriteStatus(DataCollectionState.NoData, dtTimeStamp);
+            writer.WriteStatus(DataCollectionState.Starting, dtTimeStamp);
 
             // serial port channels
             for (iIndx = 0; iIndx <= (m_inputSerialChannels.Length - 1); iIndx++)
@@ -946,7 +945,7 @@ namespace Instrumentation.Drivers.Lorledor
                {
                   m_inputSerialChannels[iIndx].CopySettingsTo(writer);
                   writer.LocationID = iResult;
-                  writer.WriteStatus(DataCollectionState.NoData, dtTimeStamp);
+                  writer.WriteStatus(DataCollectionState.Starting, dtTimeStamp);
                }
             }
 
@@ -957,7 +956,7 @@ namespace Instrumentation.Drivers.Lorledor
                {
                   m_inputAnalogChannels[iIndx].CopySettingsTo(writer);
                   writer.LocationID = iResult;
-                  writer.WriteStatus(DataCollectionState.NoData, dtTimeStamp);
+                  writer.WriteStatus(DataCollectionState.Starting, dtTimeStamp);
                }
             }
          }

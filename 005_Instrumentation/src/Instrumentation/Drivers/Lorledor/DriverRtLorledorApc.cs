@@ -753,9 +753,9 @@ public class DriverRtLorledorApc : DriverRtModbus
 					chanReg += 2;
 				}
 				
-				Summation.SummationType method = PropertyManager.Get("summation_method_rolling", true) ? Summation.SummationType.Rolling : Summation.SummationType.Reset;
+				Summation.SummationType method = PropertyManager.Get("summation_method_rolling", true) ? Summation.SummationType.Rolling : Summation.SummationType.Block;
 				double volume = PropertyManager.Get("summation_volume", 1.0);
-				int id = (int)UnitTypeID.CubicFeet;
+				int id = (int)UnitTypeID.FeetCubed;
 				id = PropertyManager.Get("summation_volume_unit", id);
 				Units unit = new Units(UnitServices.TypeIDToTypeString((UnitTypeID)id));
 				// The summation object tracks 16 channels, matching the 16 particle count entries.
@@ -799,7 +799,7 @@ public class DriverRtLorledorApc : DriverRtModbus
             switch ((LorledorStarModbusMsgCommandID)tag.CommandID)
             {
                 case LorledorStarModbusMsgCommandID.InstrumentStart:
-                    UpdateDriverState(DriverState.Sampling);
+                    UpdateDriverState(DriverState.Running);
                     Log(true, false, Strings.LogDriverRTInstrumentStarted);
                 	if (m_statusContact != null)
                 	{
@@ -1369,9 +1369,9 @@ public class DriverRtLorledorApc : DriverRtModbus
 			{
 				// The summation settings are re-read on every record, so property changes take
 				// effect without restarting the driver.
-				m_SummationObj.SumType = PropertyManager.Get("summation_method_rolling", true) ? Summation.SummationType.Rolling : Summation.SummationType.Reset;
+				m_SummationObj.SumType = PropertyManager.Get("summation_method_rolling", true) ? Summation.SummationType.Rolling : Summation.SummationType.Block;
 				m_SummationObj.VolumeToCheck = PropertyManager.Get("summation_volume", 1.0);
-				int id = (int)UnitTypeID.CubicFeet;
+				int id = (int)UnitTypeID.FeetCubed;
 				id = PropertyManager.Get("summation_volume_unit", id);			
 				m_SummationObj.VolumeToCheckUnit = new Units(UnitServices.TypeIDToTypeString((UnitTypeID)id));
 			}
@@ -1499,7 +1499,7 @@ public class DriverRtLorledorApc : DriverRtModbus
 		                iData = 0; //default to zero
 		                // A failed channel does not update countPrev, so the next valid channel's
 		                // differential is taken against the last valid channel below it.
-		                writer.WriteStatus(DataCollectionState.Failure, Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
+		                writer.WriteStatus(DataCollectionState.Suspended, Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
 		            }
 
 	                //process certified normalized channels
@@ -1539,7 +1539,7 @@ public class DriverRtLorledorApc : DriverRtModbus
 		                }
 		                else
 		                {
-		                    writer.WriteStatus(DataCollectionState.Failure, Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
+		                    writer.WriteStatus(DataCollectionState.Suspended, Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
 		                }
 	                }//if                
 	            }//if
@@ -1608,7 +1608,7 @@ public class DriverRtLorledorApc : DriverRtModbus
 		            }
 		            else
 		            {
-		                writer.WriteStatus(DataCollectionState.Failure, Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
+		                writer.WriteStatus(DataCollectionState.Suspended, Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
 		            }
 	            }//if
                 

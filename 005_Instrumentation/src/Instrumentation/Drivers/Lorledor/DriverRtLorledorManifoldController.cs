@@ -166,7 +166,7 @@ namespace Instrumentation.Drivers.Lorledor
             {
                 // With no message builder, the device cannot be told to stop, so the driver is
                 // flagged as being in error.
-                UpdateDriverState(DriverState.Error);
+                UpdateDriverState(DriverState.Stopped);
                 return;
             }
 
@@ -358,9 +358,9 @@ namespace Instrumentation.Drivers.Lorledor
                         // Summation settings are read from properties here to build the objects.
                         // SaveData reads them again for each record, so property changes take
                         // effect without a restart.
-                        Summation.SummationType objSumType = (Summation.SummationType)Eval.IIf(PropertyManager.Get("summation_method_rolling", true), (short)Summation.SummationType.Rolling, (short)Summation.SummationType.Last);
+                        Summation.SummationType objSumType = (Summation.SummationType)Eval.IIf(PropertyManager.Get("summation_method_rolling", true), (short)Summation.SummationType.Rolling, (short)Summation.SummationType.Block);
                         double dblSummationVolume = PropertyManager.Get("summation_volume", 1d);
-                        int iVolumeTypeID = (int)UnitTypeID.SCF;
+                        int iVolumeTypeID = (int)UnitTypeID.FeetCubed;
                         iVolumeTypeID = PropertyManager.Get("summation_volume_unit", iVolumeTypeID);
                         var objSummationUnits = new DortaTra.DataStructures.DataSets.Units(UnitServices.TypeIDToTypeString((UnitTypeID)iVolumeTypeID));
 
@@ -792,9 +792,9 @@ namespace Instrumentation.Drivers.Lorledor
 
                 if (m_SummationObjPerManifoldPos?[iPosition] != null)
                 {
-                    m_SummationObjPerManifoldPos[iPosition].SumType = PropertyManager.Get("summation_method_rolling", true) ? Summation.SummationType.Rolling : Summation.SummationType.Last;
+                    m_SummationObjPerManifoldPos[iPosition].SumType = PropertyManager.Get("summation_method_rolling", true) ? Summation.SummationType.Rolling : Summation.SummationType.Block;
                     m_SummationObjPerManifoldPos[iPosition].VolumeToCheck = PropertyManager.Get("summation_volume", 1d);
-                    int iVolumeUnits = PropertyManager.Get("summation_volume_unit", (int)UnitTypeID.SCF);
+                    int iVolumeUnits = PropertyManager.Get("summation_volume_unit", (int)UnitTypeID.FeetCubed);
                     m_SummationObjPerManifoldPos[iPosition].VolumeToCheckUnit = new DortaTra.DataStructures.DataSets.Units(UnitServices.TypeIDToTypeString((UnitTypeID)iVolumeUnits));
                 }
 
@@ -863,7 +863,7 @@ namespace Instrumentation.Drivers.Lorledor
                         else
                         {
                             iData = 0;
-                            writer.WriteStatus(DataCollectionState.Error, Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
+                            writer.WriteStatus(DataCollectionState.Suspended, Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
                         }
 
                         m_inputCumulativeNormalizedParticleChannels[iLast].CopySettingsTo(writer);
@@ -887,7 +887,7 @@ namespace Instrumentation.Drivers.Lorledor
                         }
                         else
                         {
-                            writer.WriteStatus(DataCollectionState.Error, Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
+                            writer.WriteStatus(DataCollectionState.Suspended, Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
                         }
                     }
 
@@ -940,7 +940,7 @@ namespace Instrumentation.Drivers.Lorledor
                             writer.WriteDataPoint(objDataPoint);
                         }
                         else
-                            writer.WriteStatus(DataCollectionState.Error, Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
+                            writer.WriteStatus(DataCollectionState.Suspended, Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
                     }
 
                     iLast++;
@@ -974,7 +974,7 @@ namespace Instrumentation.Drivers.Lorledor
             objWriter.LocationID = m_cfgContact.LocationID;
             objWriter.InstrumentChannel = 0;
             m_inputManifoldPosition.CopySettingsTo(objWriter);
-            objWriter.WriteStatus(DataCollectionState.None, dtTimeStamp);
+            objWriter.WriteStatus(DataCollectionState.Starting, dtTimeStamp);
 
             // A position may appear more than once in the sequence. The sorted set resets each
             // position's location once.
@@ -986,11 +986,11 @@ namespace Instrumentation.Drivers.Lorledor
 
                 m_inputSampleTime.CopySettingsTo(objWriter);
                 objWriter.LocationID = iNextPos;
-                objWriter.WriteStatus(DataCollectionState.None, dtTimeStamp);
+                objWriter.WriteStatus(DataCollectionState.Starting, dtTimeStamp);
 
                 m_inputSampleVolume.CopySettingsTo(objWriter);
                 objWriter.LocationID = iNextPos;
-                objWriter.WriteStatus(DataCollectionState.None, dtTimeStamp);
+                objWriter.WriteStatus(DataCollectionState.Starting, dtTimeStamp);
 
                 for (k = 0; k <= m_inputCumulativeParticleChannels.Length - 1; k++)
                 {
@@ -998,23 +998,23 @@ namespace Instrumentation.Drivers.Lorledor
                     {
                         m_inputCumulativeParticleChannels[k].CopySettingsTo(objWriter);
                         objWriter.LocationID = iNextPos;
-                        objWriter.WriteStatus(DataCollectionState.None, dtTimeStamp);
+                        objWriter.WriteStatus(DataCollectionState.Starting, dtTimeStamp);
 
                         m_inputCumulativeNormalizedParticleChannels[k].CopySettingsTo(objWriter);
                         objWriter.LocationID = iNextPos;
-                        objWriter.WriteStatus(DataCollectionState.None, dtTimeStamp);
+                        objWriter.WriteStatus(DataCollectionState.Starting, dtTimeStamp);
 
                         m_inputDifferentialParticleChannels[k].CopySettingsTo(objWriter);
                         objWriter.LocationID = iNextPos;
-                        objWriter.WriteStatus(DataCollectionState.None, dtTimeStamp);
+                        objWriter.WriteStatus(DataCollectionState.Starting, dtTimeStamp);
 
                         m_inputIAQMassConcentrationChannels[k].CopySettingsTo(objWriter);
                         objWriter.LocationID = iNextPos;
-                        objWriter.WriteStatus(DataCollectionState.None, dtTimeStamp);
+                        objWriter.WriteStatus(DataCollectionState.Starting, dtTimeStamp);
 
                         m_inputSummationParticleChannels[k].CopySettingsTo(objWriter);
                         objWriter.LocationID = iNextPos;
-                        objWriter.WriteStatus(DataCollectionState.None, dtTimeStamp);
+                        objWriter.WriteStatus(DataCollectionState.Starting, dtTimeStamp);
                     }
 
                 }
@@ -1026,7 +1026,7 @@ namespace Instrumentation.Drivers.Lorledor
                 {
                     m_inputAnalogChannels[k].CopySettingsTo(objWriter);
                     objWriter.LocationID = m_cfgContact.LocationID;
-                    objWriter.WriteStatus(DataCollectionState.None, dtTimeStamp);
+                    objWriter.WriteStatus(DataCollectionState.Starting, dtTimeStamp);
                 }
             }
             DataSetServices.ResetInstrumentContactStatusesNotIn(m_cfgContact.ContactID, objWriter.DataSetsLastWrittenTo);
@@ -1115,7 +1115,7 @@ namespace Instrumentation.Drivers.Lorledor
                 return retval;
 
             sParamKey = string.Format(ParamPositionLocationFormatKey, iPosition);
-            sParamKey = m_cfgDriver.Parameters[sParamKey];
+            sParamKey = m_cfgDriver.Parameters.get_Param(sParamKey);
             if (sParamKey.Length > 0)
                 int.TryParse(sParamKey, out retval);
 

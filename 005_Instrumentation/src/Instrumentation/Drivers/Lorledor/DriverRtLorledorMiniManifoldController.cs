@@ -150,7 +150,7 @@ namespace Instrumentation.Drivers.Lorledor
 
             string sValue;
 
-            sValue = m_cfgDriver.Parameters[ParamPurgeTimeKey];
+            sValue = m_cfgDriver.Parameters.get_Param(ParamPurgeTimeKey);
             commandID = LorledorStarModbusMsgCommandID.SetInitialDelayHigh;
             short shortWord = 0;
             // IntToShorts index 1 is sent as the high word and index 0 as the low word. An
@@ -167,7 +167,7 @@ namespace Instrumentation.Drivers.Lorledor
             msgCmd = m_msgBuilder.BuildMessage(commandID, shortWord);
             QueueMessage(msgCmd, (int)commandID, 0, 2, 500, null, m_delTimeoutRestart);
 
-            sValue = m_cfgDriver.Parameters[ParamHoldTimeKey];
+            sValue = m_cfgDriver.Parameters.get_Param(ParamHoldTimeKey);
             // Unlike the device writes, int.Parse here sits outside a try, so an unparsable hold
             // time throws before any hold-time command is queued.
             m_HoldTime = int.Parse(sValue);
@@ -183,7 +183,7 @@ namespace Instrumentation.Drivers.Lorledor
             msgCmd = m_msgBuilder.BuildMessage(commandID, shortWord);
             QueueMessage(msgCmd, (int)commandID, 0, 2, 500, null, m_delTimeoutRestart);
 
-            sValue = m_cfgDriver.Parameters[ParamSampleTimeKey];
+            sValue = m_cfgDriver.Parameters.get_Param(ParamSampleTimeKey);
             // An unparsable sample time throws here in the same way, before its registers are
             // written.
             m_SampleTime = int.Parse(sValue);
@@ -207,7 +207,7 @@ namespace Instrumentation.Drivers.Lorledor
             {
                 sValue = ParamSequencePositionFormatKey;                
                 sValue = string.Format(sValue, index + 1);
-                sValue = m_cfgDriver.Parameters[sValue];
+                sValue = m_cfgDriver.Parameters.get_Param(sValue);
                 // Reading stops at the first empty, zero or unparsable entry, because TryParse
                 // leaves 0. Later entries are ignored even if they are set.
                 if (sValue.Length <= 0) { break; }
@@ -432,11 +432,11 @@ namespace Instrumentation.Drivers.Lorledor
                             }
 
                             Summation.SummationType m_SumType;
-                            m_SumType = (PropertyManager.Get("summation_method_rolling", true)) ? Summation.SummationType.Rolling : Summation.SummationType.Cutoff;
+                            m_SumType = (PropertyManager.Get("summation_method_rolling", true)) ? Summation.SummationType.Rolling : Summation.SummationType.Block;
                             double m_SumVol;
                             m_SumVol = PropertyManager.Get("summation_volume", 1.0);
                             int iUomID;
-                            iUomID = (int)UnitTypeID.CubicFeet;
+                            iUomID = (int)UnitTypeID.FeetCubed;
                             iUomID = PropertyManager.Get("summation_volume_unit", iUomID);
                             Units m_SumUOM;
                             m_SumUOM = new Units(UnitServices.TypeIDToTypeString((UnitTypeID) iUomID));
@@ -826,10 +826,10 @@ namespace Instrumentation.Drivers.Lorledor
                 // without a restart. Slot 0 and positions above 6 have no object.
                 if (m_SummationObjPerManifoldPos?[manifoldPosition] != null)
                 {
-                    m_SummationObjPerManifoldPos[manifoldPosition].SumType = (PropertyManager.Get("summation_method_rolling", true)) ? Summation.SummationType.Rolling : Summation.SummationType.Cutoff;
+                    m_SummationObjPerManifoldPos[manifoldPosition].SumType = (PropertyManager.Get("summation_method_rolling", true)) ? Summation.SummationType.Rolling : Summation.SummationType.Block;
                     m_SummationObjPerManifoldPos[manifoldPosition].VolumeToCheck = PropertyManager.Get("summation_volume", 1.0);
                     int iUomID;
-                    iUomID = (int)UnitTypeID.CubicFeet;
+                    iUomID = (int)UnitTypeID.FeetCubed;
                     iUomID = PropertyManager.Get("summation_volume_unit", iUomID);
                     Units m_SumUOM;
                     m_SumUOM = new Units(UnitServices.TypeIDToTypeString((UnitTypeID)iUomID));
@@ -912,7 +912,7 @@ namespace Instrumentation.Drivers.Lorledor
                             // An invalid channel sets dataRec to 0 and also takes the status
                             // branch below, so no normalized or mass point comes from it.
                             dataRec = 0;
-                            writer.WriteStatus(DataCollectionState.DataCollectionErrorVerifyOpticsVacuum, DortaTra.Core.Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
+                            writer.WriteStatus(DataCollectionState.Suspended, DortaTra.Core.Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
                         }
 
                         m_inputCumulativeNormalizedParticleChannels[index].CopySettingsTo(writer);
@@ -942,7 +942,7 @@ namespace Instrumentation.Drivers.Lorledor
                         }
                         else
                         {
-                            writer.WriteStatus(DataCollectionState.DataCollectionErrorVerifyOpticsVacuum, DortaTra.Core.Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
+                            writer.WriteStatus(DataCollectionState.Suspended, DortaTra.Core.Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
                         }
                     }
                     index++;
@@ -992,7 +992,7 @@ namespace Instrumentation.Drivers.Lorledor
                         }
                         else
                         {
-                            writer.WriteStatus(DataCollectionState.DataCollectionErrorVerifyOpticsVacuum, DortaTra.Core.Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
+                            writer.WriteStatus(DataCollectionState.Suspended, DortaTra.Core.Strings.DataCollectionErrorSensorFailure, dtTimeStamp);
                         }
                     }
                     index++;
@@ -1023,7 +1023,7 @@ namespace Instrumentation.Drivers.Lorledor
             writer.LocationID = m_cfgContact.LocationID;
             writer.InstrumentChannel = 0;
             m_inputManifoldPosition.CopySettingsTo(writer);
-            writer.WriteStatus(DataCollectionState.DataCollectionNotStarted, timestamp);
+            writer.WriteStatus(DataCollectionState.Starting, timestamp);
             Bribelio.Core.Collections.SortedSet<int> sortedPositions = new Bribelio.Core.Collections.SortedSet<int>();
             sortedPositions.AddRange(m_colManifoldPositionSequence);
 
@@ -1032,29 +1032,29 @@ namespace Instrumentation.Drivers.Lorledor
                 int locationID = GetPositionLocationID(pos);               
                 m_inputSampleTime.CopySettingsTo(writer);
                 writer.LocationID = locationID;
-                writer.WriteStatus(DataCollectionState.DataCollectionNotStarted, timestamp);
+                writer.WriteStatus(DataCollectionState.Starting, timestamp);
                 m_inputSampleVolume.CopySettingsTo(writer);
                 writer.LocationID = locationID;
-                writer.WriteStatus(DataCollectionState.DataCollectionNotStarted, timestamp);
+                writer.WriteStatus(DataCollectionState.Starting, timestamp);
                 for (int iIndex = 0; iIndex <= m_inputCumulativeParticleChannels.Length - 1; iIndex++)
                 {
                     if(m_inputCumulativeParticleChannels[iIndex].Enabled == true)
                     {
                         m_inputCumulativeParticleChannels[iIndex].CopySettingsTo(writer);
                         writer.LocationID = locationID;
-                        writer.WriteStatus(DataCollectionState.DataCollectionNotStarted, timestamp);
+                        writer.WriteStatus(DataCollectionState.Starting, timestamp);
                         m_inputCumulativeNormalizedParticleChannels[iIndex].CopySettingsTo(writer);
                         writer.LocationID = locationID;
-                        writer.WriteStatus(DataCollectionState.DataCollectionNotStarted, timestamp);
+                        writer.WriteStatus(DataCollectionState.Starting, timestamp);
                         m_inputDifferentialParticleChannels[iIndex].CopySettingsTo(writer);
                         writer.LocationID = locationID;
-                        writer.WriteStatus(DataCollectionState.DataCollectionNotStarted, timestamp);
+                        writer.WriteStatus(DataCollectionState.Starting, timestamp);
                         m_inputIAQMassConcentrationChannels[iIndex].CopySettingsTo(writer);
                         writer.LocationID = locationID;
-                        writer.WriteStatus(DataCollectionState.DataCollectionNotStarted, timestamp);
+                        writer.WriteStatus(DataCollectionState.Starting, timestamp);
                         m_inputSummationParticleChannels[iIndex].CopySettingsTo(writer);
                         writer.LocationID = locationID;
-                        writer.WriteStatus(DataCollectionState.DataCollectionNotStarted, timestamp);
+                        writer.WriteStatus(DataCollectionState.Starting, timestamp);
                     }
                 }
             }
@@ -1064,7 +1064,7 @@ namespace Instrumentation.Drivers.Lorledor
                 {
                     m_inputAnalogChannels[iIndex].CopySettingsTo(writer);
                     writer.LocationID = m_cfgContact.LocationID;
-                    writer.WriteStatus(DataCollectionState.DataCollectionNotStarted, timestamp);
+                    writer.WriteStatus(DataCollectionState.Starting, timestamp);
                 }
             }
             DataSetServices.ResetInstrumentContactStatusesNotIn(m_cfgContact.ContactID, writer.DataSetsLastWrittenTo);
@@ -1140,7 +1140,7 @@ namespace Instrumentation.Drivers.Lorledor
             if (m_cfgDriver == null) { return locationID; }
 
             sValue = string.Format(ParamPositionLocationFormatKey, iPosition);
-            sValue = m_cfgDriver.Parameters[sValue];
+            sValue = m_cfgDriver.Parameters.get_Param(sValue);
            
             if (sValue.Length > 0)
             {

@@ -2,7 +2,6 @@ using Instrumentation.Devices;
 using Instrumentation.Protocols.Lorledor;
 using Instrumentation.Protocols.Modbus;
 using Bribelio.Core.Collections;
-using Bribelio.Core.Exceptions;
 using DortaTra.Core;
 using DortaTra.Database;
 using DortaTra.Database.DataSets;
@@ -92,7 +91,7 @@ namespace Instrumentation.Drivers.Lorledor
             for (int analogIndex = 1; analogIndex <= 16; analogIndex++)
             {
                 string key = string.Format(ParamAnalogDeviceFormatKey, analogIndex);
-                string type = m_cfgDriver.Parameters.Param[key].Trim();
+                string type = m_cfgDriver.Parameters.get_Param(key).Trim();
 
                 AnalogSensorInfo analogSensorInfo = null;
 
@@ -105,13 +104,13 @@ namespace Instrumentation.Drivers.Lorledor
                 else if (type.Equals(ParamAnalogDeviceTypeCustom))
                 {
                     key = string.Format(ParamAnalogDataMinFormatKey, analogIndex);
-                    double dataMin = ExpressConvert.StringToFloat(m_cfgDriver.Parameters.Param[key], true);
+                    double dataMin = ExpressConvert.StringToFloat(m_cfgDriver.Parameters.get_Param(key), true);
                     key = string.Format(ParamAnalogDataMaxFormatKey, analogIndex);
-                    double dataMax = ExpressConvert.StringToFloat(m_cfgDriver.Parameters.Param[key], true);
+                    double dataMax = ExpressConvert.StringToFloat(m_cfgDriver.Parameters.get_Param(key), true);
                     key = string.Format(ParamAnalogDataUnitsFormatKey, analogIndex);
-                    Units dataUnits = new Units(m_cfgDriver.Parameters.Param[key]);
+                    Units dataUnits = new Units(m_cfgDriver.Parameters.get_Param(key));
                     key = string.Format(ParamAnalogDataTypeFormatKey, analogIndex);
-                    DataType dataType = new DataType(m_cfgDriver.Parameters.Param[key]);
+                    DataType dataType = new DataType(m_cfgDriver.Parameters.get_Param(key));
 
                     // Custom sensors are always 4-20 mA, scaled linearly onto the configured min
                     // and max.
@@ -126,14 +125,14 @@ namespace Instrumentation.Drivers.Lorledor
 
                 int locationID = m_cfgContact.LocationID;
                 key = string.Format(ParamAnalogRecordAtInstrumentLocationFormatKey, analogIndex);
-                key = m_cfgDriver.Parameters.Param[key];
+                key = m_cfgDriver.Parameters.get_Param(key);
                 // An empty or "0" value means the channel records at the instrument's own
                 // location. Any other value uses the channel's own location setting. If that
                 // setting doesn't parse, TryParse leaves the location ID at 0.
                 if (key.Length <= 0 || key.Equals("0"))
                 {
                     key = string.Format(ParamAnalogLocationFormatKey, analogIndex);
-                    key = m_cfgDriver.Parameters.Param[key];
+                    key = m_cfgDriver.Parameters.get_Param(key);
                     int.TryParse(key, out locationID);
                 }
 
@@ -307,7 +306,7 @@ namespace Instrumentation.Drivers.Lorledor
             if (m_msgBuilder == null)
                 return;
 
-            if (DriverState == DriverState.Initializing || DriverState == DriverState.Stopped)
+            if (DriverState == DriverState.Starting || DriverState == DriverState.Stopped)
                 return;
 
             // Relay commands exist only from map version 143 on. This matches the check in Stop.
@@ -348,13 +347,13 @@ namespace Instrumentation.Drivers.Lorledor
                 // See if any state status should be made true by the relay
                 enable = false;
                 key = string.Format(ParamRelayStatusFormatKey, i);
-                configItem = m_cfgDriver.Parameters.Config[key];
+                configItem = m_cfgDriver.Parameters[key];
                 if (configItem != null)
                 {
                     statusKey = null;
                     // A missing or unparsable status key leaves the relay off, because enable
                     // stays false.
-                    StatusKey.TryParse(configItem.Value, out statusKey);
+                    StatusKey.TryParse(configItem.Value, ref statusKey);
                     stateStatus = StatusServices.AllStateStatuses.GetItemByStatusKey(statusKey);
                     if (stateStatus != null)
                         enable = stateStatus.IsActive();
@@ -510,7 +509,7 @@ namespace Instrumentation.Drivers.Lorledor
                         // example, 60 becomes a 60000 ms delay. Zero or a negative value falls
                         // back to 60. A non-numeric value throws, and the catch below logs it,
                         // which ends the poll chain.
-                        delaySecsPrimary = int.Parse(m_cfgDriver.Parameters.Param[ParamSampleTimeKey]);
+                        delaySecsPrimary = int.Parse(m_cfgDriver.Parameters.get_Param(ParamSampleTimeKey));
                         if (delaySecsPrimary <= 0) delaySecsPrimary = ParamSampleTimeDefault;
                         delaySecsPrimary *= 1000;
                         QueueMessage(
@@ -546,7 +545,7 @@ namespace Instrumentation.Drivers.Lorledor
 
                             // Get the serial number (to keep the driver going)
                             commandID = LorledorStarModbusMsgCommandID.GetSerialNumber;
-                            delaySecsPrimary = int.Parse(m_cfgDriver.Parameters.Param[ParamSampleTimeKey]);
+                            delaySecsPrimary = int.Parse(m_cfgDriver.Parameters.get_Param(ParamSampleTimeKey));
                             if (delaySecsPrimary <= 0) delaySecsPrimary = ParamSampleTimeDefault;
                             delaySecsPrimary *= 1000;
                             QueueMessage(
@@ -802,7 +801,7 @@ namespace Instrumentation.Drivers.Lorledor
                         else
                         {
                             // Track problem
-                            writer.WriteStatus(DataCollectionState.DataCollectionError, Strings.DataCollectionErrorSensorFailure, timeStamp);
+                            writer.WriteStatus(DataCollectionState.Suspended, Strings.DataCollectionErrorSensorFailure, timeStamp);
                         }
                     }
                     analogIndex++;
@@ -853,6 +852,15 @@ namespace Instrumentation.Drivers.Lorledor
             }
         }
 
+        /// <summary>
+        /// This driver records its samples in OnResponseData and downloads no data buffer, so
+        /// there is nothing to save here.
+        /// </summary>
+        protected override bool SaveData(short[] arrDataRegs, bool isBuffered, ref DataSetWriter writer, ref bool stopBufferDownload, ref DateTime timeStamp)
+        {
+            return false;
+        }
+
         #endregion
 
         #region Other Routines
@@ -879,7 +887,7 @@ namespace Instrumentation.Drivers.Lorledor
                 if (m_inputAnalogChannels[sensorIndex].Enabled && m_arrSensorInfos[sensorIndex] != null)
                 {
                     m_inputAnalogChannels[sensorIndex].CopySettingsTo(writer);
-                    writer.WriteStatus(DataCollectionState.DataCollecting, timeStamp);
+                    writer.WriteStatus(DataCollectionState.Sampling, timeStamp);
                 }
             }
 

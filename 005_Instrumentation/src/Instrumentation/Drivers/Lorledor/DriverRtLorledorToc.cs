@@ -94,7 +94,7 @@ namespace Instrumentation.Drivers.Lorledor
 
             // "Portable" flag to determine if stationary profile is stored.
             //
-            string s = m_cfgDriver.Parameters[ParamPortableEnableKey];
+            string s = m_cfgDriver.Parameters.get_Param(ParamPortableEnableKey);
             // An empty parameter means non-portable. Any non-empty text must parse as a byte or
             // this throws.
             if (s.Length > 0)
@@ -172,7 +172,7 @@ namespace Instrumentation.Drivers.Lorledor
 
             // Set the hold time.
             //
-            string sParamHold = m_cfgDriver.Parameters[ParamHoldTimeKey];
+            string sParamHold = m_cfgDriver.Parameters.get_Param(ParamHoldTimeKey);
             // This throws if the parameter is empty or not numeric. The driver does not check the
             // value against ParamHoldTimeMin or ParamHoldTimeMax here.
             m_HoldTime = Int32.Parse(sParamHold);
@@ -300,7 +300,7 @@ namespace Instrumentation.Drivers.Lorledor
 
             if (m_msgBuilder == null)
             {
-                UpdateDriverState(DriverState.Inactive);
+                UpdateDriverState(DriverState.Stopped);
                 return;
             }
 

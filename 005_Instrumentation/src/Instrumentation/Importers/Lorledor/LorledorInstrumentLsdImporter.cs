@@ -441,9 +441,9 @@ public class LorledorInstrumentLsdImporter : IDisposable
             // batch. Its volume and unit come from properties, with defaults of 1.0 cubic foot.
             // Its channel count is the number of enabled particle slots.
             Summation.SummationType enablesummationtype =
-                (Summation.SummationType) Eval.IIf(PropertyManager.Get("summation_method_rolling", true), (int) Summation.SummationType.Rolling, (int) Summation.SummationType.Batch);
+                (Summation.SummationType) Eval.IIf(PropertyManager.Get("summation_method_rolling", true), (int) Summation.SummationType.Rolling, (int) Summation.SummationType.Block);
             double dblsummationvolume = PropertyManager.Get("summation_volume", 1.0);
-            int intsummationvolumeunit = (int) UnitTypeID.CubicFoot;
+            int intsummationvolumeunit = (int) UnitTypeID.FeetCubed;
             intsummationvolumeunit = PropertyManager.Get("summation_volume_unit", intsummationvolumeunit);
             Units summationvolumeunits = new Units(UnitServices.TypeIDToTypeString((UnitTypeID) intsummationvolumeunit));
 
@@ -489,7 +489,7 @@ public class LorledorInstrumentLsdImporter : IDisposable
             foreach (CurrentData cd in m_dataSetWriter.DataSetsLastWrittenTo)
             {
                 writer.CopySettingsFrom(cd);
-                writer.WriteStatus(DataCollectionState.Off, m_dtLastTimestamp);
+                writer.WriteStatus(DataCollectionState.Stopped, m_dtLastTimestamp);
             }
             m_dataSetWriter.DataSetsLastWrittenTo.Clear();
         }
@@ -666,7 +666,7 @@ public class LorledorInstrumentLsdImporter : IDisposable
             }
 
             // Read the time value from the file and convert it to a date/time value.
-            dtTimestamp = ((int) readerBuffer.ReadInt32()).IntToDateTime();
+            dtTimestamp = ExpressConvert.IntToDateTime((int) readerBuffer.ReadInt32());
 
             // Get state flag.
             yChecksum = (byte) readerBuffer.ReadByte();
@@ -729,7 +729,7 @@ public class LorledorInstrumentLsdImporter : IDisposable
                 foreach (CurrentData cd in m_dataSetWriter.DataSetsLastWrittenTo)
                 {
                     writer.CopySettingsFrom(cd);
-                    writer.WriteStatus(DataCollectionState.Off, m_dtLastTimestamp);
+                    writer.WriteStatus(DataCollectionState.Stopped, m_dtLastTimestamp);
                 }
                 m_dataSetWriter.DataSetsLastWrittenTo.Clear();
             }
@@ -798,7 +798,7 @@ public class LorledorInstrumentLsdImporter : IDisposable
             {
                 // Each flag bit enables one channel, least significant bit first for channel 0.
                 bEnabled = (iFlags & 0x01) == 1;
-                iFlags = iFlags.ShiftRightInt(1);
+                iFlags = ExpressConvert.ShiftRightInt(iFlags, 1);
 
                 // The count is read for every slot, enabled or not, so the buffer offset always
                 // advances by 4 bytes.
@@ -887,7 +887,7 @@ public class LorledorInstrumentLsdImporter : IDisposable
             for (int iI = 0; iI <= MaxAnalogChannels - 1; iI++)
             {
                 bEnabled = (iFlags2 & 0x01) == 1;
-                iFlags2 = iFlags2.ShiftRightInt(1);
+                iFlags2 = ExpressConvert.ShiftRightInt(iFlags2, 1);
 
                 // All four analog floats are read on every record so the trailing checksum byte
                 // lines up.

@@ -37,10 +37,10 @@ namespace DortaTra.Instrumentation.IO.DataCollector
 
             switch (driverConfiguration.DriverType.ID)
             {
-                case DriverTypeID.IcpDas7017:
+                case DriverTypeID.RtIcpDas7017:
                     instrumentSettings.AddRange(DriverRtIcpDas7017.GetDefaultSettings(instrumentContactConfig.InstrumentAddress));
                     break;
-                case DriverTypeID.IcpDas7045:
+                case DriverTypeID.RtIcpDas7045:
                     instrumentSettings.AddRange(DriverRtIcpDas7045.GetDefaultSettings(instrumentContactConfig.InstrumentAddress));
                     break;
             }

@@ -3,6 +3,7 @@ using ExpressDconTester.ExpressWrappers;
 using DortaTra.Database;
 using DortaTra.Database.Instrumentation.IO;
 using DortaTra.DataStructures.Instrumentation.IO;
+using DortaTra.DataStructures.Instrumentation.Drivers;
 using DortaTra.Instrumentation.Drivers.Lorledor.DataCollector;
 
 namespace DortaTra.Instrumentation.IO.DataCollector

@@ -1,11 +1,9 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using DortaTra.WebServer.System;
 using DortaTra.WebServer.ExpressWrapper;
 using DortaTra.WebServer.ExpressWrapper.DataConverters;
 using Telerik.Reporting;
-using Telerik.Reporting.XmlSerialization;
 
 namespace DortaTra.WebServer.Reports.ReportGenerators
 {

@@ -1,8 +1,5 @@
 using DortaTra.Database;
-using DortaTra.Utility;
-using DortaTra.WebServer.System;
 using Telerik.Reporting;
-using Telerik.Reporting.XmlSerialization;
 
 namespace DortaTra.WebServer.Reports.ReportGenerators
 {

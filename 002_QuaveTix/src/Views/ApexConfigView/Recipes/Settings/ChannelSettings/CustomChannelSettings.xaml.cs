@@ -1,4 +1,4 @@
-using QuaveTix.Converters;
+using QuaveTix.ValueConverters;
 using QuaveTix.ViewModels;
 using System.Windows;
 using System.Windows.Controls;

@@ -158,7 +158,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
             {
                 settings.Add(new KeyValuePair<string, string>(LocationSettingKey, m_cfgContact.LocationID.ToString()));
                 InstrumentPoint.Stop();
-                UpdateDriverState(DriverState.Loaded);
+                UpdateDriverState(DriverState.Yielding);
             }
 
             // If the sample time is different
@@ -208,7 +208,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
                         this.invalidLocationOccurred = true;
                         this.Log(true, true, ex.InnerException.Message);
                         InstrumentControllerService.InstrumentController.RemoveInstrument(this.InstrumentPoint);
-                        DataSetServices.UpdateInstrumentContactStatuses(m_statusContact.ContactID, DataCollectionTypes.Continuous, DataCollectionState.Error, Strings.LogRTDriverInstrumentTimeout);
+                        DataSetServices.UpdateInstrumentContactStatuses(m_statusContact.ContactID, DataCollectionTypes.Continuous, DataCollectionState.Stopped, Strings.LogRTDriverInstrumentTimeout);
                         this.UpdateInstrumentAlarmStatus();
                         this.m_statusContact.DataCollectionErrorOccurred = true;
                         this.m_statusContact.MeasurementErrorOccurred = false;
@@ -245,7 +245,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
 
         public override bool Start()
         {
-            bool needInit = this.DriverState == DriverState.Loaded;
+            bool needInit = this.DriverState == DriverState.Yielding;
             bool ret = false;
 
             // set flag that allows the hardware device to initialize if needed
@@ -281,7 +281,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
                         // diable the driver so only one log message is created
                         var oldInstrCfgContact = DirectCast<ConfigInstrumentContact>(this.m_cfgContact.Clone(), typeof(ConfigInstrumentContact));
                         this.m_cfgContact.Sampling = false;
-                        this.UpdateDriverState(DriverState.Loaded);
+                        this.UpdateDriverState(DriverState.Yielding);
                         InstrumentContactServices.ForceUpdateInstrumentContactsEanable(this.m_cfgContact, false);
                         this.previouslyUsersEnabled = true;
 
@@ -314,7 +314,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
                 this.Log(true, true, ex.Message);
                 InstrumentControllerService.InstrumentController.RemoveInstrument(this.InstrumentPoint);
                 DataSetServices.UpdateInstrumentContactStatuses(m_statusContact.ContactID, DataCollectionTypes.Continuous,
-                    DataCollectionState.Error, Strings.LogRTDriverInstrumentTimeout);
+                    DataCollectionState.Stopped, Strings.LogRTDriverInstrumentTimeout);
                 this.UpdateInstrumentAlarmStatus();
                 this.m_statusContact.DataCollectionErrorOccurred = true;
                 this.m_statusContact.MeasurementErrorOccurred = false;
@@ -1042,7 +1042,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
                 if (this.summationObj != null)
                 {
                     // Set or reset the setting for summation method, 1 minute or Rolling 5 minutes
-                    this.summationObj.SumType = PropertyManager.Get("summation_method_rolling", true) ? DortaTra.Database.Summation.SummationType.Rolling5Min : DortaTra.Database.Summation.SummationType.Traditional1Min;
+                    this.summationObj.SumType = PropertyManager.Get("summation_method_rolling", true) ? DortaTra.Database.Summation.SummationType.Rolling : DortaTra.Database.Summation.SummationType.Block;
                     // Set or reset the volume to check for summation
                     this.summationObj.VolumeToCheck = PropertyManager.Get("summation_volume", 1.0);
                     // Set or reset the unit to check summation volume with
@@ -1306,12 +1306,12 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
             // stopped, or had been disabled because users were enabled.
             if (!deviceStatus.Running)
             {
-                if (this.DriverState != DriverState.Loaded && this.DriverState != DriverState.Initializing)
+                if (this.DriverState != DriverState.Yielding && this.DriverState != DriverState.Starting)
                 {
                     // Shut off driver
                     var oldInstrCfgContact = DirectCast<ConfigInstrumentContact>(this.m_cfgContact.Clone(), typeof(ConfigInstrumentContact));
                     this.m_cfgContact.Sampling = false;
-                    this.UpdateDriverState(DriverState.Loaded);
+                    this.UpdateDriverState(DriverState.Yielding);
                     InstrumentContactServices.ForceUpdateInstrumentContactsEanable(this.m_cfgContact, false);
                     global::Instrumentation.RealTimeServices.LogChanges(this.m_cfgContact, oldInstrCfgContact);
                 }
@@ -1395,18 +1395,18 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
             {
                 statusList.Add(keyValuePair.Key, keyValuePair.Value);
             }
-            var instrumentStatus = StatusBits.OK;
+            var instrumentStatus = StatusBits.None;
             if (statusList.Select(di => di).ToList().Where(ic => FlowFaultStatusKeys.Contains(ic.Key) && ic.Value).ToList().Any())
             {
-                instrumentStatus |= StatusBits.InstrumentFlowFault;
+                instrumentStatus |= StatusBits.BadFlow;
             }
             if (statusList.Select(di => di).ToList().Where(ic => LaserFaultStatusKeys.Contains(ic.Key) && ic.Value).ToList().Any())
             {
-                instrumentStatus |= StatusBits.InstrumentLaserFault;
+                instrumentStatus |= StatusBits.BadLaser;
             }
             if (statusList.Select(di => di).ToList().Where(ic => ServiceFaultStatusKeys.Contains(ic.Key) && ic.Value).ToList().Any())
             {
-                instrumentStatus |= StatusBits.InstrumentServiceRequired;
+                instrumentStatus |= StatusBits.Service;
             }
             return new DortaTra.DataStructures.DataSets.Status(instrumentStatus);
         }
@@ -1500,7 +1500,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
                 prevKey = key;
            }
 
-            var summationType = PropertyManager.Get("summation_method_rolling", true) ? DortaTra.Database.Summation.SummationType.Rolling5Min : DortaTra.Database.Summation.SummationType.Traditional1Min;
+            var summationType = PropertyManager.Get("summation_method_rolling", true) ? DortaTra.Database.Summation.SummationType.Rolling : DortaTra.Database.Summation.SummationType.Block;
             var volumeToCheck = PropertyManager.Get("summation_volume", 1.0);
             int sumVolUnit = 14;
             sumVolUnit = PropertyManager.Get("summation_volume_unit", sumVolUnit);

@@ -344,14 +344,14 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
                 // cleared; Initialize calls Start again once it succeeds.
                 if (!initialized)
                 {
-                    this.UpdateDriverState(DriverState.Initializing);
+                    this.UpdateDriverState(DriverState.Starting);
                     m_LastUTCStartTimeStamp = null;
                     return false;
                 }
 
                 // Already started: only the start time is reset, so samples taken before this
                 // restart are skipped in Service.
-                if (this.DriverState == DriverState.Started)
+                if (this.DriverState == DriverState.Running)
                 {
                     m_LastUTCStartTimeStamp = DateTime.UtcNow;
                     return true;
@@ -382,7 +382,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
             if (this.DriverState != DriverState.Stopped)
             {
                 this.UpdateDriverState(DriverState.Stopped);
-                DataSetServices.UpdateInstrumentContactStatuses(m_statusContact.ContactID, DataCollectionTypes.Continuous, DataCollectionState.Ready, string.Empty);
+                DataSetServices.UpdateInstrumentContactStatuses(m_statusContact.ContactID, DataCollectionTypes.Continuous, DataCollectionState.Stopped, string.Empty);
                 started = false;
                 m_cfgContact.Sampling = false;
                 if (InstrumentControllerService.StopInstrument(InstrumentPoint.Id))
@@ -486,7 +486,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
 
             // Initializing means Start was called before initialization finished, so it is called
             // again now that it can start the instrument.
-            if (this.DriverState == DriverState.Initializing)
+            if (this.DriverState == DriverState.Starting)
             {
                 this.Start();
             }
@@ -515,7 +515,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
                     // instrument already lost is just logged again.
                     if (communicating)
                     {
-                        DataSetServices.UpdateInstrumentContactStatuses(m_statusContact.ContactID, DataCollectionTypes.Continuous, DataCollectionState.Ready, Strings.LogRTDriverInstrumentTimeout);
+                        DataSetServices.UpdateInstrumentContactStatuses(m_statusContact.ContactID, DataCollectionTypes.Continuous, DataCollectionState.Stopped, Strings.LogRTDriverInstrumentTimeout);
 
                         UpdateInstrumentAlarmStatus();
                         m_statusContact.DataCollectionErrorOccurred = true;
@@ -768,7 +768,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
                     // driver state is set to initializing (evaluates to true in DriverHandler) and initialized is set to false.
                     if (!initialized)
                     {
-                        this.UpdateDriverState(DriverState.Initializing);
+                        this.UpdateDriverState(DriverState.Starting);
                         return;
                     }
                     // Clearing started lets Service call StartInstrumentOnController again for the
@@ -790,7 +790,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
 
                 if (InstrumentControllerService.StartInstrument(instrumentPoint.Id))
                 {
-                    this.UpdateDriverState(DriverState.Started);
+                    this.UpdateDriverState(DriverState.Running);
 
                     //Send a log message if it started and we didn't already think it was started.
                     if (!alreadySampling)

@@ -89,10 +89,10 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
                 // Copies the channel's location, type and units into the shared writer, so the
                 // status lands on that channel's data set.
                 m_inputAnalogChannels[i].CopySettingsTo(dataSet);
-                dataSet.WriteStatus(DataCollectionState.Collecting, dateTime);
+                dataSet.WriteStatus(DataCollectionState.Sampling, dateTime);
             }
 
-            //Reset all other analog statuses to be DataCollectionState.NotCollecting
+            //Reset all other analog statuses to be DataCollectionState.Suspended
             DataSetServices.ResetInstrumentContactStatusesNotIn(m_cfgContact.ContactID, dataSet.DataSetsLastWrittenTo);
             // The status changes above can alter the instrument's alarm state, so it is recomputed
             // after the reset.
@@ -172,7 +172,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
                         writer.WriteDataPoint(sampleTime);
                     }
                     else
-                        writer.WriteStatus(DataCollectionState.NotCollecting, Strings.DataCollectionErrorSensorFailure, timestamp);
+                        writer.WriteStatus(DataCollectionState.Suspended, Strings.DataCollectionErrorSensorFailure, timestamp);
                 }
             }
             catch (Exception)
@@ -257,23 +257,23 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
                 var key = string.Format(ParamAnalogDeviceFormatKey, channel);
                 // A blank or whitespace-only device model leaves the channel with no sensor info,
                 // so its data is skipped.
-                var model = m_cfgDriver.Parameters[key].Trim();
+                var model = m_cfgDriver.Parameters.get_Param(key).Trim();
 
                 if (string.IsNullOrEmpty(model))
                     sensor = null;
                 else
                 {
                     key = string.Format(ParamAnalogDataMinFormatKey, channel);
-                    var min = m_cfgDriver.Parameters[key].StringToFloat(true);
+                    var min = ExpressConvert.StringToFloat(m_cfgDriver.Parameters.get_Param(key), true);
 
                     key = string.Format(ParamAnalogDataMaxFormatKey, channel);
-                    var max = m_cfgDriver.Parameters[key].StringToFloat(true);
+                    var max = ExpressConvert.StringToFloat(m_cfgDriver.Parameters.get_Param(key), true);
 
                     key = string.Format(ParamAnalogDataUnitsFormatKey, channel);
-                    var units = new Units(m_cfgDriver.Parameters[key]);
+                    var units = new Units(m_cfgDriver.Parameters.get_Param(key));
 
                     key = string.Format(ParamAnalogDataTypeFormatKey, channel);
-                    var type = new DataType(m_cfgDriver.Parameters[key]);
+                    var type = new DataType(m_cfgDriver.Parameters.get_Param(key));
 
                     // Input is fixed at a 4-20 mA range, mapped onto the configured min and max.
                     sensor = new AnalogSensorInfo(null, model, 4, 20, UnitTypes.Milliamps, min, max, units, type);
@@ -282,18 +282,18 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
 
                 var location = m_cfgContact.LocationID;
                 key = string.Format(ParamAnalogRecordAtInstrumentLocationFormatKey, channel);
-                var recordAtInstrumentLocation = m_cfgDriver.Parameters[key];
+                var recordAtInstrumentLocation = m_cfgDriver.Parameters.get_Param(key);
                 // The channel records at the instrument's location unless the flag is empty or
                 // "0". If the per-channel location does not parse, it becomes 0.
                 if (recordAtInstrumentLocation.Length <= 0 || recordAtInstrumentLocation.Equals("0"))
                 {
                     key = string.Format(ParamAnalogLocationFormatKey, channel);
-                    var locIdAsString = m_cfgDriver.Parameters[key];
+                    var locIdAsString = m_cfgDriver.Parameters.get_Param(key);
                     int.TryParse(locIdAsString, out location);
                 }
 
                 var keyDevice = string.Format(ParamAnalogDeviceFormatKey, channel);
-                var analogDevice = m_cfgDriver.Parameters[keyDevice];
+                var analogDevice = m_cfgDriver.Parameters.get_Param(keyDevice);
 
                 var inputSettings = new InstrumentDataInputSettings
                 {
@@ -359,13 +359,13 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
             var analogLowAlarmOccurred = IsStatusRelevant(statusList, "Low Device Limit Exceeded");
             var analogHighAlarmOccurred = IsStatusRelevant(statusList, "High Device Limit Exceeded");
 
-            var statusBits = StatusBits.NoBits;
+            var statusBits = StatusBits.None;
 
             if (analogLowAlarmOccurred)
-                statusBits |= StatusBits.AlarmLow;
+                statusBits |= StatusBits.ThresholdLow;
 
             if (analogHighAlarmOccurred)
-                statusBits |= StatusBits.AlarmHigh;
+                statusBits |= StatusBits.ThresholdHigh;
 
             return new Status(statusBits);
         }

@@ -195,7 +195,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
         protected void UpdateRelays(bool forceUpdate = false)
         {
             // If the driver is not initialized, we will get an exception when trying to communicate to the device.
-            if (DriverState == DriverState.Uninitialized)
+            if (DriverState == DriverState.Stopped)
                 return;
 
             var didFindUpdates = new List<KeyValuePair<ushort, bool>>();
@@ -205,7 +205,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
             {
                 // Get status key for a relay channel
                 var key = string.Format(ParamRelayStatusFormatKey, i + 1);
-                var relayStatusConfig = m_cfgDriver.Parameters.GetConfig(key);
+                var relayStatusConfig = m_cfgDriver.Parameters[key];
                 if (relayStatusConfig == null)
                     continue;
 
@@ -274,7 +274,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
         {
             var settings = new List<KeyValuePair<string, string>>();
             // Anything except exactly "True" is treated as disabled.
-            var status = DriverConfig.Parameters[WatchdogEnabledKey] == bool.TrueString;
+            var status = DriverConfig.Parameters.get_Param(WatchdogEnabledKey) == bool.TrueString;
             if (!status.Equals(Dcon7045Point?.watchdogConfig?.Enabled))
                 settings.Add(new KeyValuePair<string, string>(WatchdogEnabledSettingKey, status.ToString()));
 
@@ -299,7 +299,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
             {
                 // Power-on and safe values are both set to the same configured state. These keys
                 // use zero-based three-digit indexes.
-                var status = m_cfgDriver.Parameters[string.Format(ParamOutputValueFormatKey, i + 1)] == bool.TrueString;
+                var status = m_cfgDriver.Parameters.get_Param(string.Format(ParamOutputValueFormatKey, i + 1)) == bool.TrueString;
                 currentSettings.Add(new KeyValuePair<string, string>(string.Format(DigitalOutPowerOnString, i.ToString("D3")), status.ToString()));
                 safeSettings.Add(new KeyValuePair<string, string>(string.Format(DigitalOutSafeValueString, i.ToString("D3")), status.ToString()));
             }

@@ -25,7 +25,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
             var rebuildInstrument = false;
 
             // I realize we're after SampleTime some other odd way in DriverRtDataCollectorBase too, but we have to at this point, too.
-            m_SampleTime = int.Parse(DriverConfig.Parameters[ParamSampleTimeKey]);
+            m_SampleTime = int.Parse(DriverConfig.Parameters.get_Param(ParamSampleTimeKey));
             if (m_SampleTime != InstrumentPoint.Structure.Settings.SampleTime)
                 settings.Add((new KeyValuePair<string, string>(SampleTimeSettingKey, m_SampleTime.ToString())));
 
