@@ -109,10 +109,10 @@ namespace DortaTra.WebServer.ExpressWrapper
         public LorledorEventType(LogEntryType type)
         {
             Name = GetEventTypeName(type);
-            Type = type;
+            Type = (LorledorLogEntryType)type;
         }
 
-        protected static string GetEventTypeName(LorledorLogEntryType type) { return GetEventTypeName(type); }
+        protected static string GetEventTypeName(LorledorLogEntryType type) { return GetEventTypeName((LogEntryType)type); }
         protected static string GetEventTypeName(LogEntryType type) { return logService.GetLogTypeName(type); }
 
         public string Name { get; set; }

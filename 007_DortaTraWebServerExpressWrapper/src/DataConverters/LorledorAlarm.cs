@@ -30,9 +30,9 @@ namespace DortaTra.WebServer.ExpressWrapper.DataConverters
             this.DataSetId = alarm.DataSetID;
             this.Timestamp = alarm.TimeStamp;
             this.Message = alarm.Message;
-            this.StatusId = alarm.AlarmStatus.ID;
+            this.StatusId = (LorledorAlarmStatusID)alarm.AlarmStatus.ID;
             this.Status = alarm.AlarmStatus.Name;
-            this.LastStatusId = alarm.LastAlarmStatus.ID;
+            this.LastStatusId = (LorledorAlarmStatusID)alarm.LastAlarmStatus.ID;
             this.LastStatus = alarm.LastAlarmStatus.Name;
             this.Source = alarm.DataSetName();
 

@@ -18,7 +18,7 @@ namespace DortaTra.WebServer.ExpressWrapper.DataConverters
         {
             this.Label = alarm.Name;
             // Alarms is never assigned by either constructor, so it keeps its default of false.
-            this.StatusID = alarm.ID;
+            this.StatusID = (LorledorAlarmStatusID)alarm.ID;
         }
 
         /// <summary>

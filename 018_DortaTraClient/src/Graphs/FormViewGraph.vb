@@ -129,7 +129,7 @@ Public Class FormViewGraph
         Dim strTime As String = ZedGraph.XDate.XLDateToDateTime(pt.X).ToString("G")
         Dim strValue As String = pt.Y.ToString("G6")
         Dim dsPlot As DortaTra.DataStructures.DataSets.DataSet = TryCast(curve.Tag, DortaTra.DataStructures.DataSets.DataSet)
-        If dsPlot IsNot Nothing AndAlso dsPlot.Units IsNot Nothing Then strValue &= " " & dsPlot.Units.NameShort
+        If dsPlot IsNot Nothing Then strValue &= " " & dsPlot.Units.NameShort
         Return curve.Label.Text & Environment.NewLine & strTime & Environment.NewLine & strValue
     End Function
 
@@ -256,7 +256,7 @@ Public Class FormViewGraph
                                 If m_ctlView IsNot Nothing Then
                                     ' The parent view is shown before the graph is removed from
                                     ' GraphServices.
-                                    Dim lnkView As ViewLink = ViewLinkServices.Items.GetByViewID(ViewLinkServices.GetViewID(Me), m_graphBuilder.Config.GraphID)
+                                    Dim lnkView As ViewLink = ViewLinkServices.Items.GetByViewID(ViewLinkServices.GetViewID(Me), New Object() {m_graphBuilder.Config.GraphID})
                                     If lnkView IsNot Nothing Then
                                         If lnkView.ParentViewLink IsNot Nothing Then
                                             lnkView.ParentViewLink.Invoke()

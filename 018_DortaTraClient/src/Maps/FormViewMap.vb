@@ -323,7 +323,7 @@ Public Class FormViewMap
         '  if passes close, setup command to map DS view
         Dim dl As ViewLink
         Dim strViewID As String = ViewLinkServices.GetViewID(Me)
-        dl = ViewLinkServices.Items.GetByViewID(strViewID, m_mapController.MapConfig.MapID)
+        dl = ViewLinkServices.Items.GetByViewID(strViewID, New Object() {m_mapController.MapConfig.MapID})
         ' The parent view is opened before the map is removed from MapServices.
         If dl IsNot Nothing AndAlso dl.ParentViewLink IsNot Nothing Then dl.ParentViewLink.Invoke()
 

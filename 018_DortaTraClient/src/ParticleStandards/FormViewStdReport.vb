@@ -174,7 +174,7 @@ Public Class FormViewStdReport
                         Not m_ctlView Is Nothing Then
 
                         'Redirect the view (if applicable) to its parent view prior to deleting the report
-                        Dim view_link As ViewLink = ViewLinkServices.Items.GetByViewID(ViewLinkServices.GetViewID(Me), m_reportBuilder.Config.StdReportID)
+                        Dim view_link As ViewLink = ViewLinkServices.Items.GetByViewID(ViewLinkServices.GetViewID(Me), New Object() {m_reportBuilder.Config.StdReportID})
                         ' Without a parent link the view stays where it is. The report is still
                         ' removed.
                         If Not view_link Is Nothing AndAlso

@@ -534,7 +534,7 @@ Namespace ParticleStandards
                     StdReportServices.BuildUniqueName(e.StdReport), _
                     ImageLists.Views.GetImageIndexFor(e.StdReport), _
                     ViewLinkServices.GetViewID(GetType(FormViewStdReport)), _
-                    e.StdReport.StdReportID, _
+                    New Object() {e.StdReport.StdReportID}, _
                     viewLinkContainer)
 
                 ViewLinkServices.Items.Add(viewLink)
@@ -724,7 +724,7 @@ Namespace ParticleStandards
                     StdReportServices.BuildUniqueName(cfgReport), _
                     ImageLists.Views.GetImageIndexFor(cfgReport), _
                     ViewLinkServices.GetViewID(GetType(FormViewStdReport)), _
-                    cfgReport.StdReportID, _
+                    New Object() {cfgReport.StdReportID}, _
                     viewLinkContainer)
 
                     Viewing.ViewLinkServices.Items.Add(viewLink)

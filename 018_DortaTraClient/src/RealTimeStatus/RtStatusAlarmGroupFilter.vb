@@ -19,6 +19,7 @@ Public Class RtStatusAlarmGroupFilter
 
     Private m_type As FilterType = FilterType.None
     Private m_iAlarmGroupID As Integer = -1
+    Private m_cfgTrigger As DataStructures.Alarming.ConfigAlarmTrigger = Nothing
 
     Public Sub New()
         MyBase.New()
@@ -37,14 +38,30 @@ Public Class RtStatusAlarmGroupFilter
         End Get
     End Property
 
+    ''' <summary>True when the filter passes the data sets of every alarm group.</summary>
+    Public ReadOnly Property ByAll As Boolean
+        Get
+            Return m_type = FilterType.All
+        End Get
+    End Property
+
+    ''' <summary>The alarm group (trigger) filtered on; Nothing unless Type is AlarmGroup.</summary>
+    Public ReadOnly Property ByAlarmGroup As DataStructures.Alarming.ConfigAlarmTrigger
+        Get
+            Return m_cfgTrigger
+        End Get
+    End Property
+
     Public Sub ChangeToNone()
         m_type = FilterType.None
         m_iAlarmGroupID = -1
+        m_cfgTrigger = Nothing
     End Sub
 
     Public Sub ChangeToAll()
         m_type = FilterType.All
         m_iAlarmGroupID = -1
+        m_cfgTrigger = Nothing
     End Sub
 
     ''' <summary>Filters on the group of the trigger; Nothing changes to None.</summary>
@@ -54,6 +71,7 @@ Public Class RtStatusAlarmGroupFilter
         Else
             m_type = FilterType.AlarmGroup
             m_iAlarmGroupID = cfgTrigger.AlarmTriggerID
+            m_cfgTrigger = cfgTrigger
         End If
     End Sub
 
@@ -61,6 +79,7 @@ Public Class RtStatusAlarmGroupFilter
         If filter Is Nothing Then Exit Sub
         m_type = filter.m_type
         m_iAlarmGroupID = filter.m_iAlarmGroupID
+        m_cfgTrigger = filter.m_cfgTrigger
     End Sub
 
     Public Function Clone() As Object Implements ICloneable.Clone

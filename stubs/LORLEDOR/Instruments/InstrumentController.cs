@@ -223,7 +223,7 @@ namespace LORLEDOR.Instruments
 
             var list = (settings ?? Enumerable.Empty<KeyValuePair<string, string>>()).ToList();
             object cacheInstrument = null;
-            WithSettingCache(cache => { cacheInstrument = cache.CreateInstrument(location, point.CacheConnection, list); });
+            WithSettingCache(cache => { cacheInstrument = cache.CreateInstrument(location, AttachedConnection(cache, point), list); });
             Guid id = cacheInstrument == null ? Guid.NewGuid() : (Guid)((dynamic)cacheInstrument).Id;
             return CreatePoint(id, location, point, list, cacheInstrument);
         }
@@ -499,7 +499,7 @@ namespace LORLEDOR.Instruments
             var connectionPoint = Connections.FirstOrDefault(c => c.Id == point.Structure.ConnectionId);
             WithSettingCache(cache =>
             {
-                object updated = cache.UpdateInstrument(point.Id, point.Structure.Settings.Location.ToString(), connectionPoint?.CacheConnection, point.Settings.ToList());
+                object updated = cache.UpdateInstrument(point.Id, point.Structure.Settings.Location.ToString(), AttachedConnection(cache, connectionPoint), point.Settings.ToList());
                 lock (controllerLock)
                 {
                     cachedInstruments[point.Id] = updated;
@@ -507,6 +507,23 @@ namespace LORLEDOR.Instruments
                 saved = true;
             });
             return saved;
+        }
+
+        /// <summary>
+        /// The cache's own copy of the connection: the entity kept on the connection point was
+        /// loaded by an earlier, closed cache and must not be saved through another.
+        /// </summary>
+        private static dynamic AttachedConnection(dynamic cache, IConnectionPoint connectionPoint)
+        {
+            if (connectionPoint?.CacheConnection == null)
+            {
+                return null;
+            }
+            foreach (object connection in cache.SelectConnections((Guid?)connectionPoint.Id, null, null))
+            {
+                return connection;
+            }
+            return null;
         }
 
         private void RaiseSample(IDeviceRecord record)

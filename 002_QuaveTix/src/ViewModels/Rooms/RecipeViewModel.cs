@@ -56,6 +56,11 @@ namespace QuaveTix.ViewModels.Rooms
             }
         }
 
+        /// <summary>
+        /// The channel sizes of the instrument (or file) the recipe belongs to.
+        /// </summary>
+        public IList<string> ChannelLabels => this.owner.Calibration?.ChannelParam?.ChannelLabels;
+
         public int RecipeNumber
         {
             get { return this.recipe.recipeNumber; }

@@ -37,6 +37,11 @@ namespace QuaveTix.Views.ApexDataDownload
 
         public ApexBufferedDataViewModel ViewModel { get; set; }
 
+        /// <summary>
+        /// The calibrated channels of the instrument, read when the view model arrives.
+        /// </summary>
+        private ApexZDriver.v200.Concretes.CalibrationChannelParam channelInfo;
+
         #endregion Properties
 
         #region Methods
@@ -49,6 +54,7 @@ namespace QuaveTix.Views.ApexDataDownload
             if (ViewModel == null) return;
             // A handler is added on each context change and never removed.
             ViewModel.PropertyChanged += ViewModelOnPropertyChanged;
+            channelInfo = await ViewModel.GetChannelInfo().ConfigureAwait(true);
             await ViewModel.LoadData().ConfigureAwait(true);
         }
 

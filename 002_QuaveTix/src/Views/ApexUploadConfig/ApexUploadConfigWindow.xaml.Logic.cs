@@ -50,18 +50,6 @@ namespace QuaveTix.Views.ApexUploadConfig
 
         #endregion Constructors
 
-        #region Enums
-
-        public enum UploadConfigResult
-        {
-            Successful,
-            PartiallyFailed,
-            Failed,
-            TypeMismatch
-        }
-
-        #endregion Enums
-
         #region Properties
 
         public string FileName
@@ -220,6 +208,30 @@ namespace QuaveTix.Views.ApexUploadConfig
         private async Task<UploadConfigResult> UploadCofigFile(InstrumentConfig config)
         {
             var result = await apexZInstrument.UpdateConfig(config).ConfigureAwait(true);
+            return UploadConfigResults.Classify(result);
+        }
+
+        #endregion Methods
+    }
+
+    /// <summary>
+    /// Kept outside the window so the upload rules need no window to run.
+    /// </summary>
+    public enum UploadConfigResult
+    {
+        Successful,
+        PartiallyFailed,
+        Failed,
+        TypeMismatch
+    }
+
+    public static class UploadConfigResults
+    {
+        /// <summary>
+        /// Anything but Successful makes the window upload the original configuration again.
+        /// </summary>
+        public static UploadConfigResult Classify(InstrumentConfigResults result)
+        {
             // Successful needs all five sections accepted, and Failed needs all five rejected. For
             // example, Users false with the other four true gives PartiallyFailed.
             if (result.Locations && result.Recipes && result.Rooms && result.Settings && result.Users)
@@ -234,7 +246,5 @@ namespace QuaveTix.Views.ApexUploadConfig
 
             return UploadConfigResult.PartiallyFailed;
         }
-
-        #endregion Methods
     }
 }

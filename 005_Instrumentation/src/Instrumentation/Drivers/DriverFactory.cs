@@ -157,10 +157,8 @@ namespace Instrumentation.Drivers
                 case DriverTypeID.RtLorledorActiveCountSampler:
                     colParams.set_Param("hold_time", 0.ToString());
                     colParams.set_Param("sample_time", 60.ToString());
-                    colParams.set_Param("remote_cems_flow_rate", (0.ToString()));
-                    colParams.set_Param("remote_cems_chan_size", (0.ToString()));
-                    colParams.set_Param("portable_enable", Convert.ToByte(false).ToString());
-                    colParams.set_Param("one_sec_data_update", Convert.ToByte(false).ToString());
+                    colParams.set_Param(DriverRtLorledorActiveCountSampler.ParamNumberOfCyclesKey, DriverRtLorledorActiveCountSampler.ParamNumberOfCyclesDefault.ToString());
+                    colParams.set_Param(DriverRtLorledorActiveCountSampler.ParamSampleVolumeKey, (1.0).ToString("0.000", System.Globalization.CultureInfo.InvariantCulture));
                     break;
 
                 case DriverTypeID.RtLorledorAmcManifoldController:
@@ -218,13 +216,13 @@ namespace Instrumentation.Drivers
                         colParams.set_Param(sParamKey, UnitTypes.None.ToString());
                     }
                     sParamKey = String.Format("relay_{0:00}_status", 1);
-                    colParams.set_Param(sParamKey, StatusServices.StateEmpty);
+                    colParams.set_Param(sParamKey, String.Empty);
                     sParamKey = String.Format("relay_{0:00}_status", 2);
-                    colParams.set_Param(sParamKey, StatusServices.StateEmpty);
+                    colParams.set_Param(sParamKey, String.Empty);
                     sParamKey = String.Format("relay_{0:00}_status", 3);
-                    colParams.set_Param(sParamKey, StatusServices.StateEmpty);
+                    colParams.set_Param(sParamKey, String.Empty);
                     sParamKey = String.Format("relay_{0:00}_status", 4);
-                    colParams.set_Param(sParamKey, StatusServices.StateEmpty);
+                    colParams.set_Param(sParamKey, String.Empty);
                     break;
 
                 case DriverTypeID.RtLorledorToc:
@@ -241,7 +239,7 @@ namespace Instrumentation.Drivers
                 case DriverTypeID.RtIcpDas7017:
                     colParams.set_Param("sample_time", 60.ToString());
                     // The loop runs from 1, so analog parameter keys begin at "analog_01".
-                    for (i = 1; i <= IcpDas7017.AnalogInputCount; i++)
+                    for (i = 1; i <= DriverRtIcpDas7017.AnalogChannelCount; i++)
                     {
                         sParamKey = String.Format("analog_{0:00}_record_at_instrument_location", i);
                         colParams.set_Param(sParamKey, Eval.IIf(true, "1", "0"));
@@ -260,9 +258,9 @@ namespace Instrumentation.Drivers
 
                 case DriverTypeID.RtIcpDas7045:
                     colParams.set_Param("sample_time", 60.ToString());
-                    // This loop starts at 0, so relay keys begin at "relay_00_status", unlike the
-                    // LorledorMM relays, which start at 01.
-                    for (ushort u = 0; u < IcpDas7045.RelayOutputCount; u++)
+                    // Relay keys are one-based, "relay_01_status" to "relay_16_status", as the
+                    // driver and its setup form read them.
+                    for (ushort u = 1; u <= DriverRtIcpDas7045.DigitalOutChannelCount; u++)
                     {
                         sParamKey = String.Format("relay_{0:00}_status", u);
                         colParams.set_Param(sParamKey, String.Empty);

@@ -5,6 +5,7 @@ using Bribelio.Core.Operations;
 using Bribelio.Instrumentation;
 using Bribelio.Instrumentation.Modbus;
 using Instrumentation.Protocols.Modbus;
+using ModbusExceptionCode = Bribelio.Instrumentation.Modbus.ModbusExceptionCode;
 
 namespace Instrumentation.IO
 {
@@ -240,18 +241,18 @@ namespace Instrumentation.IO
                 }
             }
             
-            // A platform error means the port itself failed, so the connection is reported failed
-            // and no reply goes to the driver.
-            if (result.Communications.Error == CommunicationsError.PlatformError)
+            // A connection that is down means the port itself failed, so the connection is reported
+            // failed and no reply goes to the driver.
+            if (result.Communications.Error == CommunicationsError.ConnectionDown)
             {
                 OnConnectionFailure(DortaTra.Core.Strings.LogConnectionComPortFailure);
                 return;
             }
             
-            // For NotReady the port is closed and reopened inside one transaction so no other
+            // For a busy connection the port is closed and reopened inside one transaction so no other
             // request runs between the two steps; if the port is open afterwards the driver gets a
             // timeout and can retry, otherwise the connection fails.
-            if (result.Communications.Error == CommunicationsError.NotReady)
+            if (result.Communications.Error == CommunicationsError.ConnectionBusy)
             {
                 using (var transaction = m_slaveController.Connection.BeginTransaction("Re-open"))
                 {

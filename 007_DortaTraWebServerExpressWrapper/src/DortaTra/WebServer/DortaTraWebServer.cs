@@ -55,8 +55,9 @@ namespace DortaTra.WebServer
             return new DortaTraWebServerOptions
             {
                 WebRootPath = DeploymentServices.GetWebRoot(),
-                enabled     = PropertyManager.Get("web_server_enabled"  , true),
-                port        = PropertyManager.Get("web_server_port"     , 5000)
+                enabled     = DortaTra.Database.Properties.PropertyManager.Get("web_server_enabled"  , true),
+                port        = DortaTra.Database.Properties.PropertyManager.Get("web_server_port"     , 5000),
+                address     = DortaTra.Database.Properties.PropertyManager.Get("web_server_address"  , "0.0.0.0")
             };
         }
 
@@ -64,6 +65,7 @@ namespace DortaTra.WebServer
         {
             public bool enabled { get; set; }
             public int  port    { get; set; }
+            public string address { get; set; }
 
             public string WebRootPath { get; set; }
         }
@@ -130,10 +132,13 @@ namespace DortaTra.WebServer
                     .UseKestrel(kestrelOptions =>
                     {
                         // Configure
-                        kestrelOptions.NoDelay = true;
-                        kestrelOptions.UseConnectionLogging();
+                        kestrelOptions.ConfigureEndpointDefaults(listenOptions =>
+                        {
+                            listenOptions.NoDelay = true;
+                            listenOptions.UseConnectionLogging();
+                        });
                     })
-                    .UseUrls($"http://0.0.0.0:{options.port}")
+                    .UseUrls($"http://{options.address}:{options.port}")
                     .UseContentRoot(options.WebRootPath)
                     .UseWebRoot(options.WebRootPath)
                     .UseStartup<DortaTraWebServer>()

@@ -1,5 +1,7 @@
 using System;
 using JWT;
+using JWT.Algorithms;
+using JWT.Serializers;
 using DortaTra.WebServer.ExpressWrapper.DataConverters;
 
 namespace DortaTra.WebServer.ExpressWrapper.Services.Authentication
@@ -33,7 +35,7 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.Authentication
       if (user != null)
       {
         // encoding is never assigned, so its default enum value selects the hash algorithm.
-        token = JsonWebToken.Encode(CreatePayload(user.Id, user.Level, expiryMinutes), this.secret, this.encoding);
+        token = new JwtEncoder(new HMACSHAAlgorithmFactory().Create(this.encoding), new JsonNetSerializer(), new JwtBase64UrlEncoder()).Encode(CreatePayload(user.Id, user.Level, expiryMinutes), this.secret);
       }
 
       return token;
@@ -124,7 +126,7 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.Authentication
         return null;
       }
 
-      return JsonWebToken.DecodeToObject<LorledorTokenPayload>(token, this.secret, verify);
+      return new JwtDecoder(new JsonNetSerializer(), new JwtValidator(new JsonNetSerializer(), new UtcDateTimeProvider()), new JwtBase64UrlEncoder()).DecodeToObject<LorledorTokenPayload>(token, this.secret, verify);
     }
   }
 }

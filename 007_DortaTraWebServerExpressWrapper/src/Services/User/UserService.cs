@@ -312,9 +312,10 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.User
 		{
 			bool hasPermission = false;
 
-			if (user != null && action == UserAction.CreateEdit)
+			// Acknowledging alarms needs PowerUser authority, as in the client.
+			if (user != null && action == UserAction.AcknowledgeAlarm)
 			{
-				hasPermission = (int)user.Level >= (int)UserLevel.Admin;
+				hasPermission = (int)user.Level >= (int)LorledorUserLevel.PowerUser;
 			}
 
 			return hasPermission;

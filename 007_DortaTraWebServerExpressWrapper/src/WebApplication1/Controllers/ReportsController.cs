@@ -16,8 +16,9 @@ namespace WebApplication1.Controllers
 {
     /// <summary>
     /// Serves stored reports through the Telerik report service, resolving report names against the
-    /// Reports folder under the web root.
+    /// Reports folder under the web root. Its actions are under api/reports.
     /// </summary>
+    [Route("api/reports")]
     public class ReportsController : ReportsControllerBase
     {
         readonly ExpressWrapper expressWrapper;

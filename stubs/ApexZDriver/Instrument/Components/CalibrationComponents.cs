@@ -37,6 +37,10 @@ namespace ApexZDriver.v200.Concretes
     public class CalibrationChannelParam
     {
         public IList<string> ChannelLabels { get; set; }
+        /// <summary>
+        /// The number of calibrated channels.
+        /// </summary>
+        public int ChannelMax => ChannelLabels?.Count ?? 0;
         public IList<int> ChannelThreshold { get; set; }
         public int PwdChannel { get; set; }
         public bool PwdEnable { get; set; }

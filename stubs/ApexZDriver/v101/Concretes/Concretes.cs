@@ -67,6 +67,10 @@ namespace ApexZDriver.v101.Concretes
         public int Id { get; set; }
         public int RoomNumber { get; set; }
         public string Name { get; set; }
+        /// <summary>
+        /// "userGenerated" for rooms made in the configuration program.
+        /// </summary>
+        public string Type { get; set; }
         public IList<int> Locations { get; set; } = new List<int>();
         public IList<int> Recipes { get; set; } = new List<int>();
     }

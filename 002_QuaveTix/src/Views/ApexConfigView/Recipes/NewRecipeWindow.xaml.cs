@@ -41,6 +41,12 @@ namespace QuaveTix.Views.ApexConfigView.Recipes
             InitializeComponent();
         }
 
+        public string RecipeName
+        {
+            get { return (string)GetValue(RecipeNameProperty); }
+            set { SetValue(RecipeNameProperty, value); }
+        }
+
         public bool RecipeNameIsValid
         {
             get { return _recipeNameIsValid; }

@@ -18,6 +18,12 @@ namespace QuaveTix.Views.ApexConfigView.Rooms
             DependencyProperty.Register(nameof(SelectedItem), typeof(object), typeof(RoomsPanel), new PropertyMetadata(null));
         ObservableCollection<RoomViewModel> rooms;
 
+        public object SelectedItem
+        {
+            get { return GetValue(SelectedItemProperty); }
+            set { SetValue(SelectedItemProperty, value); }
+        }
+
         public RoomsPanel()
         {
             InitializeComponent();

@@ -5,6 +5,8 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
 
+using Logging;
+
 using Bribelio.Core.Collections;
 
 using DortaTra.Core;
@@ -1097,9 +1099,9 @@ namespace DortaTra.Instrumentation.Drivers
                         }
                         break;
                     case LorledorStarModbusMsgCommandID.GetDataUnits:
-                        iStart = ModbusConvert.PlcAddressToZeroBasedAddress(42003);
-                        // The sample-time unit string is packed into two registers starting at
-                        // 42003.
+                        iStart = ModbusConvert.PlcAddressToZeroBasedAddress(30003);
+                        // The sample-time unit string is packed into two registers at offset 2 of
+                        // the units block (42003, or 33003 on older maps).
                         strValue = ExpressConvert.ShortsToStr(arrDataRegs, iStart, iStart + 1);
                         m_inputSampleTime.Units = new Units(strValue);
                         // An unrecognized or empty unit falls back to seconds, so sample time
@@ -1174,7 +1176,7 @@ namespace DortaTra.Instrumentation.Drivers
             try
             {
                 int iCommandID = ((DriverMsgTagRt)((DriverMsg)e.Message.CommandSent).Tag).CommandID;
-                if (iCommandID == (int)LorledorStarModbusMsgCommandID.SetModeNormal)
+                if (iCommandID == (int)LorledorStarModbusMsgCommandID.SetModeLocal)
                 {
                     if (m_statusContact != null)
                     {
@@ -2087,11 +2089,11 @@ namespace DortaTra.Instrumentation.Drivers
         protected virtual void StartInstrumentPoll(int delay_in_ms = 15000)
         {
             bool bGetStatus = false;
-            // If the queue already holds a GetCalibrationDate command, the status poll is already
+            // If the queue already holds a GetSerialNumber command, the status poll is already
             // under way and no second poll loop is started.
             foreach (object objElement in m_qMessages)
             {
-                if (((DriverMsgTagRt)((DriverMsg)objElement).Tag).CommandID == (int)LorledorStarModbusMsgCommandID.GetCalibrationDate)
+                if (((DriverMsgTagRt)((DriverMsg)objElement).Tag).CommandID == (int)LorledorStarModbusMsgCommandID.GetSerialNumber)
                 {
                     bGetStatus = true;
                 }

@@ -106,7 +106,7 @@ public class DriverRtLorledorApc : DriverRtModbus
 		// The device-info read decides the model, map version and firmware that every later init
 		// step depends on, so it is the only command queued at start.
 		QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-		             (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2,
+		             (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2,
 		             m_delResponseDeviceInfo, m_delTimeoutRestart);
 		
 		return true;
@@ -118,7 +118,7 @@ public class DriverRtLorledorApc : DriverRtModbus
 
         msgCmdID = LorledorStarModbusMsgCommandID.InstrumentStartValidating;
         QueueMessageToFront(m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-        				    (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT,
+        				    (int)msgCmdID, 0, MaxRetries, TimeoutMedium,
         				    null, m_delTimeoutRestart);
     }
 
@@ -128,7 +128,7 @@ public class DriverRtLorledorApc : DriverRtModbus
 
         msgCmdID = LorledorStarModbusMsgCommandID.InstrumentStopValidating;
         QueueMessageToFront(m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-        				    (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT,
+        				    (int)msgCmdID, 0, MaxRetries, TimeoutMedium,
         				    null, m_delTimeoutRestart);
     }
 
@@ -146,52 +146,52 @@ public class DriverRtLorledorApc : DriverRtModbus
 		
 		msgCmdID = LorledorStarModbusMsgCommandID.SetModeRemote;
 		QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT, m_delResponseInit,
+        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium, m_delResponseInit,
         			 m_delTimeoutRestart);
 
 		msgCmdID = LorledorStarModbusMsgCommandID.InstrumentStop; 
 		QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-        			 (int)msgCmdID, TIMEOUT_INTERVAL_DEFAULT, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT,
+        			 (int)msgCmdID, TimeoutMedium, MaxRetries, TimeoutMedium,
         			 null, m_delTimeoutRestart);
 
         msgCmdID = LorledorStarModbusMsgCommandID.GetDataEnables; 
         QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-        			 (int)msgCmdID, TIMEOUT_INTERVAL_DEFAULT/2, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, m_delResponseInit,
+        			 (int)msgCmdID, TimeoutMedium/2, MaxRetries, TimeoutMedium/2, m_delResponseInit,
         			 m_delTimeoutRestart);
 
         msgCmdID = LorledorStarModbusMsgCommandID.GetDataTypes; 
         QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, m_delResponseInit,
+        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, m_delResponseInit,
         			 m_delTimeoutRestart);
 		
         msgCmdID = LorledorStarModbusMsgCommandID.GetDataUnits; 
         QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, m_delResponseInit,
+        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, m_delResponseInit,
 			         m_delTimeoutRestart);
 		
         msgCmdID = LorledorStarModbusMsgCommandID.SetClockHigh; 
         QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, (short)0),
-        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, m_delResponseInit,
+        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, m_delResponseInit,
 			         m_delTimeoutRestart);
 
         msgCmdID = LorledorStarModbusMsgCommandID.SetClockLow; 
         QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, (short)0),
-        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, null,
+        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         m_delTimeoutRestart);
 		
         msgCmdID = LorledorStarModbusMsgCommandID.SaveClock;
         QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, m_delResponseInit,
+        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, m_delResponseInit,
 			         m_delTimeoutRestart);
 
         msgCmdID = LorledorStarModbusMsgCommandID.SetInitialDelayHigh; 
         QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, (short)0),
-        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, null,
+        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         m_delTimeoutRestart);
 
         msgCmdID = LorledorStarModbusMsgCommandID.SetInitialDelayLow; 
         QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, (short)0),
-        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, null,
+        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         m_delTimeoutRestart);
         
         param = m_cfgDriver.Parameters.get_Param(ParamHoldTimeKey);
@@ -209,7 +209,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         }
         catch {}
         QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, value),
-        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, null,
+        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         m_delTimeoutRestart);
 
         msgCmdID = LorledorStarModbusMsgCommandID.SetHoldTimeLow;
@@ -219,7 +219,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         }
         catch {}
         QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, value),
-        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, null,
+        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         m_delTimeoutRestart);
 
         param = m_cfgDriver.Parameters.get_Param(ParamSampleTimeKey);
@@ -234,7 +234,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         catch {}
         msgCmdID = LorledorStarModbusMsgCommandID.SetSampleTimeHigh; 
         QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, value),
-        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, null,
+        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         m_delTimeoutRestart);
 
         try
@@ -244,7 +244,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         catch {}
         msgCmdID = LorledorStarModbusMsgCommandID.SetSampleTimeLow; 
         QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, value),
-        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, null,
+        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         m_delTimeoutRestart);
 
         m_bHasLocNames = false;
@@ -254,7 +254,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         {
 	        msgCmdID = LorledorStarModbusMsgCommandID.GetLocationNameCount; 
 	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-	        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2,
+	        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2,
 	        			 m_delResponseInit, m_delTimeoutRestart);
 	
 	        // The instrument takes four name registers per location, or two when it reports halved
@@ -307,7 +307,7 @@ public class DriverRtLorledorApc : DriverRtModbus
 				    															(40200+i+locationOffset),
 				    															value);
 			        QueueMessage((DriverMsg)msgCmdModbusWriteReg,
-			        			(int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, null,
+			        			(int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 				        		m_delTimeoutRestart);
 		        }
 	        }
@@ -319,20 +319,20 @@ public class DriverRtLorledorApc : DriverRtModbus
         {
 	        msgCmdID = LorledorStarModbusMsgCommandID.SetLocationNumber; 
 	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, Convert.ToInt16(m_cfgContact.LocationID)),
-	        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, null,
+	        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 		        		 m_delTimeoutRestart);
         }
         
         msgCmdID = LorledorStarModbusMsgCommandID.SaveAll; 
         QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, null,
+        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         m_delTimeoutRestart);
         
         if (m_ApplyLocationNumberWorkaround)
         {
 	        msgCmdID = LorledorStarModbusMsgCommandID.SetLocationNumber; 
 	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, Convert.ToInt16(m_cfgContact.LocationID)),
-	        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, null,
+	        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 		        		 m_delTimeoutRestart);
         }
         
@@ -342,7 +342,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         {
 	        msgCmdID = LorledorStarModbusMsgCommandID.GetLocationNumber; 
 	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-	        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, m_delResponseInit,
+	        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, m_delResponseInit,
 	        			 m_delTimeoutRestart);
         }
         
@@ -351,7 +351,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         m_RecordIndex = -1;
         msgCmdID = LorledorStarModbusMsgCommandID.SetDataIndex; 
         QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, m_RecordIndex),
-					 (int)msgCmdID, TIMEOUT_INTERVAL_DEFAULT/2, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, null,
+					 (int)msgCmdID, TimeoutMedium/2, MaxRetries, TimeoutMedium/2, null,
 			         m_delTimeoutRestart);
         
         //do download of historical data
@@ -359,7 +359,7 @@ public class DriverRtLorledorApc : DriverRtModbus
 		{
 	        msgCmdID = LorledorStarModbusMsgCommandID.GetData; 
 	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-	        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT,
+	        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium,
 	        			 m_delResponseBufferDownload, m_delTimeoutRestart);
 		}
 		
@@ -369,14 +369,14 @@ public class DriverRtLorledorApc : DriverRtModbus
 		{
 	        msgCmdID = LorledorStarModbusMsgCommandID.EnableOneSecondDataUpdate; 
 	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-	        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, null,
+	        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         null);
 		}
 		else if (!m_OneSecondDataRecording && IsOneSecondDataUpdateEnabled())
 		{
 	        msgCmdID = LorledorStarModbusMsgCommandID.DisableOneSecondDataUpdate; 
 	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-	        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, null,
+	        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         null);
 		}
 
@@ -384,7 +384,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         // only after all setup writes have been queued.
         msgCmdID = LorledorStarModbusMsgCommandID.InstrumentStart; 
         QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT,
+        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium,
         			 m_delResponseRunning, m_delTimeoutRestart);
 	}
 
@@ -465,12 +465,12 @@ public class DriverRtLorledorApc : DriverRtModbus
             
         msgCmdID = LorledorStarModbusMsgCommandID.InstrumentStop;
         QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID), 
-                     (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, 
+                     (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, 
                      m_delResponseStopping, m_delTimeoutStop);
 
 		msgCmdID = LorledorStarModbusMsgCommandID.SetModeLocal;
 		QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID), 
-		             (int)msgCmdID, TIMEOUT_INTERVAL_DEFAULT, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, 
+		             (int)msgCmdID, TimeoutMedium, MaxRetries, TimeoutMedium/2, 
 		             m_delResponseStopping, m_delTimeoutStop);
     }
     
@@ -503,7 +503,7 @@ public class DriverRtLorledorApc : DriverRtModbus
             else
                 arrDataRegRead = null;
 
-            if ((LorledorStarModbusMsgCommandID)tag.CommandID == LorledorStarModbusMsgCommandID.GetDataEnables)
+            if ((LorledorStarModbusMsgCommandID)tag.CommandID == LorledorStarModbusMsgCommandID.GetDataTypes)
             {
 	    		// Liquid counters record liquid sample volume, and all other products record air
 	    		// sample volume.
@@ -821,7 +821,7 @@ public class DriverRtLorledorApc : DriverRtModbus
                     {
                         msgCmdID = LorledorStarModbusMsgCommandID.GetSerialNumber;
                         QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-                                         (int)msgCmdID, 15000, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, m_delResponseRunning,
+                                         (int)msgCmdID, 15000, MaxRetries, TimeoutMedium/2, m_delResponseRunning,
                                          m_delTimeoutRestart);
                     }
                     break;
@@ -833,7 +833,7 @@ public class DriverRtLorledorApc : DriverRtModbus
                 	{
                         msgCmdID = LorledorStarModbusMsgCommandID.GetDeviceStatus;
                         QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-                                    (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, m_delResponseRunning,
+                                    (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, m_delResponseRunning,
                                     m_delTimeoutRestart);
                     }
                     else
@@ -864,7 +864,7 @@ public class DriverRtLorledorApc : DriverRtModbus
                         	
 					        msgCmdID = LorledorStarModbusMsgCommandID.GetData;
 					        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-					                    (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT,
+					                    (int)msgCmdID, 0, MaxRetries, TimeoutMedium,
 					                    m_delResponseData, m_delTimeoutRestart);
 					                    
 					   		// The clock update stops the instrument, rewrites and saves the clock,
@@ -875,27 +875,27 @@ public class DriverRtLorledorApc : DriverRtModbus
 					   			DiagnosticServices.LogInfo(String.Format("Location {0} - Attempting to update instrument clock.", InstrumentContactConfig.LocationID));
 						        msgCmdID = LorledorStarModbusMsgCommandID.InstrumentStop; 
 						        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-						        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, m_delResponseStopping,
+						        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, m_delResponseStopping,
 						        			 m_delTimeoutRestart);	
 						        			 
 						        msgCmdID = LorledorStarModbusMsgCommandID.SetClockHigh; 
 						        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, (short)0),
-						        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, m_delResponseInit,
+						        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, m_delResponseInit,
 						        			 m_delTimeoutRestart);
 						
 						        msgCmdID = LorledorStarModbusMsgCommandID.SetClockLow; 
 						        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, (short)0),
-						        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, null,
+						        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 						        			 m_delTimeoutRestart);
 						        			 
 						        msgCmdID = LorledorStarModbusMsgCommandID.SaveClock;
 						        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-						        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2, m_delResponseInit,
+						        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, m_delResponseInit,
 						        			 m_delTimeoutRestart);
 						        			 
 						        msgCmdID = LorledorStarModbusMsgCommandID.InstrumentStart; 
 						        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-						        			 (int)msgCmdID, 0, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT, null,
+						        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium, null,
 						        			 m_delTimeoutRestart);
 						     }
                         }
@@ -906,14 +906,14 @@ public class DriverRtLorledorApc : DriverRtModbus
 					        // In one-second mode the status is polled with 250 in place of the
 					        // half-sample value.
 					        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-					                    (int)msgCmdID, 250, RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2,
+					                    (int)msgCmdID, 250, MaxRetries, TimeoutMedium/2,
 					                    m_delResponseRunning, m_delTimeoutRestart);
 						}
 						else
 						{
 					        msgCmdID = LorledorStarModbusMsgCommandID.GetDeviceStatus;
 					        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
-					                    (int)msgCmdID, Convert.ToInt32(m_SampleTime/2*1000), RETRIES_DEFAULT, TIMEOUT_INTERVAL_DEFAULT/2,
+					                    (int)msgCmdID, Convert.ToInt32(m_SampleTime/2*1000), MaxRetries, TimeoutMedium/2,
 					                    m_delResponseRunning, m_delTimeoutRestart);
 					    }
                     }

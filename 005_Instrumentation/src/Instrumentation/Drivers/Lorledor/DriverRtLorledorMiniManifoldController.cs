@@ -752,8 +752,8 @@ namespace Instrumentation.Drivers.Lorledor
                 locationID = GetPositionLocationID(manifoldPosition);
                 // The sample-timer and RH/temperature bits are cleared, so they never reach the
                 // stored status.
-                statusRec = (byte)(statusRec & ~Status.SampleTimerMask);
-                statusRec = (byte)(statusRec & ~Status.RHTemperatureMask);
+                statusRec = (byte)(statusRec & 0xEF);
+                statusRec = (byte)(statusRec & 0xDF);
                 Status dataStatus = new Status(statusRec);
 
                 if (LocationServices.Items[locationID] == null) { return false; }

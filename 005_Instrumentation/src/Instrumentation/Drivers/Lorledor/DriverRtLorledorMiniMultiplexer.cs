@@ -87,8 +87,8 @@ namespace Instrumentation.Drivers.Lorledor
 
             InstrumentDataInputSettings inputSettings;
 
-            // Analog Data
-            for (int analogIndex = 1; analogIndex <= 16; analogIndex++)
+            // Analog Data: the mini multiplexer has four 4-20 mA inputs, analog_01 to analog_04
+            for (int analogIndex = 1; analogIndex <= 4; analogIndex++)
             {
                 string key = string.Format(ParamAnalogDeviceFormatKey, analogIndex);
                 string type = m_cfgDriver.Parameters.get_Param(key).Trim();

@@ -259,9 +259,9 @@ namespace Instrumentation.Protocols.Lorledor
 				// 32-bit settings are split across a High and a Low register; the caller sends
 				// both halves as separate messages.
 				case LorledorStarModbusMsgCommandID.SetClockHigh:
-					return new Modbus.DriverMsgCommandModbusWriteReg(this.m_iDriverID, null, this.m_siDeviceAddress, 40035, siWriteValue);
+					return new Modbus.DriverMsgCommandModbusWriteReg(this.m_iDriverID, null, this.m_siDeviceAddress, 40027, siWriteValue);
 				case LorledorStarModbusMsgCommandID.SetClockLow:
-					return new Modbus.DriverMsgCommandModbusWriteReg(this.m_iDriverID, null, this.m_siDeviceAddress, 40036, siWriteValue);
+					return new Modbus.DriverMsgCommandModbusWriteReg(this.m_iDriverID, null, this.m_siDeviceAddress, 40028, siWriteValue);
 
 				case LorledorStarModbusMsgCommandID.SetInitialDelayHigh:
 					return new Modbus.DriverMsgCommandModbusWriteReg(this.m_iDriverID, null, this.m_siDeviceAddress, 40029, siWriteValue);

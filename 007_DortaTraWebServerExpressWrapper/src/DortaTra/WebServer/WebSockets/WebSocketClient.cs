@@ -365,7 +365,7 @@ namespace DortaTra.WebServer.WebSockets
 				    if (!isAuthorized && !string.IsNullOrEmpty(userToken))
 				    {
                 // get the token info
-                var tokenPayload = this.cipherService.GetTokenPayload(userToken);
+                var tokenPayload = this.cipherService.GetTokenPayload(userToken, false);
 						    // If the payload cannot be read, Logout is still called, with a null
 						    // user, so the connection's token is replaced either way.
 						    var currentUser = tokenPayload != null ? this.userService.FindUser(tokenPayload.Id) : null;
@@ -398,15 +398,23 @@ namespace DortaTra.WebServer.WebSockets
             while (webSocket.State == WebSocketState.Open)
             {
                 var token = CancellationToken.None;
-                // A new 4096-byte buffer is allocated for every message.
+                // A new 4096-byte buffer is allocated for every message; the frames of a longer
+                // message are read into it in turn until EndOfMessage.
                 var buffer = new ArraySegment<Byte>(new Byte[4096]);
                 var received = await webSocket.ReceiveAsync(buffer, token);
+                var messageBytes = new System.IO.MemoryStream();
+                messageBytes.Write(buffer.Array, buffer.Offset, received.Count);
+                while (!received.EndOfMessage)
+                {
+                    received = await webSocket.ReceiveAsync(buffer, token);
+                    messageBytes.Write(buffer.Array, buffer.Offset, received.Count);
+                }
                 // Only text messages are answered. Binary and close frames are ignored here, and a
                 // close frame ends the loop through the state check.
                 switch (received.MessageType)
                 {
                     case WebSocketMessageType.Text:
-                        var request = Encoding.UTF8.GetString(buffer.Array, buffer.Offset, buffer.Count);
+                        var request = Encoding.UTF8.GetString(messageBytes.ToArray());
 
                         // The reply reuses the incoming command object, so it keeps the request's
                         // Type and any other fields, and only Data and Error are overwritten.

@@ -52,7 +52,7 @@ namespace DortaTra.Instrumentation.IO.DataCollector
 
         protected IoConnDataCollectorBase(ConfigConn cfgConn) : base(cfgConn)
         {
-            connectionState = Bribelio.Instrumentation.ConnectionState.NotOperating;
+            connectionState = Bribelio.Instrumentation.ConnectionState.Closed;
 
             m_qDrivers.AddedItem += DriverAdded;
             m_qDrivers.RemovedItem += DriverRemoved;
@@ -124,7 +124,7 @@ namespace DortaTra.Instrumentation.IO.DataCollector
                 ConnectionPoint = InstrumentControllerService.InstrumentController.UpdateConnection(ConnectionPoint, newConnectionSettings);
                 ResetInstrumentConnections();
             }
-            connectionState = Bribelio.Instrumentation.ConnectionState.Connected;
+            connectionState = Bribelio.Instrumentation.ConnectionState.Open;
             return true;
 
         }
@@ -144,7 +144,7 @@ namespace DortaTra.Instrumentation.IO.DataCollector
             {
                 driverDataService.Stop();
             }
-            connectionState = Bribelio.Instrumentation.ConnectionState.NotOperating;
+            connectionState = Bribelio.Instrumentation.ConnectionState.Closed;
         }
 
         #endregion Method Definitions
@@ -167,12 +167,12 @@ namespace DortaTra.Instrumentation.IO.DataCollector
             var instrumentPoint = AddDriverToInstrumentController(dcDriver);
             if (instrumentPoint == null)
             {
-                connectionState = Bribelio.Instrumentation.ConnectionState.NotOperating;
+                connectionState = Bribelio.Instrumentation.ConnectionState.Closed;
                 return;
             }
 
             dcDriver.InstrumentPoint = instrumentPoint;
-            connectionState = Bribelio.Instrumentation.ConnectionState.Connected;
+            connectionState = Bribelio.Instrumentation.ConnectionState.Open;
             dcDriver.OnInstrumentRebuild += RebuildInstrument;
 
             if (OnDriverAdded != null)

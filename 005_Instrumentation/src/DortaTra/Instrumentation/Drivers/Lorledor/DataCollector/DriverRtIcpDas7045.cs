@@ -200,8 +200,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
 
             var didFindUpdates = new List<KeyValuePair<ushort, bool>>();
 
-            // The loop bound uses <= and so reaches index 16, one past the last relay.
-            for (ushort i = 0; i <= DigitalOutChannelCount; i++)
+            for (ushort i = 0; i < DigitalOutChannelCount; i++)
             {
                 // Get status key for a relay channel
                 var key = string.Format(ParamRelayStatusFormatKey, i + 1);
