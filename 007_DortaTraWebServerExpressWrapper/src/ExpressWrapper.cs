@@ -199,9 +199,9 @@ namespace DortaTra.WebServer.ExpressWrapper
 
 			List<LorledorHistoricRecord> result = new List<LorledorHistoricRecord>();
 
-			// Column order is id, val, date_time, and the reader indexes below depend on it. Rows
+			// Column order is rowid (data_point has no id column), val, date_time, and the reader indexes below depend on it. Rows
 			// come newest first, and skip/take page from that end.
-			string query = $"select id, val, date_time from data_point where data_set_id = {id} and date_time between {DB.Main.Convert.DateTimeToSql(startTime)} and {DB.Main.Convert.DateTimeToSql(endTime.Value)} ORDER BY date_time DESC LIMIT {take} OFFSET {skip}";
+			string query = $"select rowid, val, date_time from data_point where data_set_id = {id} and date_time between {DB.Main.Convert.DateTimeToSql(startTime)} and {DB.Main.Convert.DateTimeToSql(endTime.Value)} ORDER BY date_time DESC LIMIT {take} OFFSET {skip}";
 			IDataReader reader = DB.Main.SqlSelect(query);
 			if (reader != null)
 				while (reader.Read())
@@ -223,7 +223,7 @@ namespace DortaTra.WebServer.ExpressWrapper
 			// Uses the same open-end rule as GetRecords, so counts and pages cover the same range.
 			if (!endTime.HasValue) endTime = DateTime.Now.AddHours(1);
 
-			string query = $"select count(id) from data_point where data_set_id = {id} and date_time between {DB.Main.Convert.DateTimeToSql(startTime)} and {DB.Main.Convert.DateTimeToSql(endTime.Value)}";
+			string query = $"select count(*) from data_point where data_set_id = {id} and date_time between {DB.Main.Convert.DateTimeToSql(startTime)} and {DB.Main.Convert.DateTimeToSql(endTime.Value)}";
 			IDataReader reader = DB.Main.SqlSelect(query);
 			if (reader != null)
 				while (reader.Read())

@@ -534,7 +534,14 @@ namespace ApexZInstrument
                 ["Settings"] = settings.DeepClone(),
             };
             if (Generation == 1)
+            {
                 config["Rooms"] = new JArray(items["room"].Select(i => i.DeepClone()));
+                // What a configuration must match to be taken: the model, its channels and flow (l/min).
+                config["Validation"] = new JObject
+                {
+                    ["channelLabels"] = new JArray(ChannelLabels), ["channelMax"] = ChannelLabels.Length, ["flowRate"] = 28.316, ["Model"] = Model,
+                };
+            }
             else
             {
                 config["Presets"] = new JArray(items["preset"].Select(i => i.DeepClone()));

@@ -5,6 +5,7 @@ using ApexZDriver.v200;
 using ApexZDriver.v210;
 using ApexZDriver.v220;
 using ApexZDriver.v230;
+using ApexZDriver.v240;
 using QuaveTix.ViewModels.Users;
 using System;
 using System.Linq;
@@ -28,6 +29,36 @@ namespace QuaveTix.Helpers
             // older one, a reordering could send it to the older branch.
             switch (instrument)
             {
+                // Same flow as the v230 branch, but the result is cast to the v240 configuration
+                // type.
+                case ApexZDriver.v240.ApexZInstrument v240Instrument:
+                {
+                    ApexZDriver.v210.Concretes.User user4;
+                    try
+                    {
+                        var loginStatus = await v240Instrument.Login(username, clearTextPassword).ConfigureAwait(true);
+                        if (loginStatus?.success != true || loginStatus.user?.userGroup?[0] == null)
+                            return null;
+                        user4 = loginStatus.user;
+                    }
+                    catch
+                    {
+                        return null;
+                    }
+                    var instrumentConfig = await v240Instrument.GetConfig() as
+                        ApexZDriver.v240.Concretes.InstrumentConfig;
+                    if (instrumentConfig == null) return null;
+                    switch (user4.userGroup[0])
+                    {
+                        case 0:
+                            return ConfigurationHelper.GetAdministratorPermissionLevel(true);
+                        case 1:
+                            return UserGroup.CreateDefault("Default", -1, -1, true);
+                        default:
+                            return instrumentConfig.UserGroups?.FirstOrDefault(ug => ug.userGroupNumber == user4.userGroup[0]);
+                    }
+                }
+
                 case ApexZDriver.v230.ApexZInstrument v230Instrument:
                 {
                     ApexZDriver.v210.Concretes.User user1;

@@ -16,17 +16,28 @@ namespace DortaTra.WpfForms.ApexZ
         /// <summary>
         /// Returns true when no file is chosen. Otherwise returns the import window's result.
         /// </summary>
-        public static bool GetFileNameAndImport(WinForms.Form mainForm, ImageSource image)
+        public static bool GetFileNameAndImport(WinForms::Form mainForm, ImageSource image)
         {
-            var openDialog = new WinForms.OpenFileDialog { Filter = @"LSDx Files(*.LSDx)|*.LSDx" };
+            var openDialog = new WinForms::OpenFileDialog { Filter = @"LSDx Files(*.LSDx)|*.LSDx" };
             openDialog.ShowDialog();
             if (!string.IsNullOrEmpty(openDialog.FileName))
             {
+                return Import(openDialog.FileName, stream => ShowDialog(mainForm, image, stream));
+            }
+
+            return true;
+        }
+
+        /// <summary>
+        /// Reads the file and hands a reader over its data to showDialog, whose result is returned.
+        /// </summary>
+        internal static bool Import(string fileName, Func<StreamReader, bool> showDialog)
+        {
                 // Any exception in this block falls back to the plain-text path, including one
                 // thrown while the import window is open.
                 try
                 {
-                    using (var fs = File.Open(openDialog.FileName, FileMode.Open))
+                    using (var fs = File.Open(fileName, FileMode.Open))
                     {
                         // An LSDx file is read as a tar archive whose first entry holds the data.
                         using (var tar = new ArchiveFile(fs, SevenZipFormat.Tar))
@@ -39,7 +50,7 @@ namespace DortaTra.WpfForms.ApexZ
                                 // the end of the stream.
                                 lsdxEntryStream.Position = 0;
 
-                                var dialogResult = ShowDialog(mainForm, image, new StreamReader(lsdxEntryStream));
+                                var dialogResult = showDialog(new StreamReader(lsdxEntryStream));
                                 lsdxEntryStream.Dispose();
                                 return dialogResult;
 
@@ -50,14 +61,11 @@ namespace DortaTra.WpfForms.ApexZ
                 catch (Exception)
                 {
                     // Assume old plain text file format
-                    return ShowDialog(mainForm, image, null);
+                    return showDialog(new StreamReader(fileName));
                 }
-            }
-
-            return true;
         }
 
-        private static bool ShowDialog(WinForms.Form mainForm, ImageSource image, StreamReader stream)
+        private static bool ShowDialog(WinForms::Form mainForm, ImageSource image, StreamReader stream)
         {
             var win = new LSDImportWindow(stream, ApexDataDownload.DownloadDataToDatabase, image);
             var radWindow = win as RadWindow;

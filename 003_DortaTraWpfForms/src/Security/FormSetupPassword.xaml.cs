@@ -21,6 +21,7 @@ namespace DortaTra.WpfForms.Security
         public FormSetupPassword()
         {
             InitializeComponent();
+            Load();
         }
 
         public bool ResultOK { get; set; }

@@ -276,7 +276,7 @@ namespace DortaTra.WpfForms.Security
 
             var autoLogoutTime = ConfigUser.AutoLogoutTime;
             var item1 = (WinForms.ComboBoxItem)CmbAutoLogout.SelectedItem;
-            if (item is not null)
+            if (item1 is not null)
             {
                 autoLogoutTime = (int)item1.Data;
             }
@@ -314,7 +314,7 @@ namespace DortaTra.WpfForms.Security
 
             var passwordExpires = ConfigUser.PasswordExpires;
             var itemExpires = (WinForms.ComboBoxItem)CmbPasswordExpires.SelectedItem;
-            if (item is not null)
+            if (itemExpires is not null)
             {
                 passwordExpires = (int)itemExpires.Data;
             }

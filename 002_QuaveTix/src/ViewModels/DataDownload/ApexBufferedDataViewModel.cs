@@ -192,7 +192,8 @@ namespace QuaveTix.ViewModels.DataDownload
                 {
                     DataRecords = records,
                     Calibration = await this.GetCalibration().ConfigureAwait(true),
-                    Firmware = this.apex.Firmware?.Mean,
+                    // The firmware the connected instrument reports, not the one discovery saw.
+                    Firmware = this.instrument.InstrumentInfo?.Firmware?.Mean,
                     IncludeDisableChannels = this.IncludeDisableChannels,
                 };
                 this.DataDownloadProgress = 100;

@@ -95,9 +95,9 @@ namespace QuaveTix.Views.ApexConfigManager
         private void OpenConfigView(IApexZViewModel viewModel)
         {
             ApexConfigPanel panel = new ApexConfigPanel(viewModel);
-            // The panel reports a bool on close; home navigation waits for the panel to close only
-            // when that value is false.
-            panel.OnClose += (sender, b) => NavHome(b == false);
+            // The panel raises OnClose once it has closed (true after an error or Save and Exit),
+            // so home navigation does not ask it to close again; that would raise OnClose anew.
+            panel.OnClose += (sender, b) => NavHome(false);
             ContentSection.Content = panel;
         }
     }

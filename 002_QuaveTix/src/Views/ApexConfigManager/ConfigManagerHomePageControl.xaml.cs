@@ -111,6 +111,11 @@ namespace QuaveTix.Views.ApexConfigManager
                 // OnSaveConfigFiles relies on when it calls First().
                 btnDownloadConfig.IsEnabled = instrumentSelected;
             };
+            // Picking an instrument and a file offers the upload; a double-click on an instrument
+            // opens it for configuring.
+            ApexList.SelectedInstrumentChanged += OnSelectedApexResponse;
+            ApexList.ApexSelected += AutoDiscoveryWindowOnApexSelected;
+            ConfigFileList.SelectedConfigChanged += OnSelectedConfig;
             ConfigFileList.DirectoryPath = configFolderPath;
             ConfigFileList.ConfigFileSelected += ConfigFileListOnConfigFileSelected;
         }

@@ -103,6 +103,26 @@ namespace QuaveTix.Views.ApexConfigView
             }
         }
 
+        /// <summary>
+        /// Asks for the new recipe's name; a cancelled window adds nothing.
+        /// </summary>
+        private void OnNewRecipe(object sender, RoutedEventArgs e)
+        {
+            var window = new Recipes.NewRecipeWindow { Owner = Window.GetWindow(this) };
+            if (window.ShowDialog() == true)
+            {
+                RecipesGridView.SelectedItem = viewModel.CreateRecipe(window.RecipeName);
+            }
+        }
+
+        private void OnDeleteRecipe(object sender, RoutedEventArgs e)
+        {
+            if (RecipesGridView.SelectedItem is ViewModels.Rooms.RecipeViewModel recipe)
+            {
+                viewModel.DeleteRecipe(recipe);
+            }
+        }
+
         private void ShowErrorAndClose()
         {
             MessageBox.Show("Error communicating with instrument please try again");

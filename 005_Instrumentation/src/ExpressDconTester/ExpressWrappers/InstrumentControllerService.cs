@@ -26,7 +26,8 @@ namespace ExpressDconTester.ExpressWrappers
         {
             var configurationProvider = new LORLEDOR.Core.ConfigurationProvider(ConfigurationManager.AppSettings);
 
-            var lorledorRootDirectoryName = configurationProvider["LORLEDOR.Core.ApplicationFolder"];
+            // Without the setting the folder keeps the library's default name.
+            var lorledorRootDirectoryName = configurationProvider["LORLEDOR.Core.ApplicationFolder"] ?? LORLEDOR.Core.Utility.DefaultApplicationFolder;
             var allUserDirectory = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData);
 
             var localLorledorSubFolderName = Path.IsPathRooted(lorledorRootDirectoryName)
@@ -35,12 +36,13 @@ namespace ExpressDconTester.ExpressWrappers
 
             var allUserLorledorSubFolderName = Path.Combine(allUserDirectory, lorledorRootDirectoryName);
 
-            //remove any left over files in the lorledor domain at location in bin and program data
-            if (Directory.Exists(localLorledorSubFolderName))
+            //remove any left over files in the lorledor domain at location in bin and program data;
+            //only folders inside the application folder are deleted
+            if (Directory.Exists(localLorledorSubFolderName) && IsInsideApplicationFolder(localLorledorSubFolderName))
             {
                 Directory.Delete(localLorledorSubFolderName, true);
             }
-            if (Directory.Exists(allUserLorledorSubFolderName))
+            if (Directory.Exists(allUserLorledorSubFolderName) && IsInsideApplicationFolder(allUserLorledorSubFolderName))
             {
                 Directory.Delete(allUserLorledorSubFolderName, true);
             }
@@ -63,6 +65,11 @@ namespace ExpressDconTester.ExpressWrappers
             instrumentController.InstrumentPointReplaced += InstrumentPointReplace;
             driverDictionary = new Dictionary<Guid, DriverRtDataCollectorBase>();
 
+            // Folder access rules exist on Windows only.
+            if (Environment.OSVersion.Platform != PlatformID.Win32NT)
+            {
+                return;
+            }
             if (Directory.Exists(localLorledorSubFolderName))
             {
                 var directoryInfo = new DirectoryInfo(localLorledorSubFolderName);
@@ -170,6 +177,12 @@ namespace ExpressDconTester.ExpressWrappers
         #endregion Public Instance Methods
 
         #region Private Methods
+
+        private static bool IsInsideApplicationFolder(string path)
+        {
+            var applicationFolder = Path.GetFullPath(Application.StartupPath).TrimEnd(Path.DirectorySeparatorChar) + Path.DirectorySeparatorChar;
+            return Path.GetFullPath(path).StartsWith(applicationFolder, StringComparison.OrdinalIgnoreCase);
+        }
 
         private static void InstrumentPointReplace(LORLEDOR.Instrument.Class.IInstrumentPoint instrumentPoint)
         {

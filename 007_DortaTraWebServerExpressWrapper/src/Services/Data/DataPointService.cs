@@ -100,7 +100,7 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.Data
             // is left out.
             var useLocations = locations != null && locations.Length > 0;
             var useDataTypes = dataTypes != null && dataTypes.Length > 0;
-            query.AppendLine("Select ds.location_id, dp.data_set_id, ds.data_type, count(dp.id) as records");
+            query.AppendLine("Select ds.location_id, dp.data_set_id, ds.data_type, count(*) as records");
             query.AppendLine("From data_point dp, data_set ds");
             query.AppendLine("Where dp.data_set_id = ds.id");
             query.Append("AND dp.date_time >= ");

@@ -65,6 +65,9 @@ namespace QuaveTix.Views.ApexConfigView.Users
             var valid = User.ViewIsValid;
             if (!valid)
                 return;
+            // The typed password reaches the user only here (an AD account has none).
+            if (User.AccountType == "local")
+                User.SetPassword(User.Password);
             DialogResult = valid;
             Close();
         }
