@@ -28,7 +28,10 @@ Public Class DatabaseFixture
         Dim sMain As String = Path.Combine(Folder, "main.db3")
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "empty_main.db3"), sMain)
         If Not DatabaseServices.OpenMain(sMain) Then Throw New InvalidOperationException("OpenMain failed on " & sMain)
+        Global.DortaTra.Database.Properties.PropertyManager.Init()
         UserServices.Init()
+        Global.DortaTra.Database.Instrumentation.Devices.InstrumentServices.Init()
+        Global.DortaTra.Database.Locations.LocationServices.Init()
         DataSetServices.Init()
         DataSetListServices.Init()
         For Each cfgUser As Security.ConfigUser In UserServices.Items
@@ -218,6 +221,37 @@ Public Class ServicesTests
         Assert.True(StdReportServices.Items.Remove(cfg.StdReportID))
         Assert.Equal(0, Count("SELECT COUNT(*) FROM particle_std_report_location WHERE std_report_id = " & cfg.StdReportID))
         Assert.Equal(0, Count("SELECT COUNT(*) FROM particle_std_report_particle_size WHERE std_report_id = " & cfg.StdReportID))
+    End Sub
+
+    <Fact>
+    Public Sub ReportDataReaderLoadsCountsSampleTimesAndVolumesOfTheLocation()
+        Const iInstrument As Integer = 601, iLocation As Integer = 30
+        Dim t1 As New Date(2024, 3, 1, 10, 0, 0)
+        Global.DortaTra.Database.Instrumentation.Devices.InstrumentServices.Items.Add(
+            New Global.DortaTra.DataStructures.Instrumentation.Devices.ConfigInstrument(iInstrument, "APC", "Report APC", t1, 1.0F, UnitTypes.CubicFeetPerMinute))
+        For Each sType As String In {"0.5", "STIM"}
+            Dim writer As New DataSetWriter With {.InstrumentID = iInstrument, .LocationID = iLocation, .InstrumentChannel = 1,
+                                                  .DataType = New DataType(sType), .Units = If(sType = "STIM", UnitTypes.Minutes, UnitTypes.Count)}
+            writer.WriteDataPoint(New DataPoint(If(sType = "STIM", 1, 70), t1, New Status(StatusBits.None)))
+            writer.WriteDataPoint(New DataPoint(If(sType = "STIM", 2, 50), t1.AddMinutes(2), New Status(StatusBits.None)))
+        Next
+        For Each sType As String In {"C0.5", "SVOL"}
+            DataSetServices.CurrentData.Add(New CurrentData(New ConfigDataSet(-1, iInstrument, iLocation, 1, New DataType(sType),
+                                            If(sType = "SVOL", UnitTypes.FeetCubed, UnitTypes.ParticlesPerCubicFoot), True)))
+        Next
+
+        Dim rdr As New StdReportDataReader With {.LocationID = iLocation, .ParticleSize = DataType.CreateAirborneParticleCountType(0.5)}
+        Assert.False(rdr.Load())
+        Assert.True(rdr.SetTimeRange(t1.AddMinutes(-1), t1.AddMinutes(3)))
+        Assert.True(rdr.Load())
+        Assert.True(rdr.HasData())
+        Assert.Equal(70.0, rdr.NormalizedParticleDataSets(0)(0).Value)
+        Assert.Equal(50.0, rdr.ParticleCountDataSets(0)(1).Value)
+        Dim dsTime As DataSet = rdr.SampleTimeDataSets(0)
+        Assert.Equal(2.0, UnitServices.Convert(dsTime(1).Value, dsTime.Units, UnitTypes.Minutes), 6)
+        Assert.Equal(2.0, rdr.SampleVolumeDataSets(0)(1).Value)
+        rdr.LocationID = iLocation + 1
+        Assert.False(rdr.Load())
     End Sub
 
 End Class

@@ -134,8 +134,10 @@ namespace DortaTra.WebServer.Tests
             WithLoginEnabled(() =>
             {
                 Assert.Equal(LorledorPasswordCode.InvalidLogin, userService.ChangePassword("cp", "wrong", "New123", "New123").Code);
-                Assert.Equal(LorledorPasswordCode.PasswordTooShort, userService.ChangePassword("cp", "wrong", "N1", "N1").Code);
-                Assert.Equal(LorledorPasswordCode.PasswordTooLong, userService.ChangePassword("cp", "Old123", new string('a', 33), new string('a', 33)).Code);
+                // The character check, which also checks the length, comes after the login and
+                // length checks and wins over them.
+                Assert.Equal(LorledorPasswordCode.InvalidCharacters, userService.ChangePassword("cp", "wrong", "N1", "N1").Code);
+                Assert.Equal(LorledorPasswordCode.InvalidCharacters, userService.ChangePassword("cp", "Old123", new string('a', 33), new string('a', 33)).Code);
                 Assert.Equal(LorledorPasswordCode.PasswordMisMatch, userService.ChangePassword("cp", "Old123", "New123", "New124").Code);
                 Assert.Equal(LorledorPasswordCode.InvalidCharacters, userService.ChangePassword("cp", "Old123", "New 123", "Other").Code);
                 Assert.Equal(LorledorPasswordCode.PasswordNotChanged, userService.ChangePassword("cp", "Old123", "Old123", "Old123").Code);

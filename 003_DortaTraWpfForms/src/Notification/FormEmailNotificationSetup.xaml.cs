@@ -354,49 +354,32 @@ namespace DortaTra.WpfForms.Notification
 
       private bool ValidUserName()
       {
-         if (!Authenticate)
-         {
-            return true;
-         }
-         return !string.IsNullOrEmpty(UserNameText.Text);
+         return EmailNotificationChecks.ValidUserName(Authenticate, UserNameText.Text);
       }
 
       private bool ValidPassword()
       {
-         if ( !Authenticate )
-         {
-            return true;
-         }
-         // An empty password fails, as does one with a whitespace character anywhere in it.
-         return !string.IsNullOrEmpty(EmailPasswordBox.Password) && !EmailPasswordBox.Password.Any(char.IsWhiteSpace);
+         return EmailNotificationChecks.ValidPassword(Authenticate, EmailPasswordBox.Password);
       }
 
       private bool ValidPasswordLength()
       {
-         if ( !Authenticate )
-         {
-            return true;
-         }
-         // Up to 256 characters are accepted.
-         return EmailPasswordBox.Password.Length<= 256;
+         return EmailNotificationChecks.ValidPasswordLength(Authenticate, EmailPasswordBox.Password);
       }
 
       private bool ValidPort()
       {
-         // Ports 2 to 65534 are accepted. The text check matters because clearing the box fails
-         // the int conversion, which leaves the old number in the config.
-         return ConfigNotification.PortNumber > 1 && configNotification.PortNumber < 65535  && !string.IsNullOrEmpty(PortNumberTextBox.Text);
+         return EmailNotificationChecks.ValidPort(ConfigNotification, PortNumberTextBox.Text);
       }
 
       private bool ValidTimeout()
       {
-         // Without the text check, an emptied box would leave the previous timeout in the config.
-         return ConfigNotification.Timeout > 0 && !string.IsNullOrEmpty(TimeoutText.Text);
+         return EmailNotificationChecks.ValidTimeout(ConfigNotification, TimeoutText.Text);
       }
 
       private bool ValidHost()
       {
-         return !string.IsNullOrEmpty(ConfigNotification.HostName);
+         return EmailNotificationChecks.ValidHost(ConfigNotification);
       }
 
       /// <summary>Determines whether the configured email address is valid.</summary>
@@ -447,36 +430,15 @@ namespace DortaTra.WpfForms.Notification
             return;
          }
 
-         var previousValue = (e.RemovedItems[0] as ComboBoxItemDisplayHelper)?.Value;
-         var newValue = (e.AddedItems[0] as ComboBoxItemDisplayHelper)?.Value;
+         // The list holds the SslMode values themselves.
+         var previousValue = e.RemovedItems[0];
+         var newValue = e.AddedItems[0];
          if ( previousValue == null )
          {
             return;
          }
 
-         // The port only moves while it still holds the default for the previous mode (Auto/None
-         // 25, Explicit 465, Implicit 587), so a custom port survives. Example: Explicit on 465
-         // switched to Implicit becomes 587, while Explicit on 2525 stays 2525.
-         if ( (previousValue.Equals(SslMode.Auto) || previousValue.Equals(SslMode.None)) && ConfigNotification.PortNumber == 25 ||
-              (previousValue.Equals(SslMode.Explicit)) && ConfigNotification.PortNumber == 465 ||
-              (previousValue.Equals(SslMode.Implicit)) && ConfigNotification.PortNumber == 587 )
-         {
-            if ( newValue is SslMode radioButtonGroupProps )
-               switch ( radioButtonGroupProps )
-               {
-                  case SslMode.Auto: case SslMode.None:
-                     ConfigNotification.PortNumber = 25;
-                     break;
-
-                  case SslMode.Explicit:
-                     ConfigNotification.PortNumber = 465;
-                     break;
-
-                  case SslMode.Implicit:
-                     ConfigNotification.PortNumber = 587;
-                     break;
-               }
-         }
+         ConfigNotification.PortNumber = EmailNotificationChecks.PortForProtocol(previousValue, newValue, ConfigNotification.PortNumber);
       }
 
       private void HostNameTextBox_TextChanged(object sender, TextChangedEventArgs e)

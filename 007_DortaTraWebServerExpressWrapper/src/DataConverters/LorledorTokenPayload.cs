@@ -18,7 +18,9 @@ namespace DortaTra.WebServer.ExpressWrapper.DataConverters
         /// Gets or sets the expire time (as a number) of the claim in terms of seconds since the epoch (UTC).
         /// </summary>
         /// <value>Double value which represents the number of seconds since the epoch (Jan/01/1970 00:00:00 UTC)</value>
+        /// <remarks>Left out of the token when null: a token without the claim never expires.</remarks>
         [DataMemberAttribute(IsRequired = false)]
+        [Newtonsoft.Json.JsonProperty(NullValueHandling = Newtonsoft.Json.NullValueHandling.Ignore)]
         public Nullable<double> exp { get; set; }
 
         /// <summary>

@@ -9397,5 +9397,32 @@ namespace DortaTra.Core {
                 return ResourceManager.GetString("GraphPanelCameraUndoAll", resourceCulture);
             }
         }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to You must select an alarm group..
+        /// </summary>
+        public static string ErrorMapItemAlarmGroupMustSelect {
+            get {
+                return ResourceManager.GetString("ErrorMapItemAlarmGroupMustSelect", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to This alarm group is already on the map..
+        /// </summary>
+        public static string ErrorMapItemAlarmGroupAlreadyExists {
+            get {
+                return ResourceManager.GetString("ErrorMapItemAlarmGroupAlreadyExists", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to This predefined message already exists..
+        /// </summary>
+        public static string ErrorPredefinedAlarmAckMessageNotUnique {
+            get {
+                return ResourceManager.GetString("ErrorPredefinedAlarmAckMessageNotUnique", resourceCulture);
+            }
+        }
     }
 }

@@ -1,0 +1,87 @@
+Namespace Maps
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class FormSetupMapItemAlarmGroup
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    Friend WithEvents lblAlarmGroup As Label
+    Friend WithEvents cmbAlarmGroup As ComboBox
+    Friend WithEvents btnOK As Button
+    Friend WithEvents m_fontController As Bribelio.WinForms.FontController
+    Friend WithEvents btnCancel As Button
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FormSetupMapItemAlarmGroup))
+        Me.lblAlarmGroup = New System.Windows.Forms.Label()
+        Me.cmbAlarmGroup = New System.Windows.Forms.ComboBox()
+        Me.btnOK = New System.Windows.Forms.Button()
+        Me.btnCancel = New System.Windows.Forms.Button()
+        Me.m_fontController = New Bribelio.WinForms.FontController(Me.components)
+        Me.SuspendLayout()
+        '
+        'lblAlarmGroup
+        '
+        resources.ApplyResources(Me.lblAlarmGroup, "lblAlarmGroup")
+        Me.lblAlarmGroup.Name = "lblAlarmGroup"
+        '
+        'cmbAlarmGroup
+        '
+        resources.ApplyResources(Me.cmbAlarmGroup, "cmbAlarmGroup")
+        Me.cmbAlarmGroup.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cmbAlarmGroup.Name = "cmbAlarmGroup"
+        Me.cmbAlarmGroup.Sorted = True
+        '
+        'btnOK
+        '
+        resources.ApplyResources(Me.btnOK, "btnOK")
+        Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
+        Me.btnOK.Name = "btnOK"
+        '
+        'btnCancel
+        '
+        resources.ApplyResources(Me.btnCancel, "btnCancel")
+        Me.btnCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.btnCancel.Name = "btnCancel"
+        '
+        'm_fontController
+        '
+        Me.m_fontController.Target = Me
+        '
+        'FormSetupMapItemAlarmGroup
+        '
+        Me.AcceptButton = Me.btnOK
+        resources.ApplyResources(Me, "$this")
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
+        Me.CancelButton = Me.btnCancel
+        Me.Controls.Add(Me.btnCancel)
+        Me.Controls.Add(Me.btnOK)
+        Me.Controls.Add(Me.cmbAlarmGroup)
+        Me.Controls.Add(Me.lblAlarmGroup)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "FormSetupMapItemAlarmGroup"
+        Me.ShowInTaskbar = False
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+
+End Class
+End Namespace

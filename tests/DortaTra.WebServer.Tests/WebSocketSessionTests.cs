@@ -1,0 +1,98 @@
+using System;
+using System.Data;
+using System.Linq;
+using DortaTra.Database.Database;
+using DortaTra.Database.Properties;
+using DortaTra.DataStructures.Alarming;
+using DortaTra.DataStructures.DataSets;
+using DortaTra.WebServer.ExpressWrapper.DataConverters;
+using Newtonsoft.Json.Linq;
+using Security;
+using Xunit;
+
+namespace DortaTra.WebServer.Tests
+{
+    [Collection("WebServer")]
+    public class WebSocketSessionTests
+    {
+        private readonly WebServerFixture server;
+
+        public WebSocketSessionTests(WebServerFixture server)
+        {
+            this.server = server;
+        }
+
+        [Fact]
+        public void ASessionLogsInAndRunsCommandsWhichNeedALoginFirst()
+        {
+            DateTime t0 = new DateTime(2024, 6, 1, 8, 0, 0);
+            int dataSet = WebServerFixture.AddDataSet(50, DataTypes.Temperature);
+            for (int i = 1; i <= 3; i++)
+                WebServerFixture.AddPoint(dataSet, 20 + i, t0.AddMinutes(i));
+            int alarm = WebServerFixture.AddAlarmLog(dataSet, t0.AddMinutes(2), AlarmStatusID.Alarm, AlarmStatusID.Normal);
+            WebServerFixture.AddUser("operator", UserAuthorities.PowerUser, "Oper123");
+            LogServices.Write("tester", Logging.LogEntryType.Alert, "session test event");
+
+            using (var client = new SocketClient(server.Port))
+            {
+                Assert.Equal("Unauthorized connection.", (string)client.Send("GetUsers", new { })["data"]["error"]["name"]);
+                Assert.Equal(2, (int)client.Send("GetSystemConfig", null)["data"]["userLoginMaxAttempts"]);
+
+                JObject login = client.Send("Login", new { username = "user", password = "" });
+                Assert.True((bool)login["data"]["success"]);
+                Assert.False(string.IsNullOrEmpty((string)login["data"]["token"]));
+
+                var users = client.Send("GetUsers", new { })["data"].Select(u => (string)u["username"]).ToList();
+                Assert.Contains("admin", users);
+                Assert.Contains("operator", users);
+
+                var events = client.Send("GetEventLog", new { startDate = DateTime.Now.AddHours(-1) })["data"];
+                Assert.Contains(events, e => (string)e["message"] == "session test event" && (string)e["userName"] == "tester");
+
+                // Newest first, paged by skip and take, with the count of the whole range.
+                var historic = client.Send("GetHistoricData", new { id = dataSet, startDateTime = t0, endDateTime = t0.AddHours(1), page = new { skip = 0, take = 2 } })["data"];
+                Assert.Equal(3, (int)historic["count"]);
+                Assert.Equal(new[] { 23.0, 22.0 }, historic["records"].Select(r => (double)r["value"]));
+
+                // Acknowledging needs a power user.
+                var refused = client.Send("AckAlarms", new { alarmIdList = new[] { alarm }, message = "seen", username = "user", password = "" })["data"];
+                Console.WriteLine(refused.ToString());
+                Assert.Equal((int)LorledorAcknowledgementCode.InsufficientPermissions, (int)refused["code"]);
+                var acked = client.Send("AckAlarms", new { alarmIdList = new[] { alarm }, message = "seen", username = "operator", password = "Oper123" })["data"];
+                Assert.Equal((int)LorledorAcknowledgementCode.Success, (int)acked["code"]);
+                using (IDataReader r = DatabaseServices.DB.Main.SqlSelect("SELECT entered_by, message FROM alarm_log_ack WHERE alarm_log_id = " + alarm))
+                {
+                    Assert.True(r.Read());
+                    Assert.Equal("seen", r.GetString(1));
+                }
+
+                JObject unknown = client.Send("GetClientCredentials", new { });
+                Assert.Equal("Unknown Request", (string)unknown["error"]);
+                Assert.Equal("", (string)unknown["data"]);
+            }
+        }
+
+        [Fact]
+        public void ABroadcastReachesOnlyAuthorizedSockets()
+        {
+            using (var authorized = new SocketClient(server.Port))
+            using (var anonymous = new SocketClient(server.Port))
+            {
+                Assert.True((bool)authorized.Send("Login", new { username = "user", password = "" })["data"]["success"]);
+                Assert.NotNull(anonymous.Send("GetSystemStatus", null)["data"]);
+
+                PropertyManager.Set("login_minimum_password_length", 7);
+                try
+                {
+                    JObject message = authorized.Receive();
+                    Assert.Equal((int)LorledorBroadcasts.ConfigPropertyModified, (int)message["type"]);
+                    Assert.Null(anonymous.Receive(1500));
+                }
+                finally
+                {
+                    PropertyManager.Set("login_minimum_password_length", 6);
+                }
+            }
+        }
+    }
+}
