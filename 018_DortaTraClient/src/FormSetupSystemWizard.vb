@@ -69,7 +69,7 @@ Public Class FormSetupSystemWizard
                 ' run admin console to set logon option
                 Dim processInfo As New ProcessStartInfo() _
                         With {.FileName = Path.Combine(Application.StartupPath, "DortaTra.AdminConsole.exe"),
-                              .Arguments = "/AutoRunClientEnabled=" & Eval.IIf(Of String)(chkRunOnStartup.Checked, "true", "false"),
+                              .Arguments = "/AutoRunClientEnabled=" & Eval.IIf(chkRunOnStartup.Checked, "true", "false"),
                               .WindowStyle = ProcessWindowStyle.Hidden}
                 proc = Process.Start(processInfo)
                 ' Waits up to 10 seconds. If the process is still running, ExitCode throws, which

@@ -125,7 +125,7 @@ namespace ApexZInstrument
             items["location"] = locations;
             items["user"] = new List<JObject>
             {
-                User(1, "admin", "admin", 0), User(2, "power", "power", 1), User(3, "operator", "operator", 2),
+                User(1, "admin", "admin", 3), User(2, "power", "power", 2), User(3, "operator", "operator", 1),
             };
 
             if (Generation == 1)

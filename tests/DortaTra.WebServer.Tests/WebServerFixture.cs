@@ -92,12 +92,17 @@ namespace DortaTra.WebServer.Tests
         public static string Time(DateTime time) => DatabaseServices.DB.Main.Convert.DateTimeToSql(time);
 
         /// <summary>
-        /// A data set in the default units of its type, so that records are read unconverted.
+        /// A data set known to the data set services, in the default units of its type, so that
+        /// records are read unconverted.
         /// </summary>
         public static int AddDataSet(int location, DataType type)
         {
-            Sql($"INSERT INTO data_set (sensor_id, location_id, channel, data_type, units, is_virtual) VALUES (1, {location}, 1, '{type.TypeString}', '{UnitServices.GetDefault(type).TypeString}', 0)");
-            return LastId();
+            var writer = new DataSetWriter
+            {
+                InstrumentID = location, LocationID = location, InstrumentChannel = 1, DataType = type,
+                Units = UnitServices.GetDefault(type), DataCollectionType = DataCollectionTypes.Continuous
+            };
+            return writer.GetOrCreateCurrentDataObject().Config.DataSetID;
         }
 
         public static void AddPoint(int dataSet, double value, DateTime time)

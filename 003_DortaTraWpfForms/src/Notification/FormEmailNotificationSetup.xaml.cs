@@ -243,7 +243,7 @@ namespace DortaTra.WpfForms.Notification
             {
                await EmailClient.SendTestEmail(EmailAddressTextBox.Text, ConfigNotification, new ConfigUser
                                                                                    {
-                                                                                      Authority = new UserAuthority(UserAuthorityID.Administrator),
+                                                                                      Authority = new UserAuthority(UserAuthorityID.Admin),
                                                                                       UserID = 1,
                                                                                       EmailAddress = testRecipient
                                                                                    });

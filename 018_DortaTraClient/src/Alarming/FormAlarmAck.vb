@@ -1,5 +1,5 @@
 Imports Bribelio.BribelioCoreLib
-Imports System.Windows.Forms
+Imports Keys = System.Windows.Forms.Keys
 Imports DortaTra.Client.Security
 Imports DortaTra.Core
 Imports DortaTra.DataStructures.Alarming

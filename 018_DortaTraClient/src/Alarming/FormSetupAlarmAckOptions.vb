@@ -215,7 +215,7 @@ Public Class FormSetupAlarmAckOptions
                 ' The log text receives 1 when the setting is turned on and -1 when it is turned
                 ' off.
                 strMessage = String.Format(strMessage, Eval.IIf(bValue, 1, -1))
-                DortaTra.Database.LogServices.Write(Logging.LogEntryType.Modify, strMessage, False)
+                DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Modify, strMessage, False)
 
             End If
 
@@ -224,7 +224,7 @@ Public Class FormSetupAlarmAckOptions
                 DortaTra.Database.Properties.PropertyManager.Set("alarm_ack_must_select_predefined", bValue)
                 strMessage = Strings.LogPredefinedAlarmAckForcedSelectionChanged
                 strMessage = String.Format(strMessage, Eval.IIf(bValue, 1, -1))
-                DortaTra.Database.LogServices.Write(Logging.LogEntryType.Modify, strMessage, False)
+                DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Modify, strMessage, False)
 
             End If
 
@@ -256,7 +256,7 @@ Public Class FormSetupAlarmAckOptions
                         If (AlarmServices.PredefinedAlarmAcks.Remove(ack.ID)) Then
                             strMessage = Strings.LogPredefinedAlarmAckDeleted
                             strMessage = String.Format(strMessage, ack.Message)
-                            DortaTra.Database.LogServices.Write(Logging.LogEntryType.Delete, strMessage, False)
+                            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Delete, strMessage, False)
 
                         End If
                     End If
@@ -277,7 +277,7 @@ Public Class FormSetupAlarmAckOptions
                         AlarmServices.PredefinedAlarmAcks.Add(ack)
                         strMessage = Strings.LogPredefinedAlarmAckAdded
                         strMessage = String.Format(strMessage, ack.Message)
-                        DortaTra.Database.LogServices.Write(Logging.LogEntryType.Add, strMessage, False)
+                        DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Add, strMessage, False)
 
                     End If
                 End If

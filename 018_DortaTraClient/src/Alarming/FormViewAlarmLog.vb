@@ -424,7 +424,7 @@ Public Class FormViewAlarmLog
                         ' numbers are not split into two fields. Example: with "." as the
                         ' separator the delimiter is ","; with "," it becomes ";".
                         Dim sDelimiter As String = Application.CurrentCulture.NumberFormat.NumberDecimalSeparator
-                        sDelimiter = Eval.IIf(Of String)(Not sDelimiter.Equals(","), ",", ";")
+                        sDelimiter = Eval.IIf(Not sDelimiter.Equals(","), ",", ";")
                         With sprLog.ActiveSheet
                             Try
                                 ' Column labels are not written (IncludeHeaders.None). Chr(34),

@@ -731,9 +731,9 @@ Public Class FormViewAlarmTriggers
             If cfg.TriggerType.Equals(AlarmTriggerTypes.DataLimits) Then
                 ' Indexes 0 and 1 refer to the first two images added in Load, and cfg.Enabled
                 ' picks between them. Other trigger types use the group images at 2 and 3.
-                item.ImageIndex = Eval.IIf(Of Integer)(cfg.Enabled, 0, 1)
+                item.ImageIndex = Eval.IIf(cfg.Enabled, 0, 1)
             Else
-                item.ImageIndex = Eval.IIf(Of Integer)(cfg.Enabled, 2, 3)
+                item.ImageIndex = Eval.IIf(cfg.Enabled, 2, 3)
             End If
 
             ' If type is data limits.

@@ -203,7 +203,7 @@ Public Class FormViewAlarmsUnacked
 
     Private Sub sprLog_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles sprLog.KeyDown
 
-        If ((e IsNot Nothing) AndAlso (e.KeyCode = Keys.Enter)) Then
+        If ((e IsNot Nothing) AndAlso (e.KeyCode = Windows.Forms.Keys.Enter)) Then
             ' Marking the key handled stops the grid's own Enter handling.
             e.Handled = True
             m_frmTaskPanel_CommandAck(Me, EventArgs.Empty)

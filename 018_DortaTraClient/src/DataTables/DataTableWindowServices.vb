@@ -29,7 +29,7 @@ Namespace DataTables
                 Return Nothing
             End If
 
-            Dim oUser As ConfigUser = DortaTra.Database.UserServices.CurrentUser
+            Dim oUser As ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
             If oUser Is Nothing Then
                 Return Nothing
             ElseIf oUser.UserID = -1 Then
@@ -52,7 +52,7 @@ Namespace DataTables
             End If
 
             Dim sMsg As String = String.Format(Strings.LogDataTableAdded, DataTableServices.BuildUniqueName(oConfig))
-            DortaTra.Database.LogServices.Write(Logging.LogEntryType.Add, sMsg, False)
+            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Add, sMsg, False)
 
             Return oConfig
         End Function
@@ -72,14 +72,14 @@ Namespace DataTables
                 Return DialogResult.None
             End If
 
-            Dim oUser As ConfigUser = DortaTra.Database.UserServices.CurrentUser
+            Dim oUser As ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
             If oUser Is Nothing Then
                 Return DialogResult.Abort
             End If
 
             ' Admins may edit any table; other users only tables they own.
-            If oUser.Authority < UserAuthorities.Admin AndAlso oConfig.OwnerID <> oUser.UserID Then
-                MessageBox.Show(Strings.ErrorDataTableCantModifyConfigYouDontOwn, MessageBoxType.Information)
+            If oUser.Authority.CompareTo(UserAuthorities.Admin) < 0 AndAlso oConfig.OwnerID <> oUser.UserID Then
+                WinForms.MessageBox.Show(Strings.ErrorDataTableCantModifyConfigYouDontOwn, MessageBoxType.Information)
                 Return DialogResult.Abort
             End If
 

@@ -143,13 +143,13 @@ Public Class FormViewGraph
                 chtMain.MasterPane.ReSize(e.Graphics, New RectangleF(rectPrintBounds.X, rectPrintBounds.Y, rectPrintBounds.Width, rectPrintBounds.Height))
                 chtMain.MasterPane.Draw(e.Graphics)
 
-                If DataBase.Properties.PropertyManager.Get("signature_show_line", False) Then
+                If DortaTra.DataBase.Properties.PropertyManager.Get("signature_show_line", False) Then
                     Dim strSignature As String
                     Dim fontSignature As Font
                     ' The user's name is used only when the property allows it and CurrentUserID
                     ' is not -1. Otherwise a blank line is printed for a handwritten signature.
-                    If DataBase.Properties.PropertyManager.Get("signature_show_name", False) AndAlso DataBase.Database.UserServices.CurrentUserID <> -1 Then
-                        strSignature = DataBase.Database.UserServices.CurrentUser.NameFull
+                    If DortaTra.DataBase.Properties.PropertyManager.Get("signature_show_name", False) AndAlso DortaTra.DataBase.Database.UserServices.CurrentUserID <> -1 Then
+                        strSignature = DortaTra.DataBase.Database.UserServices.CurrentUser.NameFull
                         fontSignature = New Font(Font, FontStyle.Underline)
                     Else
                         strSignature = "__________________________________________________"
@@ -236,12 +236,12 @@ Public Class FormViewGraph
         If m_graphBuilder IsNot Nothing Then
             If m_graphBuilder.Config IsNot Nothing Then
                 If SecurityWindowServices.ValidateCurrentUserAuthority(UserAuthorities.User) Then
-                    Dim user As ConfigUser = DataBase.Database.UserServices.CurrentUser
+                    Dim user As ConfigUser = DortaTra.DataBase.Database.UserServices.CurrentUser
                     If user IsNot Nothing Then
                         Dim strMessage As String
                         ' Below Admin authority, users may delete only graphs whose OwnerID is
                         ' their own UserID.
-                        If user.Authority < UserAuthorities.Admin AndAlso m_graphBuilder.Config.OwnerID <> user.UserID Then
+                        If user.Authority.CompareTo(UserAuthorities.Admin) < 0 AndAlso m_graphBuilder.Config.OwnerID <> user.UserID Then
                             strMessage = Core.Strings.ErrorGraphCantDeleteConfigYouDontOwn
                             WinForms.MessageBox.Show(strMessage, MessageBoxType.Critical)
                             Return
@@ -268,7 +268,7 @@ Public Class FormViewGraph
                                     ' holds.
                                     If GraphServices.Items.Remove(m_graphBuilder.Config.GraphID) Then
                                         strMessage = String.Format(Core.Strings.LogGraphDeleted, GraphServices.BuildUniqueName(m_graphBuilder.Config))
-                                        DataBase.Database.LogServices.Write(Logging.LogEntryType.Delete, strMessage, False)
+                                        DortaTra.DataBase.Database.LogServices.Write(Logging.LogEntryType.Delete, strMessage, False)
                                     End If
                                 End If
                             End If

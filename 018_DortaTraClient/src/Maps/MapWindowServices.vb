@@ -114,7 +114,7 @@ Public Class MapWindowServices
         '   Access Check
         '-------------------------------------------------------------------------------------
 
-        If its.Authority < Global.Security.UserAuthorities.Admin AndAlso itsConfig.OwnerID <> its.UserID Then
+        If its.Authority.CompareTo(Global.Security.UserAuthorities.Admin) < 0 AndAlso itsConfig.OwnerID <> its.UserID Then
             ' Users below Admin may only edit maps whose OwnerID matches their UserID. Admin and
             ' above may edit any map.
             WinForms.MessageBox.Show(Strings.ErrorMapCantModifyConfigYouDontOwn, WinForms.MessageBoxType.Error)

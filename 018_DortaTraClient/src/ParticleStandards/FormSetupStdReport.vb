@@ -75,7 +75,7 @@ Public Class FormSetupStdReport
         ' Build owners drop down
         cmbOwner.BeginUpdate()
         cmbOwner.Items.Clear()
-        For Each item In DortaTra.Database.UserServices.Items
+        For Each item In DortaTra.Database.Database.UserServices.Items
             ' Users without a full name are not offered as owners.
             If Not item Is Nothing AndAlso item.NameFull.Length > 0 Then
                 index = cmbOwner.Items.Add(item)
@@ -86,7 +86,7 @@ Public Class FormSetupStdReport
         If cmbOwner.SelectedIndex < 0 AndAlso cmbOwner.Items.Count > 0 Then
             ' If the saved owner is not in the list, the current user is selected. If the current
             ' user is not listed either, the first user is selected.
-            index = cmbOwner.Items.IndexOf(DortaTra.Database.UserServices.CurrentUser)
+            index = cmbOwner.Items.IndexOf(DortaTra.Database.Database.UserServices.CurrentUser)
             If index < 0 Then index = 0
             cmbOwner.SelectedIndex = index
         End If
@@ -103,7 +103,7 @@ Public Class FormSetupStdReport
         cmbViewRights.SelectedIndex = index
 
         ' prevent updates if the current user doesn't have rights
-        item = DortaTra.Database.UserServices.CurrentUser
+        item = DortaTra.Database.Database.UserServices.CurrentUser
         ' Owner and visibility can only be changed by users with Admin authority or higher. With
         ' no current user, both stay disabled.
         selected = If(Not item Is Nothing, item.Authority.CompareTo(Global.Security.UserAuthorities.Admin) >= 0, False)
@@ -365,7 +365,7 @@ Public Class FormSetupStdReport
             userID = CType(cmbOwner.SelectedItem, Global.Security.ConfigUser).UserID
 
             ' verify the owner still exists
-            If UserServices.Items.Item(userID) Is Nothing Then
+            If DortaTra.Database.Database.UserServices.Items.Item(userID) Is Nothing Then
                 tabMain.SelectedTab = pgGeneral
                 cmbOwner.Focus()
                 MessageBox.Show(Strings.ErrorDataTableOwnerDoesntExist, MessageBoxType.Stop)

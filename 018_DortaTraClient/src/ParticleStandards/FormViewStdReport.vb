@@ -155,11 +155,11 @@ Public Class FormViewStdReport
             SecurityWindowServices.ValidateCurrentUserAuthority(UserAuthorities.User) Then
 
             'Config user 
-            Dim cfgUser As ConfigUser = DortaTra.Database.UserServices.CurrentUser
+            Dim cfgUser As ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
             If Not cfgUser Is Nothing Then
 
                 'Verify current user can delete a report it doesn't own
-                If cfgUser.Authority < UserAuthorities.Admin AndAlso
+                If cfgUser.Authority.CompareTo(UserAuthorities.Admin) < 0 AndAlso
                     m_reportBuilder.Config.OwnerID <> cfgUser.UserID Then
                     MessageBox.Show(Strings.ErrorStdReportCantDeleteConfigYouDontOwn, MessageBoxType.Error)
                     Return
@@ -184,7 +184,7 @@ Public Class FormViewStdReport
 
                         'Delete report
                         If StdReportServices.Items.Remove(m_reportBuilder.Config.StdReportID) Then
-                            DortaTra.Database.LogServices.Write(Logging.LogEntryType.Delete, String.Format(Strings.LogStdReportDeleted, StdReportServices.BuildUniqueName(m_reportBuilder.Config)), False)
+                            DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Delete, String.Format(Strings.LogStdReportDeleted, StdReportServices.BuildUniqueName(m_reportBuilder.Config)), False)
                         End If
                     End If
                 End If

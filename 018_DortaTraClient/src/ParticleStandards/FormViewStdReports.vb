@@ -161,8 +161,8 @@ Namespace ParticleStandards
             AddHandler StdReportServices.ModifiedStdReport, AddressOf StdReportServices_ModifiedDataTable
             AddHandler StdReportServices.RemovedStdReport, AddressOf StdReportServices_RemovedDataTable
 
-            AddHandler DortaTra.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
-            AddHandler DortaTra.Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
+            AddHandler DortaTra.Database.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
+            AddHandler DortaTra.Database.Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
         End Sub
 
         ''' <summary>
@@ -176,8 +176,8 @@ Namespace ParticleStandards
             RemoveHandler StdReportServices.ModifiedStdReport, AddressOf StdReportServices_ModifiedDataTable
             RemoveHandler StdReportServices.RemovedStdReport, AddressOf StdReportServices_RemovedDataTable
 
-            RemoveHandler DortaTra.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
-            RemoveHandler DortaTra.Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
+            RemoveHandler DortaTra.Database.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
+            RemoveHandler DortaTra.Database.Database.UserServices.UserLoggedOut, AddressOf UserServices_UserLoggedOut
         End Sub
 
 #End Region
@@ -426,13 +426,13 @@ Namespace ParticleStandards
                     If cfgReport IsNot Nothing AndAlso _
                        SecurityWindowServices.ValidateCurrentUserAuthority(UserAuthorities.User) Then
 
-                        cfgUser = DortaTra.Database.UserServices.CurrentUser()
+                        cfgUser = DortaTra.Database.Database.UserServices.CurrentUser()
 
                         If cfgUser IsNot Nothing Then
 
                             ' Does the user own this configuration?
 
-                            If cfgUser.Authority < UserAuthorities.Admin AndAlso _
+                            If cfgUser.Authority.CompareTo(UserAuthorities.Admin) < 0 AndAlso _
                                cfgReport.OwnerID <> cfgUser.UserID Then
 
                                 ' No, the user does not own this configuration.
@@ -460,7 +460,7 @@ Namespace ParticleStandards
                                         Core.Strings.LogStdReportDeleted, _
                                         StdReportServices.BuildUniqueName(cfgReport))
 
-                                    DortaTra.Database.LogServices.Write(Logging.LogEntryType.Delete, strMessage, False)
+                                    DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Delete, strMessage, False)
                                 End If
                             End If
                         End If
@@ -680,7 +680,7 @@ Namespace ParticleStandards
             Dim viewLinkContainer As ViewLink
             Dim viewLink As ViewLink
             Dim cfgReport As ConfigStdReport
-            Dim cfgUser As ConfigUser = DortaTra.Database.UserServices.CurrentUser()
+            Dim cfgUser As ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser()
             ' This identifies the window list entries of single-setup views. All of them are
             ' removed, then re-added only for the setups that pass the visibility check, so the
             ' window list matches this list.
@@ -711,7 +711,7 @@ Namespace ParticleStandards
                         ' Does user have permission to view this configuration?
 
                         If cfgUser Is Nothing OrElse _
-                           (cfgUser.Authority < UserAuthorities.Admin AndAlso _
+                           (cfgUser.Authority.CompareTo(UserAuthorities.Admin) < 0 AndAlso _
                             cfgUser.UserID <> cfgReport.OwnerID) Then
 
                             ' No, the user does not have permission.
@@ -821,7 +821,7 @@ Namespace ParticleStandards
                 Dim strOwner As String
 
                 ' An owner ID with no matching user shows the unknown-user text.
-                cfgUser = DortaTra.Database.UserServices.Items.Item(cfgReport.OwnerID)
+                cfgUser = DortaTra.Database.Database.UserServices.Items.Item(cfgReport.OwnerID)
 
                 If cfgUser Is Nothing Then
                     strOwner = Core.Strings.UserNameUnknown

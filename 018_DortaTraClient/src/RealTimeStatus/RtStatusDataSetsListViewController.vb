@@ -97,7 +97,7 @@ Namespace RealTimeStatus
 			' The array is sized for every data set, but filtered ones are skipped, so it may have
 			' spare slots at the end.
 			Dim items(colData.Count - 1) As System.Windows.Forms.ListViewItem
-			For Each data In colData
+			For Each data As CurrentData In colData
 				' New List Item
 				Dim item As ListViewItem = NewListItem(data, filter)
 				If (item Is Nothing) Then Continue For

@@ -101,7 +101,7 @@ Public Class SecurityWindowServices
         Dim config As New Global.Security.ConfigUser
 
         'create the form
-        Dim frm As New FormSetupUser(config)
+        Dim frm As New WpfForms.Security.FormSetupUser(config)
         ' CenterOwner needs an owner, so the WPF host window is tied to the WinForms main form's
         ' handle once the host exists.
         frm.WindowStartupLocation = System.Windows.WindowStartupLocation.CenterOwner
@@ -146,7 +146,7 @@ Public Class SecurityWindowServices
         If copy Is Nothing Then Return Windows.Forms.DialogResult.Abort
 
         'create the form
-        Dim frm As New FormSetupUser(config)
+        Dim frm As New WpfForms.Security.FormSetupUser(config)
         frm.WindowStartupLocation = System.Windows.WindowStartupLocation.CenterOwner
         AddHandler frm.HostCreated, Sub(x, y)
                                         Dim helper = New System.Windows.Interop.WindowInteropHelper(y.HostWindow)

@@ -115,7 +115,7 @@ Namespace ParticleStandards
             If sClassLevelType Is Nothing = True Then Return Nothing
             If sClassLevelType.Length <= 0 Then Return Nothing
 
-            If ClassLevel.CannotClassify.Equals(sClassLevelType) = True Then _
+            If ClassLevel.CannotClassify.Type.Equals(sClassLevelType) = True Then _
                     Return ClassLevel.CannotClassify
             If ClassLevel.OutOfRange.Type.Equals(sClassLevelType) = True Then _
                     Return ClassLevel.OutOfRange

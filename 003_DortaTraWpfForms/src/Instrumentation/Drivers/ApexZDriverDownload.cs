@@ -10,6 +10,7 @@ namespace DortaTra.WpfForms.Instrumentation.Drivers
     using Database.Instrumentation.Devices;
     using DataStructures.DataSets;
     using DataStructures.Instrumentation.Devices;
+    using Status = DataStructures.DataSets.Status;
     using WinForms = System.Windows.Forms;
 
     /// <summary>

@@ -15,7 +15,7 @@ Namespace DataCollection.RealTime
             Dim intervalMS As Integer = 100
             ' The 100 ms timer is created disabled. It only starts when DataCollectionEnabled is
             ' set once a main form is present.
-            Instrumentation.RealTimeServices.DataCollectionTimer = New Timers.Timer(intervalMS) With {.Enabled = False}
+            Global.Instrumentation.RealTimeServices.DataCollectionTimer = New Timers.Timer(intervalMS) With {.Enabled = False}
 
             'Setup application event handlers
             AppInfo_MainFormChanged(Nothing, EventArgs.Empty)
@@ -45,7 +45,7 @@ Namespace DataCollection.RealTime
             If Not DortaTra.Database.Instrumentation.ConnectionServices.SerialConnections.Add(cfg) Then Return Nothing
 
             'Sync to collection thread
-            Instrumentation.RealTimeServices.Update()
+            Global.Instrumentation.RealTimeServices.Update()
 
             'Add to the log
             Dim sLog As String = String.Format(DortaTra.Core.Strings.LogRTConnectionAdded, cfg.Name)
@@ -76,9 +76,9 @@ Namespace DataCollection.RealTime
             If Not result = DialogResult.OK Then Return result
 
             'Save Config changes
-            If Not Instrumentation.RealTimeServices.Update() Then Return DialogResult.Abort
+            If Not Global.Instrumentation.RealTimeServices.Update() Then Return DialogResult.Abort
             ' The edited config is passed first and the snapshot second.
-            Instrumentation.RealTimeServices.LogChanges(cfgConn, cfgConnOriginal)
+            Global.Instrumentation.RealTimeServices.LogChanges(cfgConn, cfgConnOriginal)
 
             'Return result
             Return result
@@ -103,7 +103,7 @@ Namespace DataCollection.RealTime
             If Not DortaTra.Database.Instrumentation.ConnectionServices.EthernetConnections.Add(cfg) Then Return Nothing
 
             'Sync to collection thread
-            Instrumentation.RealTimeServices.Update()
+            Global.Instrumentation.RealTimeServices.Update()
 
             'Add to the log
             Dim sLog As String = String.Format(DortaTra.Core.Strings.LogRTConnectionAdded, cfg.Name)
@@ -157,7 +157,7 @@ Namespace DataCollection.RealTime
             If Not DortaTra.Database.Instrumentation.ConnectionServices.EthernetConnections.Add(cfg) Then Return Nothing
 
             'Sync to collection thread
-            Instrumentation.RealTimeServices.Update()
+            Global.Instrumentation.RealTimeServices.Update()
 
             'Add to the log
             Dim sLog As String = String.Format(DortaTra.Core.Strings.LogRTConnectionAdded, cfg.Name)
@@ -184,8 +184,8 @@ Namespace DataCollection.RealTime
             cfgConn = frm.Config
 
             'Save Config changes
-            If Not Instrumentation.RealTimeServices.Update() Then Return DialogResult.Abort
-            Instrumentation.RealTimeServices.LogChanges(cfgConn, cfgConnOriginal)
+            If Not Global.Instrumentation.RealTimeServices.Update() Then Return DialogResult.Abort
+            Global.Instrumentation.RealTimeServices.LogChanges(cfgConn, cfgConnOriginal)
 
             'Return result
             Return result
@@ -199,14 +199,14 @@ Namespace DataCollection.RealTime
             If curUser.UserID = -1 Then Return Nothing
 
             'Check if we have exceeded the maximum number of instruments allowed in the runtime edition
-            If Not Instrumentation.RealTimeServices.UnlimitedInstrumentsSupported Then
+            If Not Global.Instrumentation.RealTimeServices.UnlimitedInstrumentsSupported Then
                 ' The limit counts contacts across all connections, and the check is ">=".
                 ' Example: with MaxInstruments = 10 and 10 contacts already stored, the 11th is
                 ' refused.
-                If DortaTra.Database.Instrumentation.InstrumentContactServices.InstrumentContacts.Count >= Instrumentation.RealTimeServices.MaxInstruments Then
+                If DortaTra.Database.Instrumentation.InstrumentContactServices.InstrumentContacts.Count >= Global.Instrumentation.RealTimeServices.MaxInstruments Then
                     'Report error and exit
                     Dim sInfo As String = Core.Strings.ErrorRTInstrumentContactCantAddMore
-                    sInfo = String.Format(sInfo, Instrumentation.RealTimeServices.MaxInstruments.ToString)
+                    sInfo = String.Format(sInfo, Global.Instrumentation.RealTimeServices.MaxInstruments.ToString)
                     MessageBox.Show(sInfo, MessageBoxType.WarningMessage)
                     Return Nothing
                 End If
@@ -230,7 +230,7 @@ Namespace DataCollection.RealTime
             Dim cfgContact As New DataStructures.Instrumentation.Drivers.ConfigInstrumentContact
             ' Contacts created by hand always start with a Modbus driver. Their IDs are only
             ' stored if the dialog returns OK and both Adds succeed.
-            Dim cfgDriver As DataStructures.Instrumentation.Drivers.ConfigDriver = Instrumentation.Drivers.DriverFactory.MakeConfig(DataStructures.Instrumentation.Drivers.DriverTypeID.Modbus)
+            Dim cfgDriver As DataStructures.Instrumentation.Drivers.ConfigDriver = Global.Instrumentation.Drivers.DriverFactory.MakeConfig(DataStructures.Instrumentation.Drivers.DriverTypeID.Modbus)
             If cfgContact Is Nothing OrElse cfgDriver Is Nothing Then Return Nothing
             cfgDriver.DriverID = DortaTra.Database.DriverServices.NewDriverID
             cfgContact.ContactID = DortaTra.Database.Instrumentation.InstrumentContactServices.NewInstrumentContactID
@@ -254,7 +254,7 @@ Namespace DataCollection.RealTime
             If Not DortaTra.Database.Instrumentation.InstrumentContactServices.InstrumentContacts.Add(cfgContact) Then Return Nothing
 
             'Sync to collection thread
-            Instrumentation.RealTimeServices.Update()
+            Global.Instrumentation.RealTimeServices.Update()
 
             'Add to the log
             Dim sLog As String = String.Format(DortaTra.Core.Strings.LogRTInstrumentContactAdded, cfgContact.InstrumentAddress.ToString, cfgConn.Name)
@@ -277,7 +277,7 @@ Namespace DataCollection.RealTime
             Dim NoLocationFound As Integer = -1
             If Not SecurityWindowServices.ValidateCurrentUserAuthority(UserAuthorities.Admin) Then Return Nothing
             Dim cfgContact As DataStructures.Instrumentation.Drivers.ConfigInstrumentContact = New DataStructures.Instrumentation.Drivers.ConfigInstrumentContact
-            Dim cfgDriver As DataStructures.Instrumentation.Drivers.ConfigDriver = Instrumentation.Drivers.DriverFactory.MakeConfig(DataStructures.Instrumentation.Drivers.DriverTypeID.ApexHandler)
+            Dim cfgDriver As DataStructures.Instrumentation.Drivers.ConfigDriver = Global.Instrumentation.Drivers.DriverFactory.MakeConfig(DataStructures.Instrumentation.Drivers.DriverTypeID.ApexHandler)
             If cfgContact Is Nothing OrElse cfgDriver Is Nothing Then Return Nothing
             cfgDriver.DriverID = DortaTra.Database.DriverServices.NewDriverID
             cfgContact.ContactID = DortaTra.Database.Instrumentation.InstrumentContactServices.NewInstrumentContactID
@@ -317,7 +317,7 @@ Namespace DataCollection.RealTime
             If Not DortaTra.Database.Instrumentation.InstrumentContactServices.InstrumentContacts.Add(cfgContact) Then Return Nothing
 
             'Sync to collection thread
-            Instrumentation.RealTimeServices.Update()
+            Global.Instrumentation.RealTimeServices.Update()
 
             'Add to the log
             Dim sLog As String = String.Format(DortaTra.Core.Strings.LogRTInstrumentContactAdded, cfgContact.InstrumentAddress.ToString, cfgConn.Name)
@@ -346,9 +346,9 @@ Namespace DataCollection.RealTime
 
             Dim apexType As String = instrumentProp.ApexType.ToLower
             If apexType.Contains("json") Then
-                cfgDriver = Instrumentation.Drivers.DriverFactory.MakeConfig(DataStructures.Instrumentation.Drivers.DriverTypeID.ApexHandler)
+                cfgDriver = Global.Instrumentation.Drivers.DriverFactory.MakeConfig(DataStructures.Instrumentation.Drivers.DriverTypeID.ApexHandler)
             ElseIf apexType.Contains("modbus") Then
-                cfgDriver = Instrumentation.Drivers.DriverFactory.MakeConfig(DataStructures.Instrumentation.Drivers.DriverTypeID.Modbus)
+                cfgDriver = Global.Instrumentation.Drivers.DriverFactory.MakeConfig(DataStructures.Instrumentation.Drivers.DriverTypeID.Modbus)
             Else
                 Return Nothing
             End If
@@ -443,7 +443,7 @@ Namespace DataCollection.RealTime
             If Not DortaTra.Database.Instrumentation.InstrumentContactServices.InstrumentContacts.Add(cfgContact) Then Return Nothing
 
             'Sync to collection thread
-            Instrumentation.RealTimeServices.Update()
+            Global.Instrumentation.RealTimeServices.Update()
 
             'Add to the log
             Dim sLog As String = String.Format(DortaTra.Core.Strings.LogRTInstrumentContactAdded, cfgContact.InstrumentAddress.ToString, cfgConn.Name)
@@ -479,10 +479,10 @@ Namespace DataCollection.RealTime
             If result <> DialogResult.OK Then Return result
 
             'Save Config changes
-            If Not Instrumentation.RealTimeServices.Update() Then Return DialogResult.Abort
+            If Not Global.Instrumentation.RealTimeServices.Update() Then Return DialogResult.Abort
             'log changes
-            Instrumentation.RealTimeServices.LogChanges(cfgContact, cfgContactOriginal)
-            Instrumentation.RealTimeServices.LogChanges(cfgDriver, cfgDriverOriginal)
+            Global.Instrumentation.RealTimeServices.LogChanges(cfgContact, cfgContactOriginal)
+            Global.Instrumentation.RealTimeServices.LogChanges(cfgDriver, cfgDriverOriginal)
 
             'Return result
             Return result
@@ -496,18 +496,18 @@ Namespace DataCollection.RealTime
         Private Shared Sub AppInfo_MainFormChanged(sender As Object, e As EventArgs)
             'Invoke collection events on Client thread
             'Note: Using TimerBase.SynchronizingObject will automatically cause each event call back to be invoked using ISynchronizeInvoke.BeginInvoke
-            Dim timer As Timers.Timer = Instrumentation.RealTimeServices.DataCollectionTimer
+            Dim timer As Timers.Timer = Global.Instrumentation.RealTimeServices.DataCollectionTimer
             If timer Is Nothing Then Return
             ' Read before Stop so the earlier running state can be restored after the
             ' synchronizing object is swapped.
-            Dim bRunning As Boolean = Instrumentation.RealTimeServices.DataCollectionEnabled
+            Dim bRunning As Boolean = Global.Instrumentation.RealTimeServices.DataCollectionEnabled
             timer.Stop()
             timer.SynchronizingObject = AppInfo.MainForm
             If bRunning Then
                 ' With no main form the timer is left stopped. Otherwise System.Timers.Timer would
                 ' raise Elapsed on thread-pool threads, outside the UI thread.
                 If timer.SynchronizingObject Is Nothing Then Return
-                Instrumentation.RealTimeServices.DataCollectionEnabled = True
+                Global.Instrumentation.RealTimeServices.DataCollectionEnabled = True
             End If
         End Sub
 

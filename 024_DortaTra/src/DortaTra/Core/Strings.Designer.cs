@@ -9424,5 +9424,50 @@ namespace DortaTra.Core {
                 return ResourceManager.GetString("ErrorPredefinedAlarmAckMessageNotUnique", resourceCulture);
             }
         }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to The data table has too many rows to show them all. Shorten its time range or remove data sets..
+        /// </summary>
+        public static string MessageDataTableTooManyRows {
+            get {
+                return ResourceManager.GetString("MessageDataTableTooManyRows", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Do you want to cancel the data download?.
+        /// </summary>
+        public static string MessageDataDownloadWizardOkToAbort {
+            get {
+                return ResourceManager.GetString("MessageDataDownloadWizardOkToAbort", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Data download canceled..
+        /// </summary>
+        public static string LogDataDownloadCanceled {
+            get {
+                return ResourceManager.GetString("LogDataDownloadCanceled", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Data download timed out..
+        /// </summary>
+        public static string LogDataDownloadTimeout {
+            get {
+                return ResourceManager.GetString("LogDataDownloadTimeout", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Timed out while downloading the data from the instrument..
+        /// </summary>
+        public static string ErrorDataDownloadWizardTimeout {
+            get {
+                return ResourceManager.GetString("ErrorDataDownloadWizardTimeout", resourceCulture);
+            }
+        }
     }
 }
