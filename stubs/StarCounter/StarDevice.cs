@@ -85,6 +85,8 @@ namespace StarCounter
         public AnalogChannel[] Analogs { get; set; }
         /// <summary>Status byte stored with each record (bad laser 1, bad flow 2, overflow 4...).</summary>
         public byte RecordStatus { get; set; }
+        /// <summary>Particle channels (bit 0 = channel 1) whose counts are marked not valid.</summary>
+        public ushort InvalidParticleChannels { get; set; }
 
         #endregion
 
@@ -101,7 +103,11 @@ namespace StarCounter
         public bool Running { get { lock (m_lock) return m_running; } }
         public bool Remote { get { lock (m_lock) return m_remote; } }
         public bool Validating { get { lock (m_lock) return m_validating; } }
+        /// <summary>Local time as the counter's clock shows it; SaveClock sets the offset.</summary>
         public DateTime Clock { get { return DateTime.Now + m_clockOffset; } }
+        public TimeSpan ClockOffset { get { return m_clockOffset; } set { m_clockOffset = value; } }
+        /// <summary>A copy of the buffered records, oldest first.</summary>
+        public List<ushort[]> Records { get { lock (m_lock) return new List<ushort[]>(m_buffer); } }
         public int RecordCount { get { lock (m_lock) return m_buffer.Count; } }
         public bool Relay(int i) { lock (m_lock) return m_relays[i]; }
 
@@ -241,7 +247,7 @@ namespace StarCounter
                 analogValid |= (ushort)(1 << i);
             }
             rec[72] = analogValid;
-            rec[73] = particleValid;
+            rec[73] = (ushort)(particleValid & ~InvalidParticleChannels);
             m_sampleNumber++;
 
             if (m_buffer.Count >= BufferCapacity)
@@ -431,7 +437,7 @@ namespace StarCounter
                 case 32: return (ushort)(SampleTime >> 16);
                 case 33: return (ushort)SampleTime;
                 case 36: return (ushort)RelayMode;
-                case 39: return (ushort)(ViewVolume / 100);
+                case 39: return (ushort)ViewVolume;
                 case 49: return (ushort)(Options | (LocationNamesHalved ? 0x0008 : 0));
                 case 52: return (ushort)Cycles;
             }

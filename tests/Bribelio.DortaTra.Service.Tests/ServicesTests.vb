@@ -229,16 +229,15 @@ Public Class ServicesTests
         Dim t1 As New Date(2024, 3, 1, 10, 0, 0)
         Global.DortaTra.Database.Instrumentation.Devices.InstrumentServices.Items.Add(
             New Global.DortaTra.DataStructures.Instrumentation.Devices.ConfigInstrument(iInstrument, "APC", "Report APC", t1, 1.0F, UnitTypes.CubicFeetPerMinute))
-        For Each sType As String In {"0.5", "STIM"}
+        ' Counts, concentrations (as an instrument reporting them stores them) and sample times;
+        ' the sample volume is derived.
+        For Each sType As String In {"0.5", "C0.5", "STIM"}
             Dim writer As New DataSetWriter With {.InstrumentID = iInstrument, .LocationID = iLocation, .InstrumentChannel = 1,
                                                   .DataType = New DataType(sType), .Units = If(sType = "STIM", UnitTypes.Minutes, UnitTypes.Count)}
             writer.WriteDataPoint(New DataPoint(If(sType = "STIM", 1, 70), t1, New Status(StatusBits.None)))
             writer.WriteDataPoint(New DataPoint(If(sType = "STIM", 2, 50), t1.AddMinutes(2), New Status(StatusBits.None)))
         Next
-        For Each sType As String In {"C0.5", "SVOL"}
-            DataSetServices.CurrentData.Add(New CurrentData(New ConfigDataSet(-1, iInstrument, iLocation, 1, New DataType(sType),
-                                            If(sType = "SVOL", UnitTypes.FeetCubed, UnitTypes.ParticlesPerCubicFoot), True)))
-        Next
+        DataSetServices.CurrentData.Add(New CurrentData(New ConfigDataSet(-1, iInstrument, iLocation, 1, New DataType("SVOL"), UnitTypes.FeetCubed, True)))
 
         Dim rdr As New StdReportDataReader With {.LocationID = iLocation, .ParticleSize = DataType.CreateAirborneParticleCountType(0.5)}
         Assert.False(rdr.Load())

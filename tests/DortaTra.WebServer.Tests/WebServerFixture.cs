@@ -102,6 +102,7 @@ namespace DortaTra.WebServer.Tests
                 InstrumentID = location, LocationID = location, InstrumentChannel = 1, DataType = type,
                 Units = UnitServices.GetDefault(type), DataCollectionType = DataCollectionTypes.Continuous
             };
+            writer.WriteStatus(DataCollectionState.Stopped);
             return writer.GetOrCreateCurrentDataObject().Config.DataSetID;
         }
 

@@ -58,7 +58,6 @@ namespace DortaTra.WebServer.Tests
                 var refused = client.Send("AckAlarms", new { alarmIdList = new[] { alarm }, message = "seen", username = "user", password = "" })["data"];
                 Assert.Equal((int)LorledorAcknowledgementCode.InsufficientPermissions, (int)refused["code"]);
                 var acked = client.Send("AckAlarms", new { alarmIdList = new[] { alarm }, message = "seen", username = "operator", password = "Oper123" })["data"];
-                try { DortaTraWebServer.acknowledgementService.AcknowledgeAlarm(new[] { alarm }, "seen2", "operator", "Oper123"); } catch (Exception ex) { Console.WriteLine(ex); }
                 Assert.Equal((int)LorledorAcknowledgementCode.Success, (int)acked["code"]);
                 using (IDataReader r = DatabaseServices.DB.Main.SqlSelect("SELECT entered_by, message FROM alarm_log_ack WHERE alarm_log_id = " + alarm))
                 {

@@ -22,17 +22,17 @@ Public Class FormSetupConnEthernet
         cmbProtocol.BeginUpdate()
         cmbProtocol.Items.Clear()
 
-        cmbProtocol.Items.Add(New DortaTra.WinForms.ComboBoxItem(DortaTra.Core.Strings.ProtocolModbus, ConnectionType.Modbus))
-        cmbProtocol.Items.Add(New DortaTra.WinForms.ComboBoxItem(DortaTra.Core.Strings.ProtocolDCON, ConnectionType.DCON))
+        cmbProtocol.Items.Add(New DortaTra.WinForms.ComboBoxItem(DortaTra.Core.Strings.ProtocolModbus, ConnectionType.ModbusEthernet))
+        cmbProtocol.Items.Add(New DortaTra.WinForms.ComboBoxItem(DortaTra.Core.Strings.ProtocolDCON, ConnectionType.DconEthernet))
         cmbProtocol.Items.Add(New DortaTra.WinForms.ComboBoxItem(DortaTra.Core.Strings.ProtocolWebsocket, ConnectionType.Websocket))
 
         cmbProtocol.EndUpdate()
 
         ' These indexes follow the order the items were added above. Any type other than Modbus or
         ' DCON selects Websocket.
-        If m_cfgConn.ConnectionType = ConnectionType.Modbus Then
+        If m_cfgConn.ConnectionType = ConnectionType.ModbusEthernet Then
             cmbProtocol.SelectedIndex = 0
-        ElseIf m_cfgConn.ConnectionType = ConnectionType.DCON Then
+        ElseIf m_cfgConn.ConnectionType = ConnectionType.DconEthernet Then
             cmbProtocol.SelectedIndex = 1
         Else
             cmbProtocol.SelectedIndex = 2
@@ -153,7 +153,7 @@ Public Class FormSetupConnEthernet
         ' the object is kept.
         If newType <> m_cfgConn.ConnectionType Then
 
-            If newType = ConnectionType.DCON Then
+            If newType = ConnectionType.DconEthernet Then
                 m_cfgConn = New ConfigConnEthernetDcon()
             ElseIf newType = ConnectionType.Websocket Then
                 m_cfgConn = New ConfigConnWebsocket()

@@ -1008,10 +1008,10 @@ Namespace DataTables
                      If (iRowThreshold >= 0) Then
                         With .Cells(iRowThreshold, index + 1)
                            .CellType = m_ctHeader
-                           .ForeColor = (New Status(StatusBits.Threshold)).Color
+                           .ForeColor = (New Status(StatusBits.ThresholdHigh)).Color
                            .HorizontalAlignment = CellHorizontalAlignment.Right
-                           .Tag = GetStatusMessage(New Status(dataStatus.Value And StatusBits.Threshold))
-                           If (DataType.StatusApplies(dt.Config.DataType, StatusBits.Threshold)) Then
+                           .Tag = GetStatusMessage(New Status(dataStatus.Value And (StatusBits.ThresholdHigh Or StatusBits.ThresholdLow)))
+                           If (DataType.StatusApplies(dt.Config.DataType, StatusBits.ThresholdHigh)) Then
                               .Text = dataStatus.IsThresholdSet().ToString()
                            Else
                               .Text = Strings.NotApplicableAbbreviation

@@ -153,7 +153,7 @@ Public Class FormViewDatabase
     Private Sub btnDataCompact_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDataCompact.Click
 
         'ask the user if we want to do this
-        If DortaTra.WinForms.MessageBox.Show(Strings.DatabaseCompactDatabase, MessageBoxType.Warning) = DialogResult.Yes Then
+        If DortaTra.WinForms.MessageBox.Show(Strings.DatabaseCompactDatabase, MessageBoxType.WarningYesNo) = DialogResult.Yes Then
             ' Compacts the main database in place. The readouts refresh even on failure, because
             ' the file size may have changed.
             Dim success As Boolean = DatabaseServices.Compact(DatabaseServices.DB.Main, DatabaseServices.DB.Main.PathFileName)

@@ -27,6 +27,7 @@ Partial Class FormPanelEventLog
         Me.lnkSetup = New Bribelio.WinForms.ImageLinkLabel()
         Me.boxTasks = New Bribelio.WinForms.TaskPanel()
         Me.lnkPrintPreview = New Bribelio.WinForms.ImageLinkLabel()
+        Me.lnkDelete = New Bribelio.WinForms.ImageLinkLabel()
         Me.boxDetails = New Bribelio.WinForms.TaskPanel()
         Me.BackgroundExtender1 = New Bribelio.WinForms.BackgroundExtender(Me.components)
         Me.boxTasks.SuspendLayout()
@@ -109,6 +110,7 @@ Partial Class FormPanelEventLog
         Me.boxTasks.BackColor = System.Drawing.Color.Transparent
         Me.boxTasks.BorderColor = System.Drawing.SystemColors.InactiveCaption
         Me.boxTasks.BorderStyle = Bribelio.WinForms.PanelBorderStyle.Rounded
+        Me.boxTasks.Controls.Add(Me.lnkDelete)
         Me.boxTasks.Controls.Add(Me.lnkPrintPreview)
         Me.boxTasks.Controls.Add(Me.lnkPrint)
         Me.boxTasks.Controls.Add(Me.lnkPost)
@@ -124,7 +126,7 @@ Partial Class FormPanelEventLog
         Me.boxTasks.Location = New System.Drawing.Point(0, 0)
         Me.boxTasks.Name = "boxTasks"
         Me.boxTasks.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
-        Me.boxTasks.Size = New System.Drawing.Size(200, 163)
+        Me.boxTasks.Size = New System.Drawing.Size(200, 181)
         Me.boxTasks.TabIndex = 0
         Me.boxTasks.Theme = Bribelio.WinForms.TaskPanelThemeStyle.ExpressStandard
         '
@@ -143,6 +145,21 @@ Partial Class FormPanelEventLog
         Me.lnkPrintPreview.Text = "Print Preview"
         Me.lnkPrintPreview.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
+        'lnkDelete
+        '
+        Me.lnkDelete.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+            Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.lnkDelete.AutoEllipsis = True
+        Me.lnkDelete.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.lnkDelete.Image = Global.DortaTra.Client.Images.Delete_16x16
+        Me.lnkDelete.Location = New System.Drawing.Point(15, 138)
+        Me.lnkDelete.Margin = New System.Windows.Forms.Padding(1)
+        Me.lnkDelete.Name = "lnkDelete"
+        Me.lnkDelete.Size = New System.Drawing.Size(170, 16)
+        Me.lnkDelete.TabIndex = 5
+        Me.lnkDelete.Text = "Delete Log Entries"
+        Me.lnkDelete.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
+        '
         'boxDetails
         '
         Me.boxDetails.BackColor = System.Drawing.Color.Transparent
@@ -156,7 +173,7 @@ Partial Class FormPanelEventLog
         Me.boxDetails.HeaderText = "Details"
         Me.boxDetails.HeaderTextColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.boxDetails.HoverHeaderTextColor = System.Drawing.SystemColors.InactiveCaptionText
-        Me.boxDetails.Location = New System.Drawing.Point(0, 163)
+        Me.boxDetails.Location = New System.Drawing.Point(0, 181)
         Me.boxDetails.Name = "boxDetails"
         Me.boxDetails.PanelFill = New Bribelio.WinForms.FillFormat(Bribelio.WinForms.FillStyle.LinearGradient, Bribelio.WinForms.ThemeComponentColorType.Undefined, System.Drawing.Color.White, System.Drawing.Drawing2D.LinearGradientMode.Vertical, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientBegin, System.Drawing.Color.White, Bribelio.WinForms.ThemeComponentColorType.ExpressTaskPanelGradientEnd, System.Drawing.Color.White)
         Me.boxDetails.Size = New System.Drawing.Size(200, 99)
@@ -201,6 +218,7 @@ Partial Class FormPanelEventLog
     Friend WithEvents BackgroundExtender1 As BackgroundExtender
     Friend WithEvents lnkPrintPreview As ImageLinkLabel
     Friend WithEvents lnkPrint As ImageLinkLabel
+    Friend WithEvents lnkDelete As ImageLinkLabel
 
 End Class
 End Namespace

@@ -61,7 +61,7 @@ Partial Public Class FormPanelEventLog
         RaiseEvent CommandPrintPreview(Me, EventArgs.Empty)
     End Sub
 
-    Private Sub lnkDelete_LinkClicked(sender As Object, e As EventArgs)
+    Private Sub lnkDelete_LinkClicked(sender As Object, e As EventArgs) Handles lnkDelete.LinkClicked
         RaiseEvent CommandDelete(Me, EventArgs.Empty)
     End Sub
 

@@ -182,9 +182,7 @@ Public Class FormViewEventLog
     Private Sub m_ctlView_ShowedView(ByVal sender As Object, ByVal e As EventArgsViewLink) Handles m_ctlView.ShowedView
         RaiseEvent UpdateCommand(Me, New EventArgsViewCommand(ViewCommandType.New, True))
         RaiseEvent UpdateCommand(Me, New EventArgsViewCommand(ViewCommandType.Setup, True))
-        ' Delete is reported as disabled when the view is shown. The task panel still routes its
-        ' Delete command to the same handler.
-        RaiseEvent UpdateCommand(Me, New EventArgsViewCommand(ViewCommandType.Delete, False))
+        RaiseEvent UpdateCommand(Me, New EventArgsViewCommand(ViewCommandType.Delete, True))
         RaiseEvent UpdateCommand(Me, New EventArgsViewCommand(ViewCommandType.SaveAs, True))
         RaiseEvent UpdateCommand(Me, New EventArgsViewCommand(ViewCommandType.Print, True))
         RaiseEvent UpdateCommand(Me, New EventArgsViewCommand(ViewCommandType.PrintPreview, True))
@@ -295,6 +293,10 @@ Public Class FormViewEventLog
     Private Sub m_ctlView_CommandDelete(ByVal sender As Object, ByVal e As EventArgs) Handles m_ctlView.CommandDelete
         Dim frmDelete As New FormDeleteLog
         If frmDelete IsNot Nothing Then frmDelete.ShowDialog()
+    End Sub
+
+    Private Sub m_frmTaskPanel_CommandDelete(ByVal sender As Object, ByVal e As EventArgs) Handles m_frmTaskPanel.CommandDelete
+        m_ctlView_CommandDelete(sender, e)
     End Sub
 
     Private Sub m_frmTaskPanel_CommandPost(ByVal sender As Object, ByVal e As EventArgs) Handles m_frmTaskPanel.CommandPost

@@ -383,12 +383,12 @@ Public Class GraphBuilder
                         ppl.Add(XDate.DateTimeToXLDate(dtEnd), dblLineValue)
 
                         Dim clr As Color
-                        ' Minimum and Maximum lines are khaki, Alarm lines are green, and any
-                        ' other line type is red.
+                        ' Warning lines are khaki, the target line is green, and any other
+                        ' line type is red.
                         Select Case cl.LineType
-                            Case ControlLineType.Minimum, ControlLineType.Maximum
+                            Case ControlLineType.YellowLow, ControlLineType.YellowHigh
                                 clr = Color.Khaki
-                            Case ControlLineType.Alarm
+                            Case ControlLineType.GreenNormal
                                 clr = Color.Green
                             Case Else
                                 clr = Color.Red

@@ -32,6 +32,7 @@ Partial Class ControlInvalidLicenseFile
         Me.BackgroundExtender1 = New Bribelio.WinForms.BackgroundExtender(Me.components)
         Me.lblRetryInfo2 = New System.Windows.Forms.Label()
         Me.lblLicenseFileDir = New System.Windows.Forms.Label()
+        Me.btnShowLicense = New System.Windows.Forms.Button()
         Me.SuspendLayout()
         '
         'lblRetryInfo1
@@ -79,11 +80,18 @@ Partial Class ControlInvalidLicenseFile
         Me.lblLicenseFileDir.BackColor = System.Drawing.Color.Transparent
         Me.lblLicenseFileDir.Name = "lblLicenseFileDir"
         '
+        'btnShowLicense
+        '
+        resources.ApplyResources(Me.btnShowLicense, "btnShowLicense")
+        Me.btnShowLicense.Name = "btnShowLicense"
+        Me.btnShowLicense.UseVisualStyleBackColor = True
+        '
         'ControlInvalidLicenseFile
         '
         resources.ApplyResources(Me, "$this")
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
         Me.BackColor = System.Drawing.Color.White
+        Me.Controls.Add(Me.btnShowLicense)
         Me.Controls.Add(Me.lblLicenseFileDir)
         Me.Controls.Add(Me.lblRetryInfo2)
         Me.Controls.Add(Me.lblRetryInfo1)
@@ -103,6 +111,7 @@ Partial Class ControlInvalidLicenseFile
     Friend WithEvents BackgroundExtender1 As Bribelio.WinForms.BackgroundExtender
     Friend WithEvents lblRetryInfo2 As System.Windows.Forms.Label
     Friend WithEvents lblLicenseFileDir As System.Windows.Forms.Label
+    Friend WithEvents btnShowLicense As System.Windows.Forms.Button
 
 End Class
 End Namespace

@@ -13,7 +13,7 @@ Public Class ControlInvalidLicenseFile
         UpdateFields()
     End Sub
 
-    Private Sub btnShowLicense_Click(sender As Object, e As EventArgs)
+    Private Sub btnShowLicense_Click(sender As Object, e As EventArgs) Handles btnShowLicense.Click
         Dim form As New Licensing.FormLicenseInfo()
         form.ShowInvalidLicenseInfo = True
         form.CloseWhenValidLicenseFound = False
@@ -34,7 +34,7 @@ Public Class ControlInvalidLicenseFile
     ''' </summary>
     Private Sub UpdateFields()
         Dim status = DortaTra.Database.Licensing.LicenseMonitor.CurrentLicense
-        lblLicenseFileDir.Text = Bribelio.DortaTra.Service.Deployment.DeploymentServices.DefaultApplicationLicensePath
+        lblLicenseFileDir.Text = Deployment.DeploymentServices.DefaultApplicationLicensePath
     End Sub
 
 End Class

@@ -39,7 +39,7 @@ Public Class ControlLicenseExpired
             MyOperatorName = Core.Strings.ExpirationDateNever
         End If
         lblExpirationDate.Text = MyOperatorName
-        lblLicenseFileDir.Text = Bribelio.DortaTra.Service.Deployment.DeploymentServices.DefaultApplicationLicensePath
+        lblLicenseFileDir.Text = Deployment.DeploymentServices.DefaultApplicationLicensePath
     End Sub
 
 End Class

@@ -59,21 +59,21 @@ Partial Public Class FormLocationUploadWizard
         ' If the connection, its driver stack or either driver cannot be created, the form returns
         ' Abort without setting anything else up.
         m_ioConn = New IoConnSerialModbus(New DortaTra.Database.Instrumentation.IO.ConfigConnSerialModbus)
-        m_driverDetect = DriverFactory.MakeDriver(DriverTypeID.LightningStar1001)
+        m_driverDetect = DriverFactory.MakeDriver(DriverTypeID.DetectLorledorStar)
         m_driverUpload = New InstrumentDriverLocationUpload()
         If (m_ioConn Is Nothing) OrElse (m_ioConn.Drivers Is Nothing) OrElse (m_driverDetect Is Nothing) OrElse (m_driverUpload Is Nothing) Then
             Me.DialogResult = Windows.Forms.DialogResult.Abort
             Return
         End If
 
-        m_driverDetect.DriverConfig = DriverFactory.MakeConfig(DriverTypeID.LightningStar1001)
+        m_driverDetect.DriverConfig = DriverFactory.MakeConfig(DriverTypeID.DetectLorledorStar)
         m_driverUpload.DriverConfig = New ConfigDriver()
         ' The detect driver gets ID 1 and the upload driver ID 2. Both are pushed onto the same
         ' connection, detect first.
         If m_driverDetect.DriverConfig IsNot Nothing Then m_driverDetect.DriverConfig.DriverID = 1
         If m_driverUpload.DriverConfig IsNot Nothing Then
             m_driverUpload.DriverConfig.DriverID = 2
-            m_driverUpload.DriverConfig.DriverType = New DriverType(DriverTypeID.LightningStarDownload2001)
+            m_driverUpload.DriverConfig.DriverType = New DriverType(DriverTypeID.DownloadLorledorStar)
         End If
         m_ioConn.Drivers.Push(m_driverDetect)
         m_ioConn.Drivers.Push(m_driverUpload)

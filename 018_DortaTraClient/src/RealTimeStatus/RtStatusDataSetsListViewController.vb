@@ -473,9 +473,9 @@ Namespace RealTimeStatus
 
 						If (Result = 0) Then
 							' Optional Refine on Error
-							If (dataX.DataCollectionState <> DortaTra.DataStructures.DataSets.DataCollectionState.None AndAlso dataY.DataCollectionState = DortaTra.DataStructures.DataSets.DataCollectionState.None) Then
+							If (dataX.DataCollectionState <> DortaTra.DataStructures.DataSets.DataCollectionState.Stopped AndAlso dataY.DataCollectionState = DortaTra.DataStructures.DataSets.DataCollectionState.Stopped) Then
 								Result = (-1)
-							ElseIf (dataX.DataCollectionState = DortaTra.DataStructures.DataSets.DataCollectionState.None AndAlso dataY.DataCollectionState <> DortaTra.DataStructures.DataSets.DataCollectionState.None) Then
+							ElseIf (dataX.DataCollectionState = DortaTra.DataStructures.DataSets.DataCollectionState.Stopped AndAlso dataY.DataCollectionState <> DortaTra.DataStructures.DataSets.DataCollectionState.Stopped) Then
 								Result = (1)
 							Else
 								' Optional Refine on Alphabetically ("Name")

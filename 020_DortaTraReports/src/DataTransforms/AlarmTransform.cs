@@ -463,9 +463,9 @@ namespace DortaTra.Reports.DataTransforms
             reportEntries.AddRange(nextReportEntries);
 
             // Pairing in AssembleDataSetEntries needs this order: location, then data set, then
-            // time. Grouping is by location only, so the entries of several data sets of one
-            // location are paired as one sequence.
-            var groupedEntries = reportEntries.OrderBy(e => e.Location).ThenBy(e => e.DataSetId).ThenBy(e => e.DateTimeAlarmRaised).ThenBy(e => e.DataSetId).GroupBy(e => e.Location).ToList();
+            // time. Each data set of a location is paired as its own sequence, so a clearance is
+            // never taken for the closure of another data set's alarm.
+            var groupedEntries = reportEntries.OrderBy(e => e.Location).ThenBy(e => e.DataSetId).ThenBy(e => e.DateTimeAlarmRaised).ThenBy(e => e.DataSetId).GroupBy(e => new { e.Location, e.DataSetId }).ToList();
             var finalEntries = new List<ReportAlarmLogEntry>();
             foreach (var group in groupedEntries)
             {

@@ -168,7 +168,7 @@ namespace DortaTra.Reports.DataTransforms {
                     if (rawFirmwareNumber > 0) {
                         // Inserts dots after the first and third digits, for example 10203 becomes
                         // "1.02.03". A value of 5 stays "5", and 123 becomes "1.23".
-                        var characters = ((double)result.GetInt32(5)).ToString(System.Globalization.CultureInfo.InvariantCulture).ToList();
+                        var characters = ((double)rawFirmwareNumber).ToString(System.Globalization.CultureInfo.InvariantCulture).ToList();
                         if (characters.Count > 3) {
                             characters.Insert(3, '.');
                         }

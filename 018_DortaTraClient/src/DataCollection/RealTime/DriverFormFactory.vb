@@ -28,27 +28,27 @@ Namespace DataCollection.RealTime
     ''' </summary>
     Public Shared Function MakeSetupForm(ByVal iDriverTypeID As DriverTypeID) As IFormSetupDriver
       Select Case iDriverTypeID
-        Case DriverTypeID.LORLEDOR_APC
+        Case DriverTypeID.RtLorledorApc
           Return New FormSetupDriverLorledorApc
-        Case DriverTypeID.LORLEDOR_MANIFOLD_CONTROLLER_AT
+        Case DriverTypeID.RtLorledorAmcManifoldController
           Return New FormSetupDriverLorledorAmcManifoldController
-        Case DriverTypeID.LORLEDOR_MANIFOLD_CONTROLLER
+        Case DriverTypeID.RtLorledorManifoldController
           Return New FormSetupDriverLorledorManifoldController
-        Case DriverTypeID.LORLEDOR_MINI_MANIFOLD_CONTROLLER
+        Case DriverTypeID.RtLorledorMiniManifoldController
           Return New FormSetupDriverLorledorMiniManifoldController
-        Case DriverTypeID.LORLEDOR_MINI_MULTIPLEXER
+        Case DriverTypeID.RtLorledorMiniMultiplexer
           Return New FormSetupDriverLorledorMiniMultiplexer
-        Case DriverTypeID.LORLEDOR_CPC
+        Case DriverTypeID.RtLorledorActiveCountSampler
           Return New FormSetupDriverLorledorActiveCountSampler
-        Case DriverTypeID.LORLEDOR_TOC
+        Case DriverTypeID.RtLorledorToc
           Return New FormSetupDriverLorledorToc
-        Case DriverTypeID.LORLEDOR_APC_CEMS
+        Case DriverTypeID.RtLorledorApcCEMS
           Return New FormSetupDriverLorledorApcCEMS
-        Case DriverTypeID.IcpDas7017
+        Case DriverTypeID.RtIcpDas7017
           Return New FormSetupDriverIcpDas7017
-        Case DriverTypeID.IcpDas7045
+        Case DriverTypeID.RtIcpDas7045
           Return New FormSetupDriverIcpDas7045
-        Case DriverTypeID.COM_FRI_CPC_ZPS
+        Case DriverTypeID.RtLorledorApexZ
           Return New FormSetupDriverApexZ
 
         ' Unsupported types get Nothing rather than an exception, so every caller must check the

@@ -435,7 +435,7 @@ Partial Public Class FormPanelRealTime
             If (Not driver Is Nothing) Then
                 ' Only RAC drivers can expose sampling states; other driver types never show the
                 ' sampling links.
-                If (driver.DriverType.ID = DriverTypeID.RAC) Then
+                If (driver.DriverType.ID = DriverTypeID.RtLorledorActiveCountSampler) Then
                     ' expose the sample states in the GUI if ...
                     If (m_cfgContact.NewRACInstrumentWithPause) Then ' If the Pause/Resume option is enabled or if connected PPU with new Pause option
                         useSampleStatesForArray = True

@@ -26,12 +26,12 @@ Public Class FormSetupConnSerial
         cmbProtocol.Items.Clear()
         ' Item order matters: index 0 must stay Modbus and index 1 DCON to match the selection
         ' below.
-        cmbProtocol.Items.Add(New ComboBoxItem(Strings.ProtocolModbus, ConnectionType.Modbus))
-        cmbProtocol.Items.Add(New ComboBoxItem(Strings.ProtocolDCON, ConnectionType.DCON))
+        cmbProtocol.Items.Add(New ComboBoxItem(Strings.ProtocolModbus, ConnectionType.ModbusSerial))
+        cmbProtocol.Items.Add(New ComboBoxItem(Strings.ProtocolDCON, ConnectionType.DconSerial))
         cmbProtocol.EndUpdate()
         ' Setting SelectedIndex raises cmbProtocol_SelectedIndexChanged, which may swap m_cfgConn
         ' for another instance.
-        If m_cfgConn.ConnectionType = ConnectionType.Modbus Then
+        If m_cfgConn.ConnectionType = ConnectionType.ModbusSerial Then
             cmbProtocol.SelectedIndex = 0
         Else
             cmbProtocol.SelectedIndex = 1
@@ -135,9 +135,9 @@ Public Class FormSetupConnSerial
 
         If newType <> m_cfgConn.ConnectionType Then
             ' Desired configuration type different than current type
-            If newType = ConnectionType.DCON Then
+            If newType = ConnectionType.DconSerial Then
                 m_cfgConn = New ConfigConnSerialDcon
-            Else  ' ConnectionType.Modbus
+            Else  ' ConnectionType.ModbusSerial
                 m_cfgConn = New ConfigConnSerialModbus
             End If
         End If

@@ -78,11 +78,11 @@ Public Class FormSetupInstrumentContact
         ' CheckedChanged handlers repeat this rule and must stay in step.
         chkBufferDownloadEnable.Enabled = chkEnable.Checked
         chkDeleteBufferEnable.Enabled = chkEnable.Checked AndAlso chkBufferDownloadEnable.Checked
-        ' Every connection type except Lan and Socket counts as client, so the download option
-        ' shows for it; the delete option additionally excludes OpcTcp.
-        Dim isClient As Boolean = Not (m_cfgContact.ConnectionType = ConnectionType.Lan Or
-                                       m_cfgContact.ConnectionType = ConnectionType.Socket)
-        Dim isLan As Boolean = isClient And Not (m_cfgContact.ConnectionType = ConnectionType.OpcTcp)
+        ' Every connection type except DconSerial and DconEthernet counts as client, so the download option
+        ' shows for it; the delete option additionally excludes Websocket.
+        Dim isClient As Boolean = Not (m_cfgContact.ConnectionType = ConnectionType.DconSerial Or
+                                       m_cfgContact.ConnectionType = ConnectionType.DconEthernet)
+        Dim isLan As Boolean = isClient And Not (m_cfgContact.ConnectionType = ConnectionType.Websocket)
         chkBufferDownloadEnable.Visible = isClient
         chkDeleteBufferEnable.Visible = isLan
 
@@ -106,20 +106,20 @@ Public Class FormSetupInstrumentContact
         ' Only drivers matching the connection type are offered; cmbType is sorted, so indexes do
         ' not follow this Add order.
         Select Case m_cfgContact.ConnectionType
-            Case ConnectionType.Lan, ConnectionType.Socket
-                cmbType.Items.Add(New DriverType(DriverTypeID.LorledorPassiveCountSampler))
-                cmbType.Items.Add(New DriverType(DriverTypeID.LorledorActiveCountSampler))
-            Case ConnectionType.OpcTcp
-                cmbType.Items.Add(New DriverType(DriverTypeID.OpcCompleteFetch))
+            Case ConnectionType.DconSerial, ConnectionType.DconEthernet
+                cmbType.Items.Add(New DriverType(DriverTypeID.RtIcpDas7017))
+                cmbType.Items.Add(New DriverType(DriverTypeID.RtIcpDas7045))
+            Case ConnectionType.Websocket
+                cmbType.Items.Add(New DriverType(DriverTypeID.RtLorledorApexZ))
             Case Else
-                cmbType.Items.Add(New DriverType(DriverTypeID.HYS3005))
-                cmbType.Items.Add(New DriverType(DriverTypeID.NetLTS201))
-                cmbType.Items.Add(New DriverType(DriverTypeID.ModbusWmrfsRtu))
-                cmbType.Items.Add(New DriverType(DriverTypeID.RetrievalFromXmlFile))
-                cmbType.Items.Add(New DriverType(DriverTypeID.SevenByteAschii))
-                cmbType.Items.Add(New DriverType(DriverTypeID.ThermoFhitsProtocolB))
-                cmbType.Items.Add(New DriverType(DriverTypeID.Vitronics9000))
-                cmbType.Items.Add(New DriverType(DriverTypeID.YokogawaHR2400))
+                cmbType.Items.Add(New DriverType(DriverTypeID.RtLorledorApc))
+                cmbType.Items.Add(New DriverType(DriverTypeID.RtLorledorManifoldController))
+                cmbType.Items.Add(New DriverType(DriverTypeID.RtLorledorMiniManifoldController))
+                cmbType.Items.Add(New DriverType(DriverTypeID.RtLorledorAmcManifoldController))
+                cmbType.Items.Add(New DriverType(DriverTypeID.RtLorledorMiniMultiplexer))
+                cmbType.Items.Add(New DriverType(DriverTypeID.RtLorledorToc))
+                cmbType.Items.Add(New DriverType(DriverTypeID.RtLorledorActiveCountSampler))
+                cmbType.Items.Add(New DriverType(DriverTypeID.RtLorledorApcCEMS))
         End Select
         'locate current driver in list
         Dim cfgDriver = DriverServices.Drivers(m_cfgContact.DriverID)
@@ -127,11 +127,11 @@ Public Class FormSetupInstrumentContact
         If cfgDriver IsNot Nothing Then
             index = cmbType.Items.IndexOf(cfgDriver.DriverType)
         End If
-        ' Falls back to HYS3005, else to the first entry; every branch adds at least one item, so
+        ' Falls back to RtLorledorApc, else to the first entry; every branch adds at least one item, so
         ' index 0 exists.
         If index < 0 Then
             'locate default
-            index = cmbType.Items.IndexOf(New DriverType(DriverTypeID.HYS3005))
+            index = cmbType.Items.IndexOf(New DriverType(DriverTypeID.RtLorledorApc))
             If index < 0 Then
                 index = 0
             End If
@@ -143,10 +143,10 @@ Public Class FormSetupInstrumentContact
     Private Sub btnLocationSelect_Click(ByVal sender As Object, e As EventArgs) _
         Handles btnLocationSelect.Click
         Dim isSampler = False
-        ' Lan and Socket open the location picker in non-sampler mode; all other types use sampler
+        ' DconSerial and DconEthernet open the location picker in non-sampler mode; all other types use sampler
         ' mode.
         Select Case m_cfgContact.ConnectionType
-            Case ConnectionType.Lan, ConnectionType.Socket
+            Case ConnectionType.DconSerial, ConnectionType.DconEthernet
                 isSampler = False
             Case Else
                 isSampler = True
@@ -174,7 +174,7 @@ Public Class FormSetupInstrumentContact
         If cmbType.SelectedIndex < 0 Then Exit Sub
         Dim driverType As DriverType = CType(cmbType.SelectedItem, DriverType)
         'prevent current state of clone from being lost
-        If Not driverType.ID = DriverTypeID.NotDefined Then
+        If Not driverType.ID = DriverTypeID.None Then
             ' Runs before the driver form opens so a changed type is edited on a config of that
             ' type, not the old one.
             UpdateConfigDriverClone()
@@ -241,8 +241,8 @@ Public Class FormSetupInstrumentContact
                 m_cfgDriver.DriverType = m_cfgDriverClone.DriverType
                 ' The caller's driver object is updated in place rather than replaced.
                 m_cfgDriver.Parameters.CopyFrom(m_cfgDriverClone.Parameters)
-                ' Vitronics9000 accepts only location ids up to 255; the dialog then stays open.
-                If DriverTypeID.Vitronics9000 = m_cfgDriver.DriverType.ID AndAlso
+                ' RtLorledorActiveCountSampler accepts only location ids up to 255; the dialog then stays open.
+                If DriverTypeID.RtLorledorActiveCountSampler = m_cfgDriver.DriverType.ID AndAlso
                    255 < locationId Then
                     MessageBox.Show(String.Format(
                                     Strings.RTBadLocationNumber,
@@ -328,7 +328,7 @@ Public Class FormSetupInstrumentContact
 
         If cmbType.SelectedIndex < 0 Then Exit Sub
         Dim driverType As DriverType = CType(cmbType.SelectedItem, DriverType)
-        If driverType.ID = DriverTypeID.NotDefined Then Exit Sub
+        If driverType.ID = DriverTypeID.None Then Exit Sub
 
         'prevent current state of clone from being lost
         If Not m_cfgDriverClone.DriverType.Equals(driverType) Then

@@ -307,14 +307,14 @@ Partial Public Class FormViewRealTime
             Dim enaViewApexStatus As Boolean = False
 
             ' Pause and resume items appear only for RAC drivers with NewRACInstrumentWithPause
-            ' set. The Apex status item appears only for SNMP drivers. A DriverID with no driver
+            ' set. The Apex status item appears only for RtLorledorApexZ drivers. A DriverID with no driver
             ' leaves both hidden.
             Dim cfgDriver As ConfigDriver = DriverServices.Drivers(cfgContact.DriverID)
             If cfgDriver IsNot Nothing Then
-                If cfgDriver.DriverType.ID = DriverTypeID.RAC AndAlso cfgContact.NewRACInstrumentWithPause = True Then
+                If cfgDriver.DriverType.ID = DriverTypeID.RtLorledorActiveCountSampler AndAlso cfgContact.NewRACInstrumentWithPause = True Then
                     ' it's a RAC driver configuration and has the pause/resume sampling feature so update context menu
                     enaPauseSampling = True
-                ElseIf cfgDriver.DriverType.ID = DriverTypeID.SNMP Then
+                ElseIf cfgDriver.DriverType.ID = DriverTypeID.RtLorledorApexZ Then
                     enaViewApexStatus = True
                 End If
             End If
@@ -1013,11 +1013,11 @@ Partial Public Class FormViewRealTime
             treeSetup.SelectedNode = nodeConn
         End If
 
-        ' In production mode, a new EthernetZ connection also gets a default ApexZ contact, and
+        ' In production mode, a new Websocket connection also gets a default ApexZ contact, and
         ' the contact's node ends up selected instead of the connection's. The And operator
         ' evaluates both sides.
         If RealTimeServices.ProductionMode And _
-           cfgConn.ConnectionType = ConnectionType.EthernetZ Then
+           cfgConn.ConnectionType = ConnectionType.Websocket Then
             ' find the corresponding tree node
             nodeConn = TreeViewItemTag.FindNode(RealTimeWindowServices.CreateDefaultApexZContact(cfgConn), treeSetup)
             If nodeConn IsNot Nothing Then
@@ -1072,10 +1072,10 @@ Partial Public Class FormViewRealTime
         If cfgConn Is Nothing Then Return
 
         ' check the connection type and setup the connection
-        If cfgConn.ConnectionType = ConnectionType.EthernetNIC Or _
-            cfgConn.ConnectionType = ConnectionType.EthernetTerminalServer Or _
-            cfgConn.ConnectionType = ConnectionType.EthernetZ Then
-            ' EthernetNIC, EthernetTerminalServer and EthernetZ open the Ethernet setup. Every
+        If cfgConn.ConnectionType = ConnectionType.ModbusEthernet Or _
+            cfgConn.ConnectionType = ConnectionType.DconEthernet Or _
+            cfgConn.ConnectionType = ConnectionType.Websocket Then
+            ' ModbusEthernet, DconEthernet and Websocket open the Ethernet setup. Every
             ' other connection type opens the serial setup.
             RealTimeWindowServices.SetupEthernetConnection(cfgConn.ConnectionID)
         Else
@@ -1688,10 +1688,10 @@ Partial Public Class FormViewRealTime
     End Sub
     Private Sub m_menuItemViewApexStatus_Click(sender As Object, e As EventArgs) Handles m_menuItemViewApexStatus.Click
         Dim selCfgContact = GetSelectedInstrumentContact()
-        ' The contact's driver is looked up among the EthernetZ I/O connections and cast to
-        ' DriverRt. The menu item is shown only for enabled contacts with an SNMP driver. The
+        ' The contact's driver is looked up among the Websocket I/O connections and cast to
+        ' DriverRt. The menu item is shown only for enabled contacts with an RtLorledorApexZ driver. The
         ' dialog is modal.
-        Dim myDriver = ConnectionServices.GetIoConnectionsByType(ConnectionType.EthernetZ)(selCfgContact.ConnectionID).Drivers.GetByDriverID(selCfgContact.DriverID)
+        Dim myDriver = ConnectionServices.GetIoConnectionsByType(ConnectionType.Websocket)(selCfgContact.ConnectionID).Drivers.GetByDriverID(selCfgContact.DriverID)
         Dim myApexSnmpDriver = CType(myDriver, DriverRt)
         Dim myForm = New FormApexRealtimeStatus(myApexSnmpDriver)
         myForm.ShowDialog()

@@ -39,7 +39,7 @@ Namespace DataCollection.RealTime
             cfg = frm.Config
 
             'Add a new connection
-            cfg.ConnectionID = DortaTra.Database.Instrumentation.ConnectionServices.NewConnectionID(DataStructures.Instrumentation.IO.ConnectionType.Serial)
+            cfg.ConnectionID = DortaTra.Database.Instrumentation.ConnectionServices.get_NewConnectionID(DataStructures.Instrumentation.IO.ConnectionType.ModbusSerial)
             ' The ID is requested only after OK, so a cancelled dialog asks for none. If Add
             ' fails, nothing is synced or logged.
             If Not DortaTra.Database.Instrumentation.ConnectionServices.SerialConnections.Add(cfg) Then Return Nothing
@@ -91,7 +91,7 @@ Namespace DataCollection.RealTime
             If curUser.UserID = -1 Then Return Nothing
 
             Dim cfg As DortaTra.Database.Instrumentation.IO.ConfigConnEthernet = New DortaTra.Database.Instrumentation.IO.ConfigConnEthernetModbus
-            Dim frm As FormSetupConnEthernet = New FormSetupConnEthernet
+            Dim frm As New Configuration.FormSetupConnEthernet
             If cfg Is Nothing OrElse frm Is Nothing Then Return Nothing
             frm.Config = cfg
 
@@ -99,7 +99,7 @@ Namespace DataCollection.RealTime
             cfg = frm.Config
 
             'Add the connection
-            cfg.ConnectionID = DortaTra.Database.Instrumentation.ConnectionServices.NewConnectionID(DataStructures.Instrumentation.IO.ConnectionType.Ethernet)
+            cfg.ConnectionID = DortaTra.Database.Instrumentation.ConnectionServices.get_NewConnectionID(DataStructures.Instrumentation.IO.ConnectionType.ModbusEthernet)
             If Not DortaTra.Database.Instrumentation.ConnectionServices.EthernetConnections.Add(cfg) Then Return Nothing
 
             'Sync to collection thread
@@ -148,7 +148,7 @@ Namespace DataCollection.RealTime
             End If
 
             'Set default values
-            cfg.ConnectionID = DortaTra.Database.Instrumentation.ConnectionServices.NewConnectionID(DataStructures.Instrumentation.IO.ConnectionType.Auto)
+            cfg.ConnectionID = DortaTra.Database.Instrumentation.ConnectionServices.get_NewConnectionID(cfg.ConnectionType)
             cfg.Enabled = True
             cfg.IPAddress = discoveredIPAddress
             cfg.Port = discoveredPort
@@ -176,7 +176,7 @@ Namespace DataCollection.RealTime
             If cfgConnOriginal Is Nothing Then Return DialogResult.Abort
 
             'Setup Config
-            Dim frm As FormSetupConnEthernet = New FormSetupConnEthernet
+            Dim frm As New Configuration.FormSetupConnEthernet
             If frm Is Nothing Then Return DialogResult.Abort
             frm.Config = cfgConn
             Dim result As System.Windows.Forms.DialogResult = frm.ShowDialog
@@ -230,7 +230,7 @@ Namespace DataCollection.RealTime
             Dim cfgContact As New DataStructures.Instrumentation.Drivers.ConfigInstrumentContact
             ' Contacts created by hand always start with a Modbus driver. Their IDs are only
             ' stored if the dialog returns OK and both Adds succeed.
-            Dim cfgDriver As DataStructures.Instrumentation.Drivers.ConfigDriver = Global.Instrumentation.Drivers.DriverFactory.MakeConfig(DataStructures.Instrumentation.Drivers.DriverTypeID.Modbus)
+            Dim cfgDriver As DataStructures.Instrumentation.Drivers.ConfigDriver = Global.Instrumentation.Drivers.DriverFactory.MakeConfig(DataStructures.Instrumentation.Drivers.DriverTypeID.RtLorledorApc)
             If cfgContact Is Nothing OrElse cfgDriver Is Nothing Then Return Nothing
             cfgDriver.DriverID = DortaTra.Database.DriverServices.NewDriverID
             cfgContact.ContactID = DortaTra.Database.Instrumentation.InstrumentContactServices.NewInstrumentContactID
@@ -277,7 +277,7 @@ Namespace DataCollection.RealTime
             Dim NoLocationFound As Integer = -1
             If Not SecurityWindowServices.ValidateCurrentUserAuthority(UserAuthorities.Admin) Then Return Nothing
             Dim cfgContact As DataStructures.Instrumentation.Drivers.ConfigInstrumentContact = New DataStructures.Instrumentation.Drivers.ConfigInstrumentContact
-            Dim cfgDriver As DataStructures.Instrumentation.Drivers.ConfigDriver = Global.Instrumentation.Drivers.DriverFactory.MakeConfig(DataStructures.Instrumentation.Drivers.DriverTypeID.ApexHandler)
+            Dim cfgDriver As DataStructures.Instrumentation.Drivers.ConfigDriver = Global.Instrumentation.Drivers.DriverFactory.MakeConfig(DataStructures.Instrumentation.Drivers.DriverTypeID.RtLorledorApexZ)
             If cfgContact Is Nothing OrElse cfgDriver Is Nothing Then Return Nothing
             cfgDriver.DriverID = DortaTra.Database.DriverServices.NewDriverID
             cfgContact.ContactID = DortaTra.Database.Instrumentation.InstrumentContactServices.NewInstrumentContactID
@@ -346,9 +346,9 @@ Namespace DataCollection.RealTime
 
             Dim apexType As String = instrumentProp.ApexType.ToLower
             If apexType.Contains("json") Then
-                cfgDriver = Global.Instrumentation.Drivers.DriverFactory.MakeConfig(DataStructures.Instrumentation.Drivers.DriverTypeID.ApexHandler)
+                cfgDriver = Global.Instrumentation.Drivers.DriverFactory.MakeConfig(DataStructures.Instrumentation.Drivers.DriverTypeID.RtLorledorApexZ)
             ElseIf apexType.Contains("modbus") Then
-                cfgDriver = Global.Instrumentation.Drivers.DriverFactory.MakeConfig(DataStructures.Instrumentation.Drivers.DriverTypeID.Modbus)
+                cfgDriver = Global.Instrumentation.Drivers.DriverFactory.MakeConfig(DataStructures.Instrumentation.Drivers.DriverTypeID.RtLorledorApc)
             Else
                 Return Nothing
             End If

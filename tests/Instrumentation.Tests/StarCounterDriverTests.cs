@@ -1,0 +1,241 @@
+using System;
+using System.Collections.Generic;
+using System.Data;
+using System.Linq;
+using System.Net;
+using System.Reflection;
+using System.Threading;
+using Bribelio.Core.Multitasking;
+using DortaTra.Database.Database;
+using DortaTra.Database.DataSets;
+using DortaTra.Database.Instrumentation.Devices;
+using DortaTra.Database.Instrumentation.IO;
+using DortaTra.Database.Locations;
+using DortaTra.DataStructures.DataSets;
+using DortaTra.DataStructures.Instrumentation.Devices;
+using DortaTra.DataStructures.Instrumentation.Drivers;
+using DortaTra.DataStructures.Instrumentation.IO;
+using DortaTra.Instrumentation.Drivers.Lorledor.DataCollector;
+using Instrumentation.Devices;
+using Instrumentation.Drivers;
+using Instrumentation.Drivers.Lorledor;
+using Instrumentation.IO;
+using StarCounter;
+using Xunit;
+
+namespace Instrumentation.Tests
+{
+    /// <summary>
+    /// The Modbus drivers against the counter stand-in on 127.0.0.1, over the Ethernet connection
+    /// the real-time services build, serviced the way the client's timers service it.
+    /// </summary>
+    [Collection("Database")]
+    public class StarCounterDriverTests
+    {
+        public StarCounterDriverTests(DatabaseFixture db) { }
+
+        private static IoConnEthernetModbus Connect(ModbusTcpServer server)
+        {
+            var cfg = new ConfigConnEthernetModbus { IPAddress = IPAddress.Loopback, Port = server.Port };
+            return new IoConnEthernetModbus(cfg);
+        }
+
+        private static bool Run(IoConnEthernetModbus conn, Func<bool> done, int seconds)
+        {
+            DateTime end = DateTime.Now.AddSeconds(seconds);
+            while (DateTime.Now < end)
+            {
+                conn.Service();
+                TaskManager.ProcessAllTasks();
+                if (done())
+                    return true;
+                Thread.Sleep(10);
+            }
+            return false;
+        }
+
+        private static List<object[]> Points(string dataType)
+        {
+            var rows = new List<object[]>();
+            using (IDataReader r = DatabaseServices.DB.Main.SqlSelect(
+                "SELECT dp.val, dp.date_time, dp.status FROM data_point dp JOIN data_set ds ON ds.id = dp.data_set_id WHERE ds.data_type = '" + dataType + "' ORDER BY dp.date_time"))
+                while (r.Read())
+                    rows.Add(new[] { r.GetValue(0), r.GetValue(1), r.GetValue(2) });
+            return rows;
+        }
+
+        [Fact]
+        public void ApcStartSequenceSetsTheCounterUpAndItsRecordIsStoredDecoded()
+        {
+            var device = new StarDevice { SerialNumber = 2400001, SampleTime = 60, RecordStatus = 0x32, InvalidParticleChannels = 0x0002, ClockOffset = TimeSpan.FromHours(-1) };
+            device.Begin(false, 0);
+            var server = new ModbusTcpServer(device, 0);
+            server.Start();
+            IoConnEthernetModbus conn = Connect(server);
+            try
+            {
+                var driver = (DriverRtLorledorApc)DriverFactory.MakeDriver(DriverTypeID.RtLorledorApc);
+                ConfigDriver cfg = DriverFactory.MakeConfig(DriverTypeID.RtLorledorApc);
+                cfg.DriverID = 901;
+                cfg.Parameters.set_Param("sample_time", "2");
+                driver.DriverConfig = cfg;
+                driver.InstrumentContactConfig = new ConfigInstrumentContact { ContactID = 901, DriverID = 901, ConnectionType = ConnectionType.ModbusEthernet,
+                    InstrumentAddress = 1, LocationID = 1, DataBufferDownloadEnabled = false };
+                conn.Drivers.Push(driver);
+                Assert.True(driver.Start());
+
+                // The first status poll follows the start after 15 s.
+                Assert.True(Run(conn, () => Points("0.3").Count > 0, 40), "no sample stored");
+
+                // Start sequence: remote mode, settings, clock, location name and number, started.
+                Assert.True(device.Remote && device.Running);
+                Assert.Equal(2, device.SampleTime);
+                Assert.Equal(1, device.LocationNumber);
+                Assert.Equal(LocationServices.Items[1].NameShort, device.LocationName(1));
+                Assert.True((device.Clock - DateTime.Now).Duration() < TimeSpan.FromSeconds(5));
+                Assert.Equal(DriverState.Running, driver.DriverState);
+
+                // Flow rate 100 (hundredths of cfm) and view volume 10000 (hundredths) are scaled.
+                ConfigInstrument instrument = InstrumentServices.Items.GetItemById(2400001);
+                Assert.Equal(1.0f, instrument.FlowRate);
+                Assert.Equal(100.0f, instrument.ViewVolume);
+
+                // The stored values are the record's: counts high word first, floats low word
+                // first, status 0x10/0x20 masked off, a channel without its valid bit skipped.
+                object[] point = Points("0.3")[0];
+                DateTime stamp = Convert.ToDateTime(point[1]);
+                ushort[] rec = device.Records.Single(r => ((r[0] << 16) | r[1]) == (int)(stamp - new DateTime(1970, 1, 1)).TotalSeconds);
+                Assert.Equal((rec[8] << 16) | rec[9], Convert.ToInt32(point[0]));
+                Assert.Equal(0x02, Convert.ToInt32(point[2]));
+                float temp = BitConverter.ToSingle(BitConverter.GetBytes((rec[41] << 16) | rec[40]), 0);
+                Assert.Equal(temp, Convert.ToDouble(Points("TEMP").Single(p => Convert.ToDateTime(p[1]) == stamp)[0]), 4);
+                Assert.DoesNotContain(Points("0.5"), p => Convert.ToDateTime(p[1]) == stamp);
+                Assert.Contains(Points("1.0"), p => Convert.ToDateTime(p[1]) == stamp);
+            }
+            finally
+            {
+                conn.Dispose();
+                server.Stop();
+                device.End();
+            }
+        }
+
+        [Fact]
+        public void DetectScansAddressesUntilTheCounterAnswers()
+        {
+            var device = new StarDevice { Address = 3, SerialNumber = 2400002, ModelName = "Remote 5104", LocationNamesHalved = true };
+            device.Begin(false, 7);
+            var server = new ModbusTcpServer(device, 0);
+            server.Start();
+            IoConnEthernetModbus conn = Connect(server);
+            try
+            {
+                var detect = (DriverDetectLorledorStar)DriverFactory.MakeDriver(DriverTypeID.DetectLorledorStar);
+                detect.DriverConfig = DriverFactory.MakeConfig(DriverTypeID.DetectLorledorStar);
+                EventArgsDetectInstrument found = null;
+                detect.DetectedInstrument += (s, e) => { if (e.InstrumentConfig != null && found == null) found = e; };
+                conn.Drivers.Push(detect);
+                Assert.True(detect.Start());
+
+                Assert.True(Run(conn, () => found != null, 30), "counter not found");
+                Assert.Equal(3, found.InstrumentAddress);
+                Assert.Equal(2400002, found.InstrumentConfig.InstrumentID);
+                Assert.Equal("Remote 5104", found.InstrumentConfig.Model);
+                Assert.Equal(7, found.RecordCount);
+                Assert.Equal(200, found.LocationNameCount);
+                Assert.Equal(4, found.MaxLocationNameLength);
+            }
+            finally
+            {
+                conn.Dispose();
+                server.Stop();
+                device.End();
+            }
+        }
+
+        private class ProbeApc : DriverRtLorledorApc
+        {
+            public DriverMsgQueue Queue { get { return m_qMessages; } }
+            public void Enqueue(DriverMsg msg, TimeoutHandler handler) { QueueMessage(msg, 31, 0, 2, 500, null, handler); }
+            public void TimeOut() { OnTimeout(new DriverMsgTimeout(DriverID, null, null)); }
+        }
+
+        [Fact]
+        public void ATimedOutCommandIsRetriedWithItsTimeoutDoubledThenGivenUp()
+        {
+            var driver = new ProbeApc { InstrumentContactConfig = new ConfigInstrumentContact { ContactID = 902, LocationID = 1 } };
+            int handled = 0;
+            driver.Enqueue(new LorledorStarMsg().Status(), (s, e) => handled++);
+            var tag = (DriverMsgTagRt)driver.Queue.Top.Tag;
+
+            // A sent command waits at least 4 s, however small its own timeout.
+            tag.CommandWasSent = true;
+            tag.SendTime = tag.SendTime.AddMilliseconds(-3000);
+            driver.Service();
+            Assert.Equal(2, tag.Retries);
+            tag.SendTime = tag.SendTime.AddMilliseconds(-1100);
+            driver.Service();
+            Assert.Equal(1, tag.Retries);
+            Assert.Equal(1000, tag.TimeoutInMilliseconds);
+            Assert.False(tag.CommandWasSent);
+
+            driver.TimeOut();
+            Assert.Equal(0, tag.Retries);
+            Assert.Equal(2000, tag.TimeoutInMilliseconds);
+            Assert.Equal(0, handled);
+
+            driver.TimeOut();
+            Assert.Equal(1, handled);
+            Assert.Equal(0, driver.Queue.Count);
+        }
+
+        private class LorledorStarMsg
+        {
+            public DriverMsg Status()
+            {
+                return new Protocols.Lorledor.LorledorStarModbusMsgBuilder().BuildMessage(Protocols.Lorledor.LorledorStarModbusMsgCommandID.GetDeviceStatus);
+            }
+        }
+
+        private class Probe7017 : DriverRtIcpDas7017
+        {
+            public DataSetWriter Save(IDictionary<int, string> readings, DateTime stamp)
+            {
+                m_cfgContact = new ConfigInstrumentContact { ContactID = 903, LocationID = 1 };
+                m_statusContact.ContactID = 903;
+                m_statusContact.InstrumentID = 7017001;
+                var sensors = (AnalogSensorInfo[])typeof(DriverRtIcpDas7017).GetField("m_arrSensorInfos", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(this);
+                DataType[] types = { DataTypes.RelativeHumidity, DataTypes.Temperature };
+                for (int i = 0; i < 2; i++)
+                {
+                    sensors[i] = new AnalogSensorInfo(null, "-Custom-", 4, 20, UnitTypes.Milliamps, 0, 100, UnitTypes.Percent, types[i]);
+                    m_inputAnalogChannels[i] = new InstrumentDataInputSettings { Enabled = true, InstrumentChannel = (short)(i + 1), LocationID = 1, DataType = types[i], Units = UnitTypes.Percent };
+                }
+                var writer = new DataSetWriter { DataCollectionType = DataCollectionTypes.Continuous, InstrumentContactID = 903, InstrumentID = 7017001, LocationID = 1 };
+                bool stop = false;
+                Assert.True(SaveData(readings, new LORLEDOR.DataStructures.DeviceStatus(), ref writer, ref stop, ref stamp, null));
+                return writer;
+            }
+        }
+
+        [Fact]
+        public void AnalogReadingsScaleFrom4To20MilliampsAndThe7017RefusesOutsideItsWindow()
+        {
+            var sensor = new AnalogSensorInfo(null, "-Custom-", 4, 20, UnitTypes.Milliamps, 0, 100, UnitTypes.Percent, DataTypes.RelativeHumidity);
+            Assert.Equal(50.0, sensor.AnalogToData(12.0), 6);
+            Assert.Equal(0.0, sensor.AnalogToData(2.0), 6);
+            Assert.Equal(100.0, sensor.AnalogToData(21.0), 6);
+
+            InstrumentServices.Items.Add(new ConfigInstrument(7017001, "I-7017", "ICP DAS 7017", ConfigInstrument.NeverDownloadedDate, 0f, UnitTypes.CubicFeetPerMinute));
+            var stamp = new DateTime(2021, 3, 4, 5, 6, 0);
+            // 2 mA is still inside the module's window (and clamps to the minimum); 1.5 mA is a
+            // sensor failure.
+            DataSetWriter writer = new Probe7017().Save(new Dictionary<int, string> { { 1, "2.0" }, { 2, "1.5" } }, stamp);
+            Assert.Equal(0.0, Convert.ToDouble(Points("RH").Single(p => Convert.ToDateTime(p[1]) == stamp)[0]), 6);
+            Assert.DoesNotContain(Points("TEMP"), p => Convert.ToDateTime(p[1]) == stamp);
+            Assert.Single(writer.DataSetsLastWrittenTo.GetDataCollectionErrorMessages());
+            writer = new Probe7017().Save(new Dictionary<int, string> { { 1, "16.0" } }, stamp.AddMinutes(1));
+            Assert.Equal(75.0, Convert.ToDouble(Points("RH").Single(p => Convert.ToDateTime(p[1]) == stamp.AddMinutes(1))[0]), 6);
+        }
+    }
+}
