@@ -129,7 +129,7 @@ Public Class AppInfo
             End If
 
             'check for license that is not 'registered'
-            If DortaTra.Database.Licensing.LicenseMonitor.StartupLicense.LicenseType.ID > DortaTra.Database.Licensing.LicenseTypeID.Registered Then
+            If DortaTra.Database.Licensing.LicenseMonitor.StartupLicense.LicenseType.ID > DortaTra.Database.Licensing.LicenseTypeID.Subscription Then
                 strProd &= " (" & DortaTra.Database.Licensing.LicenseMonitor.StartupLicense.LicenseType.ToString() & ") "
             End If
 

@@ -594,7 +594,7 @@ Public Class FormMain
             ' A UserID of -1 stands for no one logged in and uses the same image and text as a
             ' logout.
             If e.User.UserID = -1 Then
-                Me.m_statusbarItemUser.Image = DortaTra.WinForms.ImageLists.Users.ImageList_16x16.Images(5)
+                Me.m_statusbarItemUser.Image = Images.User_16x16
                 Me.m_statusbarItemUser.Text = DortaTra.Core.Strings.UserNotLoggedIn
                 Me.m_statusbarItemUser.Tag = e.User
             Else
@@ -607,8 +607,7 @@ Public Class FormMain
     End Sub
 
     Private Sub UserServices_UserLoggedOut(ByVal sender As Object, ByVal e As Global.Security.EventArgsUser)
-        Dim iImageIndex As Integer = 5 ' ImageUserNotLoggedIn
-        Me.m_statusbarItemUser.Image = DortaTra.WinForms.ImageLists.Users.ImageList_16x16.Images(iImageIndex)
+        Me.m_statusbarItemUser.Image = Images.User_16x16
         Me.m_statusbarItemUser.Text = DortaTra.Core.Strings.UserNotLoggedIn
         Me.m_statusbarItemUser.Tag = Nothing
         ' e.User must be set here, since its name is written to the log.

@@ -568,9 +568,9 @@ Public Class FormSetupDriverIcpDas7045
         ' Validating events before any values are read.
         btnOK.Focus()
 
-        ' This assigns the Integer default of 0, so "sample_time" is always saved as "0" from this
-        ' dialog.
-        iSampleTime = Nothing
+        ' The dialog has no sample time field, so the stored "sample_time" is kept; an empty or
+        ' unparseable value falls back to 60 seconds, as in the 7017 dialog.
+        If Not Integer.TryParse(m_cfgDriver.Parameters.Param("sample_time"), iSampleTime) Then iSampleTime = 60
 
         m_cfgDriver.Parameters.Param("sample_time") = iSampleTime.ToString()
         m_cfgDriver.Parameters.Param("Watchdog") = WatchdogBox.Checked.ToString()

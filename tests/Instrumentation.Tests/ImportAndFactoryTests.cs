@@ -10,6 +10,7 @@ using DortaTra.Instrumentation.Drivers.Lorledor.DataCollector;
 using Instrumentation.Drivers;
 using Instrumentation.Drivers.Lorledor;
 using Instrumentation.Importers;
+using Instrumentation.Importers.Lorledor;
 using Xunit;
 
 namespace Instrumentation.Tests
@@ -104,7 +105,7 @@ namespace Instrumentation.Tests
                 Assert.Equal(t.AddMinutes(2), importer.LastImportedTimestamp);
             }
             using (IDataReader r = DatabaseServices.DB.Main.SqlSelect(
-                "SELECT COUNT(*), MIN(dp.val), MAX(dp.status) FROM data_point dp JOIN data_set ds ON ds.id = dp.data_set_id WHERE ds.data_type = '0.3' AND ds.instrument_id = 2400003"))
+                "SELECT COUNT(*), MIN(dp.val), MAX(dp.status) FROM data_point dp JOIN data_set ds ON ds.id = dp.data_set_id WHERE ds.data_type = '0.3' AND ds.sensor_id = 2400003"))
             {
                 Assert.True(r.Read());
                 Assert.Equal(2, Convert.ToInt32(r.GetValue(0)));

@@ -54,11 +54,11 @@ namespace Instrumentation.Tests
             return false;
         }
 
-        private static List<object[]> Points(string dataType)
+        private static List<object[]> Points(string dataType, int instrumentID)
         {
             var rows = new List<object[]>();
             using (IDataReader r = DatabaseServices.DB.Main.SqlSelect(
-                "SELECT dp.val, dp.date_time, dp.status FROM data_point dp JOIN data_set ds ON ds.id = dp.data_set_id WHERE ds.data_type = '" + dataType + "' ORDER BY dp.date_time"))
+                "SELECT dp.val, dp.date_time, dp.status FROM data_point dp JOIN data_set ds ON ds.id = dp.data_set_id WHERE ds.data_type = '" + dataType + "' AND ds.sensor_id = " + instrumentID + " ORDER BY dp.date_time"))
                 while (r.Read())
                     rows.Add(new[] { r.GetValue(0), r.GetValue(1), r.GetValue(2) });
             return rows;
@@ -85,7 +85,7 @@ namespace Instrumentation.Tests
                 Assert.True(driver.Start());
 
                 // The first status poll follows the start after 15 s.
-                Assert.True(Run(conn, () => Points("0.3").Count > 0, 40), "no sample stored");
+                Assert.True(Run(conn, () => Points("0.3", 2400001).Count > 0, 40), "no sample stored");
 
                 // Start sequence: remote mode, settings, clock, location name and number, started.
                 Assert.True(device.Remote && device.Running);
@@ -102,15 +102,15 @@ namespace Instrumentation.Tests
 
                 // The stored values are the record's: counts high word first, floats low word
                 // first, status 0x10/0x20 masked off, a channel without its valid bit skipped.
-                object[] point = Points("0.3")[0];
+                object[] point = Points("0.3", 2400001)[0];
                 DateTime stamp = Convert.ToDateTime(point[1]);
                 ushort[] rec = device.Records.Single(r => ((r[0] << 16) | r[1]) == (int)(stamp - new DateTime(1970, 1, 1)).TotalSeconds);
                 Assert.Equal((rec[8] << 16) | rec[9], Convert.ToInt32(point[0]));
                 Assert.Equal(0x02, Convert.ToInt32(point[2]));
                 float temp = BitConverter.ToSingle(BitConverter.GetBytes((rec[41] << 16) | rec[40]), 0);
-                Assert.Equal(temp, Convert.ToDouble(Points("TEMP").Single(p => Convert.ToDateTime(p[1]) == stamp)[0]), 4);
-                Assert.DoesNotContain(Points("0.5"), p => Convert.ToDateTime(p[1]) == stamp);
-                Assert.Contains(Points("1.0"), p => Convert.ToDateTime(p[1]) == stamp);
+                Assert.Equal(temp, Convert.ToDouble(Points("TEMP", 2400001).Single(p => Convert.ToDateTime(p[1]) == stamp)[0]), 4);
+                Assert.DoesNotContain(Points("0.5", 2400001), p => Convert.ToDateTime(p[1]) == stamp);
+                Assert.Contains(Points("1.0", 2400001), p => Convert.ToDateTime(p[1]) == stamp);
             }
             finally
             {
@@ -231,11 +231,11 @@ namespace Instrumentation.Tests
             // 2 mA is still inside the module's window (and clamps to the minimum); 1.5 mA is a
             // sensor failure.
             DataSetWriter writer = new Probe7017().Save(new Dictionary<int, string> { { 1, "2.0" }, { 2, "1.5" } }, stamp);
-            Assert.Equal(0.0, Convert.ToDouble(Points("RH").Single(p => Convert.ToDateTime(p[1]) == stamp)[0]), 6);
-            Assert.DoesNotContain(Points("TEMP"), p => Convert.ToDateTime(p[1]) == stamp);
+            Assert.Equal(0.0, Convert.ToDouble(Points("RH", 7017001).Single(p => Convert.ToDateTime(p[1]) == stamp)[0]), 6);
+            Assert.DoesNotContain(Points("TEMP", 7017001), p => Convert.ToDateTime(p[1]) == stamp);
             Assert.Single(writer.DataSetsLastWrittenTo.GetDataCollectionErrorMessages());
             writer = new Probe7017().Save(new Dictionary<int, string> { { 1, "16.0" } }, stamp.AddMinutes(1));
-            Assert.Equal(75.0, Convert.ToDouble(Points("RH").Single(p => Convert.ToDateTime(p[1]) == stamp.AddMinutes(1))[0]), 6);
+            Assert.Equal(75.0, Convert.ToDouble(Points("RH", 7017001).Single(p => Convert.ToDateTime(p[1]) == stamp.AddMinutes(1))[0]), 6);
         }
     }
 }

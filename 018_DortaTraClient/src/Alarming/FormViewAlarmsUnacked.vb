@@ -323,7 +323,7 @@ Public Class FormViewAlarmsUnacked
                             With sprLog.ActiveSheet
                                 Try
                                     .SaveTextFileRange(0, 0, .RowCount, .ColumnCount, dlgSaveAs.FileName,
-                                                       True, IncludeHeaders.None, Environment.NewLine, xCulture, """")
+                                                       True, Model.IncludeHeaders.None, Environment.NewLine, xCulture, """")
                                 Catch ex As Exception
                                     '  Handle files unable to overwrite
                                     MessageBox.Show(ex.Message, MessageBoxType.Error)
@@ -497,7 +497,7 @@ Public Class FormViewAlarmsUnacked
                 xCell = sprLog.ActiveSheet.Cells(x, ColumnIndexID)
                 If ((xCell IsNot Nothing) AndAlso (xCell.Tag IsNot Nothing) _
                         AndAlso (CType(xCell.Tag, AlarmLogEntry).ID = e.AlarmLogEntry.ID)) Then
-                    xCell.Row.Remove()
+                    sprLog.ActiveSheet.RemoveRows(x, 1)
                     If (m_frmTaskPanel Is Nothing) Then Exit For
                     m_frmTaskPanel.UnackedEntriesExist = (sprLog.ActiveSheet.Rows.Count > 0)
                     Exit For
@@ -511,7 +511,7 @@ Public Class FormViewAlarmsUnacked
 
         If ((e IsNot Nothing) AndAlso (e.Key IsNot Nothing) AndAlso (e.Key.Equals("alarm_ack_alerts_enable"))) Then
             ' A missing setting counts as enabled; when disabled, the label replaces the grid.
-            Dim xEnable As Boolean = PropertyManager.[Get](Of Boolean)(e.Key, True)
+            Dim xEnable As Boolean = PropertyManager.Get(e.Key, True)
             sprLog.Visible = xEnable
             lblAlertsDisabledInfo.Visible = Not xEnable
         End If

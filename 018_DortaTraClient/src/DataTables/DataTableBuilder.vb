@@ -374,7 +374,7 @@ Namespace DataTables
             If (config Is Nothing) Then
                Continue For
             Else
-               dt = m_dataReader.DataSet(config.DataSetID)
+               dt = m_dataReader.get_DataSet(config.DataSetID)
                If (dt IsNot Nothing) Then
                   dt.StoredIndex.First()
                End If
@@ -393,7 +393,7 @@ Namespace DataTables
                   If (config Is Nothing) Then
                      Continue For
                   Else
-                     dt = m_dataReader.DataSet(config.DataSetID)
+                     dt = m_dataReader.get_DataSet(config.DataSetID)
                      If (dt IsNot Nothing) AndAlso (dt.StoredIndex.IsValid) Then
                         dp = CType(dt(dt.StoredIndex.Index), DataPoint)
                         ' Get the earliest time stamp of all datapoints
@@ -430,7 +430,7 @@ Namespace DataTables
                      If (config Is Nothing) Then
                         Continue For
                      Else
-                        dt = m_dataReader.DataSet(config.DataSetID)
+                        dt = m_dataReader.get_DataSet(config.DataSetID)
                         If (dt IsNot Nothing) Then
                            ' Get the correct configuration for that data
                            Dim cfg As ConfigDataSet = dt.Config
@@ -517,7 +517,7 @@ Namespace DataTables
             Dim bShowAggregateType As Boolean = False
             For Each config In dtList.Items
                If (config IsNot Nothing) Then
-                  dt = m_dataReader.DataSet(config.DataSetID)
+                  dt = m_dataReader.get_DataSet(config.DataSetID)
                   If (dt IsNot Nothing) Then
                      dtCfg = dt.Config
                      If (dtCfg IsNot Nothing) AndAlso (dtCfg.IsAggregateData) Then
@@ -534,7 +534,7 @@ Namespace DataTables
             Dim bShowUnitName As Boolean = False
             For Each config In dtList.Items
                If (config IsNot Nothing) Then
-                  dt = m_dataReader.DataSet(config.DataSetID)
+                  dt = m_dataReader.get_DataSet(config.DataSetID)
                   If (dt IsNot Nothing) Then
                      If (Not dt.Units.Equals(DataStructures.DataSets.UnitTypes.None)) Then
                         bShowUnitName = True
@@ -580,7 +580,7 @@ Namespace DataTables
                      If (config Is Nothing) Then
                         Continue For
                      Else
-                        dt = m_dataReader.DataSet(config.DataSetID)
+                        dt = m_dataReader.get_DataSet(config.DataSetID)
                         If (dt Is Nothing) Then
                            Continue For
                         Else
@@ -865,7 +865,7 @@ Namespace DataTables
                If (cfg Is Nothing) Then
                   Continue For
                Else
-                  Dim dt As DataStructures.DataSets.DataSet = m_dataReader.DataSet(cfg.DataSetID)
+                  Dim dt As DataStructures.DataSets.DataSet = m_dataReader.get_DataSet(cfg.DataSetID)
                   If (dt Is Nothing) OrElse (dt.Config Is Nothing) Then
                      Continue For
                   Else

@@ -348,7 +348,7 @@ Public Class FormViewDataTables
                     Dim tableLink As ViewLink
 
                     ' The link identifies the display form by its type and the table ID.
-                    tableLink = New ViewLink(GetType(FormViewDataTable), cfgTable.DataTableID)
+                    tableLink = New ViewLink(GetType(FormViewDataTable), {cfgTable.DataTableID})
 
                     If tableLink IsNot Nothing Then
                         tableLink.Invoke()
@@ -381,7 +381,7 @@ Public Class FormViewDataTables
 
             tableLink = New ViewLink _
                 (DataTableServices.BuildUniqueName(e.DataTable), ImageLists.Views.GetImageIndexFor(e.DataTable), _
-                 ViewLinkServices.GetViewID(GetType(FormViewDataTable)), e.DataTable.DataTableID, ownerLink)
+                 ViewLinkServices.GetViewID(GetType(FormViewDataTable)), {e.DataTable.DataTableID}, ownerLink)
 
             ViewLinkServices.Items.Add(tableLink)
         End If
@@ -410,7 +410,7 @@ Public Class FormViewDataTables
 
                 ' A link built from the view type and table ID serves as the key for finding the
                 ' stored link.
-                tableLink = New ViewLink(GetType(FormViewDataTable), e.DataTable.DataTableID)
+                tableLink = New ViewLink(GetType(FormViewDataTable), {e.DataTable.DataTableID})
                 tableLink = ViewLinkServices.Items.GetByLink(tableLink)
 
                 If tableLink IsNot Nothing Then
@@ -437,7 +437,7 @@ Public Class FormViewDataTables
             Dim tableLink As ViewLink
 
             ' A key link built from type and ID identifies the stored link to remove.
-            tableLink = New ViewLink(GetType(FormViewDataTable), e.DataTable.DataTableID)
+            tableLink = New ViewLink(GetType(FormViewDataTable), {e.DataTable.DataTableID})
             ViewLinkServices.Items.Remove(tableLink)
         End If
     End Sub
@@ -521,7 +521,7 @@ Public Class FormViewDataTables
 
                 link = New ViewLink _
                             (DataTableServices.BuildUniqueName(cfgTable), ImageLists.Views.GetImageIndexFor(cfgTable), _
-                             ViewLinkServices.GetViewID(GetType(FormViewDataTable)), cfgTable.DataTableID, parentLink)
+                             ViewLinkServices.GetViewID(GetType(FormViewDataTable)), {cfgTable.DataTableID}, parentLink)
 
                 ViewLinkServices.Items.Add(link)
                 Me.AddConfig(cfgTable)

@@ -295,10 +295,6 @@ Public Class FormViewEventLog
         If frmDelete IsNot Nothing Then frmDelete.ShowDialog()
     End Sub
 
-    Private Sub m_frmTaskPanel_CommandDelete(ByVal sender As Object, ByVal e As EventArgs) Handles m_frmTaskPanel.CommandDelete
-        m_ctlView_CommandDelete(sender, e)
-    End Sub
-
     Private Sub m_frmTaskPanel_CommandPost(ByVal sender As Object, ByVal e As EventArgs) Handles m_frmTaskPanel.CommandPost
         m_ctlView_CommandNew(sender, e)
     End Sub

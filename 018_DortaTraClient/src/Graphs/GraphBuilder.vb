@@ -206,7 +206,7 @@ Public Class GraphBuilder
                             blnOK = dataReader.Load(dsItem.DataSetID)
                             If Not blnOK Then Exit For
 
-                            If dataReader.DataSet(dsItem.DataSetID) Is Nothing Then
+                            If dataReader.get_DataSet(dsItem.DataSetID) Is Nothing Then
                                 blnOK = False
                                 Exit For
                             End If
@@ -304,7 +304,7 @@ Public Class GraphBuilder
                 If dsListItem Is Nothing Then Continue For
 
                 Dim dataSetID As Integer = dsListItem.DataSetID
-                dsPlot = dataReader.DataSet(dataSetID)
+                dsPlot = dataReader.get_DataSet(dataSetID)
 
                 ' initialize point pair list
                 Dim ppl As New PointPairList

@@ -172,7 +172,7 @@ Public Class GraphCameraController
         Me.m_paneDrag = Nothing
 
         ' decide if this mouse event pertains to the current camera
-        If (Me.m_iCameraMode = GraphCameraControllerMode.Disabled) Then Return True
+        If (Me.m_iCameraMode = GraphCameraControllerMode.None) Then Return True
         If (Not Me.m_ctrlGraph.GraphPane.Chart.Rect.Contains _
             (New PointF(CSng(e.X), CSng(e.Y)))) Then Return True
 

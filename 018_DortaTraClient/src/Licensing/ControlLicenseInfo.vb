@@ -107,7 +107,7 @@ Public Class ControlLicenseInfo
             swVersion = status.License.SoftwareVersion
             ' The path is shown only for file-sourced licences; any other source leaves it empty,
             ' so N/A is shown.
-            If status.License.LicenseSource = DortaTra.Database.Licensing.LicenseSettings.LicenseSourceType.License_File Then
+            If status.License.LicenseSource = DortaTra.Database.Licensing.LicenseSettings.LicenseSourceType.File Then
                 licenseFilePath = status.License.LicenseFilePath
             End If
 

@@ -207,7 +207,7 @@ Public MustInherit Class DriverLocationUpload
         If (msgLast IsNot Nothing) AndAlso (msgLast.Tag IsNot Nothing) AndAlso (TypeOf msgLast.Tag Is DriverMsgTagLocationUpload) Then
             msgTagLast = DirectCast(msgLast.Tag, DriverMsgTagLocationUpload)
             If (msgTagLast.ResponseHandler IsNot Nothing) Then
-                msgTagLast.ResponseHandler(Me, New EventArgsDriverMsgResponse(msgResponse))
+                msgTagLast.ResponseHandler.Invoke(Me, New EventArgsDriverMsgResponse(msgResponse))
             End If
         End If
 
@@ -255,7 +255,7 @@ Public MustInherit Class DriverLocationUpload
 
         '********** Notify the caller that the command timed out. **********
         If (msgTagLast.TimeoutHandler IsNot Nothing) Then
-            msgTagLast.TimeoutHandler(Me, New EventArgsDriverMsgTimeout(msgTimeout))
+            msgTagLast.TimeoutHandler.Invoke(Me, New EventArgsDriverMsgTimeout(msgTimeout))
         End If
     End Sub
     Protected Overrides Sub OnConnectionFailure(msgConnFailure As DriverMsgConnFailure)

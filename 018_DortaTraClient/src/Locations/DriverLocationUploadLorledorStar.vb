@@ -67,7 +67,7 @@ Public Class DriverLocationUploadLorledorStar
         m_sProductName = String.Empty
         m_bAreLocationNamesHalved = False
 
-        Dim cmdID As LorledorStarModbusMsgCommandID = LorledorStarModbusMsgCommandID.DeviceInfo
+        Dim cmdID As LorledorStarModbusMsgCommandID = LorledorStarModbusMsgCommandID.GetDeviceInfo
         ' Only the device info request is queued here; its handler queues everything that follows.
         QueueMessage(m_msgBuilder.BuildMessage(cmdID), cmdID, 0, MaxRetries, TimeoutSmall, m_delResponseDeviceInfo, Nothing)
         Log(False, False, Strings.LogDataDownloadInstrumentInfo)
@@ -207,13 +207,13 @@ Public Class DriverLocationUploadLorledorStar
                 siData = msgReadRegs.ReadRegisters
             Else
                 ' Write responses carry no register data. siData is only read for
-                ' GetLocationNames.
+                ' GetLocationNameCount.
                 siData = Nothing
             End If
 
             Select Case CType(loc.CommandID, LorledorStarModbusMsgCommandID)
 
-                Case LorledorStarModbusMsgCommandID.GetLocationNames
+                Case LorledorStarModbusMsgCommandID.GetLocationNameCount
                     ' The first register is the device's name count. If it is not a register read,
                     ' siData is Nothing, and the exception is caught and logged below.
                     m_iLocationNameCount = siData(0)
@@ -257,7 +257,7 @@ Public Class DriverLocationUploadLorledorStar
                         Me.Stop()
                     End If
 
-                Case LorledorStarModbusMsgCommandID.SetLocationNames
+                Case LorledorStarModbusMsgCommandID.SetLocationName
 
                     UpdateDriverStatus()
 
@@ -330,9 +330,9 @@ Public Class DriverLocationUploadLorledorStar
         If m_msgBuilder Is Nothing Then Return
         Dim cmdID As LorledorStarModbusMsgCommandID
 
-        UpdateDriverState(DriverState.Locations)
+        UpdateDriverState(DriverState.Running)
 
-        cmdID = LorledorStarModbusMsgCommandID.CommunicationStart
+        cmdID = LorledorStarModbusMsgCommandID.SetModeRemote
         ' This has no response handler; it is queued ahead of the name count request.
         QueueMessage(m_msgBuilder.BuildMessage(cmdID), cmdID, 0, MaxRetries, TimeoutMedium, Nothing, Nothing)
 
@@ -340,7 +340,7 @@ Public Class DriverLocationUploadLorledorStar
 
         If m_msgBuilder.ModbusMapVersion >= &H8AS Then
 
-            cmdID = LorledorStarModbusMsgCommandID.GetLocationNames
+            cmdID = LorledorStarModbusMsgCommandID.GetLocationNameCount
             QueueMessage(m_msgBuilder.BuildMessage(cmdID), cmdID, 0, MaxRetries, TimeoutSmall, m_delResponseLocations, Nothing)
 
         Else
@@ -375,7 +375,7 @@ Public Class DriverLocationUploadLorledorStar
             siLength = siLength \ 2
         End If
 
-        cmdID = LorledorStarModbusMsgCommandID.SetLocationNames
+        cmdID = LorledorStarModbusMsgCommandID.SetLocationName
 
         For i = 0 To m_colLocationNames.Count - 1
 

@@ -686,7 +686,7 @@ Partial Public Class FormLocationUploadWizard
         If m_driverUpload.DriverState = DriverState.Stopped Then Return True
 
         ' DriverUpload has finished
-        If m_driverUpload.DriverState = DriverState.Completed Then Return True
+        If m_driverUpload.DriverState = DriverState.Stopped Then Return True
 
         ' Let's ask the user if they really want to stop this
         Dim sMessage As String = Strings.MessageLocationUploadWizardOkToAbort

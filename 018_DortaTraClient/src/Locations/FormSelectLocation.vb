@@ -56,7 +56,7 @@ Public Class FormSelectLocation
                         If loc.Driver IsNot Nothing Then
                             ' find all parameters with location info
                             loc.Driver.Parameters.OfType(Of DataStructures.Instrumentation.Drivers.ConfigDriverParam) _
-                            .Where(Function(param) Text.RegularExpressions.Regex.Match(param.Key, sLocLinePattern).Success _
+                            .Where(Function(param) System.Text.RegularExpressions.Regex.Match(param.Key, sLocLinePattern).Success _
                             ).Where(Function(param) IsNumeric(param.Value)).Select(Function(param) Integer.Parse(param.Value)).ToList() _
                             .ForEach(Sub(locNum)
                                          ' One contact can be listed under its own LocationID and

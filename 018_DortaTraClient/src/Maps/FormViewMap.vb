@@ -281,7 +281,7 @@ Public Class FormViewMap
         If config Is Nothing OrElse m_ctlView Is Nothing Then Exit Sub
 
         ' A link to this view with the new MapID shows the new map here.
-        Dim dd As New ViewLink(m_ctlView.ViewID, config.MapID)
+        Dim dd As New ViewLink(m_ctlView.ViewID, {config.MapID})
         If dd IsNot Nothing Then dd.Invoke()
     End Sub
 

@@ -591,20 +591,20 @@ Namespace OpcServer
                 AddOrUpdateDaItem(dataSetItemGroup.InstrumentStatusFaultTriggered, itemData)
                 AddOrUpdateDaItem(dataSetItemGroup.LocationStatusFaultTriggered, itemData)
 
-                ' Each fault flag is set when all bits of its LimaStatuses value are present in
+                ' Each fault flag is set when all bits of its StatusBits value are present in
                 ' the point's status. Other bits in the status do not matter.
-                bStatusBool = ((e.CurrentData.DataPoint.Status.Value And DataStructures.Instrumentation.Devices.LimaStatuses.ServiceNeeded) = DataStructures.Instrumentation.Devices.LimaStatuses.ServiceNeeded)
+                bStatusBool = ((e.CurrentData.DataPoint.Status.Value And DataStructures.DataSets.StatusBits.Service) = DataStructures.DataSets.StatusBits.Service)
                 itemData = New Opc.OpcDaItemData(bStatusBool, dataSetStatus.LastUpdated, Opc.OpcDaItemQualities.Good.NonSpecific)
 
                 AddOrUpdateDaItem(dataSetItemGroup.LocationStatusServiceFaultTriggered, itemData)
                 AddOrUpdateDaItem(dataSetItemGroup.InstrumentStatusServiceFaultTriggered, itemData)
 
-                bStatusBool = ((e.CurrentData.DataPoint.Status.Value And DataStructures.Instrumentation.Devices.LimaStatuses.FlowFault) = DataStructures.Instrumentation.Devices.LimaStatuses.FlowFault)
+                bStatusBool = ((e.CurrentData.DataPoint.Status.Value And DataStructures.DataSets.StatusBits.BadFlow) = DataStructures.DataSets.StatusBits.BadFlow)
                 itemData = New Opc.OpcDaItemData(bStatusBool, dataSetStatus.LastUpdated, Opc.OpcDaItemQualities.Good.NonSpecific)
                 AddOrUpdateDaItem(dataSetItemGroup.LocationStatusFlowFaultTriggered, itemData)
                 AddOrUpdateDaItem(dataSetItemGroup.InstrumentStatusFlowFaultTriggered, itemData)
 
-                bStatusBool = ((e.CurrentData.DataPoint.Status.Value And DataStructures.Instrumentation.Devices.LimaStatuses.LaserFault) = DataStructures.Instrumentation.Devices.LimaStatuses.LaserFault)
+                bStatusBool = ((e.CurrentData.DataPoint.Status.Value And DataStructures.DataSets.StatusBits.BadLaser) = DataStructures.DataSets.StatusBits.BadLaser)
                 itemData = New Opc.OpcDaItemData(bStatusBool, dataSetStatus.LastUpdated, Opc.OpcDaItemQualities.Good.NonSpecific)
                 AddOrUpdateDaItem(dataSetItemGroup.LocationStatusLaserFaultTriggered, itemData)
                 AddOrUpdateDaItem(dataSetItemGroup.InstrumentStatusLaserFaultTriggered, itemData)
@@ -721,17 +721,17 @@ Namespace OpcServer
         AddOrUpdateDaItem(dataSetItemGroup.InstrumentStatusFaultTriggered, itemData)
         AddOrUpdateDaItem(dataSetItemGroup.LocationStatusFaultTriggered, itemData)
 
-        itemData = New Opc.OpcDaItemData(((e.CurrentData.DataPoint.Status.Value And DataStructures.Instrumentation.Devices.LimaStatuses.ServiceNeeded) = DataStructures.Instrumentation.Devices.LimaStatuses.ServiceNeeded), e.CurrentData.DataPoint.TimeStamp, Opc.OpcDaItemQualities.Good.NonSpecific)
+        itemData = New Opc.OpcDaItemData(((e.CurrentData.DataPoint.Status.Value And DataStructures.DataSets.StatusBits.Service) = DataStructures.DataSets.StatusBits.Service), e.CurrentData.DataPoint.TimeStamp, Opc.OpcDaItemQualities.Good.NonSpecific)
 
         AddOrUpdateDaItem(dataSetItemGroup.LocationStatusServiceFaultTriggered, itemData)
         AddOrUpdateDaItem(dataSetItemGroup.InstrumentStatusServiceFaultTriggered, itemData)
 
-        itemData = New Opc.OpcDaItemData(((e.CurrentData.DataPoint.Status.Value And DataStructures.Instrumentation.Devices.LimaStatuses.FlowFault) = DataStructures.Instrumentation.Devices.LimaStatuses.FlowFault), e.CurrentData.DataPoint.TimeStamp, Opc.OpcDaItemQualities.Good.NonSpecific)
+        itemData = New Opc.OpcDaItemData(((e.CurrentData.DataPoint.Status.Value And DataStructures.DataSets.StatusBits.BadFlow) = DataStructures.DataSets.StatusBits.BadFlow), e.CurrentData.DataPoint.TimeStamp, Opc.OpcDaItemQualities.Good.NonSpecific)
 
         AddOrUpdateDaItem(dataSetItemGroup.LocationStatusFlowFaultTriggered, itemData)
         AddOrUpdateDaItem(dataSetItemGroup.InstrumentStatusFlowFaultTriggered, itemData)
 
-        itemData = New Opc.OpcDaItemData(((e.CurrentData.DataPoint.Status.Value And DataStructures.Instrumentation.Devices.LimaStatuses.LaserFault) = DataStructures.Instrumentation.Devices.LimaStatuses.LaserFault), e.CurrentData.DataPoint.TimeStamp, Opc.OpcDaItemQualities.Good.NonSpecific)
+        itemData = New Opc.OpcDaItemData(((e.CurrentData.DataPoint.Status.Value And DataStructures.DataSets.StatusBits.BadLaser) = DataStructures.DataSets.StatusBits.BadLaser), e.CurrentData.DataPoint.TimeStamp, Opc.OpcDaItemQualities.Good.NonSpecific)
 
         AddOrUpdateDaItem(dataSetItemGroup.LocationStatusLaserFaultTriggered, itemData)
         AddOrUpdateDaItem(dataSetItemGroup.InstrumentStatusLaserFaultTriggered, itemData)

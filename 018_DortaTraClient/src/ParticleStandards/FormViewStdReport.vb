@@ -124,7 +124,7 @@ Public Class FormViewStdReport
             If Not m_ctlView Is Nothing Then
 
                 'Show the view 
-                Dim view_link As ViewLink = New ViewLink(m_ctlView.ViewID, new_config_report.StdReportID)
+                Dim view_link As ViewLink = New ViewLink(m_ctlView.ViewID, {new_config_report.StdReportID})
                 If Not view_link Is Nothing Then
                     view_link.Invoke()
                 End If

@@ -496,7 +496,7 @@ Namespace ParticleStandards
                     If cfgReport IsNot Nothing Then
 
                         ' Opens the single-setup view for this setup's ID.
-                        viewRequested = New ViewLink(GetType(FormViewStdReport), cfgReport.StdReportID)
+                        viewRequested = New ViewLink(GetType(FormViewStdReport), {cfgReport.StdReportID})
 
                         If viewRequested IsNot Nothing Then
                             viewRequested.Invoke()
@@ -577,7 +577,7 @@ Namespace ParticleStandards
                     Dim viewLink As ViewLink
                     viewLink = New ViewLink( _
                         GetType(FormViewStdReport), _
-                        e.StdReport.StdReportID)
+                        {e.StdReport.StdReportID})
 
                     ' The temporary link serves only as a lookup key by view type and ID. The
                     ' stored entry is what gets updated.
@@ -614,7 +614,7 @@ Namespace ParticleStandards
 
                 viewLink = New ViewLink( _
                     GetType(FormViewStdReport), _
-                    e.StdReport.StdReportID)
+                    {e.StdReport.StdReportID})
 
                 ViewLinkServices.Items.Remove(viewLink)
             End If

@@ -459,7 +459,7 @@ Namespace Properties
             ReadUnitsProperty(cmbUnitsIAQMassConcentration)
             ' Only this combo reads a stored unit; the others show the unit UnitServices reports
             ' as default for their data type.
-            ReadUnitsProperty(cmbUnitsSummationVolume, "summation_volume_unit", DortaTra.DataStructures.DataSets.UnitTypeID.SampleVolumeL)
+            ReadUnitsProperty(cmbUnitsSummationVolume, "summation_volume_unit", DortaTra.DataStructures.DataSets.UnitTypeID.Liters)
 
             ' Display most recent saved summation volume
             Dim summationVolume As String = PropertyManager.Get("summation_volume", 1.0).ToString(DoubleFormat)

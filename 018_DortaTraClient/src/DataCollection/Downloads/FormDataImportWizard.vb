@@ -118,7 +118,7 @@ Public Class FormDataImportWizard
                 m_importer.Unload()
 
                 ' Catch any errors
-                If LoadResult.Error = Global.Instrumentation.Importers.LoadImportFileError.Cancelled Then
+                If LoadResult.Error = Global.Instrumentation.Importers.LoadImportFileError.FileFailure Then
                     e.Cancel = True
                 End If
             End If
@@ -139,7 +139,7 @@ Public Class FormDataImportWizard
         If LoadResult.HasFailed Then
             ' A cancelled load returns to file selection instead of leaving the wizard on a page
             ' it cannot finish.
-            If LoadResult.Error = Global.Instrumentation.Importers.LoadImportFileError.Cancelled Then
+            If LoadResult.Error = Global.Instrumentation.Importers.LoadImportFileError.FileFailure Then
                 ' If we were cancelled, go back to the file selection screen
                 e.NextPage = pgSelectFile
             Else
@@ -253,10 +253,10 @@ Public Class FormDataImportWizard
             If (RecordResult.Error = Global.Instrumentation.Importers.ImportFileRecordError.None) Then
                 ' Synced our imported record
                 m_iImportedRecordCount += 1
-            ElseIf RecordResult.Error = Global.Instrumentation.Importers.ImportFileRecordError.Corrupted Then
+            ElseIf RecordResult.Error = Global.Instrumentation.Importers.ImportFileRecordError.CorruptedRecord Then
                 ' Deal with the corrupted record
                 m_iCorruptedRecordCount += 1
-            ElseIf RecordResult.Error = Global.Instrumentation.Importers.ImportFileRecordError.Skipped Then
+            ElseIf RecordResult.Error = Global.Instrumentation.Importers.ImportFileRecordError.UnknownLocation Then
                 ' Don't do anything - the record was skipped for whatever reason
             Else
 
@@ -331,10 +331,10 @@ Public Class FormDataImportWizard
 
             ' Finally, show our identification panel
             pnlIdentifyInstrumentInfo.Visible = True
-        ElseIf Result.Error = Global.Instrumentation.Importers.LoadImportFileError.BadDatabaseVersion Then
+        ElseIf Result.Error = Global.Instrumentation.Importers.LoadImportFileError.FormatVersionNotSupported Then
             ' Show our version error
             pnlIdentifyVersionError.Visible = True
-        ElseIf Result.Error = Global.Instrumentation.Importers.LoadImportFileError.BadFileFormat Then
+        ElseIf Result.Error = Global.Instrumentation.Importers.LoadImportFileError.WrongFormat Then
             ' Show our identification error
             pnlIdentifyFileFormatError.Visible = True
         Else

@@ -157,7 +157,7 @@ Public Class FormSetupDriverLorledorApc
         '
         '   validate against NI limit - one sec data update
 
-        If Me.chkOneSecDataUpdate.Checked AndAlso Not RealTimeServices.IsNumInstrumentsWithinLimit(m_cfgContact, DriverRt.SampleTimeTypeToCheck.ONE_SEC_DATA_UPDATE) Then
+        If Me.chkOneSecDataUpdate.Checked AndAlso Not RealTimeServices.IsNumInstrumentsWithinLimit(m_cfgContact, DriverRt.SampleTimeTypeToCheck.OneSecDataUpdate) Then
             MessageBox.Show(String.Format(Strings.ErrorRTDriverMaxInstrumentOneSecDataUpdate, 1), MessageBoxType.ERROR)
             Me.chkOneSecDataUpdate.Checked = False
             Me.chkOneSecDataUpdate.Focus()
@@ -169,7 +169,7 @@ Public Class FormSetupDriverLorledorApc
 
         If Me.chkOneSecDataUpdate.Checked = False AndAlso
            iSampleTimeSec < 30 AndAlso
-           Not RealTimeServices.IsNumInstrumentsWithinLimit(m_cfgContact, DriverRt.SampleTimeTypeToCheck.NON_ONE_SEC_DATA_UPDATE_SAMPLE_SMALLER_30SEC) Then
+           Not RealTimeServices.IsNumInstrumentsWithinLimit(m_cfgContact, DriverRt.SampleTimeTypeToCheck.Sub30SecSampleTime) Then
 
             MessageBox.Show(String.Format(Strings.ErrorRTDriverMaxInstrumentSub30Sec, 10, 30), MessageBoxType.ERROR)
 

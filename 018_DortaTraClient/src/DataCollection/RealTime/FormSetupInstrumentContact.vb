@@ -78,8 +78,8 @@ Public Class FormSetupInstrumentContact
         ' CheckedChanged handlers repeat this rule and must stay in step.
         chkBufferDownloadEnable.Enabled = chkEnable.Checked
         chkDeleteBufferEnable.Enabled = chkEnable.Checked AndAlso chkBufferDownloadEnable.Checked
-        ' Every connection type except DconSerial and DconEthernet counts as client, so the download option
-        ' shows for it; the delete option additionally excludes Websocket.
+        ' Every connection type except DconSerial and DconEthernet counts as client, so the download
+        ' option shows for it; the delete option additionally excludes Websocket.
         Dim isClient As Boolean = Not (m_cfgContact.ConnectionType = ConnectionType.DconSerial Or
                                        m_cfgContact.ConnectionType = ConnectionType.DconEthernet)
         Dim isLan As Boolean = isClient And Not (m_cfgContact.ConnectionType = ConnectionType.Websocket)
@@ -143,8 +143,8 @@ Public Class FormSetupInstrumentContact
     Private Sub btnLocationSelect_Click(ByVal sender As Object, e As EventArgs) _
         Handles btnLocationSelect.Click
         Dim isSampler = False
-        ' DconSerial and DconEthernet open the location picker in non-sampler mode; all other types use sampler
-        ' mode.
+        ' DconSerial and DconEthernet open the location picker in non-sampler mode; all other
+        ' types use sampler mode.
         Select Case m_cfgContact.ConnectionType
             Case ConnectionType.DconSerial, ConnectionType.DconEthernet
                 isSampler = False

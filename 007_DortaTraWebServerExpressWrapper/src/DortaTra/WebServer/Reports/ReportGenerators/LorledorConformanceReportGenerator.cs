@@ -27,6 +27,7 @@ namespace DortaTra.WebServer.Reports.ReportGenerators
             Report report = new Report
             {
                 DocumentName = $"{ReportName} - Location {location}",
+                Columns = { "TimeStamp", "channel1", "channel2", "channel3", "channel4" },
                 DataSource = new ObjectDataSource
                 {
                     DataSource = typeof(DortaTraDatabase),
