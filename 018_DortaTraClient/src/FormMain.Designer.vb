@@ -628,7 +628,7 @@ Partial Class FormMain
         DockPaneStripToolWindowGradient1.InactiveTabGradient = TabGradient7
         DockPaneStripSkin1.ToolWindowGradient = DockPaneStripToolWindowGradient1
         DockPanelSkin1.DockPaneStripSkin = DockPaneStripSkin1
-        Me.m_dockPanel.Skin = DockPanelSkin1
+        Me.m_dockPanel.Theme = New WeifenLuo.WinFormsUI.Docking.VS2005Theme(DockPanelSkin1)
         Me.m_dockPanel.TabIndex = 0
         '
         'm_notifyIcon

@@ -127,17 +127,17 @@ Public Class FormMain
         ' width.
         Me.m_dockPanel.DockRightPortion = Me.m_dockPanel.DockLeftPortion
         Me.m_dockPanel.BackColor = ThemeComponentColors.ExpressPanelContainer
-        Me.m_dockPanel.Skin.DockPaneStripSkin.ToolWindowGradient.ActiveCaptionGradient.StartColor = ThemeComponentColors.ExpressSidePanelHeaderGradientBegin
-        Me.m_dockPanel.Skin.DockPaneStripSkin.ToolWindowGradient.ActiveCaptionGradient.EndColor = ThemeComponentColors.ExpressSidePanelHeaderGradientEnd
-        Me.m_dockPanel.Skin.DockPaneStripSkin.ToolWindowGradient.InactiveCaptionGradient.StartColor = Me.m_dockPanel.Skin.DockPaneStripSkin.ToolWindowGradient.ActiveCaptionGradient.StartColor
-        Me.m_dockPanel.Skin.DockPaneStripSkin.ToolWindowGradient.InactiveCaptionGradient.EndColor = Me.m_dockPanel.Skin.DockPaneStripSkin.ToolWindowGradient.ActiveCaptionGradient.EndColor
-        Me.m_dockPanel.Skin.AutoHideStripSkin.TabGradient.LinearGradientMode = Drawing2D.LinearGradientMode.Vertical
-        Me.m_dockPanel.Skin.AutoHideStripSkin.TabGradient.StartColor = ThemeComponentColors.ExpressAutoHideHeaderGradientBegin
-        Me.m_dockPanel.Skin.AutoHideStripSkin.TabGradient.EndColor = ThemeComponentColors.ExpressAutoHideHeaderGradientEnd
-        Me.m_dockPanel.Skin.AutoHideStripSkin.TabGradient.TextColor = SystemColors.ControlText
-        Me.m_dockPanel.Skin.AutoHideStripSkin.DockStripGradient.LinearGradientMode = Drawing2D.LinearGradientMode.Vertical
-        Me.m_dockPanel.Skin.AutoHideStripSkin.DockStripGradient.StartColor = ProfessionalColors.ToolStripGradientBegin
-        Me.m_dockPanel.Skin.AutoHideStripSkin.DockStripGradient.EndColor = ProfessionalColors.ToolStripGradientMiddle
+        Me.m_dockPanel.Theme.Skin.DockPaneStripSkin.ToolWindowGradient.ActiveCaptionGradient.StartColor = ThemeComponentColors.ExpressSidePanelHeaderGradientBegin
+        Me.m_dockPanel.Theme.Skin.DockPaneStripSkin.ToolWindowGradient.ActiveCaptionGradient.EndColor = ThemeComponentColors.ExpressSidePanelHeaderGradientEnd
+        Me.m_dockPanel.Theme.Skin.DockPaneStripSkin.ToolWindowGradient.InactiveCaptionGradient.StartColor = Me.m_dockPanel.Theme.Skin.DockPaneStripSkin.ToolWindowGradient.ActiveCaptionGradient.StartColor
+        Me.m_dockPanel.Theme.Skin.DockPaneStripSkin.ToolWindowGradient.InactiveCaptionGradient.EndColor = Me.m_dockPanel.Theme.Skin.DockPaneStripSkin.ToolWindowGradient.ActiveCaptionGradient.EndColor
+        Me.m_dockPanel.Theme.Skin.AutoHideStripSkin.TabGradient.LinearGradientMode = Drawing2D.LinearGradientMode.Vertical
+        Me.m_dockPanel.Theme.Skin.AutoHideStripSkin.TabGradient.StartColor = ThemeComponentColors.ExpressAutoHideHeaderGradientBegin
+        Me.m_dockPanel.Theme.Skin.AutoHideStripSkin.TabGradient.EndColor = ThemeComponentColors.ExpressAutoHideHeaderGradientEnd
+        Me.m_dockPanel.Theme.Skin.AutoHideStripSkin.TabGradient.TextColor = SystemColors.ControlText
+        Me.m_dockPanel.Theme.Skin.AutoHideStripSkin.DockStripGradient.LinearGradientMode = Drawing2D.LinearGradientMode.Vertical
+        Me.m_dockPanel.Theme.Skin.AutoHideStripSkin.DockStripGradient.StartColor = ProfessionalColors.ToolStripGradientBegin
+        Me.m_dockPanel.Theme.Skin.AutoHideStripSkin.DockStripGradient.EndColor = ProfessionalColors.ToolStripGradientMiddle
 
         ' Initialize docked views/controls
         Me.m_dockTaskPanelContainer.AutoHidePortion = Me.m_dockPanel.DockLeftPortion

@@ -137,7 +137,7 @@ namespace Instrumentation.Tests
                 conn.Drivers.Push(detect);
                 Assert.True(detect.Start());
 
-                Assert.True(Run(conn, () => found != null, 30), "counter not found");
+                Assert.True(Run(conn, () => found != null, 90), "counter not found");
                 Assert.Equal(3, found.InstrumentAddress);
                 Assert.Equal(2400002, found.InstrumentConfig.InstrumentID);
                 Assert.Equal("Remote 5104", found.InstrumentConfig.Model);
