@@ -77,6 +77,8 @@ Public Class FormMain
         ' The designer leaves the menu strip undocked, and it is docked to the top only at run
         ' time.
         Me.m_menuStrip.Dock = DockStyle.Top
+        ' Mono sizes the top tool strip panel for one row only; the toolbar row below the menu needs room too.
+        Me.m_toolStripContainer.TopToolStripPanel.MinimumSize = New Size(0, Me.m_menuStrip.Height + Me.m_toolStrip.Height)
 
         ' Initialize pin roadmap
         Dim iLink = New Viewing.ViewLink(Core.Strings.ViewHome, 0, Viewing.ViewLinkServices.GetViewID(GetType(FormViewMain)), Nothing, Nothing)

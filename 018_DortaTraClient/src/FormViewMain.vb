@@ -46,8 +46,8 @@ Public Class FormViewMain
             lblPrereleaseName.Visible = True
         End If
 
-        'Prevent screen locks when showing graphs
-        SetThreadExecutionState(
+        'Prevent screen locks when showing graphs (a kernel32 call, so on Windows only)
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then SetThreadExecutionState(
             EXECUTION_STATE.ES_DISPLAY_REQUIRED _
             Or EXECUTION_STATE.ES_CONTINUOUS
         )
@@ -180,7 +180,7 @@ Public Class FormViewMain
         ViewLinkServices.Items.Add(link)
 
         'Allow screensaver to come back on
-        SetThreadExecutionState(0)
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then SetThreadExecutionState(0)
 
     End Sub
 

@@ -2,8 +2,9 @@
 // DockPanelSuite 3.1.1 shows docked content only with a theme whose factories draw the pane strips,
 // captions and auto-hide tabs. Written from the client (018 FormMain): the theme takes the
 // designer's DockPanelSkin and draws plain tabs, captions (with an auto-hide pin) and auto-hide tabs
-// in its colours and fonts; the factories that draw nothing of their own (panes, splitters, dock,
-// float and auto-hide windows, drag indicators and outline) are the library's defaults.
+// in its colours and fonts, and lays out the window auto-hidden panes slide out in; the factories
+// that need nothing of a theme (panes, splitters, dock and float windows, drag indicators and
+// outline) are the library's defaults.
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -31,7 +32,6 @@ namespace WeifenLuo.WinFormsUI.Docking
             Extender.DockWindowFactory = defaults.DockWindowFactory;
             Extender.DockPaneSplitterControlFactory = defaults.DockPaneSplitterControlFactory;
             Extender.WindowSplitterControlFactory = defaults.WindowSplitterControlFactory;
-            Extender.AutoHideWindowFactory = defaults.AutoHideWindowFactory;
             Extender.DockIndicatorFactory = defaults.DockIndicatorFactory;
             Extender.DockOutlineFactory = defaults.DockOutlineFactory;
             Extender.PaneIndicatorFactory = defaults.PaneIndicatorFactory;
@@ -40,9 +40,10 @@ namespace WeifenLuo.WinFormsUI.Docking
             Extender.DockPaneStripFactory = new Factory(this);
             Extender.DockPaneCaptionFactory = new Factory(this);
             Extender.AutoHideStripFactory = new Factory(this);
+            Extender.AutoHideWindowFactory = new Factory(this);
         }
 
-        private sealed class Factory : DockPanelExtender.IDockPaneStripFactory, DockPanelExtender.IDockPaneCaptionFactory, DockPanelExtender.IAutoHideStripFactory
+        private sealed class Factory : DockPanelExtender.IDockPaneStripFactory, DockPanelExtender.IDockPaneCaptionFactory, DockPanelExtender.IAutoHideStripFactory, DockPanelExtender.IAutoHideWindowFactory
         {
             private readonly VS2005Theme m_theme;
 
@@ -56,6 +57,39 @@ namespace WeifenLuo.WinFormsUI.Docking
             public DockPaneCaptionBase CreateDockPaneCaption(DockPane pane) => new PaneCaption(pane, m_theme.Skin);
 
             public AutoHideStripBase CreateAutoHideStrip(DockPanel panel) => new AutoHideStrip(panel, m_theme.Skin);
+
+            public DockPanel.AutoHideWindowControl CreateAutoHideWindow(DockPanel panel) => new AutoHideWindow(panel);
+        }
+
+        /// <summary>The window an auto-hidden pane slides out in: the active pane fills it beside a splitter on the inner edge.</summary>
+        private sealed class AutoHideWindow : DockPanel.AutoHideWindowControl
+        {
+            public AutoHideWindow(DockPanel panel) : base(panel)
+            {
+            }
+
+            protected override void OnLayout(LayoutEventArgs levent)
+            {
+                DockPadding.All = 0;
+                if (DockState == DockState.DockLeftAutoHide)
+                    m_splitter.Dock = DockStyle.Right;
+                else if (DockState == DockState.DockRightAutoHide)
+                    m_splitter.Dock = DockStyle.Left;
+                else if (DockState == DockState.DockTopAutoHide)
+                    m_splitter.Dock = DockStyle.Bottom;
+                else if (DockState == DockState.DockBottomAutoHide)
+                    m_splitter.Dock = DockStyle.Top;
+
+                Rectangle displaying = DisplayingRectangle;
+                var hidden = new Rectangle(-displaying.Width, displaying.Y, displaying.Width, displaying.Height);
+                foreach (Control control in Controls)
+                {
+                    var pane = control as DockPane;
+                    if (pane != null)
+                        pane.Bounds = pane == ActivePane ? displaying : hidden;
+                }
+                base.OnLayout(levent);
+            }
         }
 
         internal static void Fill(Graphics g, Rectangle rect, DockPanelGradient gradient)
@@ -303,6 +337,16 @@ namespace WeifenLuo.WinFormsUI.Docking
             protected override void OnRefreshChanges()
             {
                 Invalidate();
+            }
+
+            // The strip spans the whole dock panel and is cut to its edges by a window region,
+            // which Mono's X11 windows ignore: kept behind the dock windows, it covers only the
+            // edges they leave free.
+            protected override void OnLayout(LayoutEventArgs levent)
+            {
+                base.OnLayout(levent);
+                if (Parent != null && Parent.Controls.GetChildIndex(this) != Parent.Controls.Count - 1)
+                    SendToBack();
             }
 
             protected override void OnPaint(PaintEventArgs e)

@@ -1,4 +1,5 @@
 Namespace DataSets
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class FormSelectDataSets
     Inherits System.Windows.Forms.Form
 

@@ -49,7 +49,6 @@ Namespace Database
             '
             'btnOK
             '
-            Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
             resources.ApplyResources(Me.btnOK, "btnOK")
             Me.btnOK.Name = "btnOK"
             '

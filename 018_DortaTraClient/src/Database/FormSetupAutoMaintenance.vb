@@ -83,7 +83,7 @@ Partial Public Class FormSetupAutoMaintenance
     End Sub
 
     ''' <summary>
-    ''' The OK button's DialogResult is reset to None at the start so that any Exit Sub keeps the
+    ''' The dialog result is reset to None at the start so that any Exit Sub keeps the
     ''' dialog open. OK is set again only after every step has finished.
     ''' </summary>
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click

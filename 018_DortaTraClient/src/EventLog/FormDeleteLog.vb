@@ -26,7 +26,7 @@ Public Class FormDeleteLog
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
-        ' The OK button's DialogResult would otherwise close the dialog on click; None keeps it
+        ' None keeps the dialog
         ' open after a declined confirmation, failed authentication or failed deletion, and OK is
         ' set only after success.
         DialogResult = DialogResult.None

@@ -130,7 +130,6 @@ Partial Class FormSetupEventLog
 		'
 		'btnOK
 		'
-		Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
 		resources.ApplyResources(Me.btnOK, "btnOK")
 		Me.btnOK.Name = "btnOK"
 		'

@@ -106,7 +106,7 @@ Public Class FormSetupEventLog
 	End Sub
 
 	''' <summary>
-	''' The button's DialogResult would close the form; it stays open until every check passes.
+	''' The form stays open until every check passes.
 	''' </summary>
 	Private Sub btnOK_Click(ByVal sender As System.Object,
 							ByVal e As System.EventArgs) Handles btnOK.Click

@@ -237,10 +237,10 @@ Public Class FormSetupStdReport
 
         If cmbStandard.SelectedItem IsNot Nothing Then
             Dim std As StdRules = CType(cmbStandard.SelectedItem, StdRules)
-            ' The standard is matched by exact name. These two flags decide whether operator and
+            ' The standard is matched by the name its rules give. These two flags decide whether operator and
             ' test time are shown and required, and how particle sizes are filtered.
-            b_IsISO14644_1_2015 = (std.StandardName = "ISO 14644-1:2015")
-            b_IsEUGMPAnnex1_2009 = (std.StandardName = "EU GMP Annex 1 (2009)")
+            b_IsISO14644_1_2015 = (std.StandardName = Global.DortaTra.Core.Strings.ParticleStandardTypeIso14644_1_2015)
+            b_IsEUGMPAnnex1_2009 = (std.StandardName = Global.DortaTra.Core.Strings.ParticleStandardTypeEuGmpAnnex1_2009)
 
             If b_IsISO14644_1_2015 Then
                 lblOperator.Visible = True
@@ -514,7 +514,7 @@ Public Class FormSetupStdReport
 
             'verify if M descriptor too is selected
             index = -1
-            For i As Integer = 0 To lstParticleSizes.CheckedItems.Count - 1 Step 2
+            For i As Integer = 0 To lstParticleSizes.CheckedItems.Count - 1 Step 1
                 If (CType(lstParticleSizes.CheckedItems(i), DataStructures.DataSets.DataType).TypeString = "5.0") Then
                     index = i
                     i = lstParticleSizes.CheckedItems.Count

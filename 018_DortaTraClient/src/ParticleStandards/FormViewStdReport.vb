@@ -396,9 +396,8 @@ Public Class FormViewStdReport
 
         'Create a report
         If Not m_reportBuilder Is Nothing Then
-            ' This is an exact string match. Any other StandardType value, including variants of
-            ' this text, is built by the general builder.
-            If m_reportBuilder.Config.StandardType = "ISO 14644-1:2015" Then
+            ' The type ISO 14644-1:2015's rules set; any other StandardType is built by the general builder.
+            If m_reportBuilder.Config.StandardType = Global.DortaTra.Core.Strings.ParticleStandardTypeIso14644_1_2015 Then
                 Dim builder_2015 As New ReportBuilder14644_2015
                 builder_2015.Config = m_reportBuilder.Config
                 ' The 2015 builder writes into the same spreadsheet control and uses the same

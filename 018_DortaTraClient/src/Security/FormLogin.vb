@@ -105,7 +105,7 @@ Public Class FormLogin
                 ' Retry attempts still remain: increment retry count, clear password, and keep dialog open.
                 m_iRetryCount += 1
                 txtPassword.Text = String.Empty
-                ' None overrides the OK result that btnOK would otherwise close the dialog with.
+                ' None keeps the dialog open (btnOK carries no DialogResult: Mono would close on it).
                 Me.DialogResult = Windows.Forms.DialogResult.None
             Else
                 ' Maximum number of retries exceeded.

@@ -57,8 +57,8 @@ Public Class FormSetupAppLogin
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
 
-        ' btnOK closes the dialog by default, so the result is cleared first; failed
-        ' authentication then keeps the dialog open with nothing saved.
+        ' The result stays None until the end, so failed authentication keeps the dialog open
+        ' with nothing saved.
         Me.DialogResult = DialogResult.None
 
         ' check current authentication

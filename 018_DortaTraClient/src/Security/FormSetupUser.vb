@@ -206,7 +206,6 @@ Public Class FormSetupUser
     End Sub
 
     ''' <summary>
-    ''' btnOK carries DialogResult.OK from the designer, so clicking it would close the dialog.
     ''' Resetting to None keeps the dialog open on every early Exit Sub below; only a successful
     ''' authentication sets OK again.
     ''' </summary>

@@ -102,7 +102,7 @@ Partial Public Class FormViewRealTime
         AddHandler m_logViewUpdateWorker.Elapsed, New ElapsedEventHandler(AddressOf LogViewUpdateHandler)
         m_logViewUpdateWorker.AutoReset = True
         m_logViewUpdateWorker.Start()
-        SetThreadExecutionState(EXECUTION_STATE.ES_CONTINUOUS And EXECUTION_STATE.ES_SYSTEM_REQUIRED)
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then SetThreadExecutionState(EXECUTION_STATE.ES_CONTINUOUS And EXECUTION_STATE.ES_SYSTEM_REQUIRED)
 
     End Sub
 
@@ -702,13 +702,15 @@ Partial Public Class FormViewRealTime
     ''' </summary>
     Private Sub SortTree()
         Dim nodeSel As TreeNode
-        Dim ScrollVertValue As Integer = GetScrollPos(CInt(treeSetup.Handle), eScrollBar.sbVertical)
-        Dim ScrollHorValue As Integer = GetScrollPos(CInt(treeSetup.Handle), eScrollBar.sbHorizontal)
+        ' USER32 exists on Windows only; elsewhere the sort runs without keeping the scroll position.
+        Dim bWin32 As Boolean = Environment.OSVersion.Platform = PlatformID.Win32NT
+        Dim ScrollVertValue As Integer = If(bWin32, GetScrollPos(CInt(treeSetup.Handle), eScrollBar.sbVertical), 0)
+        Dim ScrollHorValue As Integer = If(bWin32, GetScrollPos(CInt(treeSetup.Handle), eScrollBar.sbHorizontal), 0)
         nodeSel = treeSetup.SelectedNode
         treeSetup.Sort()
         treeSetup.SelectedNode = nodeSel
-        SetScrollPos(treeSetup.Handle, eScrollBar.sbVertical, ScrollVertValue, True)
-        SetScrollPos(treeSetup.Handle, eScrollBar.sbHorizontal, ScrollHorValue, True)
+        If bWin32 Then SetScrollPos(treeSetup.Handle, eScrollBar.sbVertical, ScrollVertValue, True)
+        If bWin32 Then SetScrollPos(treeSetup.Handle, eScrollBar.sbHorizontal, ScrollHorValue, True)
 
     End Sub
 
@@ -1472,7 +1474,8 @@ Partial Public Class FormViewRealTime
                                                 scrollData.nPos = 0
                                                 scrollData.nPage = 0
 
-                                                GetScrollInfo(lstLog.Handle.ToInt32(), SB_VERT, scrollData)
+                                                ' Without USER32 (not Windows) the defaults above keep the last row in view.
+                                                If Environment.OSVersion.Platform = PlatformID.Win32NT Then GetScrollInfo(lstLog.Handle.ToInt32(), SB_VERT, scrollData)
 
                                                 ' Auto-scrolls only when the view was already at the
                                                 ' bottom. For example, nMax 120, nPage 20 and nPos

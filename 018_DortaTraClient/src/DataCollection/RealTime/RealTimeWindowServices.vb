@@ -1,4 +1,4 @@
-Imports DortaTra.Client.Security
+﻿Imports DortaTra.Client.Security
 Imports DortaTra.Client.Locations
 Imports DortaTra.WinForms
 Imports Security
@@ -7,6 +7,9 @@ Namespace DataCollection.RealTime
     Public Class RealTimeWindowServices
 
         Private Sub New()
+        End Sub
+
+        Shared Sub New()
             AddHandler AppInfo.MainFormChanged, AddressOf AppInfo_MainFormChanged
         End Sub
 
