@@ -637,6 +637,9 @@ namespace Bribelio.WinForms
 
             // Remove any existing groups
            
+            // Held in one update: Mono lays the items out on every group added, while they still
+            // point at the groups just cleared, and divides by zero.
+            m_listView.BeginUpdate();
             m_listView.Groups.Clear();
 
             // Update the ListView's group collection with our new groups
@@ -670,6 +673,7 @@ namespace Bribelio.WinForms
             {
                 pair.Item1.Group = pair.Item2;
             }
+            m_listView.EndUpdate();
         }
 
         #endregion

@@ -64,8 +64,8 @@ namespace ApexZInstrument
             Port = port;
             Generation = firmware.StartsWith("1.", StringComparison.Ordinal) ? 1 : 2;
             Name = "ApexZ-" + port.ToString(CultureInfo.InvariantCulture);
-            Model = "APEXZ3";
-            SerialNumber = "Z3" + port.ToString("000000", CultureInfo.InvariantCulture);
+            Model = "ApexZ3";
+            SerialNumber = "3" + port.ToString("000000", CultureInfo.InvariantCulture);
             Build(sampleTime);
             Audit("system", "Power on", "Instrument started with firmware " + firmware);
         }

@@ -65,7 +65,7 @@ namespace LORLEDOR.Communication.Socket.Tests
                 Assert.True(instrument.Driver.Initialize(TimeSpan.FromSeconds(4), TimeSpan.FromSeconds(2), TimeSpan.FromSeconds(3)));
 
                 Assert.Equal(6, instrument.Driver.Channels.Count);
-                Assert.Equal("APEXZ3", Read(instrument.Driver, "Model Name"));
+                Assert.Equal("ApexZ3", Read(instrument.Driver, "Model Name"));
                 Assert.Equal(firmware, Read(instrument.Driver, "Firmware Version"));
                 Assert.Equal(1, Read(instrument.Driver, "Location Number"));
                 // Each timing write reached the instrument, and none undid another.

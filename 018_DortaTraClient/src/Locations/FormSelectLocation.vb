@@ -162,7 +162,7 @@ Public Class FormSelectLocation
             Return Me.m_iLocID
         End Get
         Set(ByVal value As Integer)
-            If Me.m_iLocID < 1 OrElse Me.m_iLocID > 999 Then Me.m_iLocID = 1
+            If value < 1 OrElse value > 999 Then value = 1
             Me.m_iLocID = value
         End Set
     End Property

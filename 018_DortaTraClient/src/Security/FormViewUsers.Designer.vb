@@ -1,4 +1,5 @@
 Namespace Security
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class FormViewUsers
     Inherits System.Windows.Forms.Form
 
