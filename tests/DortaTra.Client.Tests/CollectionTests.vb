@@ -244,6 +244,16 @@ Public Class CollectionTests
     End Sub
 
     <Fact>
+    Public Sub DownloadWizardOpensOnItsWelcomePage()
+        ' The wizard shows each page while InitializeComponent adds it, before Load makes the drivers.
+        Using wiz As New FormDataDownloadWizard
+            wiz.Show()
+            Dim main = Ctl(Of Bribelio.WinForms.Wizard)(wiz, "wizMain")
+            Assert.Equal(0, main.Pages.IndexOf(main.CurrentPage))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub LocationUploadWritesTheNamesIntoTheCounter()
         For Each halved As Boolean In {False, True}
             Dim device As New StarDevice With {.SerialNumber = 2410002 + If(halved, 1, 0), .LocationNamesHalved = halved}

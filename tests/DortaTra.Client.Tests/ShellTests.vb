@@ -18,7 +18,7 @@ Public Class ShellTests
         Dim sText As String = Nothing
         Dim h As EventHandler = Nothing
         h = Sub(s, e)
-                Dim f As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Visible)
+                Dim f As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Visible AndAlso x.GetType().Name = "MessageBoxForm")
                 If f Is Nothing Then Return
                 RemoveHandler Application.Idle, h
                 ' The message box form keeps its text in a private field.

@@ -80,7 +80,7 @@ Public Class AlarmLogReader
                                            New AlarmStatus(reader.GetInt32(3)),
                                            reader.GetInt32(4),
                                            If(reader.IsDBNull(5), String.Empty, reader.GetString(5)))
-            entry.Acknowledgements = ackReader.AckHistories.GetByAlarmEntryID(entry.ID)
+            entry.Acknowledgements = If(ackReader.AckHistories.GetByAlarmEntryID(entry.ID), entry.Acknowledgements)
             m_colEntries.Add(entry)
         End While
         reader.Close()

@@ -427,6 +427,9 @@ Public Class FormMapEditor
   ''' Updates the map items UI elements.
   ''' </summary>
   Private Sub UpdatePanelMapItems()
+    ' Setup and delete act on the selected item, so they are usable only while one is selected.
+    lnkSetupItem.Enabled = m_mapController IsNot Nothing AndAlso m_mapController.SelectedItem IsNot Nothing
+    lnkDeleteItem.Enabled = lnkSetupItem.Enabled
 
   End Sub
 #End Region ' UpdatePanelMapItems() Function

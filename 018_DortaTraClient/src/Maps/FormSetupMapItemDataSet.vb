@@ -24,7 +24,8 @@ Public Class FormSetupMapItemDataSet
     End Sub
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
-
+        ' The item is shown read-only, so OK only closes; the caller reads nothing back.
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     'PROPERTIES

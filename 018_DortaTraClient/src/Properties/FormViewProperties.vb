@@ -785,7 +785,7 @@ Namespace Properties
 
             ' Get old value
             If TypeOf (defaultValue) Is Integer Then
-                oldVal = PropertyManager.Get(sPropKey, CType(defVal, Integer)).ToString(DoubleFormat)
+                oldVal = PropertyManager.Get(sPropKey, CType(defVal, Integer)).ToString()
                 ' Compare format
                 If Not Integer.TryParse(newVal, newIntegerValue) Then
                     bIsValid = False

@@ -46,8 +46,12 @@ Public Class FormAutoLogout
             ' Update text
             UpdateText()
 
-            ' Flash dialog
-            FlashWindow(Process.GetCurrentProcess.MainWindowHandle.ToInt32, 1)
+            ' Flash dialog (user32 is absent under Mono: the countdown goes on without it)
+            Try
+                FlashWindow(Process.GetCurrentProcess.MainWindowHandle.ToInt32, 1)
+            Catch ex As Exception
+                Logging.DiagnosticServices.Log(ex)
+            End Try
         Else
             ' Timeout reached: stop timer and close dialog
             timCountDown.Stop()

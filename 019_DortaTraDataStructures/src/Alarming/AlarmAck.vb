@@ -122,10 +122,11 @@ Namespace Alarming
 
         ''' <summary>
         ''' Inserts the ack before the first one entered earlier, so the list stays newest first
-        ''' whatever order the acks arrive in.
+        ''' whatever order the acks arrive in. An ack already in the list is not added again.
         ''' </summary>
         Public Sub Add(ack As AlarmAck)
-            If (ack Is Nothing) Then
+            ' The writer's event and the acknowledging dialog both add the same new ack; keep one.
+            If (ack Is Nothing) OrElse m_listAcks.Contains(ack) Then
                 Return
             End If
 

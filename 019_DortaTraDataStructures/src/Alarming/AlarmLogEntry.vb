@@ -9,7 +9,7 @@ Imports System
 Namespace Alarming
     ''' <summary>
     ''' One row of the alarm log: a data set's alarm status changed from LastAlarmStatus to
-    ''' AlarmStatus at TimeStamp. Acknowledgements stays Nothing until one is loaded or written.
+    ''' AlarmStatus at TimeStamp. Acknowledgements starts as an empty history, which FormAlarmAck needs.
     ''' </summary>
     Public Class AlarmLogEntry
         Private m_iID As Integer
@@ -34,6 +34,7 @@ Namespace Alarming
             m_statusAlarmLast = statusAlarmLast
             m_iDataSetID = iDataSetID
             m_sMessage = sMessage
+            m_historyAcks = New AlarmAckHistory(iID)
         End Sub  '  New
 
 

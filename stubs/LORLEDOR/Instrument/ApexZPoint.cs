@@ -129,6 +129,19 @@ namespace LORLEDOR.Instrument.Class.ApexZPoint
             if (DateTime.TryParse(text("Calibration Due Date"), out date)) settings.CalibrationDueDate = date;
             bool usersEnabled;
             if (bool.TryParse(text("Users Enabled"), out usersEnabled)) ApexZDeviceStatus.UsersEnabled = usersEnabled;
+            // The particle channels (numbered from 1 as the samples number them), which the data
+            // collector maps each sample's channels by.
+            IDictionary<string, ISetting> layout = driver.Read((IEnumerable<string>)new[] { "Channel Labels", "Channel Enables" }, null);
+            var labels = (layout != null && layout.ContainsKey("Channel Labels") ? layout["Channel Labels"]?.Data as System.Collections.IEnumerable : null)?.Cast<object>().Select(o => o?.ToString()).ToList();
+            var enables = (layout != null && layout.ContainsKey("Channel Enables") ? layout["Channel Enables"]?.Data as System.Collections.IEnumerable : null)?.Cast<object>().ToList();
+            if (labels != null && labels.Count > 0)
+            {
+                Structure.Channels = labels.Select((label, i) => new ChannelSettings
+                {
+                    Id = i + 1, ChannelType = "Particle", Name = label, Label = label, Units = "#",
+                    Enabled = enables == null || i >= enables.Count || Convert.ToBoolean(enables[i]),
+                }).ToList();
+            }
             Structure.Status.Initialized = true;
             Structure.Status.Communicating = true;
             RaiseMessage(MessageType.UpdateSettings, Structure);

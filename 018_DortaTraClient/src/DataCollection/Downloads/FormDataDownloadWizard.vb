@@ -163,7 +163,8 @@ Partial Public Class FormDataDownloadWizard
         pbarConnecting.Value = pbarConnecting.Minimum
         wizMain.NextButtonEnabled = False
 
-        m_driverDetect.Start()
+        ' The wizard shows each page as it is added, before Load has made the drivers.
+        If (m_driverDetect IsNot Nothing) Then m_driverDetect.Start()
         timService.Start()
     End Sub
 
@@ -194,6 +195,7 @@ Partial Public Class FormDataDownloadWizard
         Dim iAddress As Integer
         If Not Integer.TryParse(lblConnectingAddress.Text, iAddress) Then iAddress = 1
 
+        If (m_driverDownload Is Nothing) Then Return
         m_driverDownload.InstrumentAddress = iAddress
         m_driverDownload.Start()
         timService.Start()

@@ -1344,7 +1344,7 @@ namespace DortaTra.Core {
         }
         
         /// <summary>
-        ///   Looks up a localized string similar to Archive Databases (*.db;*.mdb)|*.db;*.mdb|All Files (*.*)|*.....
+        ///   Looks up a localized string similar to Archive Databases (*.da3;*.dat)|*.da3;*.dat|All Files (*.*)|*.....
         /// </summary>
         public static string DatabaseOpenArchiveAllFileFilter {
             get {
@@ -1389,7 +1389,7 @@ namespace DortaTra.Core {
         }
         
         /// <summary>
-        ///   Looks up a localized string similar to SQLite Archive Databases (*.db)|*.db|All Files (*.*)|*.*.
+        ///   Looks up a localized string similar to SQLite Archive Databases (*.da3)|*.da3|All Files (*.*)|*.*.
         /// </summary>
         public static string DatabaseSaveSqliteArchiveFileFilter {
             get {
