@@ -130,7 +130,7 @@ Public Class SecurityAdminTests
 
     <Fact>
     Public Sub AutoLogoutFollowsTheUserTimeAndLoginSwitchAndItsWarningCountsDown()
-        Dim ctl As AutoLogoutController = SecurityWindowServices.AutoLogout
+        Dim alc As AutoLogoutController = SecurityWindowServices.AutoLogout
         Dim main As New Form
         Dim h As IntPtr = main.Handle
         AppInfo.MainForm = main
@@ -140,19 +140,19 @@ Public Class SecurityAdminTests
             PropertyManager.Set("login_enable", True)
             cfg.AutoLogoutTime = 3
             UserServices.CurrentUser = cfg
-            Assert.True(ctl.Enabled)
-            Assert.Equal(3, ctl.IntervalInMinutes)
+            Assert.True(alc.Enabled)
+            Assert.Equal(3, alc.IntervalInMinutes)
             ' Logins switched off stop the countdown; switched on again restart it.
             PropertyManager.Set("login_enable", False)
-            Assert.False(ctl.Enabled)
+            Assert.False(alc.Enabled)
             PropertyManager.Set("login_enable", True)
-            Assert.True(ctl.Enabled)
+            Assert.True(alc.Enabled)
             ' A user without a time has none.
             cfg.AutoLogoutTime = 0
             UserServices.Update(cfg.UserID)
-            Assert.False(ctl.Enabled)
+            Assert.False(alc.Enabled)
             UserServices.CurrentUser = Nothing
-            Assert.False(ctl.Enabled)
+            Assert.False(alc.Enabled)
         Finally
             PropertyManager.Set("login_enable", False)
             UserServices.CurrentUser = god
