@@ -15,7 +15,8 @@ unsafe partial class AppCallback
         // value is converted to a VARIANT that the native cache takes over.
         IntPtr ptr = Marshal.StringToHGlobalAuto(ItemID);
         Marshal.GetNativeVariantForObject(Value, new IntPtr(&value));
-        retVal = AddCacheItem(cache, AppItemHandle, (char*)(void*)ptr, &value, Quality, TimeStamp.ToFileTime());
+        // Items not yet measured carry DateTime.MinValue, before the FILETIME epoch: they go in as time 0.
+        retVal = AddCacheItem(cache, AppItemHandle, (char*)(void*)ptr, &value, Quality, TimeStamp.Year < 1601 ? 0 : TimeStamp.ToFileTime());
         Marshal.FreeHGlobal(ptr);
 
         return retVal;
@@ -27,6 +28,6 @@ unsafe partial class AppCallback
         COpcDaCache* cache = GetCache();
 
         Marshal.GetNativeVariantForObject(Value, new IntPtr(&value));
-        return SetCacheItemValue(cache, AppItemHandle, &value, Quality, TimeStamp.ToFileTime());
+        return SetCacheItemValue(cache, AppItemHandle, &value, Quality, TimeStamp.Year < 1601 ? 0 : TimeStamp.ToFileTime());
     }
 };

@@ -314,7 +314,7 @@ Public Class Main
     ' Check for other processes with the same name
     Dim instances() = Process.GetProcessesByName(currentProcess.ProcessName)
     ' Under Mono other instances are named after the runtime and hold this executable as a module.
-    If Type.GetType("Mono.Runtime") IsNot Nothing Then instances = instances.Concat(Process.GetProcessesByName("mono-sgen").Where(Function(p) p.Id <> currentProcess.Id AndAlso p.Modules.Cast(Of ProcessModule).Any(Function(m) m.FileName = GetType(Main).Assembly.Location))).ToArray()
+    If Type.GetType("Mono.Runtime") IsNot Nothing Then instances = instances.Concat(Process.GetProcessesByName("mono-sgen").Where(Function(p) IsThisExecutable(p, currentProcess))).ToArray()
     ' An upper bound of 0 or less means at most one process has this name, which is this one.
     ' Processes whose name contains "vshost" always pass.
     If currentProcess.ProcessName.Contains("vshost") OrElse instances.GetUpperBound(0) <= 0 Then
@@ -420,4 +420,14 @@ Public Class Main
     ' exit program
     Application.Exit()
   End Sub
+
+  ' A process that ended or can't be read is not another instance.
+  Private Shared Function IsThisExecutable(ByVal p As Process, ByVal currentProcess As Process) As Boolean
+    Try
+      Return p.Id <> currentProcess.Id AndAlso p.Modules.Cast(Of ProcessModule).Any(Function(m) m.FileName = GetType(Main).Assembly.Location)
+    Catch ex As Exception
+      Return False
+    End Try
+  End Function
+
 End Class

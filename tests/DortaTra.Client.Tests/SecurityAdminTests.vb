@@ -72,7 +72,7 @@ Public Class SecurityAdminTests
                                                Ctl(Of TextBox)(f, "txtPassword").Text = password
                                                ' Three wrong passwords: the dialog stays up twice, then aborts.
                                                For i As Integer = 1 To 3
-                                                   If f.Visible Then Ctl(Of Button)(f, "btnOK").PerformClick()
+                                                   If f.DialogResult = DialogResult.None Then Ctl(Of Button)(f, "btnOK").PerformClick()
                                                Next
                                            End Sub)
         Try
@@ -103,7 +103,7 @@ Public Class SecurityAdminTests
                                                             For Each pw As String In {"first01", "second02"}
                                                                 Ctl(Of TextBox)(f, "txtPassword").Text = pw
                                                                 Ctl(Of TextBox)(f, "txtConfirm").Text = pw
-                                                                If f.Visible Then Ctl(Of Button)(f, "btnOK").PerformClick()
+                                                                If f.DialogResult = DialogResult.None Then Ctl(Of Button)(f, "btnOK").PerformClick()
                                                             Next
                                                         End Sub)
             Try

@@ -846,7 +846,8 @@ Namespace OpcServer
       'where as UpdatedDaItem event only will be called for the configuration object that is changing, not all objects contained 
       'within the configuration object when loading from a file.  So we need to update items for all changed and become aware
       'of all added items...we want to preserve the time sent to opc data, not modify it to a new time.
-      s_cfgOpcServer_UpdatedDaItem(sender, e)
+      If e Is Nothing OrElse e.Config Is Nothing Then Exit Sub
+      QueueCommand(New OpcServerCommandAddDaItem(s_opcServerController, e.Config))
     End Sub
 
     Private Shared Sub s_cfgOpcServer_UpdatedDaItem(sender As Object, e As EventArgsConfigOpcDaItem) Handles s_cfgOpcServer.UpdatedDaItem
