@@ -253,6 +253,9 @@ Public Class Main
       End If
     End If
 
+    ' the automatic logout follows the main form, so it must exist before it
+    Security.SecurityWindowServices.AutoLogout.Reset()
+
     ' create form
     AppInfo.MainForm = New FormMain
 
