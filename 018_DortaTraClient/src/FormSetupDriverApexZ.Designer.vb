@@ -127,7 +127,6 @@ Partial Class FormSetupDriverApexZ
         '
         'btnOK
         '
-        Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnOK.ImeMode = System.Windows.Forms.ImeMode.NoControl
         Me.btnOK.Location = New System.Drawing.Point(163, 293)
         Me.btnOK.Name = "btnOK"

@@ -106,8 +106,8 @@ Public Class FormSetupDriverApexZ
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
 
-        ' Clear the designer's OK result first, so a rejected value keeps the dialog open; OK is
-        ' set only after both values are saved.
+        ' None keeps the dialog open on a rejected value (btnOK carries no DialogResult: Mono would
+        ' close on it); OK is set only after both values are saved.
         Me.DialogResult = Windows.Forms.DialogResult.None
         If m_cfgDriver Is Nothing OrElse m_cfgDriver.Parameters Is Nothing Then Exit Sub
 

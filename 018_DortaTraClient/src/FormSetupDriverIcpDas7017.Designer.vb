@@ -372,7 +372,6 @@ Partial Class FormSetupDriverIcpDas7017
         '
         'btnOK
         '
-        Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnOK.ImeMode = System.Windows.Forms.ImeMode.NoControl
         Me.btnOK.Location = New System.Drawing.Point(192, 322)
         Me.btnOK.Name = "btnOK"

@@ -114,9 +114,8 @@ Public Class FormSetupDriverIcpDas7017
         Dim iSampleTime As Integer
         Dim txtChannel As TextBox
 
-        ' Clear the result first so that any early return below keeps the dialog open. btnOK
-        ' is marked DialogResult.OK in the designer, and without this the form would close
-        ' with OK even when validation fails.
+        ' None keeps the dialog open on any early return below (btnOK carries no DialogResult:
+        ' Mono would close on it).
         DialogResult = DialogResult.None
 
         If m_cfgDriver Is Nothing OrElse m_cfgDriver.Parameters Is Nothing Then

@@ -258,7 +258,6 @@ Partial Class FormSetupDriverIcpDas7017Channel
         '
         'btnOK
         '
-        Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnOK.ImeMode = System.Windows.Forms.ImeMode.NoControl
         Me.btnOK.Location = New System.Drawing.Point(208, 195)
         Me.btnOK.Name = "btnOK"

@@ -185,8 +185,8 @@ Public Class FormSetupDriverIcpDas7017Channel
         Dim item As WinForms.ComboBoxItem
         Dim dtypeData As DataType = DataTypes.None
         Dim unitsData As Units = UnitTypes.None
-        ' Clears the OK button's preset result so the dialog stays open when a check fails below.
-        ' It becomes OK only at the end, once every field has passed.
+        ' None keeps the dialog open when a check fails below (btnOK carries no DialogResult: Mono
+        ' would close on it). It becomes OK only at the end, once every field has passed.
         Me.DialogResult = DialogResult.None
 
         ' Validate

@@ -768,7 +768,6 @@ Partial Class FormSetupDriverIcpDas7045
         '
         'btnOK
         '
-        Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnOK.ImeMode = System.Windows.Forms.ImeMode.NoControl
         Me.btnOK.Location = New System.Drawing.Point(191, 501)
         Me.btnOK.Name = "btnOK"

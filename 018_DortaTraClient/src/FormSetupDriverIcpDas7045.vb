@@ -556,9 +556,8 @@ Public Class FormSetupDriverIcpDas7045
         Dim sParamName As String
         Dim iSampleTime As Integer
 
-        ' The designer gives this button DialogResult.OK, which WinForms applies before Click
-        ' runs. Resetting it to None keeps the form open if the config is missing. OK is restored
-        ' only after every parameter has been written.
+        ' None keeps the form open if the config is missing (btnOK carries no DialogResult: Mono
+        ' would close on it). OK is set only after every parameter has been written.
         DialogResult = DialogResult.None
         If (m_cfgDriver Is Nothing) OrElse (m_cfgDriver.Parameters Is Nothing) Then
             Return

@@ -13,8 +13,9 @@ Public Class FormAddAlarmTrigger
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
 
         Dim fSuccess As Boolean = False
-        ' Clears the OK result the button would otherwise close with. The form only closes once a
-        ' config is actually created, so cancelling the setup dialog keeps this one open.
+        ' None keeps the dialog open (btnOK carries no DialogResult: Mono would close on it). The
+        ' form only closes once a config is actually created, so cancelling the setup dialog keeps
+        ' this one open.
         Me.DialogResult = Windows.Forms.DialogResult.None
 
         If radAlarmTrigger.Checked Then

@@ -150,8 +150,8 @@ Namespace Alarming
 
         Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
 
-            ' btnOK carries DialogResult OK, which would close the form on any click. Resetting it
-            ' keeps the dialog open unless a branch below sets a result.
+            ' None keeps the dialog open unless a branch below sets a result (btnOK carries no
+            ' DialogResult: Mono would close on it).
             Me.DialogResult = System.Windows.Forms.DialogResult.None
 
             If (m_logEntry Is Nothing) Then

@@ -160,9 +160,8 @@ Public Class FormSetupAlarmAckOptions
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOK.Click
-        ' btnOK has DialogResult.OK set in the designer, so it is cleared first. Otherwise the
-        ' form would close even when sign-in fails or a check below exits early. It is set back to
-        ' OK only after every save step has run.
+        ' None keeps the dialog open when sign-in fails or a check below exits early (btnOK carries
+        ' no DialogResult: Mono would close on it). It is set to OK only after every save step has run.
         DialogResult = DialogResult.None
 
         ' If sign-in fails, nothing is saved and the dialog stays open.

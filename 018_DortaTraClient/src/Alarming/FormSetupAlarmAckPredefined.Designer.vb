@@ -48,7 +48,6 @@ Partial Class FormSetupAlarmAckPredefined
         'btnOK
         '
         resources.ApplyResources(Me.btnOK, "btnOK")
-        Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnOK.Name = "btnOK"
         '
         'btnCancel

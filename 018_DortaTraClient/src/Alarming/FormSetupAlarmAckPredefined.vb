@@ -27,7 +27,7 @@ Public Class FormSetupAlarmAckPredefined
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOK.Click
-        ' btnOK carries DialogResult OK; None keeps the dialog open on a failed check.
+        ' None keeps the dialog open on a failed check (btnOK carries no DialogResult: Mono would close on it).
         DialogResult = DialogResult.None
 
         If m_cfgAck Is Nothing Then Return

@@ -71,8 +71,8 @@ Public Class FormSetupAlarmLog
     End Sub
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
-        ' Set to None first so the button's own DialogResult.OK does not close the dialog when a
-        ' check below fails. Only the last line sets OK again.
+        ' None keeps the dialog open when a check below fails (btnOK carries no DialogResult: Mono
+        ' would close on it). Only the last line sets OK.
         DialogResult = DialogResult.None
         btnOK.Focus()
 

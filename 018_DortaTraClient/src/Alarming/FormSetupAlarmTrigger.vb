@@ -460,10 +460,9 @@ Public Class FormSetupAlarmTrigger
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
 
-        ' The designer gives btnOK a DialogResult of OK, so clicking it would close the dialog by
-        ' itself. Resetting to None keeps the dialog open when any check below returns early. Only
-        ' the assignment near the end, after validation and authentication succeed, closes it with
-        ' OK.
+        ' None keeps the dialog open when any check below returns early (btnOK carries no
+        ' DialogResult: Mono would close on it). Only the assignment near the end, after validation
+        ' and authentication succeed, closes it with OK.
         Me.DialogResult = System.Windows.Forms.DialogResult.None
 
         If Not m_cfgTrigger Is Nothing AndAlso _

@@ -115,7 +115,6 @@ Partial Class FormSelectDataSets
         'btnOK
         '
         resources.ApplyResources(Me.btnOK, "btnOK")
-        Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnOK.Name = "btnOK"
         '
         'btnCancel

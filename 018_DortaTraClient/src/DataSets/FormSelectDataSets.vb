@@ -295,8 +295,8 @@ Public Class FormSelectDataSets
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
 
-        ' btnOK carries DialogResult.OK from the designer, so it is cleared first to keep the
-        ' dialog open when validation fails; only the success path sets OK again.
+        ' None keeps the dialog open when validation fails (btnOK carries no DialogResult: Mono
+        ' would close on it); only the success path sets OK.
         DialogResult = DialogResult.None
 
         If lstSelected.Items.Count > 0 Then

@@ -219,7 +219,7 @@ Public Class FormSetupDataTable
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
-        ' btnOK carries DialogResult OK; every early exit keeps the dialog open.
+        ' btnOK carries no DialogResult (Mono would close on it); every early exit keeps the dialog open.
         Me.DialogResult = System.Windows.Forms.DialogResult.None
 
         Dim dtmStart As Date, dtmEnd As Date, spnDuration As TimeSpan

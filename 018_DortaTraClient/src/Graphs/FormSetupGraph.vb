@@ -453,8 +453,8 @@ Public Class FormSetupGraph
     '   btnOK_Click
     ' ---------------------------------------------------------------------------
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
-        ' btnOK is built with DialogResult OK, so the result is cleared first. Every early Exit
-        ' Sub then keeps the dialog open, and only the final line sets OK.
+        ' None keeps the dialog open on every early Exit Sub (btnOK carries no DialogResult: Mono
+        ' would close on it); only the final line sets OK.
         Me.DialogResult = System.Windows.Forms.DialogResult.None
 
         Dim itmTag As DortaTra.WinForms.ComboBoxItem

@@ -27,8 +27,8 @@ Public Class FormSetupInstrument
 #Region " Button Events "
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
-        ' Reset so the OK button's designer result does not close the dialog when validation or
-        ' authentication fails.
+        ' None keeps the dialog open when validation or authentication fails (btnOK carries no
+        ' DialogResult: Mono would close on it).
         DialogResult = System.Windows.Forms.DialogResult.None
         ' Have edit?
         If m_cfgInstr Is Nothing Then

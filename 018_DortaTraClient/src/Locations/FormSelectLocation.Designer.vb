@@ -44,7 +44,6 @@ Partial Public Class FormSelectLocation
         'btnOK
         '
         resources.ApplyResources(Me.btnOK, "btnOK")
-        Me.btnOK.DialogResult = Global.System.Windows.Forms.DialogResult.OK
         Me.btnOK.Name = "btnOK"
         '
         'btnCancel

@@ -141,8 +141,8 @@ Public Class FormSelectLocation
         Call btnOK_Click(sender, e)
     End Sub
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click
-        ' btnOK has DialogResult OK, which would close the form; None keeps it open until a
-        ' selection is confirmed.
+        ' None keeps the dialog open until a selection is confirmed (btnOK carries no DialogResult:
+        ' Mono would close on it).
         DialogResult = Windows.Forms.DialogResult.None
         If Me.lstLocations.SelectedItems.Count <= 0 Then
             DortaTra.WinForms.MessageBox.Show(Core.Strings.ErrorLocationMustSelect, DortaTra.WinForms.MessageBoxType.WarningOKCancel)

@@ -46,7 +46,6 @@ Partial Class FormSelectLocations
       'btnOK
       '
       resources.ApplyResources(Me.btnOK, "btnOK")
-      Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
       Me.btnOK.Name = "btnOK"
       '
       'lblInfo

@@ -125,8 +125,8 @@ Public Class FormSelectLocations
 
    Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
       Dim alProposedLocIDs As New ArrayList
-      ' btnOK carries DialogResult OK, which would close the form on click. Resetting it to None
-      ' keeps the dialog open on each failed check below.
+      ' None keeps the dialog open on each failed check below (btnOK carries no DialogResult:
+      ' Mono would close on it).
       Me.DialogResult = Windows.Forms.DialogResult.None
 
       Dim objItem As ListViewItem

@@ -71,7 +71,6 @@ Partial Class FormSetupLocation
     'btnOK
     '
     resources.ApplyResources(Me.btnOK, "btnOK")
-    Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
     Me.btnOK.Name = "btnOK"
     '
     'btnCancel

@@ -59,8 +59,8 @@ Public Class FormSetupLocation
       Dim strLongName As String
       Dim bRet As Boolean
 
-      ' btnOK carries DialogResult OK. None keeps the dialog open on any failed check or failed
-      ' authentication.
+      ' None keeps the dialog open on any failed check or failed authentication (btnOK carries no
+      ' DialogResult: Mono would close on it).
       Me.DialogResult = Windows.Forms.DialogResult.None
 
       If Not m_cfgLoc Is Nothing Then

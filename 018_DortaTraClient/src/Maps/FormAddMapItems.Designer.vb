@@ -97,7 +97,6 @@ Namespace Maps
    '
    'btnOK
    '
-   Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
    resources.ApplyResources(Me.btnOK, "btnOK")
    Me.btnOK.Name = "btnOK"
    '

@@ -43,8 +43,8 @@ Namespace Maps
   Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
    Dim bSuccess As Boolean = False
 
-   ' btnOK carries DialogResult.OK, so clearing it here keeps the dialog open unless an add
-   ' succeeds.
+   ' None keeps the dialog open unless an add succeeds (btnOK carries no DialogResult: Mono
+   ' would close on it).
    DialogResult = DialogResult.None
 
    ' radInstrument starts checked, so one branch always runs unless the radio buttons are changed.

@@ -168,7 +168,6 @@ Partial Class FormMapEditor
     '
     'btnOK
     '
-    Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
     resources.ApplyResources(Me.btnOK, "btnOK")
     Me.btnOK.Name = "btnOK"
     '

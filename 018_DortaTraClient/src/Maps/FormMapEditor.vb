@@ -352,8 +352,8 @@ Public Class FormMapEditor
   ''' <param name="e">The <see cref="EventArgs"/> instance containing the event data.</param>
   Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
 
-    ' The button's DialogResult is OK, so this reset keeps the form open if the controller or its
-    ' map is missing. Only the branches below close the dialog.
+    ' None keeps the form open if the controller or its map is missing (btnOK carries no
+    ' DialogResult: Mono would close on it). Only the branches below close the dialog.
     Me.DialogResult = DialogResult.None
     If m_mapController IsNot Nothing AndAlso
        m_mapController.MapConfig IsNot Nothing Then

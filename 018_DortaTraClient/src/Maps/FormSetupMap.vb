@@ -89,8 +89,8 @@ Public Class FormSetupMap
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOK.Click
-        ' btnOK is designed with DialogResult.OK, so reset to None to keep the dialog open on any
-        ' failed check; OK is set again only after authentication succeeds.
+        ' None keeps the dialog open on any failed check (btnOK carries no DialogResult: Mono would
+        ' close on it); OK is set only after authentication succeeds.
         Me.DialogResult = DialogResult.None
         If m_cfgMap Is Nothing OrElse m_cfgMap.Items Is Nothing Then
             Exit Sub

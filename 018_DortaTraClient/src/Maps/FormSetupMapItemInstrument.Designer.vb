@@ -50,7 +50,6 @@ Partial Class FormSetupMapItemInstrument
         'btnOK
         '
         resources.ApplyResources(Me.btnOK, "btnOK")
-        Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnOK.Name = "btnOK"
         '
         'btnCancel

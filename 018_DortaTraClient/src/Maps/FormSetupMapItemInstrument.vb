@@ -51,8 +51,8 @@ Public Class FormSetupMapItemInstrument
     End Sub
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
-        ' btnOK carries DialogResult OK, so any click would close the dialog. Resetting to None
-        ' keeps it open unless every check below passes.
+        ' None keeps the dialog open unless every check below passes (btnOK carries no
+        ' DialogResult: Mono would close on it).
         Me.DialogResult = DialogResult.None
 
         If m_cfgMap Is Nothing OrElse m_cfgMapItem Is Nothing Then Return

@@ -339,9 +339,9 @@ Public Class FormSetupStdReport
         Dim airFlow As RoomAirFlow
         Dim combo As ComboBoxItem
 
-        ' Clearing the result keeps the dialog open while validation runs, even though the OK
-        ' button's own DialogResult is OK. Every early Exit Sub leaves it at None, and only the
-        ' last step of a confirmed save sets it back to OK.
+        ' None keeps the dialog open while validation runs (btnOK carries no DialogResult: Mono
+        ' would close on it). Every early Exit Sub leaves it at None, and only the last step of a
+        ' confirmed save sets it to OK.
         DialogResult = Windows.Forms.DialogResult.None
 
         'verify we can only be called if we have a valid config data table

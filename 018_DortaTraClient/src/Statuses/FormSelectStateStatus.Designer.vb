@@ -36,7 +36,6 @@ Partial Class FormSelectStateStatus
 		'btnOK
 		'
 		resources.ApplyResources(Me.btnOK, "btnOK")
-		Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
 		Me.btnOK.Name = "btnOK"
 		Me.btnOK.UseVisualStyleBackColor = True
 		'

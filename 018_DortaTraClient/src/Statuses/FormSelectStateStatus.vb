@@ -121,8 +121,8 @@ Public Class FormSelectStateStatus
 		Dim iSelected As Integer
 		Dim oSensor As DataStructures.Statuses.ConfigStatus
 
-		' Cleared first so the button's designer DialogResult of OK does not close the dialog when
-		' nothing is selected.
+		' None keeps the dialog open when nothing is selected (btnOK carries no DialogResult: Mono
+		' would close on it).
 		Me.DialogResult = Windows.Forms.DialogResult.None
 
 		iSelected = lstStatuses.SelectedIndex

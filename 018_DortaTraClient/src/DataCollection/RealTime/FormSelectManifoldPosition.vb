@@ -41,8 +41,8 @@ Public Class FormSelectManifoldPosition
 
     '------------------------------------------------------------------------
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
-        ' btnOK carries DialogResult.OK from the designer, so resetting it keeps the dialog open
-        ' until a position is chosen.
+        ' None keeps the dialog open until a position is chosen (btnOK carries no DialogResult:
+        ' Mono would close on it).
         Me.DialogResult = Windows.Forms.DialogResult.None
         Dim iItem As Bribelio.WinForms.ImageComboBoxItem
 

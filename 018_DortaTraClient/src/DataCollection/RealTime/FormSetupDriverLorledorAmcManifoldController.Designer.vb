@@ -101,7 +101,6 @@ Partial Class FormSetupDriverLorledorAmcManifoldController
         'btnOK
         '
         resources.ApplyResources(Me.btnOK, "btnOK")
-        Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnOK.Name = "btnOK"
         '
         'btnCancel

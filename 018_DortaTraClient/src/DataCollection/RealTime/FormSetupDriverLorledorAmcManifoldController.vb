@@ -116,8 +116,8 @@ Public Class FormSetupDriverLorledorAmcManifoldController
     End Sub
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
-        ' The OK button's DialogResult would otherwise close the form; resetting it keeps the
-        ' dialog open on an early return.
+        ' None keeps the dialog open on an early return (btnOK carries no DialogResult: Mono
+        ' would close on it).
         Me.DialogResult = Windows.Forms.DialogResult.None
 
         If m_cfgDriver Is Nothing Then

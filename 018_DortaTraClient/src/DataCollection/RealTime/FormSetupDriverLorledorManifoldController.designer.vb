@@ -47,7 +47,6 @@ Partial Class FormSetupDriverLorledorManifoldController
         'btnOK
         '
         resources.ApplyResources(Me.btnOK, "btnOK")
-        Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnOK.Name = "btnOK"
         '
         'grpPositions

@@ -114,8 +114,8 @@ Public Class FormSetupDriverLorledorManifoldController
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
-        ' Clearing the result keeps the dialog open if the early return below is taken, since
-        ' btnOK would otherwise close it with OK.
+        ' None keeps the dialog open if the early return below is taken (btnOK carries no
+        ' DialogResult: Mono would close on it).
         DialogResult = Windows.Forms.DialogResult.None
 
         If m_cfgDriver Is Nothing Then Return

@@ -204,7 +204,6 @@ Partial Class FormSetupDriverLorledorMiniManifoldController
         resources.ApplyResources(Me.lblPositionInfo, "lblPositionInfo")
         Me.lblPositionInfo.Name = "lblPositionInfo"
         'btnOK
-        Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
         resources.ApplyResources(Me.btnOK, "btnOK")
         Me.btnOK.Name = "btnOK"
         'btnCancel

@@ -358,8 +358,8 @@ Public Class FormSetupDriverLorledorMiniManifoldController
   ' OK button clicked
   '
   Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
-    ' btnOK has DialogResult OK, which would close the form. Resetting it to None keeps the dialog
-    ' open when a check below fails.
+    ' None keeps the dialog open when a check below fails (btnOK carries no DialogResult: Mono
+    ' would close on it).
     DialogResult = DialogResult.None
 
     'make sure we have a valid config object

@@ -75,7 +75,6 @@ Partial Class FormSetupDriverLorledorMiniMultiplexer
         '
         'btnOK
         '
-        Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
         resources.ApplyResources(Me.btnOK, "btnOK")
         Me.btnOK.Name = "btnOK"
         '

@@ -175,9 +175,8 @@ Public Class FormSetupDriverLorledorMiniMultiplexer
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click
 
-        ' btnOK has DialogResult OK from the designer, so the form would close on any click.
-        ' Resetting it here keeps the dialog open when validation fails. It becomes OK only after
-        ' every value is saved.
+        ' None keeps the dialog open when validation fails (btnOK carries no DialogResult: Mono
+        ' would close on it). It becomes OK only after every value is saved.
         DialogResult = Windows.Forms.DialogResult.None
 
         If m_cfgDriver IsNot Nothing AndAlso m_cfgDriver.Parameters IsNot Nothing Then

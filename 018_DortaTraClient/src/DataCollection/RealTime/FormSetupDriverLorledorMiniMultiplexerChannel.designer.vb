@@ -202,7 +202,6 @@ Partial Class FormSetupDriverLorledorMiniMultiplexerChannel
         '
         'btnOK
         '
-        Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
         resources.ApplyResources(Me.btnOK, "btnOK")
         Me.btnOK.Name = "btnOK"
         '

@@ -234,8 +234,8 @@ Public Class FormSetupDriverLorledorMiniMultiplexerChannel
         Dim combitem As ComboBoxItem
         Dim dMin, dMax As Double
 
-        ' The OK button already carries DialogResult.OK, so this is reset first to keep the dialog
-        ' open whenever a check below fails and returns early.
+        ' None keeps the dialog open whenever a check below fails and returns early (btnOK carries
+        ' no DialogResult: Mono would close on it).
         DialogResult = Windows.Forms.DialogResult.None
 
         If m_cfgDriver IsNot Nothing AndAlso m_cfgDriver.Parameters IsNot Nothing Then
