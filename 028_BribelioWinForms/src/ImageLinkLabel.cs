@@ -58,6 +58,11 @@ namespace Bribelio.WinForms {
 
         // Private Methods (13) 
 
+        // The link label draws no text when it is shorter than one line of its font.
+        protected override void SetBoundsCore(int x, int y, int width, int height, BoundsSpecified specified) {
+            base.SetBoundsCore(x, y, width, System.Math.Max(height, Font.Height), specified);
+        }
+
         private void m_imagePictureBox_MouseEnter(object sender, EventArgs e) {
             // In the designer, hovering and clicking must not change the underline or raise
             // LinkClicked.

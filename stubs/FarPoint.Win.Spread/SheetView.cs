@@ -347,8 +347,8 @@ namespace FarPoint.Win.Spread
         {
             if (row < 0 || row >= m_rows.Count || column < 0 || column >= m_columns.Count)
             {
-                if (create) throw new ArgumentOutOfRangeException(nameof(row), "Cell (" + row + ", " + column + ") is outside the sheet.");
-                return null;
+                // A cell outside the sheet holds nothing: what is written to it is dropped.
+                return create ? new CellData() : null;
             }
             CellData d;
             if (!m_rows[row].m_cells.TryGetValue(column, out d) && create)
@@ -606,8 +606,6 @@ namespace FarPoint.Win.Spread
             get
             {
                 if (m_header) return new HeaderCell(m_sheet, column);
-                if (row < 0 || row2 >= m_sheet.RowCount || column < 0 || column2 >= m_sheet.ColumnCount)
-                    throw new ArgumentOutOfRangeException(nameof(row), "Cell (" + row + ", " + column + ") is outside the sheet.");
                 return new Cell(m_sheet, row, column, row2, column2);
             }
         }
