@@ -423,6 +423,7 @@ Public Class FormViewAlarmsUnacked
 
         If (xEntry Is Nothing) Then
             MessageBox.Show(Strings.ErrorAlarmAckMustSelectLogEntry, MessageBoxType.Warning)
+            Return
         End If
 
         '  Security authorization

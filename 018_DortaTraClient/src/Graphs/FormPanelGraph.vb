@@ -65,7 +65,7 @@ Public Class FormPanelGraph
         lnk.Cursor = System.Windows.Forms.Cursors.Hand
         lnk.Image = img
         lnk.Text = strText
-        lnk.Location = New Point(lnkNew.Left, lnkNew.Top + iIndex * (lnkSetup.Top - lnkNew.Top))
+        lnk.Location = New Point(lnkNew.Left, lnkPrint.Top + iIndex * (lnkNew.Top - lnkSetup.Top))
         lnk.Size = lnkNew.Size
         lnk.Anchor = lnkNew.Anchor
         Return lnk

@@ -516,6 +516,8 @@ Namespace RealTimeStatus
           Me.m_nodeGrid = New GridNode()
           If (Me.m_nodeGrid IsNot Nothing) Then
             Me.m_nodeGrid.Font = Me.m_ctrlGrid.Font
+            ' A canvas already at its final size raises no Resize, so the node takes its size here.
+            Me.m_nodeGrid.SetBounds(0, 0, Me.m_ctrlGrid.Width, Me.m_ctrlGrid.Height)
             Me.m_ctrlGrid.Layer.AddChild(Me.m_nodeGrid)
           End If
         Else
