@@ -12,6 +12,7 @@ namespace Bribelio.WinForms {
 
         private EventHandler<EventArgs> m_linkClicked;
         private Image m_image;
+        private int m_lineHeight;
 
         #endregion Fields 
 
@@ -46,6 +47,7 @@ namespace Bribelio.WinForms {
             : base() {
             m_image = null;
             InitializeComponent();
+            m_lineHeight = Font.Height;
             SetStyle(ControlStyles.ResizeRedraw |
                 ControlStyles.SupportsTransparentBackColor |
                 ControlStyles.AllPaintingInWmPaint |
@@ -58,9 +60,15 @@ namespace Bribelio.WinForms {
 
         // Private Methods (13) 
 
-        // The link label draws no text when it is shorter than one line of its font.
+        // The link label draws no text when it is shorter than one line of its font. The line
+        // height is kept from the UI thread: bounds may also be set while a finalizer disposes.
         protected override void SetBoundsCore(int x, int y, int width, int height, BoundsSpecified specified) {
-            base.SetBoundsCore(x, y, width, System.Math.Max(height, Font.Height), specified);
+            base.SetBoundsCore(x, y, width, System.Math.Max(height, m_lineHeight), specified);
+        }
+
+        protected override void OnFontChanged(EventArgs e) {
+            m_lineHeight = Font.Height;
+            base.OnFontChanged(e);
         }
 
         private void m_imagePictureBox_MouseEnter(object sender, EventArgs e) {

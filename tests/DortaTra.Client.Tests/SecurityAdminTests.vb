@@ -27,7 +27,13 @@ Public Class SecurityAdminTests
                                     Next
                                 End Sub
         AddHandler Application.Idle, h
-        Return Sub() RemoveHandler Application.Idle, h
+        Return Sub()
+                   RemoveHandler Application.Idle, h
+                   ' Disposed here: a form left to the finalizer is laid out off the UI thread, where Mono's GDI+ fails.
+                   For Each f As Form In done
+                       f.Dispose()
+                   Next
+               End Sub
     End Function
 
     Private Shared Function AllControls(c As Control) As IEnumerable(Of Control)
