@@ -6870,7 +6870,7 @@ namespace DortaTra.Core {
         }
         
         /// <summary>
-        ///   Looks up a localized string similar to Class Level:.
+        ///   Looks up a localized string similar to Class Level.
         /// </summary>
         public static string ParticleStandardClassLevel {
             get {
