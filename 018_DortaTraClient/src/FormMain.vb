@@ -657,6 +657,9 @@ Public Class FormMain
 
                 oState = CType(e.Status, DataStructures.Statuses.CurrentCompositeStateStatus).AllStates.Item(DataStructures.Statuses.StateTypes.DataCollectionError)
                 If oState IsNot Nothing Then Me.m_statusbarItemDataCollectionError.Available = oState.IsActive()
+                ' Mono lays the strip out again only for items already placed on it, so a label
+                ' that was hidden stays off the strip until it is laid out here.
+                Me.m_statusStrip.PerformLayout()
 
                 ' This must run after the Available flags above are set, because it reads them to
                 ' choose the tray icon and text.
@@ -668,6 +671,7 @@ Public Class FormMain
     Private Sub DatabaseServices_OpenedArchive(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.m_statusbarItemArchive.Text = DortaTra.Core.Strings.DatabaseTypeArchive
         Me.m_statusbarItemArchive.Available = True
+        Me.m_statusStrip.PerformLayout()
     End Sub
 
     Private Sub DatabaseServices_ClosedArchive(ByVal sender As Object, ByVal e As System.EventArgs)

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics.CodeAnalysis;
 using System.Globalization;
+using System.IO;
 using System.IO.Ports;
 
 namespace Bribelio.Instrumentation
@@ -27,7 +28,7 @@ namespace Bribelio.Instrumentation
     public static ICollection<string> FetchAllPortNames()
     {
       var names = new List<string>();
-      names.AddRange(SerialPort.GetPortNames());
+      names.AddRange(PortNames());
       names.Sort(new ComPortNameComparer());
       return names;
     }
@@ -40,13 +41,27 @@ namespace Bribelio.Instrumentation
     {
       var names = new List<string>();
 
-      foreach (string name in SerialPort.GetPortNames())
+      foreach (string name in PortNames())
       {
         if (IsPortAvailable(name)) names.Add(name);
       }
 
       names.Sort(new ComPortNameComparer());
       return names;
+    }
+
+    /// <summary>
+    /// Mono opens a port name as a path, so "COM3" (GetPortNameFrom) is the file ./COM3, e.g. a
+    /// socat pty link; GetPortNames lists only /dev/tty* there.
+    /// </summary>
+    private static string[] PortNames()
+    {
+      var names = new List<string>(SerialPort.GetPortNames());
+      if (Environment.OSVersion.Platform == PlatformID.Unix)
+      {
+        foreach (string path in Directory.GetFiles(".", "COM*")) names.Add(Path.GetFileName(path));
+      }
+      return names.ToArray();
     }
 
     public static ComPortInfo FetchPortInfoFrom(int portNumber)

@@ -1,6 +1,7 @@
-// Stand-in for a Star particle counter on Modbus TCP, for trying the real-time collection,
-// detection, buffer download and location upload without an instrument.
-//   StarCounter.exe [--port 5020] [--address 1] [--product APC] [--model "Solair 3100"]
+// Stand-in for a Star particle counter on Modbus TCP (and Modbus ASCII on a serial line with
+// --ascii), for trying the real-time collection, detection, buffer download and location upload
+// without an instrument.
+//   StarCounter.exe [--port 5020] [--ascii PATH] [--address 1] [--product APC] [--model "Solair 3100"]
 //                   [--map 148] [--firmware 470] [--serial 123456] [--flow 100]
 //                   [--sample-time 60] [--hold-time 0] [--records 0] [--buffer 500]
 //                   [--sizes 0.3,0.5,1.0,5.0] [--analog TEMP:C:21.5,RH:%:45]
@@ -9,7 +10,8 @@
 // CONTROLLER with a model holding MINI or 6PT (6-position manifold) or AMC, CONTROLLER or UMC
 // (32-position manifold), TOC. --map picks the register map version (1.3.8 = 138) and with it the
 // record and block layouts; --positions N gives a manifold sequence 1..N; --records N prefills the
-// buffer with N past records.
+// buffer with N past records; --ascii PATH also answers Modbus ASCII on PATH (e.g. the device side
+// of a socat pty pair).
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -24,6 +26,7 @@ namespace StarCounter
         {
             var device = new StarDevice();
             int port = 5020, records = 0;
+            string ascii = null;
             bool running = true, quiet = false;
             try
             {
@@ -34,6 +37,7 @@ namespace StarCounter
                     switch (arg)
                     {
                         case "--port": port = int.Parse(next()); break;
+                        case "--ascii": ascii = next(); break;
                         case "--address": device.Address = int.Parse(next()); break;
                         case "--product": device.ProductName = next(); break;
                         case "--model": device.ModelName = next(); break;
@@ -70,12 +74,21 @@ namespace StarCounter
             server.Start();
             Console.WriteLine("Star counter stand-in: {0} \"{1}\" serial {2}, map {3}, unit {4} on 127.0.0.1:{5}",
                 device.ProductName, device.ModelName, device.SerialNumber, device.MapVersion, device.Address, server.Port);
+            ModbusAsciiServer asciiServer = null;
+            if (ascii != null)
+            {
+                asciiServer = new ModbusAsciiServer(device, ascii, server.Process);
+                asciiServer.Start();
+                Console.WriteLine("Modbus ASCII on {0}", ascii);
+            }
             Console.Out.Flush();
 
             var exit = new ManualResetEvent(false);
             Console.CancelKeyPress += (sender, e) => { e.Cancel = true; exit.Set(); };
             exit.WaitOne();
             server.Stop();
+            if (asciiServer != null)
+                asciiServer.Stop();
             device.End();
             return 0;
         }

@@ -264,7 +264,8 @@ namespace StarCounter
             get
             {
                 ushort status = 0;
-                if (m_running) status |= StatusRunning;
+                // an active count sampler (VIABLE) stays running while its sampling is stopped
+                if (m_running || ProductName == "VIABLE") status |= StatusRunning;
                 if (m_sampling) status |= StatusSampling;
                 if (m_newData) status |= StatusNewData;
                 if (m_pausing) status |= StatusPausing;

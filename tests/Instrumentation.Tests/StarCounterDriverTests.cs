@@ -1,11 +1,14 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
+using System.Diagnostics;
+using System.IO;
 using System.Linq;
 using System.Net;
 using System.Reflection;
 using System.Threading;
 using Bribelio.Core.Multitasking;
+using Bribelio.Instrumentation;
 using DortaTra.Database.Database;
 using DortaTra.Database.DataSets;
 using DortaTra.Database.Instrumentation.Devices;
@@ -27,7 +30,8 @@ namespace Instrumentation.Tests
 {
     /// <summary>
     /// The Modbus drivers against the counter stand-in on 127.0.0.1, over the Ethernet connection
-    /// the real-time services build, serviced the way the client's timers service it.
+    /// the real-time services build (and Modbus ASCII over a socat pty pair, as the wizards use),
+    /// serviced the way the client's timers service it.
     /// </summary>
     [Collection("Database")]
     public class StarCounterDriverTests
@@ -40,7 +44,7 @@ namespace Instrumentation.Tests
             return new IoConnEthernetModbus(cfg);
         }
 
-        private static bool Run(IoConnEthernetModbus conn, Func<bool> done, int seconds)
+        private static bool Run(IoConnModbus conn, Func<bool> done, int seconds)
         {
             DateTime end = DateTime.Now.AddSeconds(seconds);
             while (DateTime.Now < end)
@@ -150,6 +154,61 @@ namespace Instrumentation.Tests
                 conn.Dispose();
                 server.Stop();
                 device.End();
+            }
+        }
+
+        [Fact]
+        public void DownloadOverSerialModbusAsciiStoresRecordsUnderTheLocationTheCounterNamesAndClearsThem()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), "star-serial-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(folder);
+            Process socat = Process.Start(new ProcessStartInfo("socat", "pty,raw,echo=0,link=" + folder + "/COM7 pty,raw,echo=0,link=" + folder + "/device") { UseShellExecute = false });
+            string cwd = Environment.CurrentDirectory;
+            var device = new StarDevice { SerialNumber = 2400004 };
+            device.Begin(false, 3);
+            // The counter's location 1 is named LOC002 (as a location upload leaves it).
+            device.WriteHolding(40200, 0x4C4F);
+            device.WriteHolding(40201, 0x4330);
+            device.WriteHolding(40202, 0x3032);
+            ModbusAsciiServer server = null;
+            IoConnSerialModbus conn = null;
+            try
+            {
+                for (int i = 0; i < 50 && !File.Exists(folder + "/device"); i++)
+                    Thread.Sleep(100);
+                server = new ModbusAsciiServer(device, folder + "/device", new ModbusTcpServer(device, 0).Process);
+                server.Start();
+
+                // The wizards list ports by name and keep the number; under Mono "COM7" is ./COM7.
+                Environment.CurrentDirectory = folder;
+                int port = ComPortServices.GetPortNumberFrom(ComPortServices.FetchAvailablePortNames().Single(n => n.StartsWith("COM")));
+                conn = new IoConnSerialModbus(new ConfigConnSerialModbus { ComPort = port });
+                var download = new DriverDownloadLorledorStar { DriverConfig = DriverFactory.MakeConfig(DriverTypeID.DownloadLorledorStar) };
+                bool finished = false;
+                download.Finished += (s, e) => finished = true;
+                conn.Drivers.Push(download);
+                Assert.True(download.Start());
+
+                Assert.True(Run(conn, () => finished, 60), "download not finished");
+                Assert.Equal(3, Points("0.3", 2400004).Count);
+                using (IDataReader r = DatabaseServices.DB.Main.SqlSelect("SELECT DISTINCT location_id FROM data_set WHERE sensor_id = 2400004"))
+                {
+                    Assert.True(r.Read());
+                    Assert.Equal(2, Convert.ToInt32(r.GetValue(0)));
+                    Assert.False(r.Read());
+                }
+                Assert.Equal(0, device.RecordCount);
+            }
+            finally
+            {
+                Environment.CurrentDirectory = cwd;
+                if (conn != null)
+                    conn.Dispose();
+                if (server != null)
+                    server.Stop();
+                device.End();
+                socat.Kill();
+                Directory.Delete(folder, true);
             }
         }
 

@@ -67,10 +67,9 @@ Public Class AlarmLogReader
 
         Dim sSql As String = "SELECT id, date_time, alarm_status, alarm_status_last, data_set_id, message" &
                              " FROM alarm_log" &
-                             " WHERE date_time >= " & DatabaseServices.DB.Main.Convert.DateTimeToSql(m_dtStart) &
-                             " AND date_time <= " & DatabaseServices.DB.Main.Convert.DateTimeToSql(m_dtEnd) &
+                             " WHERE date_time >= ? AND date_time <= ?" &
                              " ORDER BY date_time"
-        Dim reader As IDataReader = DatabaseServices.DB.Main.SqlSelect(sSql)
+        Dim reader As IDataReader = DirectCast(DatabaseServices.DB.Main, DortaTra.Database.DatabaseConnectionSQLite).SqlSelect(sSql, m_dtStart, m_dtEnd)
         If reader Is Nothing Then Return False
 
         While reader.Read()

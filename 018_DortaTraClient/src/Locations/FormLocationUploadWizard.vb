@@ -685,8 +685,8 @@ Partial Public Class FormLocationUploadWizard
         ' Not running right now
         If m_driverUpload.DriverState = DriverState.Stopped Then Return True
 
-        ' DriverUpload has finished
-        If m_driverUpload.DriverState = DriverState.Stopped Then Return True
+        ' DriverUpload has finished: it stops itself once the timer no longer services it
+        If m_driverUpload.DriverState = DriverState.Stopping Then Return True
 
         ' Let's ask the user if they really want to stop this
         Dim sMessage As String = Strings.MessageLocationUploadWizardOkToAbort
@@ -695,7 +695,7 @@ Partial Public Class FormLocationUploadWizard
         If timService IsNot Nothing Then timService.Stop()
         Dim dlgResult As DialogResult = MessageBox.Show(sMessage, MessageBoxType.YesNo)
         If timService IsNot Nothing Then timService.Start()
-        If (dlgResult = Windows.Forms.DialogResult.Yes) Then Return False
+        If (dlgResult <> Windows.Forms.DialogResult.Yes) Then Return False
 
         sMessage = Strings.LogLocationUploadCanceled
         DortaTra.Database.Database.LogServices.Write(Logging.LogEntryType.Error, sMessage, False)
