@@ -8,10 +8,10 @@
 //                   [--positions 0] [--halved] [--stopped] [--quiet]
 // Products the drivers accept: APC, PARTICLE, LPC (APC driver), VIABLE (active count sampler),
 // CONTROLLER with a model holding MINI or 6PT (6-position manifold) or AMC, CONTROLLER or UMC
-// (32-position manifold), TOC. --map picks the register map version (1.3.8 = 138) and with it the
-// record and block layouts; --positions N gives a manifold sequence 1..N; --records N prefills the
-// buffer with N past records; --ascii PATH also answers Modbus ASCII on PATH (e.g. the device side
-// of a socat pty pair).
+// (32-position manifold), TOC, MUX (mini multiplexer: give --analog values in mA). --map picks
+// the register map version (1.3.8 = 138) and with it the record and block layouts; --positions N
+// gives a manifold sequence 1..N; --records N prefills the buffer with N past records; --ascii
+// PATH also answers Modbus ASCII on PATH (e.g. the device side of a socat pty pair).
 using System;
 using System.Collections.Generic;
 using System.Globalization;

@@ -264,9 +264,11 @@ namespace StarCounter
             get
             {
                 ushort status = 0;
-                // an active count sampler (VIABLE) stays running while its sampling is stopped
-                if (m_running || ProductName == "VIABLE") status |= StatusRunning;
-                if (m_sampling) status |= StatusSampling;
+                // an active count sampler (VIABLE) stays running while its sampling is stopped, and
+                // its sampling bit tells the sampling mode (also in hold or pause)
+                bool sampler = ProductName == "VIABLE";
+                if (m_running || sampler) status |= StatusRunning;
+                if (m_sampling || (sampler && m_running)) status |= StatusSampling;
                 if (m_newData) status |= StatusNewData;
                 if (m_pausing) status |= StatusPausing;
                 return status;

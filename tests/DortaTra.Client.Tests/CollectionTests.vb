@@ -24,37 +24,14 @@ Imports StarCounter
 ''' services in start order, login disabled so the built-in administrator is current).
 ''' </summary>
 Public Class CollectionDatabase
-    Implements IDisposable
-
-    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "client-collection-" & Guid.NewGuid().ToString("N"))
+    Inherits ClientDatabase
 
     Public Sub New()
-        GetType(Deployment.DeploymentServices).GetField("s_appVersion", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, New Version(8, 5, 0))
-        Directory.CreateDirectory(Folder)
-        Dim main As String = Path.Combine(Folder, "main.db3")
-        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "empty_main.db3"), main)
-        DortaTra.Database.Licensing.LicenseMonitor.Validate()
-        DatabaseServices.ResetLocationTableRows(main)
-        If Not DatabaseServices.OpenMain(main) Then Throw New InvalidOperationException("OpenMain failed on " & main)
-        DortaTra.Database.Properties.PropertyManager.Init()
-        UserServices.Init()
-        InstrumentServices.Init()
-        LocationServices.Init()
-        DataSetServices.Init()
-        DataSetListServices.Init()
+        MyBase.New("collection")
         StatusServices.Init()
         DortaTra.Database.Alarming.AlarmServices.Init()
         Global.Instrumentation.RealTimeServices.Init()
         UserServices.CurrentUserID = UserServices.GodUserID
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        DatabaseServices.CloseMain()
-        System.Data.SQLite.SQLiteConnection.ClearAllPools()
-        Try
-            Directory.Delete(Folder, True)
-        Catch ex As IOException
-        End Try
     End Sub
 End Class
 
@@ -66,22 +43,6 @@ Public Class CollectionTests
     Public Sub New(db As CollectionDatabase)
         m_db = db
     End Sub
-
-    ''' <summary>Runs act on the first shown form of the type named once the dialog loop idles.</summary>
-    Private Shared Sub WhenShown(typeName As String, act As Action(Of Form))
-        Dim h As EventHandler = Nothing
-        h = Sub(s, e)
-                Dim f As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Visible AndAlso x.GetType().Name = typeName)
-                If f Is Nothing Then Return
-                RemoveHandler Application.Idle, h
-                act(f)
-            End Sub
-        AddHandler Application.Idle, h
-    End Sub
-
-    Private Shared Function Ctl(Of T As Control)(f As Form, name As String) As T
-        Return DirectCast(f.Controls.Find(name, True)(0), T)
-    End Function
 
     <Fact>
     Public Sub ConnectionsAreCreatedThroughTheirDialogsAndContactsStopAtTheLicenceGate()
@@ -243,52 +204,136 @@ Public Class CollectionTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Runs act with the working folder holding COM7, one end of a socat pty pair whose other end
+    ''' the stand-in answers in Modbus ASCII (Mono opens the port name COM7 as ./COM7).
+    ''' </summary>
+    Private Sub OverSerial(device As StarDevice, act As Action)
+        Dim folder As String = Path.Combine(m_db.Folder, Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Dim socat As System.Diagnostics.Process = System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo("socat", "pty,raw,echo=0,link=" & folder & "/COM7 pty,raw,echo=0,link=" & folder & "/device") With {.UseShellExecute = False})
+        Dim cwd As String = Environment.CurrentDirectory
+        Dim server As ModbusAsciiServer = Nothing
+        Try
+            For i As Integer = 0 To 49
+                If File.Exists(folder & "/device") Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
+            Dim tcp As New ModbusTcpServer(device, 0)
+            server = New ModbusAsciiServer(device, folder & "/device", AddressOf tcp.Process)
+            server.Start()
+            Environment.CurrentDirectory = folder
+            act()
+        Finally
+            Environment.CurrentDirectory = cwd
+            If server IsNot Nothing Then server.Stop()
+            socat.Kill()
+            socat.WaitForExit()
+        End Try
+    End Sub
+
+    Private Shared Function WaitFor(done As Func(Of Boolean)) As Boolean
+        Dim until As DateTime = DateTime.Now.AddSeconds(60)
+        While Not done() AndAlso DateTime.Now < until
+            Application.DoEvents()
+            TaskManager.ProcessAllTasks()
+            Threading.Thread.Sleep(10)
+        End While
+        Return done()
+    End Function
+
+    ''' <summary>
+    ''' Shows a serial wizard modally and steps it as a user would: port COM7, detection, the pages
+    ''' between (choose), the run until its finished panel shows, then Finish. Message boxes are
+    ''' answered Yes and their texts kept in asked; a step that never comes cancels the wizard.
+    ''' </summary>
+    Private Shared Function RunSerialWizard(wiz As Form, finishedPanel As String, asked As List(Of String), Optional choose As Action(Of Form) = Nothing) As DialogResult
+        WhenShown(wiz.GetType().Name, Sub(f)
+                                          Dim main = Ctl(Of Bribelio.WinForms.Wizard)(f, "wizMain")
+                                          Dim port = Ctl(Of ComboBox)(f, "cmbConnSetupSerialPort")
+                                          port.SelectedIndex = DortaTra.WinForms.ComboBoxItem.FindItem(7, port)
+                                          main.Next()   ' welcome -> setup
+                                          main.Next()   ' setup -> connecting, where detection runs
+                                          If WaitFor(Function() main.NextButtonEnabled) Then
+                                              main.Next()
+                                              If choose IsNot Nothing Then
+                                                  choose(f)
+                                                  main.Next()
+                                              End If
+                                              If WaitFor(Function() Ctl(Of Control)(f, finishedPanel).Visible) Then
+                                                  main.Next()   ' Finish
+                                                  Return
+                                              End If
+                                          End If
+                                          f.DialogResult = DialogResult.Cancel
+                                      End Sub)
+        Dim unanswer As Action = WhenShown("MessageBoxForm", Sub(m)
+                                                                 asked.Add(m.Text)
+                                                                 m.DialogResult = DialogResult.Yes
+                                                             End Sub)
+        Try
+            Return wiz.ShowDialog()
+        Finally
+            unanswer()
+            wiz.Dispose()
+        End Try
+    End Function
+
     <Fact>
-    Public Sub DownloadWizardOpensOnItsWelcomePage()
-        ' The wizard shows each page while InitializeComponent adds it, before Load makes the drivers.
-        Using wiz As New FormDataDownloadWizard
-            wiz.Show()
-            Dim main = Ctl(Of Bribelio.WinForms.Wizard)(wiz, "wizMain")
-            Assert.Equal(0, main.Pages.IndexOf(main.CurrentPage))
+    Public Sub DownloadWizardStoresTheCounterRecordsReadOverSerialModbusAscii()
+        Dim device As New StarDevice With {.SerialNumber = 2410004}
+        device.Begin(False, 3)
+        ' The counter's location 1 is named LOC002, a location the database knows.
+        device.WriteHolding(40200, &H4C4F)
+        device.WriteHolding(40201, &H4330)
+        device.WriteHolding(40202, &H3032)
+        Dim asked As New List(Of String)
+        Dim result As DialogResult
+        Try
+            OverSerial(device, Sub() result = RunSerialWizard(New FormDataDownloadWizard, "pnlDownloadFinished", asked))
+        Finally
+            device.End()
+        End Try
+        Assert.Equal(DialogResult.OK, result)
+        Assert.Empty(asked)
+        Using r As IDataReader = DatabaseServices.DB.Main.SqlSelect("SELECT COUNT(*), MIN(ds.location_id), MAX(ds.location_id) FROM data_point dp JOIN data_set ds ON ds.id = dp.data_set_id WHERE ds.data_type = '0.3' AND ds.sensor_id = 2410004")
+            Assert.True(r.Read())
+            Assert.Equal({3, 2, 2}, {Convert.ToInt32(r.GetValue(0)), Convert.ToInt32(r.GetValue(1)), Convert.ToInt32(r.GetValue(2))})
         End Using
+        ' The clear box is ticked by default, so the counter's buffer is emptied.
+        Assert.Equal(0, device.RecordCount)
     End Sub
 
     <Fact>
-    Public Sub LocationUploadWritesTheNamesIntoTheCounter()
-        For Each halved As Boolean In {False, True}
-            Dim device As New StarDevice With {.SerialNumber = 2410002 + If(halved, 1, 0), .LocationNamesHalved = halved}
-            device.Begin(False, 0)
-            Dim server As New ModbusTcpServer(device, 0)
-            server.Start()
-            Dim conn As New Global.Instrumentation.IO.IoConnEthernetModbus(New ConfigConnEthernetModbus With {.IPAddress = IPAddress.Loopback, .Port = CUShort(server.Port)})
-            Try
-                ' Set up as the upload wizard sets it up.
-                Dim upload As New DriverLocationUploadLorledorStar With {.InstrumentAddress = 1,
-                    .DriverConfig = New ConfigDriver With {.DriverID = 2, .DriverType = New DriverType(DriverTypeID.DownloadLorledorStar)}}
-                upload.LocationNames = New StringCollection From {"ROOM-A1", "ROOM-B2", "HALL"}
-                Dim done As Boolean = False
-                AddHandler upload.Finished, Sub(s, e) done = True
-                conn.Drivers.Push(upload)
-                Assert.True(upload.Start())
-                Dim until As DateTime = DateTime.Now.AddSeconds(30)
-                While Not done AndAlso DateTime.Now < until
-                    conn.Service()
-                    TaskManager.ProcessAllTasks()
-                    Threading.Thread.Sleep(10)
-                End While
-                Assert.True(done, upload.DriverState.ToString() & " " & upload.PercentUploaded() & " [" & device.LocationName(1) & "]")
-                Assert.Equal(100, upload.PercentUploaded())
-                ' Halved counters keep 4 characters a name.
-                Assert.Equal(If(halved, "ROOM", "ROOM-A1"), device.LocationName(1).Trim())
-                Assert.Equal(If(halved, "ROOM", "ROOM-B2"), device.LocationName(2).Trim())
-                Assert.Equal("HALL", device.LocationName(3).Trim())
-                Assert.NotNull(InstrumentServices.Items.Item(device.SerialNumber))
-            Finally
-                conn.Dispose()
-                server.Stop()
-                device.End()
-            End Try
-        Next
+    Public Sub LocationUploadWizardWritesTheChosenNamesIntoTheCounterAndFinishesWithoutAsking()
+        Dim device As New StarDevice With {.SerialNumber = 2410002}
+        device.Begin(False, 0)
+        Dim asked As New List(Of String)
+        Dim result As DialogResult
+        Dim chooser As Form = Nothing
+        Try
+            ' On the select page, Add offers the database's locations: LOC001 and LOC003 are ticked.
+            OverSerial(device, Sub() result = RunSerialWizard(New FormLocationUploadWizard, "pnlUploadFinished", asked,
+                Sub(f)
+                    WhenShown("FormSelectLocations", Sub(s)
+                                                         chooser = s
+                                                         For Each i As ListViewItem In Ctl(Of ListView)(s, "lstLocations").Items
+                                                             i.Checked = (CInt(i.Tag) = 1 OrElse CInt(i.Tag) = 3)
+                                                         Next
+                                                         Ctl(Of Button)(s, "btnOK").PerformClick()
+                                                     End Sub)
+                    Ctl(Of Button)(f, "btnLocationAdd").PerformClick()
+                End Sub))
+        Finally
+            If chooser IsNot Nothing Then chooser.Dispose()
+            device.End()
+        End Try
+        ' Finish on a finished upload (its driver still Stopping) closes without asking to cancel.
+        Assert.Equal(DialogResult.OK, result)
+        Assert.Empty(asked)
+        Assert.Equal("LOC001", device.LocationName(1).Trim())
+        Assert.Equal("LOC003", device.LocationName(2).Trim())
+        Assert.NotNull(InstrumentServices.Items.Item(device.SerialNumber))
     End Sub
 
     <Fact>

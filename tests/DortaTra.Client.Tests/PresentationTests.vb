@@ -22,26 +22,13 @@ Imports ZedGraph
 ''' as the collection writes them, one reading a minute for an hour.
 ''' </summary>
 Public Class PresentationDatabase
-    Implements IDisposable
+    Inherits ClientDatabase
 
-    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "client-presentation-" & Guid.NewGuid().ToString("N"))
     Public Shared ReadOnly T0 As New DateTime(2024, 5, 6, 8, 0, 0)
     Public ReadOnly Ids As New Dictionary(Of String, Integer)
 
     Public Sub New()
-        GetType(Deployment.DeploymentServices).GetField("s_appVersion", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, New Version(8, 5, 0))
-        Directory.CreateDirectory(Folder)
-        Dim main As String = Path.Combine(Folder, "main.db3")
-        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "empty_main.db3"), main)
-        DortaTra.Database.Licensing.LicenseMonitor.Validate()
-        DatabaseServices.ResetLocationTableRows(main)
-        If Not DatabaseServices.OpenMain(main) Then Throw New InvalidOperationException("OpenMain failed on " & main)
-        DortaTra.Database.Properties.PropertyManager.Init()
-        UserServices.Init()
-        InstrumentServices.Init()
-        LocationServices.Init()
-        DataSetServices.Init()
-        DataSetListServices.Init()
+        MyBase.New("presentation")
         GraphServices.Init()
         DataTableServices.Init()
         StdReportServices.Init()
@@ -82,15 +69,6 @@ Public Class PresentationDatabase
         Next
         Return lst
     End Function
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        DatabaseServices.CloseMain()
-        System.Data.SQLite.SQLiteConnection.ClearAllPools()
-        Try
-            Directory.Delete(Folder, True)
-        Catch ex As IOException
-        End Try
-    End Sub
 End Class
 
 Public Class PresentationTests
@@ -102,22 +80,6 @@ Public Class PresentationTests
     Public Sub New(db As PresentationDatabase)
         m_db = db
     End Sub
-
-    ''' <summary>Runs act on the first shown form of the type named once the dialog loop idles.</summary>
-    Private Shared Sub WhenShown(typeName As String, act As Action(Of Form))
-        Dim h As EventHandler = Nothing
-        h = Sub(s, e)
-                Dim f As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Visible AndAlso x.GetType().Name = typeName)
-                If f Is Nothing Then Return
-                RemoveHandler Application.Idle, h
-                act(f)
-            End Sub
-        AddHandler Application.Idle, h
-    End Sub
-
-    Private Shared Function Ctl(Of T As Control)(f As Form, name As String) As T
-        Return DirectCast(f.Controls.Find(name, True)(0), T)
-    End Function
 
     Private Function NewGraph() As ConfigGraph
         Dim cfg As New ConfigGraph With {.Name = "Trend", .OwnerID = UserServices.GodUserID, .DurationType = Bribelio.DortaTra.Service.Graphs.DurationType.Static,

@@ -40,10 +40,6 @@ Public Class SecurityAdminTests
         Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(AllControls(x)))
     End Function
 
-    Private Shared Function Ctl(Of T As Control)(f As Form, name As String) As T
-        Return DirectCast(f.Controls.Find(name, True)(0), T)
-    End Function
-
     ''' <summary>Answers every message box with the result given, keeping their titles.</summary>
     Private Shared Function Answer(result As DialogResult, texts As List(Of String)) As Action
         Return OnShown("MessageBoxForm", Sub(f)

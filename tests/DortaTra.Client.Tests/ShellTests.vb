@@ -93,36 +93,13 @@ End Class
 
 ''' <summary>A temporary copy of empty_main.db3 opened and initialised as Main does, with login off.</summary>
 Public Class NewDatabase
-    Implements IDisposable
-
-    Private ReadOnly m_sFolder As String = Path.Combine(Path.GetTempPath(), "client-shell-" & Guid.NewGuid().ToString("N"))
+    Inherits ClientDatabase
 
     Public Sub New()
         ' The version comes from the entry assembly, which here is the test runner.
-        GetType(Deployment.DeploymentServices).GetField("s_appVersion", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, GetType(FormMain).Assembly.GetName().Version)
-        Directory.CreateDirectory(m_sFolder)
-        Dim sMain As String = Path.Combine(m_sFolder, "main.db3")
-        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "empty_main.db3"), sMain)
-        DortaTra.Database.Licensing.LicenseMonitor.Validate()
-        DatabaseServices.ResetLocationTableRows(sMain)
-        Assert.True(DatabaseServices.OpenMain(sMain))
-        DortaTra.Database.Properties.PropertyManager.Init()
-        UserServices.Init()
-        DortaTra.Database.Instrumentation.Devices.InstrumentServices.Init()
-        DortaTra.Database.Locations.LocationServices.Init()
-        DortaTra.Database.DataSets.DataSetServices.Init()
-        DortaTra.Database.DataSets.DataSetListServices.Init()
+        MyBase.New("shell", GetType(FormMain).Assembly.GetName().Version)
         DortaTra.Database.Statuses.StatusServices.Init()
         DortaTra.Database.Alarming.AlarmServices.Init()
         UserServices.CurrentUserID = UserServices.GodUserID
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        DatabaseServices.CloseMain()
-        System.Data.SQLite.SQLiteConnection.ClearAllPools()
-        Try
-            Directory.Delete(m_sFolder, True)
-        Catch ex As IOException
-        End Try
     End Sub
 End Class

@@ -125,6 +125,39 @@ namespace Instrumentation.Tests
         }
 
         [Fact]
+        public void RacTakesItsAnalogChannelTypesFromTheDataTypesReply()
+        {
+            var device = new StarDevice { ProductName = "VIABLE", ModelName = "Remote R50", SerialNumber = 2400003 };
+            device.Begin(false, 0);
+            var server = new ModbusTcpServer(device, 0);
+            server.Start();
+            IoConnEthernetModbus conn = Connect(server);
+            try
+            {
+                var driver = DriverFactory.MakeDriver(DriverTypeID.RtLorledorActiveCountSampler);
+                ConfigDriver cfg = DriverFactory.MakeConfig(DriverTypeID.RtLorledorActiveCountSampler);
+                cfg.DriverID = 904;
+                cfg.Parameters.set_Param("sample_time", "2");
+                driver.DriverConfig = cfg;
+                ((DriverRtLorledorActiveCountSampler)driver).InstrumentContactConfig = new ConfigInstrumentContact { ContactID = 904, DriverID = 904,
+                    ConnectionType = ConnectionType.ModbusEthernet, InstrumentAddress = 1, LocationID = 2, DataBufferDownloadEnabled = false };
+                conn.Drivers.Push(driver);
+                Assert.True(driver.Start());
+
+                // The analog channels the types block names (TEMP, RH) are stored with the sample time.
+                Assert.True(Run(conn, () => Points("RH", 2400003).Count > 0, 40), "no analog sample stored");
+                Assert.NotEmpty(Points("TEMP", 2400003));
+                Assert.NotEmpty(Points("STIM", 2400003));
+            }
+            finally
+            {
+                conn.Dispose();
+                server.Stop();
+                device.End();
+            }
+        }
+
+        [Fact]
         public void DetectScansAddressesUntilTheCounterAnswers()
         {
             var device = new StarDevice { Address = 3, SerialNumber = 2400002, ModelName = "Remote 5104", LocationNamesHalved = true };

@@ -161,6 +161,9 @@ Public Class FormViewMap
 
         'print map to graphics
         Me.canvasMap.SuspendLayout()        'turn off auto layout and redraw stuff
+        ' Mono gives back the undocked size without a Resize, so a second print would take the nodes at
+        ' screen size; the bounds are put back below so each print resizes from them.
+        Dim rectCanvas As Rectangle = Me.canvasMap.Bounds
         ' Width and Height below are ignored while the canvas is docked, so docking is turned off
         ' for the duration of the print.
         Me.canvasMap.Dock = System.Windows.Forms.DockStyle.None 'so we can resize
@@ -194,6 +197,7 @@ Public Class FormViewMap
         End If
 
         ' This must run after the image is taken, or the on-screen canvas keeps the print size.
+        Me.canvasMap.Bounds = rectCanvas
         Me.canvasMap.Dock = System.Windows.Forms.DockStyle.Fill 'reset size so dock works again
         Me.canvasMap.ResumeLayout() 'turn back on auto layout and redraw stuff
 

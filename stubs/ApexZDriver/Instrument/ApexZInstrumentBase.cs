@@ -204,4 +204,29 @@ namespace ApexZDriver.Instrument
             }
         }
     }
+
+    /// <summary>
+    /// A generation's typed data and status events, raised from the pushed events.
+    /// </summary>
+    public abstract class ApexZInstrumentBase<TSample, TStatus> : ApexZInstrumentBase
+        where TSample : class
+        where TStatus : class
+    {
+        public event Action<TSample> OnNewData;
+        public event Action<TStatus> OnNewStatus;
+
+        protected override void HandleEvent(string name, JToken data)
+        {
+            if (name == EventNewData)
+            {
+                var sample = EventData<TSample>(data);
+                if (sample != null) OnNewData?.Invoke(sample);
+            }
+            else if (name == EventNewStatus)
+            {
+                var status = EventData<TStatus>(data);
+                if (status != null) OnNewStatus?.Invoke(status);
+            }
+        }
+    }
 }

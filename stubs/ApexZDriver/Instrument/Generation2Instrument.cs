@@ -5,33 +5,15 @@ using System.Collections.Generic;
 using System.Threading.Tasks;
 using ApexZDriver.Communication.Concretes;
 using ApexZDriver.v200.Concretes;
-using Newtonsoft.Json.Linq;
 using static ApexZDriver.Communication.Concretes.ApexZAPI_v101;
 
 namespace ApexZDriver.Instrument
 {
-    public abstract class Generation2Instrument<TCurrentSettings, TRecipe, TConfig> : ApexZInstrumentBase
+    public abstract class Generation2Instrument<TCurrentSettings, TRecipe, TConfig> : ApexZInstrumentBase<SimplifiedSample, Status>
         where TCurrentSettings : v200.Concretes.CurrentSettings
         where TRecipe : v200.Concretes.Recipe
         where TConfig : v210.Concretes.InstrumentConfig
     {
-        public event Action<SimplifiedSample> OnNewData;
-        public event Action<Status> OnNewStatus;
-
-        protected override void HandleEvent(string name, JToken data)
-        {
-            if (name == EventNewData)
-            {
-                var sample = EventData<SimplifiedSample>(data);
-                if (sample != null) OnNewData?.Invoke(sample);
-            }
-            else if (name == EventNewStatus)
-            {
-                var status = EventData<Status>(data);
-                if (status != null) OnNewStatus?.Invoke(status);
-            }
-        }
-
         public Task<Calibration> GetCalibration(int timeout = 0, bool enableJsonExceptions = false) =>
             Call<Calibration>(CommandGetCalibration, null, timeout, enableJsonExceptions);
 

@@ -5,30 +5,12 @@ using System.Threading.Tasks;
 using ApexZDriver.Communication.Concretes;
 using ApexZDriver.Instrument;
 using ApexZDriver.v200.Concretes;
-using Newtonsoft.Json.Linq;
 using static ApexZDriver.Communication.Concretes.ApexZAPI_v101;
 
 namespace ApexZDriver.v200
 {
-    public class ApexZInstrument : ApexZInstrumentBase
+    public class ApexZInstrument : ApexZInstrumentBase<SimplifiedSample, Status>
     {
-        public event Action<SimplifiedSample> OnNewData;
-        public event Action<Status> OnNewStatus;
-
-        protected override void HandleEvent(string name, JToken data)
-        {
-            if (name == EventNewData)
-            {
-                var sample = EventData<SimplifiedSample>(data);
-                if (sample != null) OnNewData?.Invoke(sample);
-            }
-            else if (name == EventNewStatus)
-            {
-                var status = EventData<Status>(data);
-                if (status != null) OnNewStatus?.Invoke(status);
-            }
-        }
-
         public Task<Calibration> GetCalibration(bool enableJsonExceptions = false) =>
             Call<Calibration>(CommandGetCalibration, null, null, enableJsonExceptions);
 

@@ -513,9 +513,9 @@ namespace Instrumentation.Drivers.Lorledor
                     arrRegs = null;
                 }
 
-                // Only the GetDataEnables reply is parsed. The other init replies go through
+                // Only the GetDataTypes reply is parsed. The other init replies go through
                 // ResponseInitBase alone.
-                if (tagSent.CommandID == (int)LorledorStarModbusMsgCommandID.GetDataEnables)
+                if (tagSent.CommandID == (int)LorledorStarModbusMsgCommandID.GetDataTypes)
                 {
                     // Multi-Sampler instrument supporting DAFS only does has liquid measurement with fixed parameters.
                     // DortaTra tries to collect liquid measurement normally as liquid sample volume may have actual user input.
