@@ -264,4 +264,26 @@ Public Class AlarmsMapsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub LiveReadingReachesItsOpcDataItem()
+        ' The config and handler OpcServerManager's shared constructor sets up once licensed on Windows.
+        Dim cfgProp As PropertyInfo = GetType(OpcServerManager).GetProperty("s_cfgOpcServer", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim ev As EventInfo = GetType(DataSetServices).GetEvent("ReceivedCurrentData")
+        Dim h As [Delegate] = [Delegate].CreateDelegate(ev.EventHandlerType, GetType(OpcServerManager).GetMethod("DataSetServices_ReceivedCurrentData", BindingFlags.NonPublic Or BindingFlags.Static))
+        Using db As New AlarmsDatabase()
+            Dim cfg As New Bribelio.DortaTra.Opc.ConfigOpcServer()
+            cfgProp.SetValue(Nothing, cfg)
+            ev.AddEventHandler(Nothing, h)
+            Try
+                db.Feed(db.Ids("0.5"), 42, AlarmsDatabase.T0)      ' a real-time (Continuous) reading
+                Dim item As Bribelio.DortaTra.Opc.ConfigOpcDaItem = cfg.DA.Items(New OpcDaItemNameGroupDataSet(db.Ids("0.5")).InstrumentData)
+                Assert.NotNull(item)
+                Assert.Equal(42.0, CDbl(item.Data.Value))
+            Finally
+                ev.RemoveEventHandler(Nothing, h)
+                cfgProp.SetValue(Nothing, Nothing)
+            End Try
+        End Using
+    End Sub
+
 End Class

@@ -481,7 +481,7 @@ Namespace OpcServer
 
       'only do this once
       If e.CurrentData.Config.DataType.IsSelectable = True Then
-        If e.CurrentData.DataCollectionType.NotEquals(DataStructures.DataSets.DataCollectionTypes.Continuous) Then
+        If e.CurrentData.DataCollectionType.Equals(DataStructures.DataSets.DataCollectionTypes.Continuous) Then
           'setup a data set group with item names, where all are indexed with same index position, and use it to add or update all item data below
           dataSetItemGroup = New OpcDaItemNameGroupDataSet(e.CurrentData.Config)
           If dataSetItemGroup IsNot Nothing Then
@@ -658,7 +658,7 @@ Namespace OpcServer
 
       Dim instUnitsShortName As String
 
-      If e.CurrentData.DataCollectionType.NotEquals(DataStructures.DataSets.DataCollectionTypes.Continuous) Then  'send alarming and dataset data to opc da items, all others assumed to feed an instrument measurement data set
+      If e.CurrentData.DataCollectionType.Equals(DataStructures.DataSets.DataCollectionTypes.Continuous) Then  'send alarming and dataset data to opc da items, all others assumed to feed an instrument measurement data set
         'use first data point returned as best source for time of data 
         '(or updated time of data set)
         daItemData = s_cfgOpcServer.DA.Items(dataSetItemGroup.InstrumentData)
