@@ -110,6 +110,10 @@ Public Class CollectionTests
             Assert.True(r.Read())
             Assert.Equal(1, Convert.ToInt32(r.GetValue(0)))
         End Using
+
+        ' A default ApexZ contact takes the lowest location no contact is at.
+        Dim used = InstrumentContactServices.InstrumentContacts.Cast(Of ConfigInstrumentContact)().Select(Function(c) c.LocationID).ToList()
+        Assert.Equal(Enumerable.Range(1, 999).First(Function(n) Not used.Contains(n)), RealTimeWindowServices.CreateDefaultApexZContact(eth).LocationID)
     End Sub
 
     <Fact>

@@ -288,12 +288,11 @@ Namespace DataCollection.RealTime
             cfgContact.ConnectionType = cfgConn.ConnectionType
             cfgContact.DriverID = cfgDriver.DriverID
             cfgContact.Enabled = True
-            ' The first number from 1 to 999 for which the InstrumentContacts lookup returns
-            ' nothing becomes the LocationID. Driver parameters are not checked here. Example: if
-            ' 1 and 2 return contacts and 3 does not, the location is 3.
+            ' The first number from 1 to 999 that no contact's LocationID uses becomes the
+            ' LocationID. Driver parameters are not checked here.
             For locationNum As Integer = 1 To 999
                 Dim existingContact As DataStructures.Instrumentation.Drivers.ConfigInstrumentContact
-                existingContact = DortaTra.Database.Instrumentation.InstrumentContactServices.InstrumentContacts(locationNum)
+                existingContact = DortaTra.Database.Instrumentation.InstrumentContactServices.InstrumentContacts.Cast(Of DataStructures.Instrumentation.Drivers.ConfigInstrumentContact)().FirstOrDefault(Function(c) c.LocationID = locationNum)
 
                 If existingContact Is Nothing Then
                     'break when existing contact is nothing 
