@@ -60,10 +60,11 @@ namespace Bribelio.WinForms {
 
         // Private Methods (13) 
 
-        // The link label draws no text when it is shorter than one line of its font. The line
-        // height is kept from the UI thread: bounds may also be set while a finalizer disposes.
+        // The link label draws no text when it is shorter than one line of its font, so it is kept at
+        // least one line tall; height 0 still hides it, as the task panels do. The line height is kept
+        // from the UI thread: bounds may also be set while a finalizer disposes.
         protected override void SetBoundsCore(int x, int y, int width, int height, BoundsSpecified specified) {
-            base.SetBoundsCore(x, y, width, System.Math.Max(height, m_lineHeight), specified);
+            base.SetBoundsCore(x, y, width, height == 0 ? 0 : System.Math.Max(height, m_lineHeight), specified);
         }
 
         protected override void OnFontChanged(EventArgs e) {

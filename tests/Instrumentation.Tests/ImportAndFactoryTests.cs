@@ -124,6 +124,24 @@ namespace Instrumentation.Tests
         }
 
         [Fact]
+        public void LsdImporterAsksOnceForAnUnknownLocationTheUserSkips()
+        {
+            var t = new DateTime(2020, 2, 3, 10, 0, 0);
+            List<byte> file = Header(10);
+            Record(file, t, "NOWHERE", true);
+            Record(file, t.AddMinutes(1), "NOWHERE", true);
+            int asked = 0;
+            using (var importer = new LorledorInstrumentLsdImporter())
+            {
+                importer.UnknownLocationDetectedHandler = (s, e) => asked++;
+                Assert.Equal(LoadImportFileError.None, importer.Load(Write(file, "skip.lsd")).Error);
+                Assert.Equal(ImportFileRecordError.UnknownLocation, importer.ImportNextRecord().Error);
+                Assert.Equal(ImportFileRecordError.UnknownLocation, importer.ImportNextRecord().Error);
+            }
+            Assert.Equal(1, asked);
+        }
+
+        [Fact]
         public void FactoryMakesEachDriverWithTheParametersItReads()
         {
             var classes = new Dictionary<DriverTypeID, Type>

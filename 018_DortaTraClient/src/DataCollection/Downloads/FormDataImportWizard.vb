@@ -414,7 +414,7 @@ Public Class FormDataImportWizard
             If timerEnabled Then timService.Stop()
 
             ' If we do NOT want to abort the import, re-enable the timer and return false
-            If MessageBox.Show(Strings.MessageDataImportWizardOkToAbort, MessageBoxType.ExclaimQuestion) = DialogResult.Yes Then
+            If MessageBox.Show(Strings.MessageDataImportWizardOkToAbort, MessageBoxType.ExclaimQuestion) <> DialogResult.Yes Then
                 If timerEnabled Then timService.Start()
                 Return False
             Else

@@ -3495,7 +3495,7 @@ namespace DortaTra.Core {
         }
         
         /// <summary>
-        ///   Looks up a localized string similar to Instrument Data Files (*.csv;*.txt)|*.csv;*.txt|All Files (*....
+        ///   Looks up a localized string similar to Instrument Data Files (*.lsd)|*.lsd|All Files (*.*)|*.*.
         /// </summary>
         public static string InstrumentDataOpenFileFilter {
             get {

@@ -709,11 +709,10 @@ public class LorledorInstrumentLsdImporter : IDisposable
                         {
                             iLocationID = args.SyncToLocationId;
                         }
-                        // When the chosen sync target does not exist, -1 is stored for the name,
-                        // so later records with that name fail as UnknownLocation without asking
-                        // again.
-                        m_locationNameSyncTable.Add(sLocationName, iLocationID);
                     }
+                    // A skipped name, or a sync target that does not exist, is stored as -1, so
+                    // later records with that name fail as UnknownLocation without asking again.
+                    m_locationNameSyncTable.Add(sLocationName, iLocationID);
                 }
             }
             // Did we find a location for this record?

@@ -1,0 +1,42 @@
+Imports DortaTra.Client.DataCollection.RealTime
+Imports DortaTra.DataStructures.Instrumentation.Drivers
+Imports DortaTra.WinForms
+
+Public Class ContactSetupTests
+    Implements IClassFixture(Of CollectionDatabase)
+
+    Public Sub New(db As CollectionDatabase)
+    End Sub
+
+    <Fact>
+    Public Sub MiniMultiplexerChannelDialogStacksItsPanelsAboveTheButtons()
+        Dim tops As New List(Of Integer)
+        WhenShown("FormSetupDriverLorledorMiniMultiplexerChannel",
+                  Sub(f)
+                      Dim cmb = Ctl(Of ComboBox)(f, "cmbDevice")
+                      cmb.SelectedItem = cmb.Items.Cast(Of ComboBoxItem)().First(Function(i) "-Custom-".Equals(i.Data))
+                      For Each sName As String In {"pnlDevice", "pnlDeviceInfo", "pnlLocation", "pnlButtons"}
+                          tops.Add(Ctl(Of Panel)(f, sName).Top)
+                      Next
+                      tops.Add(f.ClientSize.Height - Ctl(Of Panel)(f, "pnlButtons").Bottom)
+                      Ctl(Of Button)(f, "btnCancel").PerformClick()
+                  End Sub)
+        Using frm As New FormSetupDriverLorledorMiniMultiplexerChannel With {.Config = Global.Instrumentation.Drivers.DriverFactory.MakeConfig(DriverTypeID.RtLorledorMiniMultiplexer), .Channel = 1}
+            frm.ShowDialog()
+        End Using
+        ' Device, device info and location panels from the top, the buttons below them, and the
+        ' form ends at the buttons.
+        Assert.Equal(5, tops.Count)
+        Assert.True(tops(0) < tops(1) AndAlso tops(1) < tops(2) AndAlso tops(2) < tops(3), String.Join(",", tops))
+        Assert.Equal(0, tops(4))
+    End Sub
+
+    <Fact>
+    Public Sub RealTimePanelShowsEitherEnableOrDisableForTheSelectedConnection()
+        Using panel As New FormPanelRealTime()
+            panel.SelectedConnection = New DortaTra.Database.Instrumentation.IO.ConfigConnEthernetModbus With {.Enabled = True}
+            Assert.Equal(0, Ctl(Of Control)(panel, "lnkEnableConn").Height)
+            Assert.NotEqual(0, Ctl(Of Control)(panel, "lnkDisableConn").Height)
+        End Using
+    End Sub
+End Class
