@@ -52,39 +52,35 @@ Public Class FormViewAdmin
 
         'get list of views
         Dim ctlLink As ViewLink
-        ' Starts the chain from this view's own registered link. Each link built below takes the
-        ' previously built link as its last argument, so reordering these blocks changes that
-        ' chain.
-        ctlLink = ViewLinkServices.Items.GetByViewID(ViewLinkServices.GetViewID(Me))
+        ' Each admin view's link takes this view's own registered link as its parent.
+        Dim lnkAdmin As ViewLink = ViewLinkServices.Items.GetByViewID(ViewLinkServices.GetViewID(Me))
 
         'add admin views to list of views
-        ctlLink = New ViewLink(Strings.ViewAppProperties, ImageLists.Views.ImageIndex.Properties, ViewLinkServices.GetViewID(GetType(Properties.FormViewProperties)), Nothing, ctlLink)
+        ctlLink = New ViewLink(Strings.ViewAppProperties, ImageLists.Views.ImageIndex.Properties, ViewLinkServices.GetViewID(GetType(Properties.FormViewProperties)), Nothing, lnkAdmin)
         ' These links are added to the shared collection on every Load of this form, not once per
         ' application run.
         ViewLinkServices.Items.Add(ctlLink)
 
-        ctlLink = New ViewLink(Strings.ViewUserAccounts, ImageLists.Views.ImageIndex.Users, ViewLinkServices.GetViewID(GetType(Security.FormViewUsers)), Nothing, ctlLink)
+        ctlLink = New ViewLink(Strings.ViewUserAccounts, ImageLists.Views.ImageIndex.Users, ViewLinkServices.GetViewID(GetType(Security.FormViewUsers)), Nothing, lnkAdmin)
         ViewLinkServices.Items.Add(ctlLink)
 
-        ctlLink = New ViewLink(Strings.ViewInstruments, ImageLists.Views.ImageIndex.Instruments, ViewLinkServices.GetViewID(GetType(FormViewInstruments)), Nothing, ctlLink)
+        ctlLink = New ViewLink(Strings.ViewInstruments, ImageLists.Views.ImageIndex.Instruments, ViewLinkServices.GetViewID(GetType(FormViewInstruments)), Nothing, lnkAdmin)
         ViewLinkServices.Items.Add(ctlLink)
 
-        ctlLink = New ViewLink(Strings.ViewLocations, ImageLists.Views.ImageIndex.Locations, ViewLinkServices.GetViewID(GetType(FormViewLocations)), Nothing, ctlLink)
+        ctlLink = New ViewLink(Strings.ViewLocations, ImageLists.Views.ImageIndex.Locations, ViewLinkServices.GetViewID(GetType(FormViewLocations)), Nothing, lnkAdmin)
         ViewLinkServices.Items.Add(ctlLink)
 
-        ctlLink = New ViewLink(Strings.ViewEventLog, ImageLists.Views.ImageIndex.EventLog, ViewLinkServices.GetViewID(GetType(EventLog.FormViewEventLog)), Nothing, ctlLink)
+        ctlLink = New ViewLink(Strings.ViewEventLog, ImageLists.Views.ImageIndex.EventLog, ViewLinkServices.GetViewID(GetType(EventLog.FormViewEventLog)), Nothing, lnkAdmin)
         ViewLinkServices.Items.Add(ctlLink)
 
-        ctlLink = New ViewLink(Strings.ViewDatabase, ImageLists.Views.ImageIndex.Database, ViewLinkServices.GetViewID(GetType(FormViewDatabase)), Nothing, ctlLink)
+        ctlLink = New ViewLink(Strings.ViewDatabase, ImageLists.Views.ImageIndex.Database, ViewLinkServices.GetViewID(GetType(FormViewDatabase)), Nothing, lnkAdmin)
         ViewLinkServices.Items.Add(ctlLink)
 
         'add Alarm Trigger Configuration form only if the valid license exists
         'LMS-865 Conditional use of the Alarm Triggers view
         If LicenseMonitor.StartupLicense.IsOptionLicensed(LmsLicenseOptions.AlarmTriggers) Then
-            ' When this view is licensed, its link is added last and chains after the database
-            ' link. When it is unlicensed, the chain ends at the database link and no alarm
-            ' trigger link is registered.
-            ctlLink = New ViewLink(Strings.ViewAlarmTriggers, ImageLists.Views.ImageIndex.AlarmTriggers, ViewLinkServices.GetViewID(GetType(FormViewAlarmTriggers)), Nothing, ctlLink)
+            ' When this view is unlicensed, no alarm trigger link is registered.
+            ctlLink = New ViewLink(Strings.ViewAlarmTriggers, ImageLists.Views.ImageIndex.AlarmTriggers, ViewLinkServices.GetViewID(GetType(FormViewAlarmTriggers)), Nothing, lnkAdmin)
             ViewLinkServices.Items.Add(ctlLink)
         Else
             'Else hide its trigger for viewing

@@ -83,6 +83,11 @@ Public Class ShellTests
                 ' The home view is shown in the document container at start.
                 Dim home = DirectCast(GetType(FormMain).GetField("m_frmViewMain", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(frm), IFormView)
                 Assert.True(home.Form.Visible)
+                ' The admin view's links stand side by side under it in the navigation tree.
+                Call New ViewLink(GetType(FormViewAdmin)).Invoke()
+                Application.DoEvents()
+                Assert.Equal(ViewLinkServices.GetViewID(GetType(FormViewAdmin)),
+                             ViewLinkServices.Items.GetByViewID(ViewLinkServices.GetViewID(GetType(Security.FormViewUsers))).ParentViewLink.ViewID)
             Finally
                 frm.Close()
                 frm.Dispose()
