@@ -23,26 +23,13 @@ Imports UMD.HCIL.Piccolo
 ''' a driver does and then runs AlarmServices' own evaluation, the step the licence check skips.
 ''' </summary>
 Public Class AlarmsDatabase
-    Implements IDisposable
+    Inherits ClientDatabase
 
-    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "client-alarms-" & Guid.NewGuid().ToString("N"))
     Public Shared ReadOnly T0 As New DateTime(2024, 5, 6, 8, 0, 0)
     Public ReadOnly Ids As New Dictionary(Of String, Integer)
 
     Public Sub New()
-        GetType(Deployment.DeploymentServices).GetField("s_appVersion", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, New Version(8, 5, 0))
-        Directory.CreateDirectory(Folder)
-        Dim main As String = Path.Combine(Folder, "main.db3")
-        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "empty_main.db3"), main)
-        DortaTra.Database.Licensing.LicenseMonitor.Validate()
-        DatabaseServices.ResetLocationTableRows(main)
-        If Not DatabaseServices.OpenMain(main) Then Throw New InvalidOperationException("OpenMain failed on " & main)
-        DortaTra.Database.Properties.PropertyManager.Init()
-        UserServices.Init()
-        InstrumentServices.Init()
-        LocationServices.Init()
-        DataSetServices.Init()
-        DataSetListServices.Init()
+        MyBase.New("alarms")
         DortaTra.Database.Statuses.StatusServices.Init()
         UserServices.CurrentUserID = UserServices.GodUserID
         For Each d In {Tuple.Create(701, 1, "0.5", "APC"), Tuple.Create(701, 1, "5.0", "APC"), Tuple.Create(702, 2, "TEMP", "TEMP")}
@@ -106,9 +93,6 @@ Public Class AlarmsDatabase
             End Sub)
     End Function
 
-    Public Sub Dispose() Implements IDisposable.Dispose
-        DatabaseServices.DB.Main.Close()
-    End Sub
 End Class
 
 
