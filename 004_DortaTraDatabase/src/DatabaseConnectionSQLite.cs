@@ -392,6 +392,15 @@ namespace DortaTra.Database
         /// </summary>
         public override IDataReader SqlSelect(string sSqlStatement)
         {
+            return SqlSelect(sSqlStatement, new object[0]);
+        }
+
+        /// <summary>
+        /// SqlSelect with each '?' in the SQL bound, in order, to the next value. Dates are bound
+        /// as the text DateTimeToSql writes, so they compare with the stored values.
+        /// </summary>
+        public IDataReader SqlSelect(string sSqlStatement, params object[] values)
+        {
             IDataReader reader = null;
 
             if (sSqlStatement == null)
@@ -417,44 +426,15 @@ namespace DortaTra.Database
                 {
                     if (command != null)
                     {
+                        foreach (object value in values)
+                        {
+                            command.Parameters.AddWithValue(null, value is DateTime dt ? Convert.DateTimeToSql(dt).Trim('\'') : value);
+                        }
                         reader = command.ExecuteReader();
                         // A successful select clears DidLastQueryFail, so the flag reflects only
                         // the last select or a later failure.
                         m_bDidLastQueryFail = false;
                     }
-                }
-            }
-            catch (Exception ex)
-            {
-                DiagnosticServices.Log(ex);
-                m_bDidLastQueryFail = true;
-            }
-            return reader;
-        }
-
-        /// <summary>
-        /// SqlSelect with each '?' in the SQL bound, in order, to the next value. Dates are bound
-        /// as the text DateTimeToSql writes, so they compare with the stored values.
-        /// </summary>
-        public IDataReader SqlSelect(string sSqlStatement, params object[] values)
-        {
-            IDataReader reader = null;
-
-            if (string.IsNullOrEmpty(sSqlStatement) || IsClosed())
-            {
-                return null;
-            }
-
-            try
-            {
-                using (SQLiteCommand command = new SQLiteCommand(sSqlStatement, databaseConnection))
-                {
-                    foreach (object value in values)
-                    {
-                        command.Parameters.AddWithValue(null, value is DateTime dt ? Convert.DateTimeToSql(dt).Trim('\'') : value);
-                    }
-                    reader = command.ExecuteReader();
-                    m_bDidLastQueryFail = false;
                 }
             }
             catch (Exception ex)

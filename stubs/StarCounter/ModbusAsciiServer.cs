@@ -25,8 +25,6 @@ namespace StarCounter
             m_process = process;
         }
 
-        public string Path { get { return m_path; } }
-
         public void Start()
         {
             m_stream = new FileStream(m_path, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, 1);
