@@ -258,19 +258,29 @@ Public Class SecurityAdminTests
             Assert.DoesNotContain("live entry", messages())
 
             ' Export as text through the grid, as Save As does: the hidden sort key is left out.
-            Dim sFile As String = Path.Combine(Path.GetTempPath(), "eventlog-" & Guid.NewGuid().ToString("N") & ".csv")
+            ' An empty folder, and Save clicked a little after the dialog shows: Mono's dialog lists the folder on a
+            ' thread that fails (and ends the process) when the dialog is gone before the listing is.
+            Dim sDir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "eventlog-" & Guid.NewGuid().ToString("N"))).FullName
+            Dim sFile As String = Path.Combine(sDir, "eventlog.csv")
             Try
                 Dim dlg As SaveFileDialog = DirectCast(GetType(FormViewEventLog).GetProperty("dlgSaveAs", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(view), SaveFileDialog)
                 dlg.FileName = sFile
                 dlg.FilterIndex = 2
-                Dim un = OnShown("DialogForm", Sub(f) AllControls(f).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Save").PerformClick())
+                Dim un = OnShown("DialogForm", Sub(f)
+                                                   Dim t As New Timer With {.Interval = 500}
+                                                   AddHandler t.Tick, Sub()
+                                                                          t.Dispose()
+                                                                          AllControls(f).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Save").PerformClick()
+                                                                      End Sub
+                                                   t.Start()
+                                               End Sub)
                 view.Controller.SendCommand(Viewing.ViewCommandType.SaveAs)
                 un()
                 Dim lines As String() = File.ReadAllLines(sFile)
                 Assert.Single(lines)
                 Assert.Equal({"Administrator", "Post", "ten days"}, lines(0).Split(","c).Skip(1).Select(Function(x) x.Trim(""""c)).ToArray())
             Finally
-                File.Delete(sFile)
+                Directory.Delete(sDir, True)
             End Try
         End Using
     End Sub
