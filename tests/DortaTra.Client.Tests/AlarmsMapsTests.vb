@@ -60,23 +60,12 @@ Public Class AlarmsDatabase
 
     ''' <summary>Runs the call while the dialog of type T it opens is driven by the action.</summary>
     Public Shared Function WithDialog(Of T As Form, R)(fnCall As Func(Of R), actDialog As Action(Of T)) As R
-        Dim tim As New Timer With {.Interval = 50}
-        AddHandler tim.Tick, Sub()
-                                 Dim frm As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
-                                 If frm Is Nothing OrElse Not frm.Visible Then Exit Sub
-                                 tim.Stop()
-                                 actDialog(frm)
-                             End Sub
-        tim.Start()
+        Dim unshown As Action = WhenShown(GetType(T).Name, Sub(f) actDialog(DirectCast(f, T)))
         Try
             Return fnCall()
         Finally
-            tim.Dispose()
+            unshown()
         End Try
-    End Function
-
-    Public Shared Function Ctl(Of C)(frm As Object, sName As String) As C
-        Return CType(frm.GetType().GetProperty(sName, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(frm), C)
     End Function
 
     ''' <summary>Creates a data-limits trigger through the client's dialog, as the user fills it.</summary>
@@ -109,8 +98,8 @@ Public Class AlarmsMapsTests
             Dim result As DialogResult = AlarmsDatabase.WithDialog(Of FormSetupAlarmTrigger, DialogResult)(
                 Function() AlarmWindowServices.SetupAlarmTrigger(cfg.AlarmTriggerID),
                 Sub(f)
-                    AlarmsDatabase.Ctl(Of TextBox)(f, "txtAlarmHigh").Text = "45"
-                    AlarmsDatabase.Ctl(Of Button)(f, "btnOK").PerformClick()
+                    Ctl(Of TextBox)(f, "txtAlarmHigh").Text = "45"
+                    Ctl(Of Button)(f, "btnOK").PerformClick()
                 End Sub)
             Assert.Equal(DialogResult.OK, result)
             Assert.Equal(45.0, CDbl(db.Scalar("SELECT alarm_high_value FROM alarm_trigger WHERE id = " & cfg.AlarmTriggerID)))
@@ -161,8 +150,8 @@ Public Class AlarmsMapsTests
                     End Using
                 End Function,
                 Sub(f)
-                    AlarmsDatabase.Ctl(Of ComboBox)(f, "cmbMessage").Text = sMessage
-                    AlarmsDatabase.Ctl(Of Button)(f, "btnOK").PerformClick()
+                    Ctl(Of ComboBox)(f, "cmbMessage").Text = sMessage
+                    Ctl(Of Button)(f, "btnOK").PerformClick()
                 End Sub)
 
             Assert.Equal(DialogResult.OK, ack("Filter replaced"))

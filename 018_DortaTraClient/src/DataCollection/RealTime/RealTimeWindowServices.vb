@@ -1,4 +1,4 @@
-﻿Imports DortaTra.Client.Security
+Imports DortaTra.Client.Security
 Imports DortaTra.Client.Locations
 Imports DortaTra.WinForms
 Imports Security
