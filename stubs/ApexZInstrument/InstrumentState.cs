@@ -142,10 +142,11 @@ namespace ApexZInstrument
                     },
                     ["locations"] = new JArray(1, 2, 3),
                 }).ToList();
-                items["room"] = Enumerable.Range(0, 3).Select(n => new JObject
+                // Room 0 is the unit's own "No room" (see Find): not in its list of rooms, so no upload drops it.
+                items["room"] = Enumerable.Range(1, 2).Select(n => new JObject
                 {
-                    ["Id"] = n, ["RoomNumber"] = n, ["Name"] = n == 0 ? "No room" : "Room " + n,
-                    ["Locations"] = n == 0 ? new JArray() : n == 1 ? new JArray(1, 2, 3) : new JArray(4, 5),
+                    ["Id"] = n, ["RoomNumber"] = n, ["Name"] = "Room " + n,
+                    ["Locations"] = n == 1 ? new JArray(1, 2, 3) : new JArray(4, 5),
                     ["Recipes"] = n == 1 ? new JArray(0, 1, 2) : new JArray(),
                 }).ToList();
                 current = new JObject { ["recipe"] = 0, ["room"] = 0, ["location"] = 1, ["batch"] = "" };
@@ -205,6 +206,7 @@ namespace ApexZInstrument
         private JObject Find(string type, int number)
         {
             if (!items.TryGetValue(type, out var list)) return null;
+            if (type == "room" && number == 0) return new JObject { ["Id"] = 0, ["RoomNumber"] = 0, ["Name"] = "No room", ["Locations"] = new JArray(), ["Recipes"] = new JArray() };
             return list.FirstOrDefault(i => (int?)i[KeyFields[type]] == number);
         }
 
