@@ -231,6 +231,17 @@ Public Class PresentationTests
     End Sub
 
     <Fact>
+    Public Sub StandardReportsClassifyFed209eFeetInItsUnitAndTakeTheMinimumVolumeFromASizeWithALimit()
+        ' Fed 209E (ft): the highest location mean, Room B's 200/ft3, is class 1,000.
+        Dim rows As List(Of String) = Run(NewReport(New Federal.StdRulesFederal209eFeet, "1,000", "0.5"))
+        Assert.Contains(String.Format(Core.Strings.StandardReportCleanroomClassification, Core.Strings.Pass, "1,000") & "|||||", rows)
+        ' EU GMP 2003, grade A, 0.5 and 1.0 um: 1.0 um has no limit, so the 0.5 um minimum volume
+        ' (20 / 3500 m3 = 5.714 L) stands in its volume row.
+        rows = Run(NewReport(New EU.StdRulesEuGmpAnnex1_2003, "A", "0.5", "1.0"))
+        Assert.Contains(String.Format(Core.Strings.StandardReportStatisticMinSampleVolumeLimit, UnitTypes.Liters.NameShort) & "|||||5.714", rows)
+    End Sub
+
+    <Fact>
     Public Sub SpreadsheetPrintDocumentPagesTwoHundredRowsWithTheHeaderOnEveryPage()
         Dim sheet As New SheetView With {.RowCount = 200, .ColumnCount = 3}
         For r As Integer = 0 To 199

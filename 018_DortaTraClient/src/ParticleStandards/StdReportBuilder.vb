@@ -82,11 +82,15 @@ Public Class StdReportBuilder
         m_cfgReport.Locations.Sort()
         m_cfgReport.ParticleSizes.Sort()
 
-        ' The largest size sets the minimum sample volume for every size.
+        ' The largest size with a limit (else the largest size) sets the minimum sample volume for every size.
         Dim largestPS As New DataType
         If m_cfgReport.ParticleSizes.Count > 0 Then
             largestPS = m_cfgReport.ParticleSizes.Item(m_cfgReport.ParticleSizes.Count - 1).ParticleSize
         End If
+        Dim rules = StdServices.StandardRules(m_cfgReport.StandardType)
+        For Each cfgPS As ConfigStdReportParticleSize In m_cfgReport.ParticleSizes
+            If rules IsNot Nothing AndAlso rules.ConcentrationLimit(m_cfgReport.ClassLevel, m_cfgReport.RoomStatus, cfgPS.ParticleSize) >= 0 Then largestPS = cfgPS.ParticleSize
+        Next
 
         Dim bPassed = True
         For Each cfgPS As ConfigStdReportParticleSize In m_cfgReport.ParticleSizes
@@ -161,7 +165,7 @@ Public Class StdReportBuilder
         If m_clsRoom Is Nothing Then m_clsRoom = ClassLevel.CannotClassify
         Dim cell As FarPoint.Win.Spread.Cell
         If ClassLevel.CannotClassify.CompareTo(m_clsRoom) = 0 Then
-            cell = AddTextRow(iRow, String.Format(Strings.StandardReportCleanroomClassification, m_clsRoom.Name, m_clsRoom.Name))
+            cell = AddTextRow(iRow, String.Format(Strings.StandardReportCleanroomClassification, m_clsRoom.Name, String.Empty))
             cell.ForeColor = Color.Red
         ElseIf Not breportClassificationPassed Then
             cell = AddTextRow(iRow, String.Format(Strings.StandardReportCleanroomClassification, Strings.Fail, m_clsRoom.Name))
@@ -331,7 +335,7 @@ Public Class StdReportBuilder
                     .Cells(iRow, 5).CellType = m_ctHeader
                     If dConcLimit >= dAvgConc Then
                         .Cells(iRow, 5).Text = Strings.Pass
-                    Else
+                    ElseIf dConcLimit >= 0 Then
                         .Cells(iRow, 4).ForeColor = Color.Red
                         .Cells(iRow, 5).Text = Strings.Fail
                         .Cells(iRow, 5).ForeColor = Color.Red
@@ -384,7 +388,7 @@ Public Class StdReportBuilder
         Dim bPassed = True
         Dim clsSize As ClassLevel = ClassLevel.CannotClassify
         If colErrorStrings Is Nothing OrElse colErrorStrings.Count <= 0 Then
-            clsSize = rules.Classify(m_cfgReport.RoomStatus, typeParticleSize, dMaxAvgAllLocations)
+            clsSize = rules.Classify(m_cfgReport.RoomStatus, typeParticleSize, DortaTra.Database.DataSets.UnitServices.Convert(dMaxAvgAllLocations, rules.ConcentrationUnits, UnitTypes.ParticlesPerCubicMeter))
         End If
         If dClassLimit >= 0 AndAlso (m_clsRoom Is Nothing OrElse clsSize.CompareTo(m_clsRoom) > 0) Then m_clsRoom = clsSize
         If dMaxAvgAllLocations > dClassLimit Then bPassed = False

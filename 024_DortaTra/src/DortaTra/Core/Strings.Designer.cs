@@ -7374,7 +7374,7 @@ namespace DortaTra.Core {
         }
         
         /// <summary>
-        ///   Looks up a localized string similar to Cleanroom classification: {0}{1}.
+        ///   Looks up a localized string similar to Cleanroom classification: {0} {1}.
         /// </summary>
         public static string StandardReportCleanroomClassification {
             get {
