@@ -6,8 +6,9 @@
 //                   [--sample-time 60] [--hold-time 0] [--records 0] [--buffer 500]
 //                   [--sizes 0.3,0.5,1.0,5.0] [--analog TEMP:C:21.5,RH:%:45]
 //                   [--positions 0] [--halved] [--stopped] [--quiet]
-// Products the drivers accept: APC, PARTICLE, LPC (APC driver), VIABLE (active count sampler),
-// CONTROLLER with a model holding MINI or 6PT (6-position manifold) or AMC, CONTROLLER or UMC
+// Products the drivers accept: APC, PARTICLE, LPC (APC driver), VIABLE (active count sampler;
+// on map 149 it waits for the start command), CONTROLLER with a model holding MINI or 6PT
+// (6-position manifold) or AMC (counts as floats), CONTROLLER or UMC
 // (32-position manifold), TOC, MUX (mini multiplexer: give --analog values in mA). --map picks
 // the register map version (1.3.8 = 138) and with it the record and block layouts; --positions N
 // gives a manifold sequence 1..N; --records N prefills the buffer with N past records; --ascii

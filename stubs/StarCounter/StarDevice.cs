@@ -154,7 +154,8 @@ namespace StarCounter
                     StoreRecord(start.AddSeconds((double)i * Period));
                 m_newData = false;
                 DataIndex = -1;
-                if (running)
+                // an active count sampler with the pause-aware map waits for its start command
+                if (running && !(ProductName == "VIABLE" && MapVersion >= 149))
                     StartSampling();
             }
             m_timer = new Timer(state => Tick(), null, 100, 100);
@@ -232,7 +233,12 @@ namespace StarCounter
                 int count = (int)Math.Round(mean * (0.8 + 0.4 * m_random.NextDouble()));
                 count = Math.Min(count, previous);
                 previous = count;
-                SetInt(rec, 8 + 2 * i, count);
+                // an AMC manifold controller sends its counts as floats, low word first
+                int bits = BitConverter.ToInt32(BitConverter.GetBytes((float)count), 0);
+                if (ProductName == "CONTROLLER" && ModelName.ToUpper().Contains("AMC"))
+                    SetInt(rec, 8 + 2 * i, (bits << 16) | ((bits >> 16) & 0xFFFF));
+                else
+                    SetInt(rec, 8 + 2 * i, count);
                 particleValid |= (ushort)(1 << i);
             }
 
