@@ -175,9 +175,7 @@ namespace LORLEDOR.Service
       {
         var getConnectionsMessage = this.dataCollector.GetConnections(type);
 
-        // The cast throws if Data is not a ConnectionStructure array. The exception is logged and
-        // an empty sequence is returned instead.
-        return (ConnectionStructure[])getConnectionsMessage.Data;
+        return (IConnectionStructure[])getConnectionsMessage.Data;
       }
       catch (Exception e)
       {
@@ -753,6 +751,12 @@ namespace LORLEDOR.Service
         // Add meta data to the endpoint.
         this.AddEndPointMetaData(this.configurationProvider, this.host);
 
+        foreach (var operation in this.host.Description.Endpoints.SelectMany(e => e.Contract.Operations))
+        {
+          operation.Behaviors.Remove<System.ServiceModel.Description.DataContractSerializerOperationBehavior>();
+          operation.Behaviors.Add(new KnownTypeSerializerBehavior(operation));
+        }
+
         this.host.Open();
       }
     }
@@ -774,5 +778,21 @@ namespace LORLEDOR.Service
     }
 
     #endregion
+  }
+
+  /// <summary>Gives each operation's serializer the contract's known types (Mono 6.8 passes them to asynchronous operations only).</summary>
+  internal class KnownTypeSerializerBehavior : System.ServiceModel.Description.DataContractSerializerOperationBehavior
+  {
+    private readonly System.ServiceModel.Description.OperationDescription operation;
+
+    public KnownTypeSerializerBehavior(System.ServiceModel.Description.OperationDescription operation) : base(operation)
+    {
+      this.operation = operation;
+    }
+
+    public override System.Runtime.Serialization.XmlObjectSerializer CreateSerializer(Type type, string name, string ns, IList<Type> knownTypes)
+    {
+      return base.CreateSerializer(type, name, ns, knownTypes.Union(this.operation.KnownTypes).ToList());
+    }
   }
 }

@@ -39,9 +39,9 @@ namespace LORLEDOR.Service.Tests
             return configuration;
         }
 
-        internal static DeviceRecord Record(DateTime time, int location, string serialNumber, double value)
+        internal static DeviceRecord Record(DateTime time, int location, string serialNumber, double value, string channelType = "Particle")
         {
-            var settings = new ChannelSettings { Id = 1, ChannelType = "Particle", Name = "0.5um", Label = "0.5", Enabled = true, Units = "counts" };
+            var settings = new ChannelSettings { Id = 1, ChannelType = channelType, Name = "0.5um", Label = "0.5", Enabled = true, Units = "counts" };
             return new DeviceRecord
             {
                 TimeStamp = new DateTimeOffset(time),
@@ -50,7 +50,7 @@ namespace LORLEDOR.Service.Tests
                 Type = "Streaming",
                 InstrumentSettings = new DeviceSettings { SerialNumber = serialNumber, ModelName = "M", ProductName = "P", Location = location },
                 InstrumentStatus = new DeviceStatus { Running = true, StatusList = new List<KeyValuePair<string, bool>> { new KeyValuePair<string, bool>("Flow", true) } },
-                Channels = new List<IChannelRecord> { new DataStructures.ChannelRecord { Id = 1, ChannelType = "Particle", Label = "0.5", Value = value.ToString(), Settings = settings } },
+                Channels = new List<IChannelRecord> { new DataStructures.ChannelRecord { Id = 1, ChannelType = channelType, Label = "0.5", Value = value.ToString(), Settings = settings } },
             };
         }
 
@@ -81,6 +81,23 @@ namespace LORLEDOR.Service.Tests
                 Assert.Single(cache.GetRecords(6));
                 Assert.True(cache.RecordExists(start, 6));
                 Assert.Equal("SN-1", cache.GetInstruments(5).Cast<LORLEDOR.Cache.Instrument.Data.Instrument>().Single().SerialNumber);
+            }
+        }
+
+        [Fact]
+        public void RecordDataBatch_CachesAnalogAndDigitalChannelsBatchAfterBatch()
+        {
+            var start = new DateTime(2024, 3, 1, 10, 0, 0);
+            using (var cache = new CacheController(Configuration(folder)))
+            {
+                // The second batch compares each module's channels with the cached ones.
+                for (var i = 0; i < 2; i++)
+                {
+                    cache.RecordDataBatch(new[] { Record(start.AddSeconds(i), 1, "7017", 4, "Analog"), Record(start.AddSeconds(i), 2, "7045", 1, "Digital") });
+                }
+
+                Assert.Equal(2, cache.GetRecordsCount(1));
+                Assert.Equal(2, cache.GetRecordsCount(2));
             }
         }
 

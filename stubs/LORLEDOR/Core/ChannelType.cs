@@ -7,5 +7,6 @@ namespace LORLEDOR.Core
     {
         Particle = 0,
         Analog = 1,
+        Digital = 2,
     }
 }

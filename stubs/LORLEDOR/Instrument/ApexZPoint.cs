@@ -57,6 +57,9 @@ namespace LORLEDOR.Instrument.Class.ApexZPoint
             }
             Structure.Status.Communicating = true;
             Structure.Status.LastContact = DateTimeOffset.Now;
+            // The driver's record has only the timing settings; the cache files it by the point's identity.
+            record.InstrumentSettings = (DeviceSettings)Structure.Settings;
+            record.Type = SampleType.Streaming.ToString();
             RaiseSample(record);
         }
 
