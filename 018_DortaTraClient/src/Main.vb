@@ -290,10 +290,11 @@ Public Class Main
       ' if the security feature is enabled, check if we should display login
       If PropertyManager.Get("login_on_startup", False) Then
         ' show login window
-        Dim loginForm = New FormLogin()
-        If Not loginForm.ShowDialog() = DialogResult.OK Then
-          Return False
-        End If
+        Using loginForm As New FormLogin()
+          If Not loginForm.ShowDialog() = DialogResult.OK Then
+            Return False
+          End If
+        End Using
       Else
         ' With login enabled but not shown at startup, the application runs with no current
         ' user.

@@ -69,7 +69,9 @@ Public Class SecurityAdminTests
         Dim texts As New List(Of String)
         Dim unanswer = Answer(DialogResult.OK, texts)
         Dim password As String = "wrong"
+        Dim shown As Form = Nothing
         Dim unlogin = OnShown("FormLogin", Sub(f)
+                                               shown = f
                                                Ctl(Of TextBox)(f, "txtUser").Text = "operator"
                                                Ctl(Of TextBox)(f, "txtPassword").Text = password
                                                ' Three wrong passwords: the dialog stays up twice, then aborts.
@@ -121,7 +123,15 @@ Public Class SecurityAdminTests
             Assert.Equal(UserServices.EncryptPassword("second02"), UserServices.LoadUsers(DatabaseServices.DB.Main).Item(cfg.UserID).PasswordLogin)
             Assert.False(cfg.PasswordChangeOnLogin)
             Assert.Equal(1, LogCount(Logging.LogEntryType.Modify, DortaTra.Core.Strings.LogLoginPasswordChangedOnLogin))
+
+            ' The start-up login disposes its dialog, here after three wrong (old) passwords.
+            PropertyManager.Set("login_enable", True)
+            PropertyManager.Set("login_on_startup", True)
+            Assert.False(CBool(GetType(Main).GetMethod("Login", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)))
+            Assert.True(shown.IsDisposed)
         Finally
+            PropertyManager.Set("login_enable", False)
+            PropertyManager.Set("login_on_startup", False)
             unlogin()
             unanswer()
             PropertyManager.Set("login_enter_name", False)

@@ -90,6 +90,9 @@ Public Class ControlViewLinkRoadmap
                     ' Clear the existing Roadmap set
                     lnkText.Text = String.Empty
                     lnkText.Links.Clear()
+                    ' Mono keeps the index of the link last clicked over the rebuild, and the next
+                    ' click reads it from the new, maybe shorter, links: reset it to none.
+                    GetType(LinkLabel).GetField("focused_index", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.SetValue(lnkText, -1)
                     ' Builds the trail from the root down. Each link starts at the space before
                     ' its name and covers that space and the name. For example, "Home" then
                     ' "Orders" gives " > Home > Orders", with links at (2, 5) and (9, 7).
