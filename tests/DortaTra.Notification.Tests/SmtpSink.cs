@@ -43,6 +43,7 @@ namespace DortaTra.Notification.Tests
             }
             catch (SocketException) { }
             catch (ObjectDisposedException) { }
+            catch (InvalidOperationException) { }
         }
 
         private void Talk(NetworkStream stream)
