@@ -120,7 +120,10 @@ namespace ApexZDriver.Instrument
             }
 
             var wait = timeout.HasValue && timeout.Value > 0 ? timeout.Value : DefaultTimeout;
-            var finished = await Task.WhenAny(reply.Task, Task.Delay(wait)).ConfigureAwait(false);
+            // The wait's timer is cancelled once answered, so no timer outlives the request.
+            var waiting = new CancellationTokenSource();
+            var finished = await Task.WhenAny(reply.Task, Task.Delay(wait, waiting.Token)).ConfigureAwait(false);
+            waiting.Cancel();
             pending.TryRemove(id, out _);
             if (finished != reply.Task || reply.Task.Result == null)
                 return Fail<T>(new TimeoutException($"The instrument did not answer {command} within {wait} ms."), enableJsonExceptions);
