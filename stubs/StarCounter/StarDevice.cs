@@ -233,10 +233,9 @@ namespace StarCounter
                 int count = (int)Math.Round(mean * (0.8 + 0.4 * m_random.NextDouble()));
                 count = Math.Min(count, previous);
                 previous = count;
-                // an AMC manifold controller sends its counts as floats, low word first
-                int bits = BitConverter.ToInt32(BitConverter.GetBytes((float)count), 0);
+                // an AMC manifold controller sends its counts as floats
                 if (ProductName == "CONTROLLER" && ModelName.ToUpper().Contains("AMC"))
-                    SetInt(rec, 8 + 2 * i, (bits << 16) | ((bits >> 16) & 0xFFFF));
+                    SetFloat(rec, 8 + 2 * i, count);
                 else
                     SetInt(rec, 8 + 2 * i, count);
                 particleValid |= (ushort)(1 << i);
@@ -246,10 +245,7 @@ namespace StarCounter
             for (int i = 0; i < Analogs.Length && i < 16; i++)
             {
                 double value = Analogs[i].Value + 0.5 * Math.Sin(m_sampleNumber / 5.0 + i);
-                int bits = BitConverter.ToInt32(BitConverter.GetBytes((float)value), 0);
-                // floats are sent low word first
-                rec[40 + 2 * i] = (ushort)(bits & 0xFFFF);
-                rec[41 + 2 * i] = (ushort)((bits >> 16) & 0xFFFF);
+                SetFloat(rec, 40 + 2 * i, value);
                 analogValid |= (ushort)(1 << i);
             }
             rec[72] = analogValid;
@@ -519,6 +515,14 @@ namespace StarCounter
             // 32-bit values are sent high word first
             regs[index] = (ushort)((value >> 16) & 0xFFFF);
             regs[index + 1] = (ushort)(value & 0xFFFF);
+        }
+
+        private static void SetFloat(ushort[] regs, int index, double value)
+        {
+            // floats are sent low word first
+            int bits = BitConverter.ToInt32(BitConverter.GetBytes((float)value), 0);
+            regs[index] = (ushort)(bits & 0xFFFF);
+            regs[index + 1] = (ushort)((bits >> 16) & 0xFFFF);
         }
 
         /// <summary>Register n of a text, two characters a register, high byte first.</summary>
