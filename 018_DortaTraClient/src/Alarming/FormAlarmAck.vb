@@ -140,11 +140,12 @@ Namespace Alarming
             If (Not m_logEntry Is Nothing) AndAlso Not m_logEntry.Acknowledgements Is Nothing _
                     AndAlso m_logEntry.Acknowledgements.Count >= 2 Then
                 ' Open the history window
-                Dim history As FormAlarmAckHistory = New FormAlarmAckHistory
+                Using history As FormAlarmAckHistory = New FormAlarmAckHistory
                 If Not history Is Nothing Then
                     history.AckHistory = m_logEntry.Acknowledgements
                     history.ShowDialog()
                 End If
+                End Using
             End If
         End Sub
 
@@ -270,7 +271,7 @@ Namespace Alarming
             End If
 
             'Prompt
-            Dim form As FormSetupAlarmAckOptions = New FormSetupAlarmAckOptions
+            Using form As FormSetupAlarmAckOptions = New FormSetupAlarmAckOptions
             If form Is Nothing Then
                 Exit Sub
             End If
@@ -283,6 +284,7 @@ Namespace Alarming
 
             'The form updates the persistent store. Let's refresh the display
             UpdateMessageComboBox()
+            End Using
 
         End Sub
     End Class

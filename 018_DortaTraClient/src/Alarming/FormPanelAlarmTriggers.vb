@@ -66,8 +66,9 @@ Public Class FormPanelAlarmTriggers
     Private Sub btnSetupAcks_Click(sender As Object, e As EventArgs) Handles btnSetupAcks.Click
         ' Nothing is refreshed after the dialog closes. The ack box changes only when
         ' ModifiedProperty reports alarm_ack_alerts_enable.
-        Dim form As New FormSetupAlarmAckOptions
+        Using form As New FormSetupAlarmAckOptions
         form.ShowDialog()
+        End Using
     End Sub
 
 #End Region

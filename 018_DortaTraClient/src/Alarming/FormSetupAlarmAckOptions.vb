@@ -75,7 +75,7 @@ Public Class FormSetupAlarmAckOptions
 
 #Region "Event Handlers"
     Private Sub btnMessageAdd_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnMessageAdd.Click
-        Dim form As FormSetupAlarmAckPredefined = New FormSetupAlarmAckPredefined
+        Using form As FormSetupAlarmAckPredefined = New FormSetupAlarmAckPredefined
         Dim ack As ConfigAlarmAckPredefined = New ConfigAlarmAckPredefined
 
         If Not (form Is Nothing) AndAlso Not (ack Is Nothing) Then
@@ -96,6 +96,7 @@ Public Class FormSetupAlarmAckOptions
             End If
 
         End If
+        End Using
     End Sub
 
     Private Sub btnMessageEdit_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnMessageEdit.Click
@@ -103,7 +104,7 @@ Public Class FormSetupAlarmAckOptions
             Dim item As ListBoxItem = CType(lstMessages.SelectedItem, ListBoxItem)
             If Not (item.Data Is Nothing) Then
                 Dim ack As ConfigAlarmAckPredefined = CType(item.Data, ConfigAlarmAckPredefined)
-                Dim form As FormSetupAlarmAckPredefined = New FormSetupAlarmAckPredefined
+                Using form As FormSetupAlarmAckPredefined = New FormSetupAlarmAckPredefined
 
                 If Not (form Is Nothing) Then
                     ' Edit the message
@@ -124,6 +125,7 @@ Public Class FormSetupAlarmAckOptions
                     End If
 
                 End If
+                End Using
 
             End If
         End If

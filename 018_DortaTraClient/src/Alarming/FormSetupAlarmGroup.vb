@@ -93,7 +93,7 @@ Public Class FormSetupAlarmGroup
    ''' Callback when the add data type button is clicked.
    ''' </summary>
    Private Sub btnDataTypeAdd_Click(sender As Object, e As EventArgs) Handles btnDataTypeAdd.Click
-      Dim form As New DataSets.FormSelectDataTypes()
+      Using form As New DataSets.FormSelectDataTypes()
       If (form.ShowDialog = Windows.Forms.DialogResult.OK) Then
          For Each dt As DataStructures.DataSets.DataType In form.SelectedDataTypes
             ' A data type that is already listed is skipped, so picking it again adds no
@@ -103,6 +103,7 @@ Public Class FormSetupAlarmGroup
             End If
          Next
       End If
+      End Using
    End Sub
 
    ''' <summary>
@@ -142,7 +143,7 @@ Public Class FormSetupAlarmGroup
    ''' Callback when the add location button is clicked.
    ''' </summary>
    Private Sub btnLocationAdd_Click(sender As Object, e As EventArgs) Handles btnLocationAdd.Click
-      Dim form As New Locations.FormSelectLocations()
+      Using form As New Locations.FormSelectLocations()
       ' The location dialog is shown with MaxSelection set to -1.
       form.MaxSelection = -1
       If (form.ShowDialog = Windows.Forms.DialogResult.OK) Then
@@ -157,6 +158,7 @@ Public Class FormSetupAlarmGroup
             End If
          Next
       End If
+      End Using
    End Sub
 
    ''' <summary>

@@ -355,7 +355,7 @@ Public Class FormSetupAlarmTrigger
 
     Private Sub btnLocationAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLocationAdd.Click
 
-        Dim frmLocs As Locations.FormSelectLocations = New Locations.FormSelectLocations
+        Using frmLocs As Locations.FormSelectLocations = New Locations.FormSelectLocations
 
         If Not frmLocs Is Nothing Then
             With frmLocs
@@ -378,6 +378,7 @@ Public Class FormSetupAlarmTrigger
 
             End With
         End If
+        End Using
 
     End Sub
 

@@ -374,7 +374,7 @@ Public Class FormViewAlarmLog
     Private Sub m_ctlView_CommandSetup(sender As Object,
                                       e As EventArgs) _
             Handles m_ctlView.CommandSetup
-        Dim dlg As New FormSetupAlarmLog
+        Using dlg As New FormSetupAlarmLog
         If m_cfgLog IsNot Nothing AndAlso
            dlg IsNot Nothing AndAlso
            SecurityWindowServices.ValidateCurrentUserAuthority(UserAuthorities.User) Then
@@ -407,6 +407,7 @@ Public Class FormViewAlarmLog
                 End With
             End If
         End If
+        End Using
     End Sub
 
     Private Sub m_ctlView_CommandSaveAs(sender As Object,
@@ -494,9 +495,10 @@ Public Class FormViewAlarmLog
         docPrinter.Spreadsheet = docPrinter.CreateCloneFrom(sprLog.ActiveSheet)
 
         'Show the dialog
-        Dim dlg As New FormPrintPreviewSpreadsheet
+        Using dlg As New FormPrintPreviewSpreadsheet
         dlg.Document = docPrinter
         dlg.ShowDialog()
+        End Using
 
         'Clean up the document spreadsheets
         docPrinter.CopySettingsTo(sprLog.ActiveSheet)
@@ -560,6 +562,7 @@ Public Class FormViewAlarmLog
                 dlg.ShowDialog()
                 'Start updating again
                 timUpdate.Start()
+                dlg.Dispose()
             End If
         End If
     End Sub

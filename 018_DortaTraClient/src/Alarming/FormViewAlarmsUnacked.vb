@@ -379,8 +379,9 @@ Public Class FormViewAlarmsUnacked
             ' cleared after the dialog closes.
             .Spreadsheet = .CreateCloneFrom(sprLog.ActiveSheet)
             '  Use spreadsheet page setup form
-            Dim xFrm As New FormPrintPreviewSpreadsheet With {.Document = docPrinter}
+            Using xFrm As New FormPrintPreviewSpreadsheet With {.Document = docPrinter}
             xFrm.ShowDialog()
+            End Using
             ' Page setup changes made in the preview are copied back to the live sheet, so later
             ' prints and exports reuse them.
             .CopySettingsTo(sprLog.ActiveSheet)
@@ -429,12 +430,13 @@ Public Class FormViewAlarmsUnacked
         '  Security authorization
         If (SecurityWindowServices.ValidateCurrentUserAuthority(Global.Security.UserAuthorities.PowerUser)) Then
 
-            Dim xFrm As New FormAlarmAck
+            Using xFrm As New FormAlarmAck
             If (xFrm IsNot Nothing) Then
                 '   Pass entry to form
                 xFrm.AlarmLogEntry = xEntry
                 xFrm.ShowDialog()
             End If
+            End Using
 
         End If
 
@@ -456,7 +458,7 @@ Public Class FormViewAlarmsUnacked
         '  Security authorization
         If (SecurityWindowServices.ValidateCurrentUserAuthority(Global.Security.UserAuthorities.PowerUser)) Then
             '  Ack all unacked entries, use comment from first entry
-            Dim xFrmAck As New FormAlarmAck()
+            Using xFrmAck As New FormAlarmAck()
             If (xFrmAck IsNot Nothing) Then
                 '   Dialog to get comment
                 xFrmAck.AlarmLogEntry = xEntry
@@ -476,6 +478,7 @@ Public Class FormViewAlarmsUnacked
                     End If
                 End If
             End If
+            End Using
         End If
 
     End Sub

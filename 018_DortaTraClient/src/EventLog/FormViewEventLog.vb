@@ -198,12 +198,13 @@ Public Class FormViewEventLog
     End Sub
 
     Private Sub m_ctlView_CommandNew(ByVal sender As Object, ByVal e As EventArgs) Handles m_ctlView.CommandNew
-        Dim frmPost As New FormPost
+        Using frmPost As New FormPost
         If frmPost IsNot Nothing Then frmPost.ShowDialog()
+        End Using
     End Sub
 
     Private Sub m_ctlView_CommandSetup(ByVal sender As Object, ByVal e As EventArgs) Handles m_ctlView.CommandSetup
-        Dim frmSetup As New FormSetupEventLog
+        Using frmSetup As New FormSetupEventLog
         If m_cfgLog IsNot Nothing AndAlso frmSetup IsNot Nothing Then
             ' Reset before the dialog, so only changes made in this dialog cause a rebuild. Cancel
             ' never rebuilds.
@@ -218,6 +219,7 @@ Public Class FormViewEventLog
                 End If
             End If
         End If
+        End Using
     End Sub
 
     Private Sub m_ctlView_CommandSaveAs(ByVal sender As Object, ByVal e As EventArgs) Handles m_ctlView.CommandSaveAs
@@ -283,16 +285,18 @@ Public Class FormViewEventLog
         ' Preview runs on a clone, so the live sheet is untouched. Settings chosen in the preview
         ' are copied back below, then the clone is disposed.
         docPrinter.Spreadsheet = docPrinter.CreateCloneFrom(sprLog.ActiveSheet)
-        Dim frmPrintPreview As New Printing.FormPrintPreviewSpreadsheet With {.Document = docPrinter}
+        Using frmPrintPreview As New Printing.FormPrintPreviewSpreadsheet With {.Document = docPrinter}
         frmPrintPreview.ShowDialog()
+        End Using
         docPrinter.CopySettingsTo(sprLog.ActiveSheet)
         docPrinter.Spreadsheet.Dispose()
         docPrinter.Spreadsheet = Nothing
     End Sub
 
     Private Sub m_ctlView_CommandDelete(ByVal sender As Object, ByVal e As EventArgs) Handles m_ctlView.CommandDelete
-        Dim frmDelete As New FormDeleteLog
+        Using frmDelete As New FormDeleteLog
         If frmDelete IsNot Nothing Then frmDelete.ShowDialog()
+        End Using
     End Sub
 
     Private Sub m_frmTaskPanel_CommandPost(ByVal sender As Object, ByVal e As EventArgs) Handles m_frmTaskPanel.CommandPost
