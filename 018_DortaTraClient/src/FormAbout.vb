@@ -58,6 +58,7 @@ Public Class FormAbout
             .ShowInvalidLicenseInfo = True
             .CloseWhenValidLicenseFound = False
             .ShowDialog()
+            .Dispose()
         End With
     End Sub
 

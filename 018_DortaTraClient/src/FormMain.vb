@@ -227,6 +227,7 @@ Public Class FormMain
             If iFrmExitWarn.ShowDialog(Me) <> Windows.Forms.DialogResult.Yes Then
                 e.Cancel = True
             End If
+            iFrmExitWarn.Dispose()
         End If
     End Sub
 
@@ -413,8 +414,9 @@ Public Class FormMain
     Private Sub ToolStripItemLogin_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles m_menuItemLogin.Click, m_toolbarItemLogin.Click
         ' The current user is cleared before the dialog opens, not after a successful login.
         DortaTra.Database.Database.UserServices.CurrentUser = Nothing
-        Dim itemForm As New Security.FormLogin
+        Using itemForm As New Security.FormLogin
         If itemForm IsNot Nothing Then itemForm.ShowDialog()
+        End Using
     End Sub
 
     Private Sub ToolStripItemWebsite_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles m_menuItemWebsite.Click, m_toolbarItemWebsite.Click
@@ -465,6 +467,7 @@ Public Class FormMain
             iFrmAbout.StartPosition = FormStartPosition.WindowsDefaultLocation
         End If
         iFrmAbout.ShowDialog(Me)
+        iFrmAbout.Dispose()
     End Sub
 
     Private Sub ToolStripItemExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles m_menuItemExit.Click, m_toolbarItemExit.Click, m_notifyMenuItemExit.Click

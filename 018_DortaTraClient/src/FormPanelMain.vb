@@ -36,10 +36,11 @@ Public Class FormPanelMain
   End Sub
 
   Private Sub lnkAbout_LinkClicked(sender As Object, e As EventArgs) Handles lnkAbout.LinkClicked
-    Dim mForm As New FormAbout
+    Using mForm As New FormAbout
     If mForm IsNot Nothing Then
       mForm.ShowDialog()
     End If
+    End Using
   End Sub
 
   Public ReadOnly Property Form As System.Windows.Forms.Form Implements IFormPanel.Form

@@ -148,14 +148,16 @@ Public Class Main
           ' Case-sensitive substring test. An .mdb path is migrated, and startup then continues
           ' with main.db3 in the startup folder whatever the migration dialog returned.
           If sDBPath.Contains("main.mdb") Then
-            Dim frmDBMigration = New FormDatabaseMigration(sDBPath, False)
+            Using frmDBMigration = New FormDatabaseMigration(sDBPath, False)
             frmDBMigration.ShowDialog()
+            End Using
             sDBPath = IO.Path.Combine(Application.StartupPath, "main.db3")
           End If
         Else
           ' A legacy main.mdb beside the executable is migrated the same way.
-          Dim frmDBMigration = New FormDatabaseMigration(sDBPath, False)
+          Using frmDBMigration = New FormDatabaseMigration(sDBPath, False)
           frmDBMigration.ShowDialog()
+          End Using
           sDBPath = IO.Path.Combine(Application.StartupPath, "main.db3")
         End If
       End If

@@ -33,10 +33,11 @@ Namespace Database
         End Sub
 
         Private Sub btnSetupMaintenance_Click(sender As Object, e As EventArgs) Handles btnSetupMaintenance.Click
-            Dim f As New FormSetupAutoMaintenance()
+            Using f As New FormSetupAutoMaintenance()
             ' The dialog's result is ignored. The status label refreshes through the
             ' property-change handler instead.
             f?.ShowDialog()
+            End Using
         End Sub
 
         Private Sub PropertyMngr_ModifiedProperty(sender As Object, e As EventArgsProperty)

@@ -65,6 +65,7 @@ Public Class FormViewDatabase
                 ' migration first, and the SQLite path of the converted file is opened instead.
                 If dlgFileOpen.FileName.Contains(".dat") = True Then
                     frmDatabaseMigration = New FormDatabaseMigration(archivePaths, True)
+                    Using frmDatabaseMigration
                     frmDatabaseMigration.ShowDialog()
                     If frmDatabaseMigration.DialogResult = DialogResult.OK Then
                         archivePaths = DatabaseServices.GetSQLitePath(archivePaths)
@@ -72,6 +73,7 @@ Public Class FormViewDatabase
                         System.Windows.Forms.MessageBox.Show("Database convertion failed")
                         Return
                     End If
+                    End Using
                 End If
 
                 ' If opening fails, the earlier archive is reopened only when one was open before;
@@ -140,13 +142,14 @@ Public Class FormViewDatabase
     Private Sub btnDataDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDataDelete.Click
 
         'show dialog to user
-        Dim frm As FormDeleteData = New FormDeleteData
+        Using frm As FormDeleteData = New FormDeleteData
         If frm Is Nothing = False Then
             If frm.ShowDialog = DialogResult.OK Then
                 UpdateDatabaseFields()
                 UpdateHardDiskFields()
             End If
         End If
+        End Using
 
     End Sub
 

@@ -22,7 +22,7 @@ Namespace Instruments
       End If
 
       ' create dialog
-      Dim frmSetup As New FormSetupInstrument
+      Using frmSetup As New FormSetupInstrument
       If frmSetup Is Nothing Then
         Return DialogResult.Abort
       End If
@@ -47,6 +47,7 @@ Namespace Instruments
       InstrumentServices.LogChanges(cfgDevice, cfgTemp)
 
       Return enmReturn
+      End Using
     End Function
 
   End Class

@@ -14,11 +14,12 @@ Public Class ControlInvalidLicenseFile
     End Sub
 
     Private Sub btnShowLicense_Click(sender As Object, e As EventArgs) Handles btnShowLicense.Click
-        Dim form As New Licensing.FormLicenseInfo()
+        Using form As New Licensing.FormLicenseInfo()
         form.ShowInvalidLicenseInfo = True
         form.CloseWhenValidLicenseFound = False
         form.StartPosition = FormStartPosition.WindowsDefaultLocation
         form.ShowDialog()
+        End Using
     End Sub
 
 #Region "LicenseMonitor Events"

@@ -11,12 +11,13 @@ Public Class ControlLicenseExpired
     End Sub
 
     Private Sub btnShowLicense_Click(sender As Object, e As EventArgs) Handles btnShowLicense.Click
-        Dim form As New Licensing.FormLicenseInfo()
+        Using form As New Licensing.FormLicenseInfo()
         form.ShowInvalidLicenseInfo = True
         ' Keeps the dialog open after a valid licence appears, so its details can still be read.
         form.CloseWhenValidLicenseFound = False
         form.StartPosition = FormStartPosition.WindowsDefaultLocation
         form.ShowDialog()
+        End Using
     End Sub
 
 #Region "LicenseMonitor Events"

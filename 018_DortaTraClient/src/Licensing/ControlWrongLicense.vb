@@ -14,12 +14,13 @@ Public Class ControlWrongLicense
     End Sub
 
     Private Sub btnShowLicense_Click(sender As Object, e As EventArgs) Handles btnShowLicense.Click
-        Dim f As New FormLicenseInfo
+        Using f As New FormLicenseInfo
         f.ShowInvalidLicenseInfo = True
         f.CloseWhenValidLicenseFound = False
         f.StartPosition = FormStartPosition.WindowsDefaultLocation
 
         f.ShowDialog()
+        End Using
     End Sub
 
     Private Sub LicenseMonitor_UpdatedLicense(sender As Object, e As EventArgsLicenseStatus)

@@ -14,12 +14,13 @@ Public Class ControlWrongMachineID
 
     'Show the license input window
     Private Sub btnShowLicense_Click(sender As Object, e As EventArgs) Handles btnShowLicense.Click
-        Dim frm As New FormLicenseInfo
+        Using frm As New FormLicenseInfo
         frm.ShowInvalidLicenseInfo = True
         frm.CloseWhenValidLicenseFound = False
         frm.StartPosition = FormStartPosition.WindowsDefaultLocation
 
         frm.ShowDialog()
+        End Using
     End Sub
 
 

@@ -183,7 +183,7 @@ Partial Public Class FormLocationUploadWizard
     '/ Click the add button
     '/ </summary>
     Private Sub btnLocationAdd_Click(sender As Object, e As EventArgs) Handles btnLocationAdd.Click
-        Dim dlgSelectLocations As FormSelectLocations = New FormSelectLocations()
+        Using dlgSelectLocations As FormSelectLocations = New FormSelectLocations()
         If dlgSelectLocations Is Nothing Then Return
         ' Only the slots still free may be chosen. With 16 name slots and 10 names listed, the
         ' dialog allows 6. When none are free, the dialog is never shown.
@@ -216,6 +216,7 @@ Partial Public Class FormLocationUploadWizard
         End If
         lstLocations.Columns(lstLocations.Columns.Count - 1).Width = -2
         UpdateLocationButtons()
+        End Using
     End Sub
 
     '/ <summary>

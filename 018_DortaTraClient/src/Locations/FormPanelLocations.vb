@@ -44,10 +44,11 @@ Public Class FormPanelLocations
     ''' until the wizard closes.
     ''' </summary>
     Private Sub lnkUpload_LinkClicked(sender As Object, e As EventArgs) Handles lnkUpload.LinkClicked
-        Dim wizard = New FormLocationUploadWizard
+        Using wizard = New FormLocationUploadWizard
         If wizard IsNot Nothing Then
             wizard.ShowDialog()
         End If
+        End Using
     End Sub
 
 

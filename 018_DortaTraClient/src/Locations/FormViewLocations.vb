@@ -345,6 +345,7 @@ Namespace Locations
                     .Document = docPrinter
                 }
                 frm.ShowDialog()
+                frm.Dispose()
 
                 ' Page settings chosen in the preview are kept on the sheet for later prints and
                 ' exports.

@@ -20,7 +20,7 @@ Namespace Locations
             Dim cfgOld As DataStructures.Locations.ConfigLocation = CType(cfgLoc.Clone(), DataStructures.Locations.ConfigLocation)
 
             ' create and initialize dialog; it changes the names of the object it is given
-            Dim frmSetup As New FormSetupLocation
+            Using frmSetup As New FormSetupLocation
             frmSetup.Config = cfgLoc
 
             ' show dialog
@@ -40,6 +40,7 @@ Namespace Locations
             LocationServices.LogChanges(cfgLoc, cfgOld)
 
             Return enmReturn
+            End Using
         End Function
 
     End Class

@@ -340,11 +340,12 @@ Namespace Security
                   If AppInfo.MainForm.WindowState = System.Windows.Forms.FormWindowState.Minimized Then
                      AppInfo.MainForm.WindowState = System.Windows.Forms.FormWindowState.Normal
                   End If
-                  Dim form As FormAutoLogout = New FormAutoLogout()
+                  Using form As FormAutoLogout = New FormAutoLogout()
                   ' Only Cancel aborts the logout. If the main form is hidden, no warning is shown
                   ' and the logout goes ahead. On Cancel the state stays WarnUser and a full
                   ' interval restarts.
                   bContinue = (form.ShowDialog(AppInfo.MainForm) <> System.Windows.Forms.DialogResult.Cancel)
+                  End Using
                End If
 
                If bContinue Then

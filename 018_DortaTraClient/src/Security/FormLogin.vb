@@ -223,7 +223,7 @@ Public Class FormLogin
         Dim sPasswordNew As String = String.Empty
 
         ' Bring up change password dialog
-        Dim frmPass As New FormSetupPassword
+        Using frmPass As New FormSetupPassword
         If frmPass IsNot Nothing Then
             ' Initialize text, set the current password, and show the dialog
             frmPass.SetMainText(sMessage)
@@ -231,6 +231,7 @@ Public Class FormLogin
             If frmPass.ShowDialog <> Windows.Forms.DialogResult.OK Then Return False
             sPasswordNew = frmPass.GetEnteredPassword
         End If
+        End Using
 
         ' If a new password was entered, update the cfgUser, set the modification date, and save to the database.
         If sPasswordNew.Length <= 0 Then Return False

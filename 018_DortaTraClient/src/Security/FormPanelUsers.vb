@@ -60,8 +60,9 @@ Public Class FormPanelUsers
     End Sub
 
     Private Sub btnSetupLogins_Click(sender As Object, e As EventArgs) Handles btnSetupLogins.Click
-        Dim f As New FormSetupAppLogin()
+        Using f As New FormSetupAppLogin()
         f?.ShowDialog()
+        End Using
     End Sub
 
     Private Sub lnkEmailSetup_Clicked(sender As Object, e As EventArgs) Handles lnkEmailSetup.LinkClicked

@@ -184,7 +184,7 @@ Public Class FormSetupUser
             Handles btnPasswordSetup.Click
 
 
-        Dim W_password As New FormSetupPassword
+        Using W_password As New FormSetupPassword
 
         If W_password IsNot Nothing Then
 
@@ -202,6 +202,7 @@ Public Class FormSetupUser
                 End If
             End If
         End If
+        End Using
 
     End Sub
 

@@ -30,12 +30,13 @@ Public Class SecurityWindowServices
         If Not config.PasswordEnabled Then Return True
         If config.PasswordLogin.Length <= 0 Then Return True
 
-        Dim frm As New FormAuthenticateUser
+        Using frm As New FormAuthenticateUser
         If frm Is Nothing Then Return False
         frm.Config = config
 
         ' Only OK counts as success; cancelling or closing the dialog returns False.
         Return frm.ShowDialog() = Windows.Forms.DialogResult.OK
+        End Using
     End Function
 
     ''' <summary>
@@ -72,13 +73,14 @@ Public Class SecurityWindowServices
         End If
 
         'login with new authority
-        Dim frm As New FormLogin
+        Using frm As New FormLogin
         If frm Is Nothing Then Return False
         ' Only an OK result from the login form returns True; the authority is not compared again
         ' here.
         frm.MinAuthority = minAuthority
         If frm.ShowDialog <> Windows.Forms.DialogResult.OK Then Return False
         Return True
+        End Using
     End Function
 
     ''' <summary>
