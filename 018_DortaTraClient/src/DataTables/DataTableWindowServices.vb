@@ -37,7 +37,7 @@ Namespace DataTables
             End If
 
             Dim oConfig As New ConfigDataTable
-            Dim DataTableForm As New FormSetupDataTable
+            Using DataTableForm As New FormSetupDataTable
             If oConfig Is Nothing OrElse DataTableForm Is Nothing Then
                 Return Nothing
             End If
@@ -46,6 +46,7 @@ Namespace DataTables
             If DataTableForm.ShowDialog <> DialogResult.OK Then
                 Return Nothing
             End If
+            End Using
 
             If Not DataTableServices.Items.Add(oConfig) Then
                 Return Nothing
@@ -90,7 +91,7 @@ Namespace DataTables
                 Return DialogResult.Abort
             End If
 
-            Dim oDataTableForm As New FormSetupDataTable
+            Using oDataTableForm As New FormSetupDataTable
             If oDataTableForm Is Nothing Then
                 Return DialogResult.Abort
             End If
@@ -108,6 +109,7 @@ Namespace DataTables
             DataTableServices.LogChanges(oConfig, oConfigOrig)
 
             Return eResult
+            End Using
         End Function
 
 #End Region

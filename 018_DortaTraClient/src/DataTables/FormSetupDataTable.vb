@@ -177,7 +177,7 @@ Public Class FormSetupDataTable
     End Sub
 
     Private Sub btnDataAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDataAdd.Click
-        Dim frmSelectDataSets As New DataSets.FormSelectDataSets()
+        Using frmSelectDataSets As New DataSets.FormSelectDataSets()
 
         If frmSelectDataSets.ShowDialog() = Windows.Forms.DialogResult.OK AndAlso
            frmSelectDataSets.SelectedDataSetIDs() IsNot Nothing Then
@@ -193,6 +193,7 @@ Public Class FormSetupDataTable
             lstData.EndUpdate()
             UpdateButtons()
         End If
+        End Using
     End Sub
 
     Private Sub btnDataRemove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDataRemove.Click

@@ -218,9 +218,10 @@ Public Class FormViewDataTable
             docPrinter.Font = sprTable.Font
             docPrinter.Spreadsheet = docPrinter.CreateCloneFrom(sprTable.ActiveSheet)
 
-            Dim preview_dialog As New FormPrintPreviewSpreadsheet
+            Using preview_dialog As New FormPrintPreviewSpreadsheet
             preview_dialog.Document = docPrinter
             preview_dialog.ShowDialog()
+            End Using
 
             docPrinter.CopySettingsTo(sprTable.ActiveSheet)
             docPrinter.Spreadsheet.Dispose()

@@ -333,6 +333,7 @@ Public Class FormSetupGraph
 
                 End If
             End If
+            Call frmSelectDataSets.Dispose()
         End If
     End Sub
     Private Sub btnDataRemove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDataRemove.Click

@@ -25,7 +25,7 @@ Public Class GraphWindowServices
         End If
 
         Dim cfgGraph = New ConfigGraph
-        Dim win As New FormSetupGraph
+        Using win As New FormSetupGraph
 
         If Not (cfgGraph Is Nothing OrElse win Is Nothing) Then
 
@@ -44,6 +44,7 @@ Public Class GraphWindowServices
 
             Return cfgGraph
         End If
+        End Using
 
         Return Nothing
 
@@ -77,7 +78,7 @@ Public Class GraphWindowServices
         Dim cfgBackup = CType(cfgCurrent.Clone, ConfigGraph)
         If cfgBackup Is Nothing Then Return DialogResult.Abort
 
-        Dim win = New FormSetupGraph
+        Using win = New FormSetupGraph
         If win Is Nothing Then Return DialogResult.Abort
 
         ' Present setup window
@@ -93,6 +94,7 @@ Public Class GraphWindowServices
         GraphServices.LogChanges(cfgCurrent, cfgBackup)
 
         Return drResult
+        End Using
 
     End Function
 

@@ -103,7 +103,7 @@ Namespace Maps
    If m_cfgMap Is Nothing Then Return False
    If m_cfgMap.Items Is Nothing Then Return False
 
-   Dim frm As New DortaTra.Client.DataSets.FormSelectDataSets
+   Using frm As New DortaTra.Client.DataSets.FormSelectDataSets
    If frm Is Nothing Then Return False
 
    ' get the remaining slots for new items
@@ -146,6 +146,7 @@ Namespace Maps
     End If
 
    Next
+   End Using
 
    ' now see if we found duplicates
    If numDuplicates > 0 Then
@@ -173,7 +174,7 @@ Namespace Maps
    If m_cfgMap Is Nothing Then Return False
    If m_cfgMap.Items Is Nothing Then Return False
 
-   Dim frm As New FormSetupMapItemInstrument
+   Using frm As New FormSetupMapItemInstrument
    If frm Is Nothing Then Return False
 
    ' create one
@@ -191,6 +192,7 @@ Namespace Maps
    cfgNewItem.Point = New PointF(0.1F, 0.1F)
    ' The result of Add decides whether this dialog closes with OK.
    Return m_cfgMap.Items.Add(cfgNewItem)
+   End Using
 
   End Function
 
@@ -206,7 +208,7 @@ Namespace Maps
    If m_cfgMap Is Nothing Then Return False
    If m_cfgMap.Items Is Nothing Then Return False
 
-   Dim frm As New FormSetupMapItemAlarmGroup
+   Using frm As New FormSetupMapItemAlarmGroup
    If frm Is Nothing Then Return False
 
    ' create one
@@ -221,6 +223,7 @@ Namespace Maps
    ' set position on map
    cfgNewItem.Point = New PointF(0.1F, 0.1F)
    Return m_cfgMap.Items.Add(cfgNewItem)
+   End Using
 
   End Function
 
@@ -236,7 +239,7 @@ Namespace Maps
    If m_cfgMap Is Nothing Then Return False
    If m_cfgMap.Items Is Nothing Then Return False
 
-   Dim frm As New FormSetupMapItemWebCam
+   Using frm As New FormSetupMapItemWebCam
    If frm Is Nothing Then Return False
 
    ' create one
@@ -251,6 +254,7 @@ Namespace Maps
    ' set position on map
    cfgNewItem.Point = New PointF(0.1F, 0.1F)
    Return m_cfgMap.Items.Add(cfgNewItem)
+   End Using
 
   End Function
 

@@ -164,13 +164,14 @@ Public Class FormMapEditor
        m_mapController.MapConfig IsNot Nothing Then
 
       ' Obtain a list of items to add from the user.
-      Dim dlgAddItems As FormAddMapItems = New FormAddMapItems
+      Using dlgAddItems As FormAddMapItems = New FormAddMapItems
       If dlgAddItems IsNot Nothing Then
         ' The add dialog receives the controller's working copy itself. Its result is not checked,
         ' so whatever it commits to that copy stays.
         dlgAddItems.Config = m_mapController.MapConfig
         dlgAddItems.ShowDialog()
       End If
+      End Using
 
     End If
 
@@ -192,15 +193,16 @@ Public Class FormMapEditor
       ' dialog. Each CType assumes the item's class agrees with its ItemType string, and throws
       ' InvalidCastException otherwise.
       If cfgMapItem.ItemType.Equals("DataSet") Then
-        Dim dlgSetupDataSet As FormSetupMapItemDataSet = New FormSetupMapItemDataSet
+        Using dlgSetupDataSet As FormSetupMapItemDataSet = New FormSetupMapItemDataSet
         If dlgSetupDataSet IsNot Nothing Then
           dlgSetupDataSet.MapConfig = m_mapController.MapConfig
           dlgSetupDataSet.MapItemConfig = CType(cfgMapItem, ConfigMapItemDataSet)
           dlgSetupDataSet.ShowDialog()
         End If
+        End Using
 
       ElseIf cfgMapItem.ItemType.Equals("AlarmGroup") Then
-        Dim dlgSetupAlarmGroup As FormSetupMapItemAlarmGroup = New FormSetupMapItemAlarmGroup
+        Using dlgSetupAlarmGroup As FormSetupMapItemAlarmGroup = New FormSetupMapItemAlarmGroup
         If dlgSetupAlarmGroup IsNot Nothing Then
           dlgSetupAlarmGroup.MapConfig = m_mapController.MapConfig
           dlgSetupAlarmGroup.MapItemConfig = CType(cfgMapItem, ConfigMapItemAlarmGroup)
@@ -208,9 +210,10 @@ Public Class FormMapEditor
           dlgSetupAlarmGroup.ReadOnly = True
           dlgSetupAlarmGroup.ShowDialog()
         End If
+        End Using
 
       ElseIf cfgMapItem.ItemType.Equals("Instrument") Then
-        Dim dlgSetupInstrument As FormSetupMapItemInstrument = New FormSetupMapItemInstrument
+        Using dlgSetupInstrument As FormSetupMapItemInstrument = New FormSetupMapItemInstrument
         If dlgSetupInstrument IsNot Nothing Then
           dlgSetupInstrument.MapConfig = m_mapController.MapConfig
           dlgSetupInstrument.MapItemConfig = CType(cfgMapItem, ConfigMapItemInstrument)
@@ -218,9 +221,10 @@ Public Class FormMapEditor
           dlgSetupInstrument.ReadOnly = True
           dlgSetupInstrument.ShowDialog()
         End If
+        End Using
 
       ElseIf cfgMapItem.ItemType.Equals("WebCam") Then
-        Dim dlgSetupWebCam As FormSetupMapItemWebCam = New FormSetupMapItemWebCam
+        Using dlgSetupWebCam As FormSetupMapItemWebCam = New FormSetupMapItemWebCam
         If dlgSetupWebCam IsNot Nothing Then
           dlgSetupWebCam.MapConfig = m_mapController.MapConfig
           dlgSetupWebCam.MapItemConfig = CType(cfgMapItem, ConfigMapItemWebCam)
@@ -235,6 +239,7 @@ Public Class FormMapEditor
             m_mapController.SelectedItem = cfgMapItem
           End If
         End If
+        End Using
       End If
     End If
 

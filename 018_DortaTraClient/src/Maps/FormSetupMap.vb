@@ -79,13 +79,14 @@ Public Class FormSetupMap
     End Sub
 
     Private Sub btnEditMap_Click(sender As Object, e As EventArgs) Handles btnEditMap.Click
-        Dim form As New FormMapEditor
+        Using form As New FormMapEditor
         If form IsNot Nothing Then
             form.Config = m_cfgMapClone
             If form.ShowDialog() = DialogResult.OK Then
                 UpdateMapDetails()
             End If
         End If
+        End Using
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOK.Click

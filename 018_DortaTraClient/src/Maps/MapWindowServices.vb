@@ -44,7 +44,7 @@ Public Class MapWindowServices
         '-------------------------------------------------------------------------------------
 
         Dim itsConfig As New ConfigMap
-        Dim itsForm As New FormSetupMap()
+        Using itsForm As New FormSetupMap()
 
         If itsConfig Is Nothing OrElse itsForm Is Nothing Then
             Return Nothing
@@ -61,6 +61,7 @@ Public Class MapWindowServices
             '       User cancelled
             Return Nothing
         End If
+        End Using
 
         '-------------------------------------------------------------------------------------
         '   Add To Our Collection
@@ -130,7 +131,7 @@ Public Class MapWindowServices
         ' for LogChanges to compare.
         If itsConfigToModify Is Nothing Then Return DialogResult.Abort
 
-        Dim itsForm As New FormSetupMap()
+        Using itsForm As New FormSetupMap()
         If itsForm Is Nothing Then Return DialogResult.Abort
 
         ' The dialog gets the stored instance, not the clone, so edits apply to the entry that
@@ -150,6 +151,7 @@ Public Class MapWindowServices
         MapServices.LogChanges(itsConfig, itsConfigToModify)
 
         Return itsResult
+        End Using
     End Function
 
 End Class

@@ -282,9 +282,10 @@ Public Class FormViewStdReport
             docPrinter.Spreadsheet = docPrinter.CreateCloneFrom(sprReport.ActiveSheet)
 
             'Show spreadsheet preview
-            Dim preview_dialog As New FormPrintPreviewSpreadsheet
+            Using preview_dialog As New FormPrintPreviewSpreadsheet
             preview_dialog.Document = docPrinter
             preview_dialog.ShowDialog()
+            End Using
 
             'Cleanup
             docPrinter.CopySettingsTo(sprReport.ActiveSheet)

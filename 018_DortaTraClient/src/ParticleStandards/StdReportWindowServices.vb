@@ -23,13 +23,14 @@ Public Class StdReportWindowServices
         If user.UserID = -1 Then Return Nothing
 
         Dim config As New ConfigStdReport
-        Dim form As New FormSetupStdReport
+        Using form As New FormSetupStdReport
         If config Is Nothing Then Return Nothing
         If form Is Nothing Then Return Nothing
 
         form.Config = config
         ' Cancelling returns Nothing and adds nothing.
         If form.ShowDialog <> DialogResult.OK Then Return Nothing
+        End Using
 
         ' The audit entry is written only after the add succeeds.
         If StdReportServices.Items.Add(config) = False Then Return Nothing
@@ -66,7 +67,7 @@ Public Class StdReportWindowServices
         Dim configOld As ConfigStdReport = CType(config.Clone(), ConfigStdReport)
         If configOld Is Nothing Then Return DialogResult.Abort
 
-        Dim form As New FormSetupStdReport()
+        Using form As New FormSetupStdReport()
         If form Is Nothing Then Return DialogResult.Abort
 
         form.Config = config
@@ -79,6 +80,7 @@ Public Class StdReportWindowServices
         StdReportServices.LogChanges(config, configOld)
 
         Return result
+        End Using
     End Function
 
 
