@@ -182,6 +182,7 @@ Public Class FormSetupDriverIcpDas7017
             If frmChannel.ShowDialog = DialogResult.OK Then
                 UpdateChannelField(iChannel)
             End If
+            frmChannel.Dispose()
         End If
 
     End Sub

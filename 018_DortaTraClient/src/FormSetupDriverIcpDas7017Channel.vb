@@ -167,7 +167,7 @@ Public Class FormSetupDriverIcpDas7017Channel
 
 
     Private Sub btnLocationSelect_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnLocationSelect.Click
-        Dim dlgSelect As New Locations.FormSelectLocation
+        Using dlgSelect As New Locations.FormSelectLocation
         If (dlgSelect IsNot Nothing) Then
             dlgSelect.LocationID = DirectCast(txtLocation.Tag, Integer)
             If (dlgSelect.ShowDialog = DialogResult.OK) Then
@@ -178,6 +178,7 @@ Public Class FormSetupDriverIcpDas7017Channel
                 End If
             End If
         End If
+        End Using
     End Sub
 
 

@@ -315,6 +315,7 @@ Public Class FormSetupDriverIcpDas7045
                 End If
                 UpdateRelayField(iRelay)
             End If
+            wndSelectState.Dispose()
         End If
     End Sub ' SetupRelay
 

@@ -278,13 +278,14 @@ Partial Public Class FormDataDownloadWizard
 
         ' The connection is not serviced while the question is open.
         timService.Stop()
-        Dim form As New FormSyncLocation
+        Using form As New FormSyncLocation
         form.SetUnknownLocation(e.UnknownLocationIndex, e.UnknownLocationName)
         form.ShowDialog()
         e.SyncLocationEnabled = form.SynchLocations
         If form.SynchLocations Then
             e.SyncToLocationId = form.SynchLocationID
         End If
+        End Using
         timService.Start()
     End Sub
 

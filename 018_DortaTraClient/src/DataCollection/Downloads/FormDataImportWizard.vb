@@ -385,7 +385,7 @@ Public Class FormDataImportWizard
         UpdateImportProgress()
 
         ' Handle our location detection
-        Dim form As New FormSyncLocation
+        Using form As New FormSyncLocation
         If form IsNot Nothing Then
             form.SetUnknownLocation(e.UnknownLocationIndex, e.UnknownLocationName)
             form.ShowDialog()
@@ -396,6 +396,7 @@ Public Class FormDataImportWizard
                 e.SyncToLocationId = form.SynchLocationID
             End If
         End If
+        End Using
     End Sub
     Private Function CanAbortImport() As Boolean
         ' After a finished import the importer is unloaded, so closing or going back from that

@@ -42,7 +42,7 @@ Public Class FormSyncLocation
 
             If radSync.Checked Then
 
-                Dim f = New FormSelectLocation(True, True)
+                Using f = New FormSelectLocation(True, True)
 
                 If f Is Nothing Then Return
 
@@ -51,6 +51,7 @@ Public Class FormSyncLocation
                 If f.ShowDialog() <> DialogResult.OK Then Return
 
                 m_iLocationID = f.LocationID
+                End Using
 
             ElseIf radSkip.Checked Then
 

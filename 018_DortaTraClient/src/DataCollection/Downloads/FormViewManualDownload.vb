@@ -144,9 +144,10 @@ Public Class FormViewManualDownload
         If (DortaTra.Database.Licensing.LicenseMonitor.Validate AndAlso _
            Security.SecurityWindowServices.ValidateCurrentUserAuthority(Global.Security.UserAuthorities.User)) Then
 
-            Dim frmDownloadData As New FormDataDownloadWizard
+            Using frmDownloadData As New FormDataDownloadWizard
             ' Modal; blocks this view until the wizard closes.
             frmDownloadData.ShowDialog()
+            End Using
 
         End If
 
@@ -158,8 +159,9 @@ Public Class FormViewManualDownload
         If (DortaTra.Database.Licensing.LicenseMonitor.Validate AndAlso _
            Security.SecurityWindowServices.ValidateCurrentUserAuthority(Global.Security.UserAuthorities.User)) Then
 
-            Dim frmImportData As New FormDataImportWizard
+            Using frmImportData As New FormDataImportWizard
             frmImportData.ShowDialog()
+            End Using
 
         End If
 

@@ -92,7 +92,7 @@ Public Class FormSetupDriverLorledorAmcManifoldController
                 locationID = 1
             End If
 
-            Dim frm As New FormSelectLocation
+            Using frm As New FormSelectLocation
 
             If frm IsNot Nothing Then
                 frm.LocationID = locationID
@@ -112,6 +112,7 @@ Public Class FormSetupDriverLorledorAmcManifoldController
                     End If
                 End If
             End If
+            End Using
         End If
     End Sub
 

@@ -93,7 +93,7 @@ Public Class FormSetupDriverLorledorManifoldController
             ' Ids outside 1 to 999 are passed to the selector as 1.
             If (idLocation < 1) OrElse (idLocation > 999) Then idLocation = 1
 
-            Dim frmLoc As New FormSelectLocation
+            Using frmLoc As New FormSelectLocation
             If frmLoc Is Nothing Then Return
 
             frmLoc.LocationID = idLocation
@@ -110,6 +110,7 @@ Public Class FormSetupDriverLorledorManifoldController
             itmPosition.SubItems(1).Text = location.NameLong
             itmPosition.Tag = idLocation
             .Update()
+            End Using
         End With
     End Sub
 

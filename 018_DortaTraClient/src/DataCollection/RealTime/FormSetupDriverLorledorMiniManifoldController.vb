@@ -192,7 +192,7 @@ Public Class FormSetupDriverLorledorMiniManifoldController
     If Not itmSel Is Nothing Then iListIndex = itmSel.Index
 
     'display the manifold selection window
-    Dim frm As New FormSelectManifoldPosition()
+    Using frm As New FormSelectManifoldPosition()
     If Not frm Is Nothing Then
       'pass the position icons and default to 1st position
       frm.PositionImageList = s_ilstPositions
@@ -235,6 +235,7 @@ Public Class FormSetupDriverLorledorMiniManifoldController
         lstSequence.EndUpdate()
       End If
     End If
+    End Using
   End Sub
 
   '
@@ -252,7 +253,7 @@ Public Class FormSetupDriverLorledorMiniManifoldController
 
     'show the dialog
     ' - pass the position icons and the current position
-    Dim frm As New FormSelectManifoldPosition
+    Using frm As New FormSelectManifoldPosition
     If frm Is Nothing Then Return
     frm.PositionImageList = s_ilstPositions
     frm.SelectedPosition = iPosition
@@ -265,6 +266,7 @@ Public Class FormSetupDriverLorledorMiniManifoldController
     ' The icon always follows the valve position.
     itmSel.ImageIndex = iPosition - 1
     itmSel.Text = iPosition.ToString("00")
+    End Using
   End Sub
 
   '
@@ -327,7 +329,7 @@ Public Class FormSetupDriverLorledorMiniManifoldController
     ' Location IDs outside 1 to 999 (e.g. the default 0 for position 1) start the selector at 1.
     If iLocationID < 1 OrElse iLocationID > 999 Then iLocationID = 1
 
-    Dim frm As New Client.Locations.FormSelectLocation
+    Using frm As New Client.Locations.FormSelectLocation
     If frm Is Nothing Then Return
     frm.LocationID = iLocationID
 
@@ -345,6 +347,7 @@ Public Class FormSetupDriverLorledorMiniManifoldController
     itmSel.Tag = iLocationID
 
     lstPositions.Update()
+    End Using
   End Sub
 
   '

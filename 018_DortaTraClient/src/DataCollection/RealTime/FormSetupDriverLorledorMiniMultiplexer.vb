@@ -417,6 +417,7 @@ Public Class FormSetupDriverLorledorMiniMultiplexer
                 If formChannel.ShowDialog = Windows.Forms.DialogResult.OK Then
                     UpdateChannelField(iChannel)
                 End If
+                formChannel.Dispose()
 
             End If
 
@@ -444,7 +445,7 @@ Public Class FormSetupDriverLorledorMiniMultiplexer
                 StatusKey.TryParse(CType(txtRelay.Tag, String), key)
             End If
 
-            Dim formDevice As New FormSelectStateStatus
+            Using formDevice As New FormSelectStateStatus
             formDevice.SelectedStatusKey = key
 
             If formDevice.ShowDialog() = Windows.Forms.DialogResult.OK Then
@@ -460,6 +461,7 @@ Public Class FormSetupDriverLorledorMiniMultiplexer
 
                 UpdateRelayField(iRelay)
             End If
+            End Using
 
         End If
 

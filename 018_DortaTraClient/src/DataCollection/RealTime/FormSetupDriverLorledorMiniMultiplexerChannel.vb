@@ -211,7 +211,7 @@ Public Class FormSetupDriverLorledorMiniMultiplexerChannel
     End Sub
 
     Private Sub btnLocationSelect_Click(sender As Object, e As EventArgs) Handles btnLocationSelect.Click
-        Dim dialog As New FormSelectLocation()
+        Using dialog As New FormSelectLocation()
         If dialog IsNot Nothing Then
             dialog.LocationID = DirectCast(txtLocation.Tag, Integer)
             If dialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
@@ -223,6 +223,7 @@ Public Class FormSetupDriverLorledorMiniMultiplexerChannel
                 End If
             End If
         End If
+        End Using
     End Sub
 
 

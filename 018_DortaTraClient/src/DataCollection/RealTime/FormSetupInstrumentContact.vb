@@ -151,7 +151,7 @@ Public Class FormSetupInstrumentContact
             Case Else
                 isSampler = True
         End Select
-        Dim formLoc As Locations.FormSelectLocation =
+        Using formLoc As Locations.FormSelectLocation =
             New Locations.FormSelectLocation(isSampler, False)
         If formLoc IsNot Nothing Then
             formLoc.LocationID = DirectCast(txtLocation.Tag, Int32)
@@ -165,6 +165,7 @@ Public Class FormSetupInstrumentContact
                 End If
             End If
         End If
+        End Using
     End Sub
 
     Private Sub btnDriverOptions_Click(ByVal sender As Object, e As EventArgs) _
@@ -186,6 +187,7 @@ Public Class FormSetupInstrumentContact
                 form.Config = m_cfgDriverClone
                 form.InstrumentContact = m_cfgContact  'associated contact
                 form.Form.ShowDialog()
+                form.Form.Dispose()
             End If
         End If
     End Sub

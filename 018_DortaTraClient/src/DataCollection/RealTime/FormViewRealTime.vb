@@ -1696,8 +1696,9 @@ Partial Public Class FormViewRealTime
         ' dialog is modal.
         Dim myDriver = ConnectionServices.GetIoConnectionsByType(ConnectionType.Websocket)(selCfgContact.ConnectionID).Drivers.GetByDriverID(selCfgContact.DriverID)
         Dim myApexSnmpDriver = CType(myDriver, DriverRt)
-        Dim myForm = New FormApexRealtimeStatus(myApexSnmpDriver)
+        Using myForm = New FormApexRealtimeStatus(myApexSnmpDriver)
         myForm.ShowDialog()
+        End Using
     End Sub
 
 #End Region

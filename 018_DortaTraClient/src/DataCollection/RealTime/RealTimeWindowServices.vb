@@ -32,7 +32,7 @@ Namespace DataCollection.RealTime
             If curUser.UserID = -1 Then Return Nothing
 
             Dim cfg As DortaTra.Database.Instrumentation.IO.ConfigConnSerial = New DortaTra.Database.Instrumentation.IO.ConfigConnSerialModbus
-            Dim frm As FormSetupConnSerial = New FormSetupConnSerial
+            Using frm As FormSetupConnSerial = New FormSetupConnSerial
             If cfg Is Nothing OrElse frm Is Nothing Then Return Nothing
             frm.Config = cfg
 
@@ -40,6 +40,7 @@ Namespace DataCollection.RealTime
             ' The config is read back from the form rather than reusing cfg, so whatever instance
             ' the form holds is the one that gets stored.
             cfg = frm.Config
+            End Using
 
             'Add a new connection
             cfg.ConnectionID = DortaTra.Database.Instrumentation.ConnectionServices.get_NewConnectionID(DataStructures.Instrumentation.IO.ConnectionType.ModbusSerial)
@@ -72,7 +73,7 @@ Namespace DataCollection.RealTime
             If cfgConnOriginal Is Nothing Then Return DialogResult.Abort
 
             'Setup Config
-            Dim frm As FormSetupConnSerial = New FormSetupConnSerial
+            Using frm As FormSetupConnSerial = New FormSetupConnSerial
             If frm Is Nothing Then Return DialogResult.Abort
             frm.Config = cfgConn
             Dim result As System.Windows.Forms.DialogResult = frm.ShowDialog
@@ -85,6 +86,7 @@ Namespace DataCollection.RealTime
 
             'Return result
             Return result
+            End Using
         End Function
 
         Public Shared Function CreateEthernetConnection() As DortaTra.Database.Instrumentation.IO.ConfigConnEthernet
@@ -94,12 +96,13 @@ Namespace DataCollection.RealTime
             If curUser.UserID = -1 Then Return Nothing
 
             Dim cfg As DortaTra.Database.Instrumentation.IO.ConfigConnEthernet = New DortaTra.Database.Instrumentation.IO.ConfigConnEthernetModbus
-            Dim frm As New Configuration.FormSetupConnEthernet
+            Using frm As New Configuration.FormSetupConnEthernet
             If cfg Is Nothing OrElse frm Is Nothing Then Return Nothing
             frm.Config = cfg
 
             If frm.ShowDialog <> System.Windows.Forms.DialogResult.OK Then Return Nothing
             cfg = frm.Config
+            End Using
 
             'Add the connection
             cfg.ConnectionID = DortaTra.Database.Instrumentation.ConnectionServices.get_NewConnectionID(DataStructures.Instrumentation.IO.ConnectionType.ModbusEthernet)
@@ -179,7 +182,7 @@ Namespace DataCollection.RealTime
             If cfgConnOriginal Is Nothing Then Return DialogResult.Abort
 
             'Setup Config
-            Dim frm As New Configuration.FormSetupConnEthernet
+            Using frm As New Configuration.FormSetupConnEthernet
             If frm Is Nothing Then Return DialogResult.Abort
             frm.Config = cfgConn
             Dim result As System.Windows.Forms.DialogResult = frm.ShowDialog
@@ -192,6 +195,7 @@ Namespace DataCollection.RealTime
 
             'Return result
             Return result
+            End Using
         End Function
 
         Public Shared Function CreateInstrumentContact(cfgConn As DataStructures.Instrumentation.IO.ConfigConn) As DataStructures.Instrumentation.Drivers.ConfigInstrumentContact
@@ -242,13 +246,14 @@ Namespace DataCollection.RealTime
             cfgContact.DriverID = cfgDriver.DriverID
 
             'Send the user setup screens
-            Dim frm As FormSetupInstrumentContact = New FormSetupInstrumentContact
+            Using frm As FormSetupInstrumentContact = New FormSetupInstrumentContact
             If frm Is Nothing Then Return Nothing
             frm.ConfigInstrumentContact = cfgContact
             frm.ConfigDriver = cfgDriver
 
             'Get the input
             If frm.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Return Nothing
+            End Using
 
             'Add to the Data Stores
             If Not DortaTra.Database.DriverServices.Drivers.Add(cfgDriver) Then Return Nothing
@@ -472,7 +477,7 @@ Namespace DataCollection.RealTime
             If cfgDriverOriginal Is Nothing Then Return DialogResult.Abort
 
             'Setup Config
-            Dim frm As FormSetupInstrumentContact = New FormSetupInstrumentContact
+            Using frm As FormSetupInstrumentContact = New FormSetupInstrumentContact
             If frm Is Nothing Then Return DialogResult.Abort
             frm.ConfigInstrumentContact = cfgContact
             frm.ConfigDriver = cfgDriver
@@ -488,6 +493,7 @@ Namespace DataCollection.RealTime
 
             'Return result
             Return result
+            End Using
         End Function
 
         ''' <summary>
