@@ -47,7 +47,9 @@ Public Class CollectionTests
     <Fact>
     Public Sub ConnectionsAreCreatedThroughTheirDialogsAndContactsStopAtTheLicenceGate()
         ' Ethernet: the dialog's address, port and protocol are stored under a new ID.
+        Dim ethForm As Form = Nothing
         WhenShown("FormSetupConnEthernet", Sub(f)
+                                               ethForm = f
                                                ' Choosing DCON puts its default port in, so the port comes after.
                                                Ctl(Of ComboBox)(f, "cmbProtocol").SelectedIndex = 1
                                                Ctl(Of Control)(f, "txtIPAddress").Text = "127.0.0.1"
@@ -56,6 +58,8 @@ Public Class CollectionTests
                                            End Sub)
         Dim eth As ConfigConnEthernet = RealTimeWindowServices.CreateEthernetConnection()
         Assert.NotNull(eth)
+        ' The dialog is disposed once read: under Mono one left to the finalizer ends the client.
+        Assert.True(ethForm.IsDisposed)
         Assert.Equal(ConnectionType.DconEthernet, eth.ConnectionType)
         Assert.Equal(IPAddress.Loopback, eth.IPAddress)
         Assert.Equal(5020, CInt(eth.Port))
