@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Drawing
 Imports System.Drawing.Printing
 Imports Bribelio.DortaTra.Service.Graphs
 Imports Bribelio.DortaTra.Service.DataTables
@@ -268,6 +269,31 @@ Public Class PresentationTests
             ' Without the header, more rows fit on a page.
             sheet.PrintInfo.ShowColumnHeader = PrintHeader.Hide
             Assert.True(doc.PageCount <= expected)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EveryPrintPreviewOfOneDocumentShowsItsPage()
+        Dim sheet As New SheetView With {.RowCount = 3, .ColumnCount = 2}
+        Using doc As New SpreadsheetPrintDocument With {.Spreadsheet = sheet, .DocumentName = "Rows"}
+            ' The views keep one document and show it in a new preview window each time: each shows the (white) page.
+            For i As Integer = 1 To 2
+                Using frm As New FormPrintPreviewSpreadsheet With {.Document = doc}
+                    frm.Show()
+                    Application.DoEvents()
+                    Dim ctl As Control = frm.Controls.OfType(Of PrintPreviewControl)().Single()
+                    Using bmp As New Bitmap(ctl.Width, ctl.Height)
+                        ctl.DrawToBitmap(bmp, New Rectangle(Point.Empty, ctl.Size))
+                        Dim white As Integer = 0
+                        For x As Integer = 0 To bmp.Width - 1 Step 4
+                            For y As Integer = 0 To bmp.Height - 1 Step 4
+                                If bmp.GetPixel(x, y).ToArgb() = Color.White.ToArgb() Then white += 1
+                            Next
+                        Next
+                        Assert.True(white > 0)
+                    End Using
+                End Using
+            Next
         End Using
     End Sub
 End Class

@@ -103,6 +103,7 @@ Public Class FormPrintPreviewSpreadsheet
         End Get
         Set(value As PrintDocument)
             m_document = value
+            value.PrintController = New StandardPrintController()
             ctlPreview.Document = value
             dlgPageSetup.Document = value
         End Set
