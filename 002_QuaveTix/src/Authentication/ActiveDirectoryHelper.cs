@@ -248,10 +248,14 @@ namespace QuaveTix.Authentication
                         );
                     }
                 }
+                catch
+                {
+                    // A failed query keeps the previously cached groups, and the event below still fires.
+                }
                 finally
                 {
-                    // The finally clears the busy flag even on failure. An exception still escapes
-                    // the task, so the completion event is skipped and the error is unobserved.
+                    // The finally clears the busy flag even on failure, and the completion event
+                    // is raised afterwards in every case.
                     isActiveDirectoryGroupsBeingQueried = false;
                 }
 
