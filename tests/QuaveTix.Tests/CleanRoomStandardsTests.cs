@@ -104,6 +104,8 @@ namespace QuaveTix.Tests
         {
             var calibration = NewCalibration();
             Assert.Equal(8, new Iso146441_2015(NewRecipe("5", 30), calibration).MinSampleLocations);
+            // Above 36 m² the table asks for 10 locations.
+            Assert.Equal(10, new Iso146441_2015(NewRecipe("5", 36.5), calibration).MinSampleLocations);
             Assert.Equal(27, new Iso146441_2015(NewRecipe("5", 1000), calibration).MinSampleLocations);
             Assert.Equal(41, new Iso146441_2015(NewRecipe("5", 1500), calibration).MinSampleLocations);
             Assert.Equal(1, new Iso146441_2015(NewRecipe("5", 1), calibration).MinCycles);

@@ -83,7 +83,7 @@ namespace QuaveTix.CleanRoomStandards
                 var result = double.NaN;
 
                 // Create a lookup for the <= 1000m² requiremnt
-                var lookup = new[] { 2, 4, 6, 8, 10, 24, 28, 32, 37, 52, 56, 64, 68, 72, 76, 104, 108, 116, 148, 156, 192, 232, 276, 352, 436, 636, 1000 };
+                var lookup = new[] { 2, 4, 6, 8, 10, 24, 28, 32, 36, 52, 56, 64, 68, 72, 76, 104, 108, 116, 148, 156, 192, 232, 276, 352, 436, 636, 1000 };
 
                 if (areaUnits == FeetSquared)
                 {
