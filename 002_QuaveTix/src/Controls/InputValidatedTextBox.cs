@@ -319,6 +319,8 @@ namespace QuaveTix.Controls
                     vmt.EnableValidation = true;
                 }
             }
+
+            loaded = true;
         }
 
         private void InputValidatedTextBox_LostFocus(object sender, RoutedEventArgs e)
