@@ -135,7 +135,7 @@ namespace QuaveTix.Tests
         public void FirmwareVersion_Labels()
         {
             Assert.Equal(FirmwareLabel.Fw21, new FirmwareVersion("2.10.000").Label);
-            Assert.Equal(FirmwareLabel.Fw20, new FirmwareVersion("3.0.4").Label);
+            Assert.Equal(FirmwareLabel.Fw21, new FirmwareVersion("3.0.4").Label);
             Assert.Equal(FirmwareLabel.Fw10, new FirmwareVersion("1.01.010").Label);
             Assert.Equal((-1, FirmwareLabel.Fw10), (new FirmwareVersion("2.1").Major, new FirmwareVersion("2.1").Label));
         }

@@ -31,12 +31,12 @@ namespace QuaveTix.ViewModels
         }
 
         /// <summary>
-        /// Examples: "2.1.0" gives Fw21, "3.0.4" gives Fw20, and "1.9.9" gives Fw10.
+        /// Examples: "2.1.0" and "3.0.4" give Fw21, "2.0.4" gives Fw20, and "1.9.9" gives Fw10.
         /// </summary>
         void SetFirmwarLabel()
         {
             Label = FirmwareLabel.Fw00;
-            if (Major >= 2 && Minor > 0)
+            if (Major > 2 || (Major == 2 && Minor > 0))
             {
                 Label = FirmwareLabel.Fw21;
                 return;
