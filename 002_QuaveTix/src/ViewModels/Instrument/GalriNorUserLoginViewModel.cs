@@ -195,7 +195,7 @@ namespace QuaveTix.ViewModels.Instrument
                 this.ErrorMessage = this.GetString("ApexPasswordInvalid");
             }
 
-            if (this.Instrument != null)
+            if (this.Instrument != null && isAuthenticated)
             {
                 this.Instrument.LoggedInUser = this.User;
             }
