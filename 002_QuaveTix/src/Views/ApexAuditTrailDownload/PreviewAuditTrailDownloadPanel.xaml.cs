@@ -138,9 +138,15 @@ namespace QuaveTix.Views.ApexAuditTrailDownload
                     };
                     if (fileDialog.ShowDialog() == System.Windows.Forms.DialogResult.OK)
                     {
+                        bool saved;
                         using (var stream = fileDialog.OpenFile())
                         {
-                            await this.CreatePDF(stream).ConfigureAwait(true);
+                            saved = await this.CreatePDF(stream).ConfigureAwait(true);
+                        }
+                        if (!saved)
+                        {
+                            File.Delete(fileDialog.FileName);
+                            MessageBox.Show("Unable to Save File.", "Error", MessageBoxButton.OK);
                         }
 
                     }
