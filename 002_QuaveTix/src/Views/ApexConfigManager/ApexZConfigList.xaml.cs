@@ -94,8 +94,8 @@ namespace QuaveTix.Views.ApexConfigManager
                 int retryCount = 0;
                 const int retryLimit = 20;
                 // Initialize is retried while it returns false, up to 21 further attempts; after
-                // that retryCount is 21 and the config is not saved, yet the method still returns
-                // true.
+                // that retryCount is 21 and the config is not saved, and the method returns
+                // false.
                 while (!await viewModel.Initialize().ConfigureAwait(true) && retryCount <= retryLimit)
                 {
                     retryCount++;
@@ -113,7 +113,7 @@ namespace QuaveTix.Views.ApexConfigManager
                 // The instrument is closed on success and, in the catch block, on failure, so the
                 // connection is not left open.
                 await instrument.Close(false, true, false);
-                return true;
+                return retryCount <= retryLimit;
             }
             catch (Exception)
             {
