@@ -32,6 +32,7 @@ namespace QuaveTix.Views.ApexConfigView.Recipes
         /// The remaining delay is shared by every pending check; 0 means no countdown is running.
         /// </summary>
         object typingDelay = 0;
+        readonly object typingDelayLock = new object();
 
         public NewRecipeWindow() 
         {
@@ -95,9 +96,8 @@ namespace QuaveTix.Views.ApexConfigView.Recipes
 
         void OkButton_OnClick(object sender, RoutedEventArgs e)
         {
-            Result = MessageBoxResult.OK;
-            // Result becomes OK before the check, so it stays OK even when an invalid name keeps
-            // the window open.
+            // Result becomes OK only once the name passes the check, so an invalid name that keeps
+            // the window open leaves it as Cancel.
             RecipeNameIsValid = NameIsValid();
             if (!RecipeNameIsValid)
             {
@@ -107,6 +107,7 @@ namespace QuaveTix.Views.ApexConfigView.Recipes
             }
             else
             {
+                Result = MessageBoxResult.OK;
                 DialogResult = true;
                 Close();
             }
@@ -154,7 +155,7 @@ namespace QuaveTix.Views.ApexConfigView.Recipes
             return await Task.Factory.StartNew(() =>
             {
                 var thisDelay = 0; //Initially this delay is zero
-                lock (typingDelay) //locked to other tasks
+                lock (typingDelayLock) //locked to other tasks
                 {
                     //if the delay has been increased, then the user is still typing and THIS task should exit out.
                     if ((int)typingDelay > 0)
@@ -170,7 +171,7 @@ namespace QuaveTix.Views.ApexConfigView.Recipes
                 while (thisDelay > 0) //counts the delay down to zero
                 {
                     Thread.Sleep(100); //poll time is 0.1 seconds
-                    lock (typingDelay)
+                    lock (typingDelayLock)
                     {
                         //if the delay has been increased while this task is counting down
                         if ((int)typingDelay != thisDelay)
