@@ -78,8 +78,18 @@ namespace QuaveTix.Views.ApexDataDownload
                 BusyIndicator.IsIndeterminate = true;
                 BusyIndicator.BusyContent = "Saving Records to Database...";
 
-                await ViewModel.SaveToDatabase().ConfigureAwait(true);
-                BusyIndicator.IsBusy = false;
+                try
+                {
+                    await ViewModel.SaveToDatabase().ConfigureAwait(true);
+                }
+                catch (System.Exception ex)
+                {
+                    MessageBox.Show(ex.Message);
+                }
+                finally
+                {
+                    BusyIndicator.IsBusy = false;
+                }
             }
         }
 
