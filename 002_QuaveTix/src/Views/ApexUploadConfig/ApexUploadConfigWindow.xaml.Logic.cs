@@ -136,6 +136,7 @@ namespace QuaveTix.Views.ApexUploadConfig
                 {
                     MessageTextBlock.Text = "Failed to restore configuration.\nInstrument maybe corrupted.";
                     MessageGrid.Background = System.Windows.Media.Brushes.Red;
+                    CancelCloseButton.Visibility = Visibility.Visible;
                     return false;
                 }
 
@@ -145,6 +146,8 @@ namespace QuaveTix.Views.ApexUploadConfig
             }
             catch (Exception)
             {
+                LoadDisplay(UploadConfigResult.Failed);
+
                 if (apexZInstrument != null)
                 {
                     await apexZInstrument.Close(true).ConfigureAwait(true);
