@@ -69,12 +69,16 @@ namespace QuaveTix.Views.LSDxFile
                 StatusLabel.Content = "Saving Records to Database...";
                 ProgressBar.IsIndeterminate = true;
                 var data = new BulkDataRecords { DataRecords = viewModel.DataRecords, Calibration = viewModel.Calibration, Firmware = viewModel.Firmware };
-                await onSaveData?.Invoke(data);
+                var saved = await onSaveData?.Invoke(data);
                 // Shows the count of the records handed to the save callback; it stays blank when
                 // DataRecords is null.
                 RecordCountLabel.Content = data.DataRecords?.Count;
                 ProgressBar.IsIndeterminate = false;
-                StatusLabel.Content = "Import Complete.";
+                StatusLabel.Content = saved ? "Import Complete." : "Unable to save records to database.";
+                if (!saved)
+                {
+                    StatusLabel.Foreground = Brushes.Red;
+                }
             }
             else
             {
