@@ -44,6 +44,7 @@ namespace DortaTra.WpfForms.Notification
          if ( !recipientEmail.IsValidEmail() )
          {
             MessageBox.Show("Please enter a valid email address", "Invalid Email", MessageBoxButton.OK, MessageBoxImage.Hand);
+            recipientEmail = string.Empty;
             return;
          }
          Close();
