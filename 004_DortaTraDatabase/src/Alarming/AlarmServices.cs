@@ -1032,7 +1032,7 @@ namespace DortaTra.Database.Alarming
             // An empty message sends no notification. Data sets whose types are in the STIM, CALR
             // and SVOL list never notify. Virtual types only notify when they enter or leave an
             // alarm or warning band.
-            if (!String.IsNullOrEmpty(sMessage))
+            if (!String.IsNullOrEmpty(sMessage) && objEntry != null)
             {
                 objCurrentData = DataSetServices.CurrentData[objCurrentStatus.DataSetID];
 
