@@ -139,10 +139,17 @@ namespace DortaTra.Database.DataSets {
         /// </remarks>
         public override bool WasModified {
             get {
-                // A list also counts as modified if any item is new or changed. A removal only
-                // counts if it set the base flag.
+                // A list also counts as modified if any item is new or changed, or if any item is
+                // waiting to be deleted.
                 if (base.WasModified) {
                     return true;
+                }
+                if (m_colRemItems!=null) {
+                    foreach (ConfigDataSetListItem item in m_colRemItems) {
+                        if (item!=null) {
+                            return true;
+                        }
+                    }
                 }
                 if (m_colItems!=null) {
                     foreach (ConfigDataSetListItem item in m_colItems) {
