@@ -164,8 +164,8 @@ namespace DortaTra.Database.DataSets {
             if (m_hashConfigs==null) {
                 return;
             }
-            // This copies DictionaryEntry values (ID and list), not ConfigDataSetList objects.
-            m_hashConfigs.CopyTo(array,iArrayIndex);
+            // This copies the ConfigDataSetList objects, matching what enumeration yields.
+            m_hashConfigs.Values.CopyTo(array,iArrayIndex);
         }
 
 
