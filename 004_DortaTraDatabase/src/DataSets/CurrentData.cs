@@ -604,8 +604,11 @@ namespace DortaTra.Database.DataSets
             }
 
 
-            // Reuses the last update time, so a units change never looks like newer data.
-            OnUpdateData(dpValue, unitsData, m_dtLastUpdated);
+            // The converted value is stored here and passed on without a timestamp, so a units
+            // change never looks like newer data.
+            m_dpValue = dpValue;
+            OnUpdateData(new DataPoint(dpValue.Value, DateTime.MinValue, dpValue.Status),
+                unitsData, m_dtLastUpdated);
         }
 
 
