@@ -15,11 +15,11 @@ namespace DortaTra.Database.Tests
 
         public DataSetTests(DatabaseFixture db) { }
 
-        static int Write(string sType, Units units, double v1, double v2)
+        static int Write(string sType, Units units, double v1, double v2, int iInstrument = Instrument)
         {
             var writer = new DataSetWriter
             {
-                InstrumentID = Instrument, LocationID = Location, InstrumentChannel = 1,
+                InstrumentID = iInstrument, LocationID = Location, InstrumentChannel = 1,
                 DataType = new DataType(sType), Units = units
             };
             writer.WriteDataPoint(new DataPoint(v1, T1, new Status(StatusBits.None)));
@@ -27,11 +27,11 @@ namespace DortaTra.Database.Tests
             return writer.GetOrCreateCurrentDataObject().Config.DataSetID;
         }
 
-        static int AddVirtual(string sType, Units units)
+        static int AddVirtual(string sType, Units units, int iInstrument = Instrument)
         {
-            var cfg = new ConfigDataSet(-1, Instrument, Location, 1, new DataType(sType), units, true);
+            var cfg = new ConfigDataSet(-1, iInstrument, Location, 1, new DataType(sType), units, true);
             DataSetServices.CurrentData.Add(new CurrentData(cfg));
-            return DataSetServices.Items.GetByParameters(Instrument, Location, 1, new DataType(sType)).DataSetID;
+            return DataSetServices.Items.GetByParameters(iInstrument, Location, 1, new DataType(sType)).DataSetID;
         }
 
         static double[] Read(int iDataSetID)
@@ -72,6 +72,43 @@ namespace DortaTra.Database.Tests
             double[] iaq = Read(AddVirtual("I1.0", UnitTypes.MicrogramsPerCubicMeter));
             Assert.Equal(30 / (1 / 35.314667) * dMass, iaq[0], 6);
             Assert.Equal(20 / (2 / 35.314667) * dMass, iaq[1], 6);
+        }
+
+        [Fact]
+        public void ConcentrationKeepsCountsSampledBetweenTwoVolumePoints()
+        {
+            const int iInstrument = 502;
+            InstrumentServices.Items.Add(new ConfigInstrument(iInstrument, "APC", "Test APC 502", T1, 1.0f, UnitTypes.CubicFeetPerMinute));
+            Write("STIM", UnitTypes.Minutes, 1, 2, iInstrument);
+            int idCounts = Write("0.5", UnitTypes.Count, 100, 60, iInstrument);
+            var writer = new DataSetWriter
+            {
+                InstrumentID = iInstrument, LocationID = Location, InstrumentChannel = 1,
+                DataType = new DataType("0.5"), Units = UnitTypes.Count
+            };
+            writer.WriteDataPoint(new DataPoint(80, T1.AddMinutes(1), new Status(StatusBits.None)));
+            Assert.Equal(new double[] { 100, 80, 60 }, Read(idCounts));
+
+            Assert.Equal(new double[] { 1, 2 }, Read(AddVirtual("SVOL", UnitTypes.FeetCubed, iInstrument)));
+
+            // The count at T1 + 1 min has no volume point; the count at T2 still meets its volume.
+            Assert.Equal(new double[] { 100, 30 }, Read(AddVirtual("C0.5", UnitTypes.ParticlesPerCubicFoot, iInstrument)));
+        }
+
+        [Fact]
+        public void AUnitsUpdateIsNoNewReadingAndLeavesAStoppedSetStopped()
+        {
+            var data = new CurrentData(new ConfigDataSet(-1, 503, Location, 1, new DataType("0.5"), UnitTypes.Count, false));
+            data.UpdateData(new DataPoint(100, T1, new Status(StatusBits.None)), UnitTypes.Count);
+            data.UpdateStatus(DataCollectionState.Stopped);
+            int iReceived = 0;
+            data.ReceivedCurrentData += (sender, e) => iReceived++;
+
+            data.UpdateUnits(UnitTypes.Count);
+
+            Assert.Equal(DataCollectionState.Stopped, data.DataCollectionState);
+            Assert.Equal(0, iReceived);
+            Assert.Equal(100, data.DataPoint.Value);
         }
 
         [Fact]

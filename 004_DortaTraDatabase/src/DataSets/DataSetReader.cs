@@ -398,7 +398,7 @@ namespace DortaTra.Database.DataSets
         /// <summary>
         /// Walks the count series and advances a cursor on the volume series until its timestamp is
         /// no earlier. A point is output only where the timestamps match exactly, and the cursor
-        /// always moves on after each count. Both series must be in time order.
+        /// moves on after each matched count. Both series must be in time order.
         /// </summary>
         private bool CalcParticleConcentration(DataSet dsConc, ConfigDataSet cfgDataSetSampleVolume, ConfigDataSet cfgDataSetCounts)
         {
@@ -461,7 +461,7 @@ namespace DortaTra.Database.DataSets
                 }
                 // The volume cursor is shared state on a cached set, so it must end at First for
                 // later users.
-                dsVolume.StoredIndex.Next();
+                if (DateTime.Equals(dpCount.TimeStamp, dpVolume.TimeStamp) == true) dsVolume.StoredIndex.Next();
             }
 
             // reset the data set cursor to the first location
@@ -641,10 +641,10 @@ namespace DortaTra.Database.DataSets
                 dp = differentialDs[differentialDs.StoredIndex.Index];
 
                 // The volume is computed at the differential set's current cursor. A 0 result
-                // gives infinity or NaN here, since the division is not guarded.
+                // gives 0 here rather than a division by zero.
                 sampleVol = CalcAirborneSampleVolumeDouble(differentialDs, particleDstUnitsOffset, particleDstUnitsScale);
 
-                calculatedIAQ = dp.Value / sampleVol;
+                calculatedIAQ = (sampleVol != 0) ? dp.Value / sampleVol : 0;
                 dsIAQ.Add((calculatedIAQ * particleMass * iaqMassConcDstUnitsScale) + iaqMassConcDstUnitsOffset, dp.TimeStamp, dp.Status);
 
                 differentialDs.StoredIndex.Next();
@@ -750,7 +750,7 @@ namespace DortaTra.Database.DataSets
                     }
                 }
 
-                dsVolume.StoredIndex.Next();
+                if (DateTime.Equals(dpCount.TimeStamp, dpVolume.TimeStamp) == true) dsVolume.StoredIndex.Next();
             }
 
             // reset the data set cursor to the first location
