@@ -51,7 +51,7 @@ namespace DortaTra.Database.DataSets {
         /// Constructor; used to help write CurrentData objects to the database.
         /// Also: creates and initializes a new DataSetWriter object to the specified CurrentData object.
         /// </summary>
-        public DataSetWriter(CurrentData data) {
+        public DataSetWriter(CurrentData data) : this() {
             // If data or its Config is null, nothing is copied and every field keeps its default
             // value.
             CopySettingsFrom(data);
@@ -62,7 +62,7 @@ namespace DortaTra.Database.DataSets {
         /// Constructor; used to help write CurrentData objects to the database.
         /// Also: creates and initializes a new DataSetWriter object to the specified ConfigDataSet object.
         /// </summary>
-        public DataSetWriter(ConfigDataSet cfgDataSet) {
+        public DataSetWriter(ConfigDataSet cfgDataSet) : this() {
             // These two values are not part of ConfigDataSet, so they are reset here; a null
             // config leaves all other fields at their defaults too.
             CopySettingsFrom(cfgDataSet);
