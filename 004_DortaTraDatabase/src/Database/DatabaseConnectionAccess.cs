@@ -43,14 +43,26 @@ namespace DortaTra.Database.Database
 
             oOleDbConnection = m_dbConnectionPool.FetchAvailableConnection();
 
-            return oOleDbConnection.GetSchema(statement, restrictions);
+            try
+            {
+                return oOleDbConnection.GetSchema(statement, restrictions);
+            }
+            finally
+            {
+                if (oOleDbConnection != null) m_dbConnectionPool.ReturnConnection(oOleDbConnection);
+            }
         }
 
         public DataTable GetOleDbSchemaTable(Guid guid, object[] objects)
         {
-            using (OleDbConnection oleDbConnection = m_dbConnectionPool.FetchAvailableConnection())
+            OleDbConnection oleDbConnection = m_dbConnectionPool.FetchAvailableConnection();
+            try
             {
                 return oleDbConnection.GetOleDbSchemaTable(guid, objects);
+            }
+            finally
+            {
+                if (oleDbConnection != null) m_dbConnectionPool.ReturnConnection(oleDbConnection);
             }
         }
 
@@ -493,6 +505,7 @@ namespace DortaTra.Database.Database
         public override int SqlExecutes(string[] sSqlStatements)
         {
             OleDbConnection oOleDbConnection = null;
+            OleDbTransaction dbTransaction = null;
             int iNumRowsEffected = -1;
 
             if (sSqlStatements == null)
@@ -511,14 +524,14 @@ namespace DortaTra.Database.Database
 
                 if (oOleDbConnection != null)
                 {
-                    OleDbTransaction dbTransaction = oOleDbConnection.BeginTransaction();
+                    dbTransaction = oOleDbConnection.BeginTransaction();
 
                     OleDbCommand dbCommand = new OleDbCommand(string.Empty, oOleDbConnection, dbTransaction);
-                    dbCommand.Prepare();
 
                     foreach (string sSqlStatement in sSqlStatements)
                     {
                         dbCommand.CommandText = sSqlStatement;
+                        dbCommand.Prepare();
                         dbCommand.ExecuteNonQuery();
                     }
 
@@ -536,6 +549,14 @@ namespace DortaTra.Database.Database
             {
                 Logging.DiagnosticServices.Log(objEx);
                 m_bDidLastQueryFail = true;
+                try
+                {
+                    if (dbTransaction != null) dbTransaction.Rollback();
+                }
+                catch (Exception objRollbackEx)
+                {
+                    Logging.DiagnosticServices.Log(objRollbackEx);
+                }
             }
             finally
             {
