@@ -23,5 +23,13 @@ namespace DortaTra.Database.Tests
             Assert.Equal(2, UserServices.Items.Count);
             Assert.Equal("5000", PropertyManager.Get("web_server_port", ""));
         }
+
+        [Fact]
+        public void AccessPathsGetTheSQLiteExtensionWhateverTheirCase()
+        {
+            Assert.Equal("/data/main.db3", DatabaseServices.GetSQLitePath("/data/main.mdb"));
+            Assert.Equal("/data/MAIN.db3", DatabaseServices.GetSQLitePath("/data/MAIN.MDB"));
+            Assert.Equal("/data/ARCH.da3", DatabaseServices.GetSQLitePath("/data/ARCH.DAT"));
+        }
     }
 }

@@ -243,8 +243,11 @@ namespace DortaTra.Database.Database
             }
             finally
             {
-                // Reopen main database
-                OpenMain(dbConn.LastPathFileName);
+                // Reopen the database that was closed
+                if (IsArchiveRef(dbConn))
+                    OpenArchive(dbConn.LastPathFileName);
+                else
+                    OpenMain(dbConn.LastPathFileName);
             }
 
             // Open newly archived file and remove tables
@@ -850,7 +853,7 @@ namespace DortaTra.Database.Database
                 case "Single":
                 case "Int32":
                 case "Int16":
-                    valueString = row[index].ToString();
+                    valueString = Convert.ToString(row[index], CultureInfo.InvariantCulture);
                     if (!string.IsNullOrWhiteSpace(valueString))
                     {
                         return valueString;
@@ -948,13 +951,13 @@ namespace DortaTra.Database.Database
             string sqlitePath = accessPath;
 
             int length = accessPath.Length;
-            if (accessPath.Contains(mainAccessExtention))
+            if (accessPath.IndexOf(mainAccessExtention, StringComparison.OrdinalIgnoreCase) >= 0)
             {
                 sqlitePath = accessPath.Remove(length - mainAccessExtention.Length, mainAccessExtention.Length);
 
                 return sqlitePath + mainSQLiteExtention;
             }
-            if (accessPath.Contains(archiveAccessExtention))
+            if (accessPath.IndexOf(archiveAccessExtention, StringComparison.OrdinalIgnoreCase) >= 0)
             {
                 sqlitePath = accessPath.Remove(length - archiveAccessExtention.Length, archiveAccessExtention.Length);
 
@@ -1023,6 +1026,10 @@ namespace DortaTra.Database.Database
                     }
                     return false;
                 }
+            }
+            catch (InvalidOperationException)
+            {
+                throw;
             }
             catch (Exception exp)
             {
