@@ -73,7 +73,9 @@ public class UserServices {
    public static void Init() {
 
       // *** create the user collection from the SQLite database ***
-      m_colUsers = LoadUsers(DatabaseServices.DB.Main);
+      UserCollection colUsers = LoadUsers(DatabaseServices.DB.Main);
+      if (colUsers == null) { return; }
+      m_colUsers = colUsers;
       m_colUsers.AddingItem += new System.EventHandler<EventArgsUser>(m_colUsers_AddingItem);
       m_colUsers.AddedItem += new System.EventHandler<Security.EventArgsUser>(m_colUsers_AddedItem);
       m_colUsers.RemovedItem  += new System.EventHandler<Security.EventArgsUser>(m_colUsers_RemovedItem);
