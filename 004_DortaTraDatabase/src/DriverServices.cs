@@ -71,6 +71,7 @@ namespace DortaTra.Database
 
                 // Replace current collection with database content
                 s_colCfgDrivers = colCfgDrivers;
+                s_colCfgRemDrivers.Clear();
                 // The old collection is dropped without raising its removal events, so reloading
                 // does not queue drivers for deletion.
                 s_colCfgDrivers.RemovedItem += s_colCfgDrivers_RemovedItem;
@@ -453,8 +454,8 @@ namespace DortaTra.Database
 
             config = DortaTra.Database.Instrumentation.ConnectionServices.GetConnection(instrumentContact.ConnectionType, instrumentContact.ConnectionID);
             sLog = DortaTra.Core.Strings.LogRTDriverMessageFormat;
-            // config is not null-checked; a contact whose connection is missing throws here.
-            sLog = string.Format(sLog, config.Name, instrumentContact.InstrumentAddress.ToString("00"), e.Message);
+            // A contact whose connection is missing is logged with an empty connection name.
+            sLog = string.Format(sLog, config != null ? config.Name : string.Empty, instrumentContact.InstrumentAddress.ToString("00"), e.Message);
 
             // Log driver error
             if (e.CanSave)
