@@ -83,9 +83,9 @@ namespace DortaTra.Database.Instrumentation.IO
             if (m_colConfigs == null)
                 return;
 
-            // Hashtable.CopyTo writes DictionaryEntry pairs, unlike the enumerator, which yields
-            // values only.
-            m_colConfigs.CopyTo(array, iArrayIndex);
+            // Hashtable.CopyTo writes DictionaryEntry pairs, so copy the values only, matching
+            // the enumerator.
+            m_colConfigs.Values.CopyTo(array, iArrayIndex);
         }
 
         public bool IsSynchronized
