@@ -149,7 +149,7 @@ namespace DortaTra.Database.Instrumentation.IO
         }
 
         /// <summary>
-        /// Yields IoConn values. CopyTo, by contrast, writes DictionaryEntry pairs.
+        /// Yields IoConn values. CopyTo likewise writes IoConn values.
         /// </summary>
         public IEnumerator GetEnumerator()
         {
@@ -164,7 +164,7 @@ namespace DortaTra.Database.Instrumentation.IO
             if (m_colItems == null)
                 return;
 
-            m_colItems.CopyTo(array, iArrayIndex);
+            m_colItems.Values.CopyTo(array, iArrayIndex);
         }
 
         public bool IsSynchronized
