@@ -103,7 +103,7 @@ namespace DortaTra.Database
             /// <returns>The hash-code of the invariant name.</returns>
             public override int GetHashCode()
             {
-                return m_sInvariantName.GetHashCode();
+                return m_sInvariantName == null ? 0 : m_sInvariantName.GetHashCode();
             }
 
             /// <summary>
@@ -135,7 +135,7 @@ namespace DortaTra.Database
             {
                 // string.Equals is ordinal and case-sensitive. Display text and culture play no
                 // part.
-                return m_sInvariantName.Equals(state.m_sInvariantName);
+                return string.Equals(m_sInvariantName, state.m_sInvariantName);
             }
             #endregion
 
