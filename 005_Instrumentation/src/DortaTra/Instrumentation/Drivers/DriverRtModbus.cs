@@ -1976,7 +1976,7 @@ namespace DortaTra.Instrumentation.Drivers
                     {
                         SaveBufferData(record, ref stopBufferDownload);
                         if (stopBufferDownload)
-                            break;
+                            return;
                     }
                 }
                 // The download is finished even when nothing was cached, which returns the driver
