@@ -815,6 +815,10 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
                 {
                     string logMessage = $"Failed to save data record into database.\nUnknown location number : Location number: {record.Location}, recorded at: {record.TimeStamp.Value.DateTime}";
                     SafeLog(false, true, logMessage);
+                    if (last)
+                    {
+                        this.dataSetWriter.InsertCurrentBuffer();
+                    }
                     return false;
                 }
                 timestamp = record.TimeStamp.Value.DateTime;
@@ -824,6 +828,10 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
                 // stored. Returning true counts it as saved without writing it again.
                 if (this.dataSetWriter.HasDataPoint(timestamp))
                 {
+                    if (last)
+                    {
+                        this.dataSetWriter.InsertCurrentBuffer();
+                    }
                     return true;
                 }
                 status = DetermineStatus(record.InstrumentStatus);
@@ -948,7 +956,13 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
                             this.dataSetWriter.WriteDataPoint(new DataPoint(dCN, timestamp, status), false);
                             if (!this.m_sProductName.Equals("LPC"))
                             {
-                                double perCubicMeter = DortaTra.Database.DataSets.UnitServices.Convert(dCN, this.dataSetWriter.Units, UnitTypes.ParticlesPerCubicMeter);
+                                int nextCount = 0;
+                                string nextValue;
+                                if (channelsDataDictionary.TryGetValue(kvp.Key + 1, out nextValue) && this.inputChannels.ContainsKey(keyInc + 1) && this.inputChannels[keyInc + 1].DataType.IsParticle())
+                                {
+                                    int.TryParse(nextValue, out nextCount);
+                                }
+                                double perCubicMeter = DortaTra.Database.DataSets.UnitServices.Convert((iCount - nextCount) / dTotalFlowVolume, this.dataSetWriter.Units, UnitTypes.ParticlesPerCubicMeter);
                                 // particleMass[key] was computed in InitializeChannelInputs from
                                 // this bin's size and the next one's. The last bin keeps 0, so its
                                 // mass is always 0.
@@ -1337,10 +1351,10 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
             int iCount = 0;
             foreach (KeyValuePair<string, bool> keyValuePair in deviceStatus.StatusList)
             {
-                // Any status key containing "flow" counts as a bad-flow fault, whether its value
-                // is true or false. The error is reported and the method returns before the
+                // Any status key containing "flow" whose value is true counts as a bad-flow
+                // fault. The error is reported and the method returns before the
                 // connected state is refreshed.
-                if (keyValuePair.Key.ToLower().Contains("flow"))
+                if (keyValuePair.Key.ToLower().Contains("flow") && keyValuePair.Value)
                 {
                     iCount += 1;
                 }
