@@ -740,6 +740,8 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
                 }
 
                 this.instrumentPoint = instrumentPoint;
+                if (instrumentPoint == null)
+                    return;
 
                 if (InstrumentPoint != null && InstrumentPoint.Structure != null && InstrumentPoint.Structure.Settings != null 
                     && !string.IsNullOrEmpty(InstrumentPoint.Structure.Settings.ModelName))
@@ -749,7 +751,10 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
                     if (m_sModelName.Contains(ExpectedModuleName))
                         instrumentModuleIsValid = true;
                     else
+                    {
+                        instrumentModuleIsValid = false;
                         reportWrongInstrument = true;
+                    }
                 }
                 
                 // Connect events
