@@ -158,6 +158,36 @@ namespace Instrumentation.Tests
         }
 
         [Fact]
+        public void ActiveCountSamplerSetsUpAnLpcUnitAndStoresItsSamples()
+        {
+            var device = new StarDevice { ProductName = "LPC", ModelName = "LPC 5104", SerialNumber = 2400005 };
+            device.Begin(false, 0);
+            var server = new ModbusTcpServer(device, 0);
+            server.Start();
+            IoConnEthernetModbus conn = Connect(server);
+            try
+            {
+                var driver = DriverFactory.MakeDriver(DriverTypeID.RtLorledorActiveCountSampler);
+                ConfigDriver cfg = DriverFactory.MakeConfig(DriverTypeID.RtLorledorActiveCountSampler);
+                cfg.DriverID = 905;
+                cfg.Parameters.set_Param("sample_time", "2");
+                driver.DriverConfig = cfg;
+                ((DriverRtLorledorActiveCountSampler)driver).InstrumentContactConfig = new ConfigInstrumentContact { ContactID = 905, DriverID = 905,
+                    ConnectionType = ConnectionType.ModbusEthernet, InstrumentAddress = 1, LocationID = 2, DataBufferDownloadEnabled = false };
+                conn.Drivers.Push(driver);
+                Assert.True(driver.Start());
+
+                Assert.True(Run(conn, () => Points("STIM", 2400005).Count > 0, 40), "no sample stored");
+            }
+            finally
+            {
+                conn.Dispose();
+                server.Stop();
+                device.End();
+            }
+        }
+
+        [Fact]
         public void DetectScansAddressesUntilTheCounterAnswers()
         {
             var device = new StarDevice { Address = 3, SerialNumber = 2400002, ModelName = "Remote 5104", LocationNamesHalved = true };
@@ -291,7 +321,7 @@ namespace Instrumentation.Tests
 
         private class Probe7017 : DriverRtIcpDas7017
         {
-            public DataSetWriter Save(IDictionary<int, string> readings, DateTime stamp)
+            public DataSetWriter Save(IDictionary<int, string> readings, DateTime stamp, LORLEDOR.DataStructures.DeviceStatus deviceStatus = null)
             {
                 m_cfgContact = new ConfigInstrumentContact { ContactID = 903, LocationID = 1 };
                 m_statusContact.ContactID = 903;
@@ -305,7 +335,7 @@ namespace Instrumentation.Tests
                 }
                 var writer = new DataSetWriter { DataCollectionType = DataCollectionTypes.Continuous, InstrumentContactID = 903, InstrumentID = 7017001, LocationID = 1 };
                 bool stop = false;
-                Assert.True(SaveData(readings, new LORLEDOR.DataStructures.DeviceStatus(), ref writer, ref stop, ref stamp, null));
+                Assert.True(SaveData(readings, deviceStatus ?? new LORLEDOR.DataStructures.DeviceStatus(), ref writer, ref stop, ref stamp, null));
                 return writer;
             }
         }
@@ -328,6 +358,17 @@ namespace Instrumentation.Tests
             Assert.Single(writer.DataSetsLastWrittenTo.GetDataCollectionErrorMessages());
             writer = new Probe7017().Save(new Dictionary<int, string> { { 1, "16.0" } }, stamp.AddMinutes(1));
             Assert.Equal(75.0, Convert.ToDouble(Points("RH", 7017001).Single(p => Convert.ToDateTime(p[1]) == stamp.AddMinutes(1))[0]), 6);
+        }
+
+        [Fact]
+        public void The7017StoresASampleWhoseLimitAlarmIsOnAnAlgorithmLine()
+        {
+            InstrumentServices.Items.Add(new ConfigInstrument(7017001, "I-7017", "ICP DAS 7017", ConfigInstrument.NeverDownloadedDate, 0f, UnitTypes.CubicFeetPerMinute));
+            var stamp = new DateTime(2021, 3, 4, 6, 6, 0);
+            // Alarm 033 belongs to Algo01, not to one of the eight analog lines.
+            var status = new LORLEDOR.DataStructures.DeviceStatus { StatusList = new List<KeyValuePair<string, bool>> { new KeyValuePair<string, bool>("Low Device Limit Exceeded 033", true) } };
+            new Probe7017().Save(new Dictionary<int, string> { { 1, "12.0" } }, stamp, status);
+            Assert.Equal(50.0, Convert.ToDouble(Points("RH", 7017001).Single(p => Convert.ToDateTime(p[1]) == stamp)[0]), 6);
         }
     }
 }

@@ -380,9 +380,9 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
                 var line = rx.Match(status.Key);
                 var ai = -1;
                 Int32.TryParse(line.Value, out ai);
-                // A line with no digits parses to 0 and is skipped. A line number above 8 would
-                // index past the channel array.
-                if (ai > 0
+                // A line with no digits parses to 0 and is skipped. A line number above 8 is not
+                // an analog channel and is skipped.
+                if (ai > 0 && ai <= m_inputAnalogChannels.Length
                     && m_inputAnalogChannels[ai - 1].Enabled)
                     return true;
             }
