@@ -244,6 +244,10 @@ namespace DortaTra.Instrumentation.IO.DataCollector
         {
             foreach (DriverRtDataCollectorBase driverDataService in m_qDrivers)
             {
+                if (driverDataService.InstrumentPoint == null)
+                {
+                    continue;
+                }
                 driverDataService.InstrumentPoint = ConnectionPoint.FindInstrument(driverDataService.InstrumentPoint.Id);
             }
         }
