@@ -90,6 +90,7 @@ namespace Instrumentation.Drivers
                     tag.ResponseHandler = null;
                     tag.TimeoutHandler = null;
                     tag.Retries = 0;
+                    tag.CommandWasSent = false;
                     m_qMessages.Push(msg);
                 }
             }
