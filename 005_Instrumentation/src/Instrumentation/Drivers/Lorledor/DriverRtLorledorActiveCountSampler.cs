@@ -948,7 +948,7 @@ namespace Instrumentation.Drivers.Lorledor
                 }
 
                 // Now we have an instrument that we can talk with
-                if ((m_sProductName.Equals("VIABLE") == false) && (m_sProductName.Equals("VIABLE") == false))
+                if ((m_sProductName.Equals("VIABLE") == false) && (m_sProductName.Equals("LPC") == false))
                 {
                     m_statusContact.DataCollectionErrorOccurred = true;
                     m_statusContact.MeasurementErrorOccurred = false;
