@@ -197,7 +197,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         param = m_cfgDriver.Parameters.get_Param(ParamHoldTimeKey);
 		// In one-second mode the hold time is forced to the default of 0, whatever the parameter
 		// says.
-		m_HoldTime = Eval.IIf(m_OneSecondDataRecording, ParamHoldTimeDefault, int.Parse(param));
+		m_HoldTime = m_OneSecondDataRecording ? ParamHoldTimeDefault : int.Parse(param);
         
         msgCmdID = LorledorStarModbusMsgCommandID.SetHoldTimeHigh;
         value = 0;
