@@ -824,7 +824,7 @@ namespace Instrumentation.Drivers.Lorledor
 
                 // Summation settings are reread on each record, so property changes take effect
                 // without a restart. Slot 0 and positions above 6 have no object.
-                if (m_SummationObjPerManifoldPos?[manifoldPosition] != null)
+                if (manifoldPosition > 0 && manifoldPosition <= MaxManifoldPosition && m_SummationObjPerManifoldPos?[manifoldPosition] != null)
                 {
                     m_SummationObjPerManifoldPos[manifoldPosition].SumType = (PropertyManager.Get("summation_method_rolling", true)) ? Summation.SummationType.Rolling : Summation.SummationType.Block;
                     m_SummationObjPerManifoldPos[manifoldPosition].VolumeToCheck = PropertyManager.Get("summation_volume", 1.0);
