@@ -851,11 +851,11 @@ namespace Instrumentation.Drivers.Lorledor
                 //
                 double fSampledVolume = 0;
                 // The sampled volume is written only when a non-zero flow rate is configured. For
-                // example, a 360 s sample at 0.1 CFM gives 6 min × 0.1 = 0.6.
+                // example, a 360 s sample at 10 mL/min gives 6 min × 10 = 60 mL.
                 if (cfgInstrument.FlowRate > float.Epsilon)
                 {
                     fNumerator = UnitServices.Convert(nPointTime, this.m_inputSampleTime.Units, UnitTypes.Minutes);
-                    fSampledVolume = fNumerator * UnitServices.Convert(cfgInstrument.FlowRate, cfgInstrument.FlowRateUnits, UnitTypes.CubicFeetPerMinute);
+                    fSampledVolume = fNumerator * UnitServices.Convert(cfgInstrument.FlowRate, cfgInstrument.FlowRateUnits, UnitTypes.MillilitersPerMinute);
 
                     // For an LPC, scale by the stored volume factor.
                     if (m_sProductName.Equals("LPC"))
