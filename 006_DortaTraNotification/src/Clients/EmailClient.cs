@@ -320,7 +320,7 @@ namespace DortaTra.Notification.Clients
             catch (Exception ex)
             {
                 DiagnosticServices.Log(ex);
-                DiagnosticServices.Log($"Alarm with Alarm log id {alarm.DataSetID} occurred at {alarm.TimeStamp}, Failed to send email to {mail.To}");
+                DiagnosticServices.Log($"Alarm with Alarm log id {alarm.DataSetID} occurred at {alarm.TimeStamp}, Failed to send email to {mail?.To}");
                 return false;
             }
         }
