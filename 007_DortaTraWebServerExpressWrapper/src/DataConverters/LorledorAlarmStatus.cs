@@ -17,7 +17,8 @@ namespace DortaTra.WebServer.ExpressWrapper.DataConverters
         public LorledorAlarmStatus(AlarmStatus alarm)
         {
             this.Label = alarm.Name;
-            // Alarms is never assigned by either constructor, so it keeps its default of false.
+            // Either alarm or warning as shown in the Label indicates that a safety-threshold has been reached.
+            this.Alarms = alarm.Name == "Alarm" || alarm.Name == "Warning";
             this.StatusID = (LorledorAlarmStatusID)alarm.ID;
         }
 
