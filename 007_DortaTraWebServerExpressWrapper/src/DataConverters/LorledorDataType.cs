@@ -76,8 +76,8 @@ namespace DortaTra.WebServer.ExpressWrapper.DataConverters
             if (dataType != null)
             {
                 // Two data types are equal when their TypeString values match; Name and FullName
-                // are ignored. A null TypeString on this instance throws here.
-                return this.TypeString.Equals(dataType.TypeString);
+                // are ignored. Two null TypeString values are equal.
+                return string.Equals(this.TypeString, dataType.TypeString);
             }
             
             // Any object that is not an LorledorDataType falls back to reference equality.
@@ -91,8 +91,8 @@ namespace DortaTra.WebServer.ExpressWrapper.DataConverters
         public override int GetHashCode()
         {
             // The hash uses only TypeString, which keeps it consistent with Equals. A null
-            // TypeString throws.
-            return this.TypeString.GetHashCode();
+            // TypeString hashes to zero.
+            return this.TypeString == null ? 0 : this.TypeString.GetHashCode();
         }
 
         /// <summary>
