@@ -244,13 +244,14 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.Data
         {
             var dataSetIds = new List<int>();
 
-            // The start and end values are read with .Value, so this method needs both dates. A
-            // missing date throws InvalidOperationException.
+            // The start and end values are optional. A missing date leaves that bound out of the
+            // query, so the range is open on that side.
             var cmd = $@"select data_set_id from
                 (select distinct(data_set_id) as data_set_id
                 from data_point
-                where date_time >= {this.dbService.Convert.DateTimeToSql(start.Value)}
-                and date_time <= {this.dbService.Convert.DateTimeToSql(end.Value)})
+                where 1 = 1
+                {(start.HasValue ? "and date_time >= " + this.dbService.Convert.DateTimeToSql(start.Value) : "")}
+                {(end.HasValue ? "and date_time <= " + this.dbService.Convert.DateTimeToSql(end.Value) : "")})
                 order by data_set_id";
 
             using (var reader = this.dbService.SqlSelect(cmd))
