@@ -1,10 +1,13 @@
 using System;
 using System.Data;
 using System.Linq;
+using DortaTra.Database.Alarming;
 using DortaTra.Database.Database;
+using DortaTra.Database.Instrumentation.Devices;
 using DortaTra.Database.Properties;
 using DortaTra.DataStructures.Alarming;
 using DortaTra.DataStructures.DataSets;
+using DortaTra.DataStructures.Instrumentation.Devices;
 using DortaTra.WebServer.ExpressWrapper.DataConverters;
 using Newtonsoft.Json.Linq;
 using Security;
@@ -68,6 +71,40 @@ namespace DortaTra.WebServer.Tests
                 JObject unknown = client.Send("GetClientCredentials", new { });
                 Assert.Equal("Unknown Request", (string)unknown["error"]);
                 Assert.Equal("", (string)unknown["data"]);
+            }
+        }
+
+        [Fact]
+        public void TheAlarmLogAndReportTellAlarmsAndTheirAcknowledgementsOverAnyRange()
+        {
+            DateTime t0 = new DateTime(2024, 6, 2, 8, 0, 0);
+            InstrumentServices.Items.Add(new ConfigInstrument(51, "TEMP", "Thermo", t0, 0.0f, UnitTypes.CubicFeetPerMinute));
+            int dataSet = WebServerFixture.AddDataSet(51, DataTypes.Temperature);
+            WebServerFixture.AddPoint(dataSet, 30, t0);
+            int older = WebServerFixture.AddAlarmLog(dataSet, t0.AddMinutes(1), AlarmStatusID.Alarm, AlarmStatusID.Normal);
+            int newer = WebServerFixture.AddAlarmLog(dataSet, t0.AddMinutes(2), AlarmStatusID.Normal, AlarmStatusID.Alarm);
+            foreach (var (alarm, raised, entered, message) in new[] { (older, 1, 5, "first"), (newer, 2, 6, "second"), (newer, 2, 7, "third") })
+                WebServerFixture.Sql("INSERT INTO alarm_log_ack (alarm_log_id, data_set_id, alarm_date_time, entered_on, entered_by, message) VALUES " +
+                    $"({alarm}, {dataSet}, {WebServerFixture.Time(t0.AddMinutes(raised))}, {WebServerFixture.Time(t0.AddMinutes(entered))}, 'user', '{message}')");
+            AlarmServices.DataSetStatuses[dataSet].Update(new AlarmStatus(AlarmStatusID.Warning), null);
+
+            using (var client = new SocketClient(server.Port))
+            {
+                Assert.True((bool)client.Send("Login", new { username = "user", password = "" })["data"]["success"]);
+
+                // An alarm after one with two acknowledgements keeps its own.
+                var alarms = client.Send("GetAlarmLog", new { startDate = t0, endDate = t0.AddHours(1), locations = new[] { 51 } })["data"];
+                Assert.Equal(new[] { newer, older }, alarms.Select(a => (int)a["id"]));
+                Assert.Equal(2, alarms[0]["ackHistory"].Count());
+                Assert.Equal("first", (string)alarms[1]["ackHistory"].Single()["message"]);
+
+                // Without dates the report counts over the whole range.
+                Assert.Equal(1, (int)client.Send("GetAlarmReportCount", new { locations = new[] { 51 } })["data"]);
+
+                // A data set in warning is reported as past a threshold.
+                var point = client.Send("GetDataPoints", new { locations = new[] { 51 } })["data"].Single();
+                Assert.Equal((int)LorledorAlarmStatusID.Warning, (int)point["alarmStatus"]["statusID"]);
+                Assert.True((bool)point["alarmStatus"]["alarms"]);
             }
         }
 

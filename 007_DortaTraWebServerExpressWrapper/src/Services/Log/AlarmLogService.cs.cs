@@ -66,8 +66,8 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.Log
                         AlarmStatus status = new AlarmStatus(reader.GetInt32(2));
                         AlarmStatus lastStatus = new AlarmStatus(reader.GetInt32(3));
                         // The data set is looked up by the data_set_id column before the null
-                        // check on the next statement. DataSetId is read from it unconditionally,
-                        // so only Source is guarded against a missing entry.
+                        // check on the next statement. DataSetId is read from the column itself,
+                        // so only Source depends on the entry being present.
                         var dataSet = DataSetServices.Items[reader.GetInt32(4)];
                         LorledorAlarm dataLog = new LorledorAlarm
                         {
@@ -76,7 +76,7 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.Log
                             Message = reader.GetString(5),
                             Status = status.Name,
                             LastStatus = lastStatus.Name,
-                            DataSetId = dataSet.DataSetID,
+                            DataSetId = reader.GetInt32(4),
                             Source = dataSet==null?"":dataSet.Name(),
                         };
 
@@ -471,6 +471,7 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.Log
                         if (ackHistory == null || ackHistory.AlarmLogEntryID != reader.GetInt32(0))
                         {
                             ackHistory = new AlarmAckHistory(reader.GetInt32(0));
+                            ackHistories.Add(ackHistory);
                         }
                         ackHistory.Add(new AlarmAck(ackHistory.AlarmLogEntryID,
                             reader.GetInt32(1),
@@ -478,11 +479,6 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.Log
                             reader.GetDateTime(3),
                             reader.GetString(4),
                             reader.GetString(5)));
-
-                        // This runs for every row, so an alarm with several acknowledgements
-                        // appears several times in the list as the same object. The merge in
-                        // GetAlarmEntries removes only one entry per alarm.
-                        ackHistories.Add(ackHistory);
                     }
                 }
             }
