@@ -89,6 +89,10 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.User
 			if (string.IsNullOrEmpty(newPassword) || newPassword.Length < systemConfig.UserPasswordMinLength)
 			{
 				code = LorledorPasswordCode.PasswordTooShort;
+				if (newPassword == null)
+				{
+					return new LorledorPasswordResult() { Code = code, Message = GetPasswordResultMessage(code) };
+				}
 			}
 
 			// Check that new password length is not too long.
