@@ -176,6 +176,9 @@ namespace LORLEDOR.Cache.Instrument.Data
       // that Dispose always completes.
       lock (this.disposeLock)
       {
+        this.cleanData.Elapsed -= this.CleanDataEvent;
+        this.cleanData.Stop();
+        this.cleanData.Dispose();
         this.ConfigurationProvider = null;
         this.DatabaseFactory = null;
         try
