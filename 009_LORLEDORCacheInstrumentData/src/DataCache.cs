@@ -889,7 +889,7 @@ namespace LORLEDOR.Cache.Instrument.Data
         public Channel UpdateChannel(int identifier, string channelType, string name, string label, bool enabled, Instrument instrument, IList<KeyValuePair<string, string>> settings)
         {
             //find the channel
-            Channel channel = CurrentSession.Query<Channel>().FirstOrDefault(c => c.Instrument.Id == instrument.Id && c.Identifier == identifier);
+            Channel channel = CurrentSession.Query<Channel>().FirstOrDefault(c => c.Instrument.Id == instrument.Id && c.Identifier == identifier && c.ChannelType == channelType);
 
             //handle null case
             if (channel == null)

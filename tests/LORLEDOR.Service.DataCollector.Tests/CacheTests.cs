@@ -102,6 +102,26 @@ namespace LORLEDOR.Service.Tests
         }
 
         [Fact]
+        public void RecordDataBatch_UpdatesTheChannelOfTheRightTypeWhereTwoShareAnId()
+        {
+            var start = new DateTime(2024, 3, 1, 10, 0, 0);
+            using (var cache = new CacheController(Configuration(folder)))
+            {
+                foreach (var (i, label) in new[] { (0, "D"), (1, "D2") })
+                {
+                    var record = Record(start.AddSeconds(i), 1, "7050", 1, "Analog");
+                    var settings = new ChannelSettings { Id = 1, ChannelType = "Digital", Name = label, Label = label, Enabled = true, Units = "" };
+                    record.Channels.Add(new DataStructures.ChannelRecord { Id = 1, ChannelType = "Digital", Label = label, Value = "1", Settings = settings });
+                    cache.RecordDataBatch(new[] { record });
+                }
+
+                var channels = cache.GetRecords(1, null, null, true, 1, 1).Single().Channels;
+                Assert.Equal("0.5um", channels.Single(c => c.ChannelType == "Analog").Settings.Name);
+                Assert.Equal("D2", channels.Single(c => c.ChannelType == "Digital").Settings.Name);
+            }
+        }
+
+        [Fact]
         public void CleanupTimer_PurgesSamplesOlderThanTheCacheDuration()
         {
             using (var cache = new CacheController(Configuration(folder, "00:00:02", "00:00:01")))
