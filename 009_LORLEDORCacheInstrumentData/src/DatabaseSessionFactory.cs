@@ -179,6 +179,7 @@ namespace LORLEDOR.Cache.Instrument.Data
                                }
                                catch (Exception)
                                {
+                                   throw;
                                    
                                }
                            }
