@@ -98,9 +98,9 @@ namespace LORLEDOR.Cache.Instrument.Setting {
       // this list.
       Bag(s => s.Instruments, cm => {
         cm.Cascade(NHibernate.Mapping.ByCode.Cascade.All.Include(NHibernate.Mapping.ByCode.Cascade.DeleteOrphans));
-        // With Inverse false this side also writes ConnectionId on the instrument rows, besides
-        // the Instrument's own many-to-one.
-        cm.Inverse(false);
+        // The collection is inverse, so the Instrument's own many-to-one alone writes ConnectionId
+        // on the instrument rows.
+        cm.Inverse(true);
         cm.Lazy(NHibernate.Mapping.ByCode.CollectionLazy.NoLazy);
         cm.Key(a => a.Column("ConnectionId"));
       }, m => m.OneToMany(x => x.Class(typeof(Instrument))));
