@@ -862,11 +862,10 @@ namespace LORLEDOR.Service
                 }
                 else if (int.TryParse(command.Identifier, out int locationIdentifier))
                 {
-                    // ToArray never returns null, so the null check always passes; when no
-                    // instrument is at the location the loop does not run and success stays true.
+                    // When no instrument is at the location, success stays false.
                     IInstrumentPoint[] instruments = instrumentController.Instruments.Where(i => i.Structure.Settings.Location == locationIdentifier).ToArray();
 
-                    if (instruments != null)
+                    if (instruments.Length > 0)
                     {
                         success = true;
 

@@ -130,6 +130,11 @@ namespace LORLEDOR.Service.Tests
             Assert.False((bool)refused["Success"]);
             Assert.Contains("not supported", (string)refused["Message"]);
 
+            // A command for a location where no instrument is registered reaches nothing.
+            var command = Request("InstrumentCommand", new { Location = "9", Command = "Start" });
+            Assert.Equal("InstrumentCommand", (string)command["Type"]);
+            Assert.False((bool)command["Success"]);
+
             // AddConnection requires a ConnectionType.
             var incomplete = Request("AddConnection", new { Name = "Bench" });
             Assert.Equal("AddConnection", (string)incomplete["Type"]);
