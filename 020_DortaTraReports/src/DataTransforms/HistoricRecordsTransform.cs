@@ -207,19 +207,21 @@ namespace DortaTra.Reports.DataTransforms {
                     return records;
                 }
                 foreach (var record in records) {
-                    // Unlike GetRecordsOne, nextLog is used here without a null check, so a single
-                    // alarm log leaves nextLog null.
-                    while (record.TimeStamp > nextLog.TimeStamp) {
+                    // As in GetRecordsOne, a single alarm log leaves nextLog null.
+                    while (record.TimeStamp > nextLog?.TimeStamp) {
                         if (!UpdateLogDomain(ref alarmLogsQueue, ref currentLog, ref nextLog)) {
                             break; // we have updated the last alarm, log
                         }
                     }
                     /* We know that the alarm log is still within range as the next line will make sure of this */
-                    if (record.TimeStamp >= currentLog.TimeStamp && record.TimeStamp < nextLog.TimeStamp) {
+                    if (record.TimeStamp >= currentLog.TimeStamp && record.TimeStamp < nextLog?.TimeStamp) {
                         record.Status = currentLog.CurrentAlarmStatus;
                         if (currentLog.CurrentAlarmStatus == nextLog.LastAlarmStatus) {
                             record.Verified = true;
                         }
+                    } else if (nextLog == null && record.TimeStamp >= currentLog.TimeStamp) { // This is a catch if we have exhausted our alarm logs
+                        record.Status = currentLog.CurrentAlarmStatus;
+                        record.Verified = true;
                     } else if (alarmLogsQueue.Count > 0 && record.TimeStamp >= nextLog.TimeStamp &&
                                record.TimeStamp < alarmLogsQueue.Peek().TimeStamp) { // We are in a log that would be in the queue next
                         record.Status = nextLog.CurrentAlarmStatus;
@@ -228,7 +230,9 @@ namespace DortaTra.Reports.DataTransforms {
                         }
                         UpdateLogDomain(ref alarmLogsQueue, ref currentLog, ref nextLog);
                     } else { // This is a catch if we have already missed some alarm logs
-                        record.Status = nextLog.CurrentAlarmStatus;
+                        if (nextLog != null) {
+                            record.Status = nextLog.CurrentAlarmStatus;
+                        }
                         record.Verified = false;
                     }
                 }
