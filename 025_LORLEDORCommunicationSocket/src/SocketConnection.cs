@@ -324,11 +324,20 @@ namespace LORLEDOR.Communication.Socket
         }
 
         /// <summary>
-        /// Does not connect first; with no live connection, the translator call fails and drops
-        /// into the reset below.
+        /// Connects first when no connection is held, and throws TimeoutException when that still
+        /// leaves no connection.
         /// </summary>
         public IDictionary<ISetting, bool> SetProperties(IEnumerable<ISetting> settings, Type retryExcludedException = null)
         {
+            if (connection == null)
+            {
+                Connect();
+                if (connection == null)
+                {
+                    throw new TimeoutException(string.Format("A Timeout occured while trying to make a connection to {0}:{1}.", this.settings.IP, this.settings.Port));
+                }
+            }
+
             try
             {
                 lock (connectionLock)
@@ -374,9 +383,8 @@ namespace LORLEDOR.Communication.Socket
 
             try
             {
-                // This locks on the connection object, not on connectionLock, so a command is not
-                // serialised against the other calls.
-                lock (connection)
+                // Serialised against the other calls on connectionLock.
+                lock (connectionLock)
                 {
                     var data = ApexZDriverTranslator.SendCommand(command, value);
 

@@ -81,7 +81,6 @@ namespace LORLEDOR.Communication.Socket.Tests
         {
             using (var instrument = new Instrument("2.20.000"))
             {
-                // Writing does not connect; the first read does.
                 Assert.Equal(1, Read(instrument.Driver, "Location Number"));
                 var results = instrument.Driver.Write(new ISetting[] { new SocketSetting { Name = "Location Number", Data = 3 } });
                 Assert.True(results.Single().Value);
@@ -90,6 +89,17 @@ namespace LORLEDOR.Communication.Socket.Tests
                 // The translator's refusal surfaces as the exception it throws.
                 Assert.Throws<InvalidLocationException>(() =>
                     instrument.Driver.Write(new ISetting[] { new SocketSetting { Name = "Location Number", Data = 42 } }));
+                Assert.Equal(3, Read(instrument.Driver, "Location Number"));
+            }
+        }
+
+        [Fact]
+        public void SetProperties_ConnectsWhenNothingWasReadFirst()
+        {
+            using (var instrument = new Instrument("2.20.000"))
+            {
+                var results = instrument.Driver.Write(new ISetting[] { new SocketSetting { Name = "Location Number", Data = 3 } });
+                Assert.True(results.Single().Value);
                 Assert.Equal(3, Read(instrument.Driver, "Location Number"));
             }
         }
