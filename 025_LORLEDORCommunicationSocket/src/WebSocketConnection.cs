@@ -56,8 +56,8 @@ namespace LORLEDOR.Communication.Socket
                             Port = ep.Port.ToString()
                         }, false, settings.Timeout).Result;
 
-                    // Picks the translator for the instrument's firmware. An unmatched type leaves
-                    // the previous translator in place.
+                    // Picks the translator for the instrument's firmware. An unmatched type closes
+                    // the connection and ends the task without one.
                     switch (connection)
                     {
                         case ApexZDriver.v101.ApexZInstrument _:
@@ -78,6 +78,10 @@ namespace LORLEDOR.Communication.Socket
                         case ApexZDriver.v240.ApexZInstrument _:
                             ApexZDriverTranslator = new ApexZDriverTranslator_v240();
                             break;
+                        default:
+                            connection?.Close(true, true, false);
+                            connection = null;
+                            return;
                     }
                 }
 
