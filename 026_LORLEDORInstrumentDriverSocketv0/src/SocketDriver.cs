@@ -521,6 +521,7 @@ namespace LORLEDOR.Instrument.Driver.Socket_v001.Concretes
                 // The timestamp carries the local UTC offset through the "zzz" specifier.
                 connection.SendCommand(SocketMessageCommand.SetRealTimeClock.ToString(), setTime.ToString(@"yyyy-MM-ddTHH\:mm\:ss.fffffffzzz"));
                 timeResults = Read("Clock");
+                if (timeResults == null || timeResults.Data == null) return null;
                 // The value read back is converted through its string form, so it must be text
                 // that Convert.ToDateTime can parse with the current culture.
                 var returnTime = Convert.ToDateTime(timeResults.Data.ToString());
