@@ -84,6 +84,7 @@ namespace Bribelio.Core
       }
 
       // An empty series gives -1 rather than matching at 0.
+      values = new List<byte>(values);
       using (IEnumerator<byte> series = values.GetEnumerator())
       {
         if (!series.MoveNext())
@@ -118,8 +119,8 @@ namespace Bribelio.Core
 
             // Try to find another match.
             series.Reset();
-            // Reset restarts the series at its first byte for the next i; iterators from
-            // yield-based sequences throw NotSupportedException on Reset.
+            // Reset restarts the series at its first byte for the next i; the series is a
+            // list copy, so Reset is supported.
             series.MoveNext();
           }
         }
@@ -378,8 +379,13 @@ namespace Bribelio.Core
 
     public override int GetHashCode()
     {
-      // Hash is of the list reference, so buffers equal by content may hash differently.
-      return m_bytes.GetHashCode();
+      // Hash is of the contents, so buffers equal by content hash the same.
+      int hash = 17;
+      foreach (byte b in m_bytes)
+      {
+        hash = unchecked(hash * 31 + b);
+      }
+      return hash;
     }
 
     public bool Equals(BaseByteBuffer buffer)

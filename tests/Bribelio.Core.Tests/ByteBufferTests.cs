@@ -1,4 +1,5 @@
 using System;
+using System.Linq;
 using Bribelio.Core;
 using Xunit;
 
@@ -77,6 +78,13 @@ namespace Bribelio.Core.Tests
       Assert.Equal("AB0C", ByteBuffer.FromHexadecimal("ab0cZZ12").ToHexadecimalString());
       Assert.Equal("BC0A", ByteBuffer.FromHexadecimal("ABC", ByteFlow.RightToLeft).ToHexadecimalString());
       Assert.Equal(2, ByteBuffer.FromHexadecimal("00FF10FF").IndexOfSeries(new byte[] { 0x10, 0xFF }));
+    }
+
+    [Fact]
+    public void SeriesSearchTakesALinqSequenceAndGoesOnAfterAPartMatch()
+    {
+      // The first two 0x10 are not followed by 0xFF, so the series starts again twice.
+      Assert.Equal(3, ByteBuffer.FromHexadecimal("10001010FF").IndexOfSeries(new byte[] { 0x10, 0xFF }.Select(b => b)));
     }
   }
 }
