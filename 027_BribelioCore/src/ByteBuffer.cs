@@ -195,6 +195,11 @@ namespace Bribelio.Core
         {
             // Treating the leading byte as padding keeps the rest word-aligned. For example,
             // [1,2,3] becomes [2,3,1], and only the word 2,3 takes part.
+            if (ByteCount < 2)
+            {
+                return;
+            }
+
             if (ByteCount % 2 == 1)  // Handle odd byte counts by moving the first byte to the end.
             {
                 // Appending before removing index 0 reads the byte while it is still at position
