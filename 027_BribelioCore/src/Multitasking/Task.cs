@@ -96,7 +96,15 @@ namespace Bribelio.Core.Multitasking
 			TaskManager.Add(this);
 
 			// Call the main operation.
-			OnStart();
+			try
+			{
+				OnStart();
+			}
+			catch
+			{
+				this.m_currentState = TaskState.Stopped;
+				throw;
+			}
 
 			// Start yielding for processing.
 			this.m_currentState = TaskState.Yielding;
