@@ -136,7 +136,8 @@ namespace Bribelio.Core
       }
 
       // The user can use a base class when they call PropertyCallback, but the property value must at least be type compatible.
-      if (property.PropertyType != typeof(TPropertyValue) && !property.PropertyType.IsSubclassOf(typeof(TPropertyValue)))
+      if (property.PropertyType != typeof(TPropertyValue) && !property.PropertyType.IsSubclassOf(typeof(TPropertyValue)) &&
+          !(typeof(TPropertyValue).IsInterface && typeof(TPropertyValue).IsAssignableFrom(property.PropertyType)))
       {
         const string msg2 =
           "{0} property '{1}' belonging to type '{2}' has a value type of '{3}' which doesn't match PropertyCallback's expected value type of '{4}'.";
