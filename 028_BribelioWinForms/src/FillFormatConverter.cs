@@ -173,12 +173,12 @@ namespace Bribelio.WinForms
                // of ConvertFrom.
                string Text = Enum.GetName(typeof(FillStyle), Format.FillStyle) + "; " +
                              Enum.GetName(typeof(ThemeComponentColorType), Format.SolidFillColorTheme) + "; " +
-                             Format.SolidFillColor.ToString() + "; " +
+                             Format.SolidFillColor.Name + "; " +
                              Enum.GetName(typeof(LinearGradientMode), Format.GradientDirection) + "; " +
                              Enum.GetName(typeof(ThemeComponentColorType), Format.GradientStartColorTheme) + "; " +
-                             Format.GradientStartColor.ToString() + "; " +
+                             Format.GradientStartColor.Name + "; " +
                              Enum.GetName(typeof(ThemeComponentColorType), Format.GradientEndColorTheme) + "; " +
-                             Format.GradientEndColor.ToString();
+                             Format.GradientEndColor.Name;
 
                return Text;
             }
