@@ -204,7 +204,7 @@ namespace Bribelio.WinForms {
                 else {
                     m_imagePictureBox.Visible = false;
                 }
-                Invalidate();
+                Invalidate(true);
             }
         }
 
