@@ -420,8 +420,8 @@ namespace Bribelio.WinForms
                     return;
                 }
 
-                // This index is not range checked. An index past an item's subitems throws while
-                // grouping runs.
+                // This index is not range checked. An item with no subitem at this index gets no
+                // group while grouping runs.
                 m_groupColumnIndex = value;
             }
         }
@@ -601,12 +601,12 @@ namespace Bribelio.WinForms
                         {
                             // Items with empty text get no group and appear in the list view's
                             // default group.
-                            groupName = item.SubItems[m_groupColumnIndex].Text;
+                            groupName = m_groupColumnIndex < item.SubItems.Count ? item.SubItems[m_groupColumnIndex].Text : string.Empty;
                             break;
                         }
                     case ListViewAutoGroupStyle.Alphabetical:
                         {
-                            groupName = item.SubItems[m_groupColumnIndex].Text;
+                            groupName = m_groupColumnIndex < item.SubItems.Count ? item.SubItems[m_groupColumnIndex].Text : string.Empty;
                             if (groupName.Length > 0)
                             {
                                 // Only the first character is kept and uppercased, so "apple" and

@@ -114,6 +114,20 @@ namespace Bribelio.WinForms.Tests
         }
 
         [Fact]
+        public void ColumnClickGroupsAroundAnItemWithoutTheGroupColumn()
+        {
+            m_listView.Items.Add(new ListViewItem("epsilon"));
+            m_extender.AutoGroupColumn = 1;
+            m_extender.AutoGroupStyle = ListViewAutoGroupStyle.ColumnValues;
+
+            ClickColumn(1);
+
+            Assert.Equal(new[] { "Admin", "Public" },
+                m_listView.Groups.Cast<ListViewGroup>().Select(g => g.Header).ToArray());
+            Assert.Null(m_listView.Items.Cast<ListViewItem>().Single(i => i.Text == "epsilon").Group);
+        }
+
+        [Fact]
         public void AlphabeticalGroupsByUpperCasedFirstLetterInSortOrder()
         {
             m_extender.AutoGroupColumn = 1;
