@@ -6,6 +6,7 @@ using System.Windows.Forms;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
+using System.Runtime.InteropServices;
 
 using Bribelio.Win32;
 
@@ -114,8 +115,12 @@ namespace Bribelio.WinForms
             int bufferSize = NativeMethods.GetEnhMetaFileBits(emfHandle, 0, null);
             byte[] tempBits = new byte[bufferSize];
             NativeMethods.GetEnhMetaFileBits(emfHandle, bufferSize, tempBits);
+            DeleteEnhMetaFile(new IntPtr(emfHandle));
             return tempBits;
         }
+        [DllImport("gdi32.dll")]
+        [return: MarshalAs(UnmanagedType.Bool)]
+        private static extern bool DeleteEnhMetaFile(IntPtr hemf);
         private static Image GetImageFromMetafileBytes(byte[] binary)
         {
             if (binary == null) throw new ArgumentNullException("binary");
