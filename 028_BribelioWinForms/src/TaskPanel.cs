@@ -263,12 +263,11 @@ namespace Bribelio.WinForms
 			{
 				if (value == m_isCollapsible) { return; }
 
-				m_isCollapsible = value;
-
-				if ((m_isCollapsible == false) && (this.Expanded == false))
+				if ((value == false) && (this.Expanded == false))
 				{ this.Expanded = true; }
-				else
-				{ this.Invalidate(); }
+
+				m_isCollapsible = value;
+				this.Invalidate();
 			}
 		}
 
