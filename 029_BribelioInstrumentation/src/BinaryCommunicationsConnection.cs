@@ -195,6 +195,7 @@ namespace Bribelio.Instrumentation
             // when the handler argument is also null.
             if (m_inputProcessor.IsRunning) throw new InvalidOperationException("The connection is already busy receiving input.");
             if (inputHandler == null) throw new ArgumentNullException("inputHandler");
+            ValidateConnection();
             // The handler is swapped in only after the busy check, so a running receive never has
             // its handler replaced mid-stream.
             m_inputProcessor.InputHandler = inputHandler;
