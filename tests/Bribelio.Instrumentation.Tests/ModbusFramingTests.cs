@@ -45,6 +45,15 @@ namespace Bribelio.Instrumentation.Tests
     }
 
     [Fact]
+    public void AsciiFrameAfterAStaleLineEndIsParsed()
+    {
+      // The "\r\n" left over from an earlier frame lies before the ':' and is dropped.
+      var reply = ModbusAsciiPacket.FromResponse("\r\n:0103021234B4\r\n");
+      Assert.Equal(PacketError.None, reply.Error);
+      Assert.Equal(":0103021234B4\r\n", reply.Packet.ToString());
+    }
+
+    [Fact]
     public void TcpHeaderCountsUnitAndMessageAndWaitsForTheWholeFrame()
     {
       var packet = ModbusTcpPacket.From(0x0102, 0, 17, ReadOneHoldingRegister());
@@ -100,6 +109,15 @@ namespace Bribelio.Instrumentation.Tests
       Assert.True(exceptionPacket.FunctionCode.HasExceptionFlag);
       Assert.Equal("Illegal Data Address", exceptionPacket.ExceptionCode.Name);
       Assert.Equal("Read Holding Registers", ModbusFunctionCode.ReadHoldingRegisters.Name);
+    }
+
+    [Fact]
+    public void CoilAddressesAbove32767ReadBackUnsigned()
+    {
+      // Zero-based coil 40000 goes on the wire as 9C 40, with the high bit set.
+      var coil = ModbusDataAddress.FromZeroBasedAddress(ModbusDataTableType.Coils, 40000);
+      Assert.Equal(40000, WriteBitRequestPacket.From(WriteBitRequestPacket.From(coil, true).ToBinary()).Packet.BitAddress.ZeroBasedAddress);
+      Assert.Equal(40000, WriteBitResponsePacket.From(WriteBitResponsePacket.From(coil, true).ToBinary()).Packet.BitAddress.ZeroBasedAddress);
     }
 
     [Fact]

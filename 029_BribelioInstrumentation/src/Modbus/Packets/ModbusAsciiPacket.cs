@@ -123,9 +123,10 @@ namespace Bribelio.Instrumentation.Modbus.Packets
 				return new ReceiveModbusPacketResult<ModbusAsciiPacket>(binary, PacketError.Invalid, Strings.ReceivedModbusPacketIsInvalid);
 
 			// Find the first end bytes
-			int endIndex = binary.IndexOfSeries(EndBytes);
+			int endIndex = new ImmutableByteBuffer(binary, startIndex, binary.ByteCount - startIndex).IndexOfSeries(EndBytes);
 			if (endIndex < 0)
 				return new ReceiveModbusPacketResult<ModbusAsciiPacket>(binary, PacketError.Incomplete, Strings.ReceivedModbusPacketIsIncomplete);
+			endIndex += startIndex;
 			// IndexOfSeries gives the index of '\r', so this moves endIndex onto '\n' and the
 			// frame length then counts both end bytes.
 			endIndex += EndBytes.Count - 1;
