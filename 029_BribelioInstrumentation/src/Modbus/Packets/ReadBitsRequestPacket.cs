@@ -100,6 +100,8 @@ namespace Bribelio.Instrumentation.Modbus.Packets
 			//  bit count:       2 bytes
 			//
 			var bitCount = reader.ReadInt16();
+			if (bitCount < 1 || bitCount > MaxBits)
+			{ return new ReceiveModbusPacketResult<ReadBitsRequestPacket>(binary, PacketError.Invalid, Strings.ReceivedModbusPacketIsInvalid); }
 
 			var packet = new ReadBitsRequestPacket(functionCode, reference, bitCount, binary);
 
