@@ -142,7 +142,7 @@ namespace Bribelio.Instrumentation.Modbus.Packets
 			}
 
 			// Read the bit address
-			var bitAddress = ModbusDataAddress.FromZeroBasedAddress(ModbusDataTableType.Coils, binaryReader.ReadInt16());
+			var bitAddress = ModbusDataAddress.FromZeroBasedAddress(ModbusDataTableType.Coils, (ushort)binaryReader.ReadInt16());
 
 			// Read the value to write
 			bool valueToWrite = binaryReader.ReadInt16() != 0;
