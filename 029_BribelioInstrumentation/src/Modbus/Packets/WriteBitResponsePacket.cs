@@ -100,7 +100,7 @@ namespace Bribelio.Instrumentation.Modbus.Packets {
         return new ReceiveModbusPacketResult<WriteBitResponsePacket>(binary, PacketError.Invalid, Strings.ReceivedModbusPacketIsInvalid);
       }
 
-      ModbusDataAddress bitAddress = ModbusDataAddress.FromZeroBasedAddress(ModbusDataTableType.Coils, reader.ReadInt16());
+      ModbusDataAddress bitAddress = ModbusDataAddress.FromZeroBasedAddress(ModbusDataTableType.Coils, unchecked((UInt16) reader.ReadInt16()));
       // Any non-zero value reads as true, not just 0xFF00, so 0x0001 is also accepted as ON.
       Boolean valueToWrite = (reader.ReadInt16() == 0x0000) ? false : true;
 
