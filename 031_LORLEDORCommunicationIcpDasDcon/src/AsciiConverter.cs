@@ -70,7 +70,7 @@ namespace LORLEDOR.Communication.IcpDas.Dcon
                     }
                     else
                     {
-                        convert = System.Convert.ToInt16(data, 16);
+                        convert = data.Length > 4 ? System.Convert.ToInt32(data, 16) : System.Convert.ToInt16(data, 16);
                     }
                     output = convert;
                 }
@@ -98,7 +98,7 @@ namespace LORLEDOR.Communication.IcpDas.Dcon
                     }
                     else
                     {
-                        output = System.Convert.ToUInt16(data, 16);
+                        output = (uint)System.Convert.ToUInt16(data, 16);
                     }
                 }
                 else if (conversion.DataType.Equals(typeof(double)))

@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using System.Globalization;
 using LORLEDOR.Communication;
 using LORLEDOR.Communication.IcpDas.Dcon;
 using LORLEDOR.DataStructures;
@@ -69,6 +70,33 @@ namespace LORLEDOR.Tests
             Assert.Equal(-32768, configuration.DataConfiguration.RangeMinimum);
             Assert.Equal("0D0642", converter.ConvertToAscii(null, new DconSetting("Module Configuration", typeof(IModuleConfiguration)), configuration));
             Assert.Null(converter.ConvertAscii(null, new DconSetting("Module Configuration", typeof(IModuleConfiguration)), "0D06"));
+        }
+
+        [Fact]
+        public void WideBitmapsAndPlainUintSettingsReadBackWhatIsWritten()
+        {
+            var wide = new DconSetting("Digital Output", typeof(IBitmap));
+            Assert.Equal("12345678", converter.ConvertToAscii(null, wide, new Bitmap(new string[32]) { Data = 0x12345678 }));
+            Assert.Equal(0x12345678, converter.ConvertAscii(null, wide, "12345678"));
+
+            var plain = new DconSetting("Channel Enable", typeof(uint));
+            Assert.Equal("00FF", converter.ConvertToAscii(null, plain, converter.ConvertAscii(null, plain, "00FF")));
+        }
+
+        [Fact]
+        public void EngineeringReadingsParseTheSameUnderADecimalCommaLocale()
+        {
+            var engineering = utility.GetDataConfigurationType("0D", DataFormat.Engineering);
+            CultureInfo culture = CultureInfo.CurrentCulture;
+            try
+            {
+                CultureInfo.CurrentCulture = new CultureInfo("de-DE");
+                Assert.Equal(1.234, utility.ParseAnalogData(engineering, "+01.234"));
+            }
+            finally
+            {
+                CultureInfo.CurrentCulture = culture;
+            }
         }
 
         [Fact]
