@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 using LORLEDOR.Core;
 
@@ -145,10 +146,10 @@ namespace LORLEDOR.Communication.IcpDas.Dcon
                 int intValue = 0;
                 double doubleValue = 0;
 
-                // Parsing uses the current culture, so a decimal comma locale may misread
-                // "+01.234". The int fallback only succeeds on text that double parsing already
+                // Parsing uses the invariant culture, so "+01.234" reads the same under any
+                // locale. The int fallback only succeeds on text that double parsing already
                 // accepts, so it never takes effect in practice.
-                if (double.TryParse(value, out doubleValue))
+                if (double.TryParse(value, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out doubleValue))
                 {
                     output = doubleValue;
                 }
