@@ -59,12 +59,11 @@ namespace QuaveTix.Views.ApexConfigView.Rooms
 
         private void OkButton_OnClick(object sender, RoutedEventArgs e)
         {
-            // Result becomes OK even when validation keeps the window open. DialogResult is set to
-            // true only for a valid view.
-            Result = MessageBoxResult.OK;
-
+            // Result becomes OK and DialogResult true only for a valid view; an invalid one keeps
+            // the window open and leaves both unchanged.
             if (!Room.ViewIsValid) { return; }
 
+            Result = MessageBoxResult.OK;
             DialogResult = true;
             Close();
         }
