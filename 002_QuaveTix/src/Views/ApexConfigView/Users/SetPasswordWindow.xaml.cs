@@ -23,6 +23,7 @@ namespace QuaveTix.Views.ApexConfigView.Users
 
         private readonly int changeDelay = 750;
         private object typingDelay = 0;
+        private readonly object typingDelayLock = new object();
         public event PropertyChangedEventHandler PropertyChanged;
 
         public SetPasswordWindow()
@@ -147,7 +148,7 @@ namespace QuaveTix.Views.ApexConfigView.Users
             return await Task.Factory.StartNew(() =>
             {
                 var delay = 0;
-                lock (typingDelay)
+                lock (typingDelayLock)
                 {
                     if ((int)typingDelay > 0)
                     {
@@ -160,7 +161,7 @@ namespace QuaveTix.Views.ApexConfigView.Users
                 while (delay > 0)
                 {
                     Thread.Sleep(100);
-                    lock (typingDelay)
+                    lock (typingDelayLock)
                     {
                         // A changed value means another call reset the countdown, so this tick
                         // adopts the new value instead of counting down.

@@ -23,6 +23,7 @@ namespace QuaveTix.Views.ApexConfigView.Users
 
         private int changeDelay = 750;
         private object typingDelay = 0;
+        private readonly object typingDelayLock = new object();
 
 
 
@@ -86,7 +87,7 @@ namespace QuaveTix.Views.ApexConfigView.Users
             return await Task.Factory.StartNew(() =>
             {
                 var delay = 0;
-                lock (typingDelay)
+                lock (typingDelayLock)
                 {
                     if ((int)typingDelay > 0)
                     {
@@ -99,7 +100,7 @@ namespace QuaveTix.Views.ApexConfigView.Users
                 while (delay > 0)
                 {
                     Thread.Sleep(100);
-                    lock (typingDelay)
+                    lock (typingDelayLock)
                     {
                         if ((int)typingDelay != delay)
                         {
