@@ -102,7 +102,14 @@ namespace Bribelio.Core.Collections
 
     public override int GetHashCode()
     {
-      return m_items.GetHashCode();
+      // Hash is of the items in order, so sets equal by content hash the same.
+      EqualityComparer<T> comparer = EqualityComparer<T>.Default;
+      int hash = 17;
+      foreach (T item in m_items)
+      {
+        hash = unchecked(hash * 31 + comparer.GetHashCode(item));
+      }
+      return hash;
     }
 
     /// <summary>
