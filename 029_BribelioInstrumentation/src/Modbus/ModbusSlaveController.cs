@@ -368,7 +368,7 @@ namespace Bribelio.Instrumentation.Modbus
 				// An ASCII frame is parsed only once both the start byte and the end bytes have
 				// arrived; until then input keeps accumulating.
 				int startIndex = e.InputBuffer.IndexOf( ModbusAsciiPacket.StartByte );
-				if ( startIndex >= 0 && e.InputBuffer.ContainsSeries( ModbusAsciiPacket.EndBytes ) )
+				if ( startIndex >= 0 && new ImmutableByteBuffer( e.InputBuffer, startIndex ).ContainsSeries( ModbusAsciiPacket.EndBytes ) )
 				{
 					// Remove any 'noise' bytes.
 					if ( startIndex > 0 )
