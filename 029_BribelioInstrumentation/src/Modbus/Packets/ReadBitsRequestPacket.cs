@@ -95,7 +95,7 @@ namespace Bribelio.Instrumentation.Modbus.Packets
 
 			//  reference:       2 bytes
 			//
-			var reference = ModbusDataAddress.FromZeroBasedAddress(functionCode.DataTableSupported, reader.ReadInt16());
+			var reference = ModbusDataAddress.FromZeroBasedAddress(functionCode.DataTableSupported, (ushort)reader.ReadInt16());
 
 			//  bit count:       2 bytes
 			//

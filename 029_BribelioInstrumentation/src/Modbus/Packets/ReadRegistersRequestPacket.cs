@@ -211,10 +211,15 @@ namespace Bribelio.Instrumentation.Modbus.Packets
 
          // Read the register fields in the request.
          ModbusDataAddress startingAddress = ModbusDataAddress.FromZeroBasedAddress(
-            functionCode.DataTableSupported, reader.ReadInt16());
-         // ReadInt16 is signed, so a count above 32767 on the wire becomes negative; the count is
-         // not range-checked after parsing.
+            functionCode.DataTableSupported, (ushort)reader.ReadInt16());
+         // ReadInt16 is signed, so a count above 32767 on the wire becomes negative; like 0 or a
+         // count past MaxRegisters, it makes the request invalid.
          int registerCount = reader.ReadInt16();
+         if (registerCount < 1 || registerCount > MaxRegisters)
+         {
+            return new ReceiveModbusPacketResult<ReadRegistersRequestPacket>(binary, PacketError.Invalid,
+               Strings.ReceivedModbusPacketIsInvalid);
+         }
 
          // Store the binary message in a packet object
          requestPacket = new ReadRegistersRequestPacket(functionCode, startingAddress, registerCount, binary);

@@ -167,7 +167,7 @@ namespace Bribelio.Instrumentation.Modbus.Packets
 
          // Read the register fields in the request.
          ModbusDataAddress registerAddress = ModbusDataAddress.FromZeroBasedAddress(
-            ModbusDataTableType.HoldingRegisters, reader.ReadInt16());
+            ModbusDataTableType.HoldingRegisters, (ushort)reader.ReadInt16());
          // The value is read back as signed, matching the short that From writes.
          short valueToWrite = reader.ReadInt16();
 

@@ -108,7 +108,7 @@ namespace Bribelio.Instrumentation.Modbus.Packets {
 
       // The table is always HoldingRegisters, because nothing in the received bytes says which
       // table was meant.
-      ModbusDataAddress registerAddress = ModbusDataAddress.FromZeroBasedAddress(ModbusDataTableType.HoldingRegisters, reader.ReadInt16());
+      ModbusDataAddress registerAddress = ModbusDataAddress.FromZeroBasedAddress(ModbusDataTableType.HoldingRegisters, (ushort)reader.ReadInt16());
       Int16 valueToWrite = reader.ReadInt16();
 
       WriteRegisterResponsePacket packet = new WriteRegisterResponsePacket(registerAddress, valueToWrite, binary);
