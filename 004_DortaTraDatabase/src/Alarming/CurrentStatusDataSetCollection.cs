@@ -171,8 +171,8 @@ namespace DortaTra.Database.Alarming
 		public void CopyTo(Array array, Int32 iArrayIndex)
 		{
 		    if (null == m_hashItems) { return; }
-            // Copies DictionaryEntry pairs, not the status values that enumeration yields.
-            m_hashItems.CopyTo(array, iArrayIndex);
+            // Copies the status values that enumeration yields, not DictionaryEntry pairs.
+            m_hashItems.Values.CopyTo(array, iArrayIndex);
 		}
 
 		#endregion

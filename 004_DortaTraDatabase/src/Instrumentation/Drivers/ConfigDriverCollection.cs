@@ -171,15 +171,14 @@ namespace DortaTra.Database.Instrumentation.Drivers
     }
 
     /// <summary>
-    /// Hashtable.CopyTo writes DictionaryEntry items, not ConfigDriver values as the enumerator
-    /// yields.
+    /// Copies the ConfigDriver values, as the enumerator yields them.
     /// </summary>
     public void CopyTo(Array array, int iArrayIndex)
     {
       if (m_colConfigs == null)
         return;
 
-      m_colConfigs.CopyTo(array, iArrayIndex);
+      m_colConfigs.Values.CopyTo(array, iArrayIndex);
     }
 
     /// <summary>

@@ -126,7 +126,7 @@ namespace Instrumentation.Drivers
         }
 
         /// <summary>
-        /// Enumerates the ConfigDriver values, not key/value entries, unlike CopyTo below.
+        /// Enumerates the ConfigDriver values, not key/value entries, like CopyTo below.
         /// </summary>
         public IEnumerator GetEnumerator()
         {
@@ -141,9 +141,8 @@ namespace Instrumentation.Drivers
             if (m_colConfigs == null)
                 return;
 
-            // Hashtable.CopyTo writes DictionaryEntry items, so the target array must accept
-            // DictionaryEntry, not ConfigDriver.
-            m_colConfigs.CopyTo(array, iArrayIndex);
+            // Copies the ConfigDriver values, not DictionaryEntry items.
+            m_colConfigs.Values.CopyTo(array, iArrayIndex);
         }
 
         public bool IsSynchronized
