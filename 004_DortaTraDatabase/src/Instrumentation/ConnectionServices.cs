@@ -310,6 +310,7 @@ namespace DortaTra.Database.Instrumentation
                 // the new instance. Without them, removing a loaded port would not queue its
                 // DELETE.
                 ConnectionServices.s_colCfgConnSerial = configConnSerialCollection;
+                ConnectionServices.s_colCfgRemConnSerial.Clear();
                 ConnectionServices.s_colCfgConnSerial.ClearingItems += new EventHandler<EventArgs>(ConnectionServices.s_colCfgConnSerial_ClearingItems);
                 ConnectionServices.s_colCfgConnSerial.RemovedItem += new EventHandler<EventArgsConfigConnSerial>(ConnectionServices.s_colCfgConnSerial_RemovedItem);
             }
@@ -359,6 +360,7 @@ namespace DortaTra.Database.Instrumentation
                 // The loaded collection replaces the one made in the static constructor, so the
                 // removal and clearing handlers are attached to it here.
                 ConnectionServices.s_colCfgConnEthernet = configConnEthernetCollection;
+                ConnectionServices.s_colCfgRemConnEthernet.Clear();
                 ConnectionServices.s_colCfgConnEthernet.RemovedItem += new EventHandler<EventArgsConfigConnEthernet>(ConnectionServices.s_colCfgConnEthernet_RemovedItem);
                 ConnectionServices.s_colCfgConnEthernet.ClearingItems += new EventHandler<EventArgs>(ConnectionServices.s_colCfgConnEthernet_ClearingItems);
             }

@@ -312,6 +312,7 @@ namespace DortaTra.Database.Instrumentation
             // constructor hung on the old list stay on that detached list; only the handlers
             // attached here fire for the loaded one.
             s_colCfgContacts = objCfgContacts;
+            s_colCfgRemContacts.Clear();
             s_colCfgContacts.RemovedItem += s_colCfgContacts_RemovedItem;
             s_colCfgContacts.ClearingItems += s_colCfgContacts_ClearingItems;
         }
