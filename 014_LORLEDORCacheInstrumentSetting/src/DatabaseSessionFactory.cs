@@ -186,6 +186,7 @@ namespace LORLEDOR.Cache.Instrument.Setting
 
                         catch (Exception)
                         {
+                            throw;
                         }
                     }
 
