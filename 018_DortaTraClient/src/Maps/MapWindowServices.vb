@@ -32,10 +32,10 @@ Public Class MapWindowServices
         '   Logged In?
         '-------------------------------------------------------------------------------------
 
-        Dim its As Global.Security.ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
+        Dim currentUser As Global.Security.ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
 
         ' A UserID of -1 counts as not signed in, the same as having no current user.
-        If its Is Nothing OrElse its.UserID = -1 Then
+        If currentUser Is Nothing OrElse currentUser.UserID = -1 Then
             Return Nothing
         End If
 
@@ -107,15 +107,15 @@ Public Class MapWindowServices
         '   Logged In?
         '-------------------------------------------------------------------------------------
 
-        Dim its As Global.Security.ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
+        Dim currentUser As Global.Security.ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
 
-        If its Is Nothing Then Return DialogResult.Abort
+        If currentUser Is Nothing Then Return DialogResult.Abort
 
         '-------------------------------------------------------------------------------------
         '   Access Check
         '-------------------------------------------------------------------------------------
 
-        If its.Authority.CompareTo(Global.Security.UserAuthorities.Admin) < 0 AndAlso itsConfig.OwnerID <> its.UserID Then
+        If currentUser.Authority.CompareTo(Global.Security.UserAuthorities.Admin) < 0 AndAlso itsConfig.OwnerID <> currentUser.UserID Then
             ' Users below Admin may only edit maps whose OwnerID matches their UserID. Admin and
             ' above may edit any map.
             WinForms.MessageBox.Show(Strings.ErrorMapCantModifyConfigYouDontOwn, WinForms.MessageBoxType.Error)
