@@ -5,7 +5,7 @@ using System.Linq;
 using DortaTra.DataStructures.DataSets;
 using DortaTra.Database;
 using DortaTra.Database.DataSets;
-using HistoricRecordStatus = DortaTra.DataStructures.Alarming.AlarmStatusID;
+using DortaTra.DataStructures.Alarming;
 
 namespace DortaTra.Reports.DataTransforms {
     /// <summary>
@@ -459,12 +459,12 @@ namespace DortaTra.Reports.DataTransforms {
             /// </summary>
             public string AlarmMessage => record.Alarm.Message;
             public string DataType => record.DataType;
-            public bool InAlarm => record.Status == (int) HistoricRecordStatus.Alarm || record.Status == (int) HistoricRecordStatus.FaultAlarm;
+            public bool InAlarm => record.Status == (int) AlarmStatusID.Alarm || record.Status == (int) AlarmStatusID.FaultAlarm;
             /// <summary>
             /// Every status from FaultNone upward counts as a fault.
             /// </summary>
-            public bool InFault => record.Status >= (int) HistoricRecordStatus.FaultNone;
-            public bool InWarning => record.Status == (int) HistoricRecordStatus.Warning || record.Status == (int) HistoricRecordStatus.FaultWarning;
+            public bool InFault => record.Status >= (int) AlarmStatusID.FaultNone;
+            public bool InWarning => record.Status == (int) AlarmStatusID.Warning || record.Status == (int) AlarmStatusID.FaultWarning;
             public bool IsFirstAlarm => record.IsFirstAlarm;
             public string StatusText => GetStatusLabel(record.Status);
             public float Value => record.Value;
