@@ -39,15 +39,15 @@ namespace LORLEDOR.Communication.Socket
 		    return serviceErrorDictionary;
 	    }
 
-        private Dictionary<string, object> GetInstrumentErrorDictionary(dynamic isntrumentError)
+        private Dictionary<string, object> GetInstrumentErrorDictionary(dynamic instrumentError)
         {
-	        if( isntrumentError == null )
+	        if( instrumentError == null )
 			{
 				return null;
 			}
 
 			var instrumentErrorDictionary = new Dictionary<string, object>();
-			instrumentErrorDictionary.Add("flowTempSensor", isntrumentError.flowTempSensor);
+			instrumentErrorDictionary.Add("flowTempSensor", instrumentError.flowTempSensor);
 			return instrumentErrorDictionary;
         }
 
