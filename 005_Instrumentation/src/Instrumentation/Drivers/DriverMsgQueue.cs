@@ -114,7 +114,7 @@ namespace Instrumentation.Drivers
                 return false;
             }
 
-            DriverMsg msg = GetyItemByIndex(iIndex);
+            DriverMsg msg = GetItemByIndex(iIndex);
             if (msg == null)
             {
                 return false;
@@ -158,14 +158,14 @@ namespace Instrumentation.Drivers
         {
             get
             {
-                return GetyItemByIndex(0);
+                return GetItemByIndex(0);
             }
         }
 
         /// <summary>
         /// Returns null for any index outside 0..Count-1 instead of throwing.
         /// </summary>
-        public DriverMsg GetyItemByIndex(int iIndex)
+        public DriverMsg GetItemByIndex(int iIndex)
         {
             if (m_colItems == null)
             {

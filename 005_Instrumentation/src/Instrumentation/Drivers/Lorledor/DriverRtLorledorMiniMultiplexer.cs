@@ -322,7 +322,7 @@ namespace Instrumentation.Drivers.Lorledor
             // Remove any status messages not yet sent (we want to replace them with new ones)
             for (i = m_qMessages.Count - 1; i >= 0; i--)
             {
-                DriverMsg msge = m_qMessages.GetyItemByIndex(i);
+                DriverMsg msge = m_qMessages.GetItemByIndex(i);
                 if (msge == null || !(msge.Tag is DriverMsgTagRt))
                     continue;
 
