@@ -1047,7 +1047,7 @@ Partial Public Class FormViewRealTime
 
             ' Create the connection
             Dim cfgConn As ConfigConn = RealTimeWindowServices. _
-                CreateDiscoveredEthernetConncection(apexInfo)
+                CreateDiscoveredEthernetConnection(apexInfo)
             If cfgConn Is Nothing Then Return
 
             ' Create InstrumentContact

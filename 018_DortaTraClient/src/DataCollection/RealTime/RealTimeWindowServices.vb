@@ -118,7 +118,7 @@ Namespace DataCollection.RealTime
             Return cfg
         End Function
 
-        Public Shared Function CreateDiscoveredEthernetConncection(apex As WpfForms.ApexZ.ApexDiscoveryInfo) As DortaTra.Database.Instrumentation.IO.ConfigConnEthernet
+        Public Shared Function CreateDiscoveredEthernetConnection(apex As WpfForms.ApexZ.ApexDiscoveryInfo) As DortaTra.Database.Instrumentation.IO.ConfigConnEthernet
 
             'Parse IP Address
             Dim discoveredIPAddress As Net.IPAddress = Net.IPAddress.Parse(apex.IpAddress)
