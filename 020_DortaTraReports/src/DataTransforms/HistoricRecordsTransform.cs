@@ -292,7 +292,7 @@ namespace DortaTra.Reports.DataTransforms {
             while (results.Read()) {
                 var r = new LorledorRecord {
                     DataRecordId = results.GetInt32(0),
-                    DataSetdId = results.GetInt32(1),
+                    DataSetId = results.GetInt32(1),
                     TimeStamp = results.GetDateTime(3),
                     Value = results.GetFloat(2),
                     DataType = results.GetString(5)
@@ -445,7 +445,7 @@ namespace DortaTra.Reports.DataTransforms {
         public class LorledorAlarmLog {
             public int CurrentAlarmStatus { get; set; }
             public int DataRecordId { get; set; }
-            public int DataSetdId { get; set; }
+            public int DataSetId { get; set; }
             public int LastAlarmStatus { get; set; }
             public string Message { get; set; }
             public DateTime TimeStamp { get; set; }
@@ -482,7 +482,7 @@ namespace DortaTra.Reports.DataTransforms {
             public LorledorAlarmLog Alarm { get; set; }
             public string ChannelNumber { get; set; }
             public int DataRecordId { get; set; }
-            public int DataSetdId { get; set; }
+            public int DataSetId { get; set; }
             public string DataType { get; set; }
             public bool IsFirstAlarm { get; set; }
             public int Status { get; set; }
