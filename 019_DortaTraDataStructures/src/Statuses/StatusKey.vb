@@ -14,7 +14,7 @@ Namespace Statuses
     ''' <summary>
     ''' Also used by TryParse to split, so ToString output can be parsed back into an equal key.
     ''' </summary>
-    Public Const StrinkKeyParameterSeparator As Char = ";"c
+    Public Const StringKeyParameterSeparator As Char = ";"c
 
 #End Region 'Constants
 
@@ -94,7 +94,7 @@ Namespace Statuses
     Public Overrides Function ToString() As String
       ' Uses TypeString, not Name, so this works for any status type. Example:
       ' "RealTimeInstrument;3;0;Alarm".
-      Return String.Concat(m_typeStatus.TypeString, StrinkKeyParameterSeparator, m_sStatusParam1, StrinkKeyParameterSeparator, m_sStatusParam2, StrinkKeyParameterSeparator, m_typeState.TypeString)
+      Return String.Concat(m_typeStatus.TypeString, StringKeyParameterSeparator, m_sStatusParam1, StringKeyParameterSeparator, m_sStatusParam2, StringKeyParameterSeparator, m_typeState.TypeString)
     End Function
 
     Public Overloads Function Equals(ByVal key As StatusKey) As Boolean
@@ -129,7 +129,7 @@ Namespace Statuses
         Return False
       End If
 
-      Dim sKeyParameters() As String = s.Split(StrinkKeyParameterSeparator)
+      Dim sKeyParameters() As String = s.Split(StringKeyParameterSeparator)
       ' Requires exactly four parts; a parameter containing ';' splits further and the parse
       ' fails. On failure result is left unchanged.
       If sKeyParameters.Length <> 4 Then
