@@ -537,8 +537,8 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.User
 		[Obsolete("Method is obsolete, please use Login instead")]
 		public LorledorAuthorizationResult ValidateUser(string username, string password)
 		{
-			var authReult = Login(username, password);
-			return authReult;
+			var authResult = Login(username, password);
+			return authResult;
 		}
 
 		/// <summary>
