@@ -1053,7 +1053,7 @@ namespace LORLEDOR.Cache.Instrument.Data
             //process the settings
             serializedSettings = ProcessSettings(serializedSettings, settings);
 
-            //Desrialize back to the object type
+            //Deserialize back to the object type
             return Deserialize<T>(serializedSettings);
         }
         /// <summary>

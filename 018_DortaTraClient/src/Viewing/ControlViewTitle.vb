@@ -6,7 +6,7 @@ Namespace Viewing
 ''' </summary>
 Public Class ControlViewTitle
 
-#Region "Private Varaibles"
+#Region "Private Variables"
     Private m_lnkView As ViewLink = Nothing
 #End Region
 

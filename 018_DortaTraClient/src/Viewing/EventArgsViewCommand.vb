@@ -7,7 +7,7 @@ Namespace Viewing
 Public Class EventArgsViewCommand
     Inherits EventArgs
 
-#Region "Private Varaibles"
+#Region "Private Variables"
     Private m_iCommand As ViewCommandType
     Private m_bEnabled As Boolean
 #End Region

@@ -32,7 +32,7 @@ End Class
 ''' </summary>
 Public Class EventArgsViewLinkCanShow : Inherits EventArgsViewLink
 
-#Region "Private Varaibles"
+#Region "Private Variables"
     Private m_bCanShow As Boolean
 #End Region
 

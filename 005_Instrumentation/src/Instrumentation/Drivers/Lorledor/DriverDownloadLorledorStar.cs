@@ -972,7 +972,7 @@ namespace Instrumentation.Drivers.Lorledor
 
         private bool SaveData(short[] arrDataRegs)
         {
-            #region Local Varaibles
+            #region Local Variables
 
             DateTime dtToken;
             int iPLCAddress, nModTypeCode, iDataTemp, nTemp;
