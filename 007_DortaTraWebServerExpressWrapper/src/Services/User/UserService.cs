@@ -319,7 +319,7 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.User
 			// Acknowledging alarms needs PowerUser authority, as in the client.
 			if (user != null && action == UserAction.AcknowledgeAlarm)
 			{
-				hasPermission = (int)user.Level >= (int)LorledorUserLevel.PowerUser;
+				hasPermission = user.Level >= LorledorUserLevel.PowerUser;
 			}
 
 			return hasPermission;
