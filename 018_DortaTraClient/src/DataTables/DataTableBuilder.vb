@@ -310,7 +310,7 @@ Namespace DataTables
          Dim user As ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
 
          ' Add table header showing who created it if configured (need a valid user here)
-         If (user IsNot Nothing) AndAlso (user.UserID <> -1) AndAlso (DortaTra.Database.Properties.PropertyManager.Get("signature_show_line", False)) AndAlso (DortaTra.Database.Properties.PropertyManager.Get("signature_show_name", False)) Then
+         If (user IsNot Nothing) AndAlso (user.UserID <> Global.Security.ConfigUser.InvalidUserID) AndAlso (DortaTra.Database.Properties.PropertyManager.Get("signature_show_line", False)) AndAlso (DortaTra.Database.Properties.PropertyManager.Get("signature_show_name", False)) Then
             ' Inserts at the top, above the column header rows. This runs after the data and
             ' statistics are built, so every existing row moves down by one.
             m_ctrlTable.ActiveSheet.Rows.Add(iFrozenRows, 1)

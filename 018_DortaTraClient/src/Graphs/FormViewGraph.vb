@@ -148,7 +148,7 @@ Public Class FormViewGraph
                     Dim fontSignature As Font
                     ' The user's name is used only when the property allows it and CurrentUserID
                     ' is not -1. Otherwise a blank line is printed for a handwritten signature.
-                    If DortaTra.DataBase.Properties.PropertyManager.Get("signature_show_name", False) AndAlso DortaTra.DataBase.Database.UserServices.CurrentUserID <> -1 Then
+                    If DortaTra.DataBase.Properties.PropertyManager.Get("signature_show_name", False) AndAlso DortaTra.DataBase.Database.UserServices.CurrentUserID <> Global.Security.ConfigUser.InvalidUserID Then
                         strSignature = DortaTra.DataBase.Database.UserServices.CurrentUser.NameFull
                         fontSignature = New Font(Font, FontStyle.Underline)
                     Else

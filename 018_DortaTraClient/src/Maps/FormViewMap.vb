@@ -206,7 +206,7 @@ Public Class FormViewMap
             Dim strName As String
             ' With CurrentUserID at -1, or the name option off, a blank underscore line is printed
             ' instead of a name.
-            If PropertyManager.Get("signature_show_name", False) AndAlso DortaTra.Database.Database.UserServices.CurrentUserID <> -1 Then
+            If PropertyManager.Get("signature_show_name", False) AndAlso DortaTra.Database.Database.UserServices.CurrentUserID <> Global.Security.ConfigUser.InvalidUserID Then
                 strName = DortaTra.Database.Database.UserServices.CurrentUser.NameFull
                 oFont = New Font(Me.Font, FontStyle.Underline)
             Else

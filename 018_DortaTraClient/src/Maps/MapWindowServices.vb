@@ -35,7 +35,7 @@ Public Class MapWindowServices
         Dim currentUser As Global.Security.ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
 
         ' A UserID of -1 counts as not signed in, the same as having no current user.
-        If currentUser Is Nothing OrElse currentUser.UserID = -1 Then
+        If currentUser Is Nothing OrElse currentUser.UserID = Global.Security.ConfigUser.InvalidUserID Then
             Return Nothing
         End If
 

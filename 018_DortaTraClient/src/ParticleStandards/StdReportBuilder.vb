@@ -132,7 +132,7 @@ Public Class StdReportBuilder
             AddTextRow(.RowCount, String.Format(Strings.StandardReportHeaderDate, Date.Now.ToString(rules.DateTimeFormat)))
             AddTextRow(.RowCount, String.Format(Strings.StandardReportHeaderTargetedClass, rules.ClassLevelHeaderName, m_cfgReport.ClassLevel.Name))
             Dim user = DortaTra.Database.Database.UserServices.CurrentUser
-            If user IsNot Nothing AndAlso user.UserID <> -1 AndAlso DortaTra.Database.Properties.PropertyManager.Get("signature_show_line", False) AndAlso
+            If user IsNot Nothing AndAlso user.UserID <> Global.Security.ConfigUser.InvalidUserID AndAlso DortaTra.Database.Properties.PropertyManager.Get("signature_show_line", False) AndAlso
                 DortaTra.Database.Properties.PropertyManager.Get("signature_show_name", False) Then
                 AddTextRow(.RowCount, String.Format(Strings.StandardReportHeaderCreatedBy, user.NameFull))
             End If
