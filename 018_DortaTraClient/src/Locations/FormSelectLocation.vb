@@ -162,7 +162,7 @@ Public Class FormSelectLocation
             Return Me.m_iLocID
         End Get
         Set(ByVal value As Integer)
-            If value < 1 OrElse value > 999 Then value = 1
+            If value < DortaTra.DataStructures.Locations.Constants.MinLocationID OrElse value > DortaTra.DataStructures.Locations.Constants.MaxLocationID Then value = 1
             Me.m_iLocID = value
         End Set
     End Property
