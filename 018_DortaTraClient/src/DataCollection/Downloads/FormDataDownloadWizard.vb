@@ -77,7 +77,7 @@ Partial Public Class FormDataDownloadWizard
         cmbConnSetupAddress.Items.Clear()
         ' Item 0 stands for auto-detect; items 1..63 carry their own address.
         cmbConnSetupAddress.Items.Add(New ComboBoxItem(Strings.DataDownloadInstrumentAddressAutoDetect, 0))
-        For iAddress As Integer = 1 To 63
+        For iAddress As Integer = Global.Instrumentation.Protocols.Lorledor.LorledorStarModbusConstants.MinDeviceAddress To Global.Instrumentation.Protocols.Lorledor.LorledorStarModbusConstants.MaxDeviceAddress
             cmbConnSetupAddress.Items.Add(New ComboBoxItem(iAddress.ToString, iAddress))
         Next
         iSelect = DortaTra.Database.Properties.PropertyManager.Get("download_address", 0)
@@ -140,7 +140,7 @@ Partial Public Class FormDataDownloadWizard
             m_driverDetect.SkipAddresses = Nothing
         Else
             Dim lstSkip As New List(Of Integer)
-            For i As Integer = 1 To 63
+            For i As Integer = Global.Instrumentation.Protocols.Lorledor.LorledorStarModbusConstants.MinDeviceAddress To Global.Instrumentation.Protocols.Lorledor.LorledorStarModbusConstants.MaxDeviceAddress
                 If (i <> iAddress) Then lstSkip.Add(i)
             Next
             m_driverDetect.SkipAddresses = lstSkip.ToArray()
