@@ -370,5 +370,19 @@ namespace Instrumentation.Tests
             new Probe7017().Save(new Dictionary<int, string> { { 1, "12.0" } }, stamp, status);
             Assert.Equal(50.0, Convert.ToDouble(Points("RH", 7017001).Single(p => Convert.ToDateTime(p[1]) == stamp)[0]), 6);
         }
+
+        [Fact]
+        public void ApexZReportsBadFlowOnlyWhenAFlowStatusIsSet()
+        {
+            foreach (bool flow in new[] { false, true })
+            {
+                var driver = new DriverRtApexZ { InstrumentContactConfig = new ConfigInstrumentContact { ContactID = 906, LocationID = 1 } };
+                var status = new LORLEDOR.DataStructures.DeviceStatus { Communicating = true, Running = true,
+                    StatusList = { new KeyValuePair<string, bool>("flow", flow), new KeyValuePair<string, bool>("laser", false) } };
+                typeof(DriverRtApexZ).GetMethod("ProcessRealTimeStatus", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(driver, new object[] { status });
+                Assert.Equal(flow, driver.InstrumentContactStatus.DataCollectionErrorOccurred);
+                Assert.Equal(flow, driver.InstrumentContactStatus.ErrorMessages.Contains(DortaTra.Core.Strings.DataStatusBadFlow));
+            }
+        }
     }
 }
