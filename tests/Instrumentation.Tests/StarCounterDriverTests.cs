@@ -124,10 +124,9 @@ namespace Instrumentation.Tests
             }
         }
 
-        [Fact]
-        public void RacTakesItsAnalogChannelTypesFromTheDataTypesReply()
+        // Starts an active count sampler for the device over Modbus TCP and reports whether it stored what stored() looks for.
+        private static bool SamplerStores(StarDevice device, int id, Func<bool> stored)
         {
-            var device = new StarDevice { ProductName = "VIABLE", ModelName = "Remote R50", SerialNumber = 2400003 };
             device.Begin(false, 0);
             var server = new ModbusTcpServer(device, 0);
             server.Start();
@@ -136,18 +135,14 @@ namespace Instrumentation.Tests
             {
                 var driver = DriverFactory.MakeDriver(DriverTypeID.RtLorledorActiveCountSampler);
                 ConfigDriver cfg = DriverFactory.MakeConfig(DriverTypeID.RtLorledorActiveCountSampler);
-                cfg.DriverID = 904;
+                cfg.DriverID = id;
                 cfg.Parameters.set_Param("sample_time", "2");
                 driver.DriverConfig = cfg;
-                ((DriverRtLorledorActiveCountSampler)driver).InstrumentContactConfig = new ConfigInstrumentContact { ContactID = 904, DriverID = 904,
+                ((DriverRtLorledorActiveCountSampler)driver).InstrumentContactConfig = new ConfigInstrumentContact { ContactID = id, DriverID = id,
                     ConnectionType = ConnectionType.ModbusEthernet, InstrumentAddress = 1, LocationID = 2, DataBufferDownloadEnabled = false };
                 conn.Drivers.Push(driver);
                 Assert.True(driver.Start());
-
-                // The analog channels the types block names (TEMP, RH) are stored with the sample time.
-                Assert.True(Run(conn, () => Points("RH", 2400003).Count > 0, 40), "no analog sample stored");
-                Assert.NotEmpty(Points("TEMP", 2400003));
-                Assert.NotEmpty(Points("STIM", 2400003));
+                return Run(conn, stored, 40);
             }
             finally
             {
@@ -158,33 +153,21 @@ namespace Instrumentation.Tests
         }
 
         [Fact]
+        public void RacTakesItsAnalogChannelTypesFromTheDataTypesReply()
+        {
+            var device = new StarDevice { ProductName = "VIABLE", ModelName = "Remote R50", SerialNumber = 2400003 };
+
+            // The analog channels the types block names (TEMP, RH) are stored with the sample time.
+            Assert.True(SamplerStores(device, 904, () => Points("RH", 2400003).Count > 0), "no analog sample stored");
+            Assert.NotEmpty(Points("TEMP", 2400003));
+            Assert.NotEmpty(Points("STIM", 2400003));
+        }
+
+        [Fact]
         public void ActiveCountSamplerSetsUpAnLpcUnitAndStoresItsSamples()
         {
             var device = new StarDevice { ProductName = "LPC", ModelName = "LPC 5104", SerialNumber = 2400005 };
-            device.Begin(false, 0);
-            var server = new ModbusTcpServer(device, 0);
-            server.Start();
-            IoConnEthernetModbus conn = Connect(server);
-            try
-            {
-                var driver = DriverFactory.MakeDriver(DriverTypeID.RtLorledorActiveCountSampler);
-                ConfigDriver cfg = DriverFactory.MakeConfig(DriverTypeID.RtLorledorActiveCountSampler);
-                cfg.DriverID = 905;
-                cfg.Parameters.set_Param("sample_time", "2");
-                driver.DriverConfig = cfg;
-                ((DriverRtLorledorActiveCountSampler)driver).InstrumentContactConfig = new ConfigInstrumentContact { ContactID = 905, DriverID = 905,
-                    ConnectionType = ConnectionType.ModbusEthernet, InstrumentAddress = 1, LocationID = 2, DataBufferDownloadEnabled = false };
-                conn.Drivers.Push(driver);
-                Assert.True(driver.Start());
-
-                Assert.True(Run(conn, () => Points("STIM", 2400005).Count > 0, 40), "no sample stored");
-            }
-            finally
-            {
-                conn.Dispose();
-                server.Stop();
-                device.End();
-            }
+            Assert.True(SamplerStores(device, 905, () => Points("STIM", 2400005).Count > 0), "no sample stored");
         }
 
         [Fact]
