@@ -284,6 +284,7 @@ Namespace Alarming
 
             'The form updates the persistent store. Let's refresh the display
             UpdateMessageComboBox()
+            cmbMessage.Text = Me.m_sCurrentMessage
             End Using
 
         End Sub
