@@ -166,6 +166,13 @@ Public Class AlarmsMapsTests
     End Sub
 
     <Fact>
+    Public Sub AcknowledgeAllIsOfferedWhileUnackedEntriesExistAndNoneIsSelected()
+        Using panel As New FormPanelAlarmsUnacked With {.UnackedEntriesExist = True}
+            Assert.True(Ctl(Of Control)(panel, "lnkAckAll").Enabled)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MapItemsArePlacedByFractionAndDraggingIsClampedToTheMap()
         Using db As New AlarmsDatabase(), canvas As New PCanvas With {.Size = New Size(400, 300)}, ctl As New MapController
             ctl.AllowItemSelection = True

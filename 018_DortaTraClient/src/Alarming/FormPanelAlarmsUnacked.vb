@@ -113,7 +113,7 @@ Public Class FormPanelAlarmsUnacked
         lnkPrint.Enabled = m_bEntriesExist
         lnkPrintPreview.Enabled = m_bEntriesExist
         lnkAck.Enabled = m_bEntriesExist And m_bEntrySelected
-        lnkAckAll.Enabled = m_bEntriesExist And m_bEntrySelected
+        lnkAckAll.Enabled = m_bEntriesExist
     End Sub
 
 #End Region
