@@ -763,6 +763,7 @@ Public Class FormViewAlarmTriggers
 
                     ' Update units.
                     subItem.Text = cfg.Units.NameShort
+                    subItem.Tag = cfg.Units.NameShort
                 End If
 
                 ' Update limits
