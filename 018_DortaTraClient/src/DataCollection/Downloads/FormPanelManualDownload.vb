@@ -34,6 +34,8 @@ Public Class FormPanelManualDownload
         End Get
     End Property
 
+    Private Declare Function DeleteObject Lib "gdi32.dll" (hObject As IntPtr) As Boolean
+
     ''' <summary>
     ''' This link opens the device export import directly, while the other two links only raise
     ''' events for the owner to handle.
@@ -41,11 +43,17 @@ Public Class FormPanelManualDownload
     Private Sub ImportLSDxFileClick(sender As Object, e As EventArgs) Handles ImageLinkLabel1.LinkClicked
         ' The import window is WPF and needs a BitmapSource, so the WinForms image is converted
         ' through its GDI bitmap handle, at 96 by 96 pixels.
-        Dim bitmapSource As BitmapSource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(
-            Images.TransferDataFromApexZs.GetHbitmap(),
-            IntPtr.Zero,
-            System.Windows.Int32Rect.Empty, BitmapSizeOptions.FromWidthAndHeight(96, 96)
-            )
+        Dim hBitmap As IntPtr = Images.TransferDataFromApexZs.GetHbitmap()
+        Dim bitmapSource As BitmapSource
+        Try
+            bitmapSource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(
+                hBitmap,
+                IntPtr.Zero,
+                System.Windows.Int32Rect.Empty, BitmapSizeOptions.FromWidthAndHeight(96, 96)
+                )
+        Finally
+            DeleteObject(hBitmap)
+        End Try
         ImportLSDxFile.GetFileNameAndImport(AppInfo.MainForm, bitmapSource)
     End Sub
 End Class
