@@ -133,7 +133,7 @@ Public Class FormSetupDriverLorledorAmcManifoldController
             lvwItem = lstPositions.Items(n)
 
             If lvwItem IsNot Nothing Then
-                paramName = String.Format("position_{0:00}_location", n + 1)
+                paramName = String.Format("position_{0:00}_location", Integer.Parse(lvwItem.Text))
                 locationID = CInt(lvwItem.Tag)
 
                 m_cfgDriver.Parameters.Param(paramName) = locationID.ToString
