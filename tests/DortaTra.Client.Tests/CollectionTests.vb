@@ -144,6 +144,23 @@ Public Class CollectionTests
         Assert.Null(DriverFormFactory.MakeSetupForm(DriverTypeID.DetectLorledorStar))
     End Sub
 
+    <Fact>
+    Public Sub ManifoldSetupOkSavesEachRowUnderItsOwnPositionWhenAnEarlierLocationIsMissing()
+        For Each id As DriverTypeID In {DriverTypeID.RtLorledorManifoldController, DriverTypeID.RtLorledorAmcManifoldController}
+            Dim cfg As ConfigDriver = Global.Instrumentation.Drivers.DriverFactory.MakeConfig(id)
+            ' Location 5000 does not exist, so position 02 gets no row.
+            cfg.Parameters.Param("position_02_location") = "5000"
+            Dim form As IFormSetupDriver = DriverFormFactory.MakeSetupForm(id)
+            form.Config = cfg
+            WhenShown(form.Form.GetType().Name, Sub(f) Ctl(Of Button)(f, "btnOK").PerformClick())
+            Using form.Form
+                Assert.Equal(DialogResult.OK, form.Form.ShowDialog())
+            End Using
+            Assert.Equal("5000", cfg.Parameters.Param("position_02_location"))
+            Assert.Equal("3", cfg.Parameters.Param("position_03_location"))
+        Next
+    End Sub
+
     Private Shared Sub Ascii(b As List(Of Byte), text As String, length As Integer)
         b.AddRange(Encoding.ASCII.GetBytes(text.PadRight(length).Substring(0, length)))
     End Sub

@@ -129,9 +129,9 @@ Public Class FormSetupDriverLorledorManifoldController
                 itmPosition = .Items.Item(iPosition)
                 If itmPosition Is Nothing Then Continue For
 
-                ' The position number comes from row order: row 0 is written as
+                ' The position number comes from the row's text: row "01" is written as
                 ' position_01_location.
-                paramName = String.Format("position_{0:00}_location", iPosition + 1)
+                paramName = String.Format("position_{0:00}_location", Integer.Parse(itmPosition.Text))
                 m_cfgDriver.Parameters.Param(paramName) = CInt(itmPosition.Tag).ToString
             Next
         End With
