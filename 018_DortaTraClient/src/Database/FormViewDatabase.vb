@@ -101,6 +101,7 @@ Public Class FormViewDatabase
         End If
 
         Me.UpdateDatabaseFields()
+        Me.UpdateHardDiskFields()
 
     End Sub
 
