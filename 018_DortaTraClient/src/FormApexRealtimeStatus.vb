@@ -31,6 +31,13 @@ Public Class FormApexRealtimeStatus
         End If
     End Sub
 
+    Private Sub FormApexRealtimeStatus_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        If TypeOf apexDriver Is DriverRtApexZ Then
+            Dim apexDriver = DirectCast(Me.apexDriver, DriverRtApexZ)
+            RemoveHandler apexDriver.StatusesChanged, AddressOf UpdateListbox
+        End If
+    End Sub
+
     Private Sub UpdateListbox(statusDictionary As IReadOnlyDictionary(Of String, Boolean))
         ' A missing key passes an empty string, which SetLabel shows as "Ok".
         If statusDictionary.ContainsKey("Laser Current") Then
