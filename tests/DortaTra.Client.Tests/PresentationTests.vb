@@ -156,6 +156,19 @@ Public Class PresentationTests
     End Sub
 
     <Fact>
+    Public Sub SetupGraphOkKeepsAStoredControlLineValueWithTwoDecimals()
+        Dim cfg As ConfigGraph = NewGraph()
+        cfg.Name = "Limits"
+        Dim line As ConfigGraphLine = cfg.Axes(AxisPosition.Left).ControlLines.Cast(Of ConfigGraphLine)().First(Function(l) l.LineType = ControlLineType.AlarmHigh)
+        line.Visible = True
+        line.LineValue = 12.34
+        Assert.True(GraphServices.Items.Add(cfg))
+        WhenShown("FormSetupGraph", Sub(f) Ctl(Of Button)(f, "btnOK").PerformClick())
+        Assert.Equal(DialogResult.OK, GraphWindowServices.SetupGraph(cfg.GraphID))
+        Assert.Equal(12.34, line.LineValue)
+    End Sub
+
+    <Fact>
     Public Sub DataTableMergesTimestampsAndAddsStatisticsAndStatusRows()
         Dim cfg As New ConfigDataTable With {.Name = "Rooms", .DurationType = Bribelio.DortaTra.Service.DataTables.DurationType.Static,
                                              .StartTime = T0, .EndTime = T0.AddHours(1),

@@ -658,7 +658,7 @@ Public Class FormSetupGraph
             If itmTag IsNot Nothing Then cfgAxis.Scale = DirectCast(itmTag.Data, AxisScale)
         End If
 
-        ' A value that fails to parse here shows a message, but the dialog still closes with OK.
+        ' Every checked value already passed the same parse in ValidateControlLineTextBox.
         Call StoreControlLineChanges(chkLineAlarmHigh, txtLineAlarmHigh, cmbLineAlarmHigh)
         Call StoreControlLineChanges(chkLineWarningHigh, txtLineWarningHigh, cmbLineWarningHigh)
         Call StoreControlLineChanges(chkLineTarget, txtLineTarget, cmbLineTarget)
@@ -933,10 +933,10 @@ Public Class FormSetupGraph
 
             chkLine.Checked = cfgLine.Visible
 
-            ' The value is shown with one decimal, so 12.345 appears as 12.3. On OK the text, not
+            ' The value is shown in round-trip form, so 12.345 appears as 12.345. On OK the text, not
             ' the original value, is parsed and stored.
             txtLine.MaxLength = 13
-            txtLine.Text = cfgLine.LineValue.ToString("0.0")
+            txtLine.Text = cfgLine.LineValue.ToString("R")
             ' The Tag ties the text box and combo to their ConfigGraphLine. Validation messages,
             ' storing and style preselection all read it.
             txtLine.Tag = cfgLine
@@ -1094,6 +1094,7 @@ Public Class FormSetupGraph
 
     Private Function ValidateControlLineTextBox(ByVal txtField As TextBox) As Boolean
         Dim cfgLine As ConfigGraphLine
+        Dim dblValue As Double
 
         If txtField Is Nothing Then Return False
         If txtField.Tag Is Nothing Then Return False
@@ -1109,7 +1110,7 @@ Public Class FormSetupGraph
             Call DortaTra.WinForms.MessageBox.Show(String.Format(Strings.ErrorGraphLineMustEnterValue, cfgLine.Name), MessageBoxType.Exclamation)
             txtField.Focus()
             Return False
-        ElseIf Not IsNumeric(txtField.Text) Then
+        ElseIf Not Double.TryParse(txtField.Text, dblValue) Then
             tabMain.SelectedTab = pgControlLines
             Call DortaTra.WinForms.MessageBox.Show(String.Format(Strings.ErrorGraphLineValueNotNumeric, cfgLine.Name), MessageBoxType.Exclamation)
             txtField.Focus()
