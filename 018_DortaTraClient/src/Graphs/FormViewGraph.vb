@@ -174,7 +174,9 @@ Public Class FormViewGraph
     Private Sub docPrinter_EndPrint(sender As Object, e As System.Drawing.Printing.PrintEventArgs) Handles docPrinter.EndPrint
         ' Tag is Nothing when no page was drawn, and then there is nothing to restore.
         If chtMain.MasterPane.Tag IsNot Nothing Then
-            chtMain.MasterPane.ReSize(chtMain.CreateGraphics, DirectCast(chtMain.MasterPane.Tag, RectangleF))
+            Using grfx As Graphics = chtMain.CreateGraphics
+                chtMain.MasterPane.ReSize(grfx, DirectCast(chtMain.MasterPane.Tag, RectangleF))
+            End Using
             chtMain.MasterPane.Tag = Nothing
         End If
     End Sub
@@ -293,10 +295,13 @@ Public Class FormViewGraph
                         Case 5 : fmtImage = ImageFormat.Tiff
                         Case Else : fmtImage = ImageFormat.Bmp
                     End Select
-                    ' A failed save is dropped without any message.
+                    ' A failed save is reported to the user.
                     Try
-                        chtMain.MasterPane.GetImage().Save(dlgSaveAs.FileName, fmtImage)
-                    Catch
+                        Using imgChart As Image = chtMain.MasterPane.GetImage()
+                            imgChart.Save(dlgSaveAs.FileName, fmtImage)
+                        End Using
+                    Catch ex As Exception
+                        WinForms.MessageBox.Show(ex.Message, MessageBoxType.Error)
                     End Try
                 End If
             End If
