@@ -306,8 +306,8 @@ Partial Public Class FormViewGraphs
                 lstConfigs.SelectedItems.Clear()
                 item.Focused = True
                 item.Selected = True
+                m_frmTaskPanel_CommandDisplay(Me, EventArgs.Empty)
             End If
-            m_frmTaskPanel_CommandDisplay(Me, EventArgs.Empty)
         End If
     End Sub
 
@@ -441,7 +441,11 @@ Partial Public Class FormViewGraphs
         If e IsNot Nothing AndAlso e.Graph IsNot Nothing Then
             ' Double check to see if the graph is in the list already since the
             ' event could have been triggered by this application.
-            If ListViewItemTag.IndexOf(e.Graph, lstConfigs) < 0 Then
+            ' Private graphs follow the same visibility rule as BuildConfigList.
+            Dim user As Global.Security.ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
+            If ListViewItemTag.IndexOf(e.Graph, lstConfigs) < 0 AndAlso _
+               (e.Graph.IsPublic OrElse (user IsNot Nothing AndAlso _
+                (user.Authority.CompareTo(Global.Security.UserAuthorities.Admin) >= 0 OrElse user.UserID = e.Graph.OwnerID))) Then
                 AddConfig(e.Graph)
                 lstConfigs.Sort()
                 m_listViewExtender.AutoGroup()
