@@ -46,6 +46,7 @@ Public MustInherit Class DriverLocationUpload
     Protected m_iInstrumentAddress As Integer
     Protected m_qMessages As DriverMsgQueue
     Protected m_colLocationNames As StringCollection
+    Private m_msgRequeued As DriverMsg
 
     '************************* Public Properties ***************************
     Public Property InstrumentAddress As Integer
@@ -93,6 +94,7 @@ Public MustInherit Class DriverLocationUpload
                 msgTagInProgress.TimeoutHandler = Nothing
                 msgTagInProgress.Retries = 0
                 m_qMessages.Push(msgInProgress)
+                m_msgRequeued = msgInProgress
             End If
 
         End If
@@ -237,6 +239,13 @@ Public MustInherit Class DriverLocationUpload
         End If
         If (msgLast Is Nothing) OrElse (msgTagLast Is Nothing) Then
             'Throw away the bad message.
+            m_qMessages.Pop()
+            Exit Sub
+        End If
+
+        '********** A command left over from before Start is only dropped. **********
+        If (msgLast Is m_msgRequeued) Then
+            m_msgRequeued = Nothing
             m_qMessages.Pop()
             Exit Sub
         End If
