@@ -252,6 +252,12 @@ Public Class DriverLocationUploadLorledorStar
                         'delete everything and then add name
                         SendWriteLocationNamesCommands()
 
+                        'nothing was queued, so no write response will arrive to end the run
+                        If m_qMessages.Count <= 0 Then
+                            OnFinished()
+                            Me.Stop()
+                        End If
+
                     Else
                         ' With zero name slots there is nothing to write, so the run ends here.
                         Me.Stop()
@@ -377,7 +383,7 @@ Public Class DriverLocationUploadLorledorStar
 
         cmdID = LorledorStarModbusMsgCommandID.SetLocationName
 
-        For i = 0 To m_colLocationNames.Count - 1
+        For i = 0 To Math.Min(m_colLocationNames.Count, m_iLocationNameCount) - 1
 
             strLocationName = m_colLocationNames(i)
             ' An empty name is skipped but still uses its index i, so its slot is never written
