@@ -57,7 +57,7 @@ Public Class FormSelectLocation
                             ' find all parameters with location info
                             loc.Driver.Parameters.OfType(Of DataStructures.Instrumentation.Drivers.ConfigDriverParam) _
                             .Where(Function(param) System.Text.RegularExpressions.Regex.Match(param.Key, sLocLinePattern).Success _
-                            ).Where(Function(param) IsNumeric(param.Value)).Select(Function(param) Integer.Parse(param.Value)).ToList() _
+                            ).Where(Function(param) Integer.TryParse(param.Value, Nothing)).Select(Function(param) Integer.Parse(param.Value)).ToList() _
                             .ForEach(Sub(locNum)
                                          ' One contact can be listed under its own LocationID and
                                          ' under every numeric location parameter of its driver.
