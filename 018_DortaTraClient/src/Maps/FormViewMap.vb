@@ -221,8 +221,8 @@ Public Class FormViewMap
             ' bottom-right of the content area, e.g. rect 1000x700 and text 300 wide with a
             ' 20-high font gives X=700, Y=660.
             Dim rectSign As New RectangleF(rect.X, rect.Y, e.Graphics.MeasureString(strName, oFont).Width, oFont.Height * 2)
-            rectSign.X = rect.Width - rectSign.Width
-            rectSign.Y = rect.Height - rectSign.Height
+            rectSign.X = rect.Right - rectSign.Width
+            rectSign.Y = rect.Bottom - rectSign.Height
             ' The white fill blanks the map under both lines. The text then goes in the lower half
             ' only.
             e.Graphics.FillRectangle(Brushes.White, rectSign)
@@ -365,8 +365,9 @@ Public Class FormViewMap
         'draw to image
         Try
             ' The image uses the current on-screen canvas size, not the print size.
-            Dim bmp As Image = Me.canvasMap.Layer.ToImage(Me.canvasMap.Width, Me.canvasMap.Height, Brushes.White)
-            bmp.Save(Me.dlgSaveAs.FileName, fmt)
+            Using bmp As Image = Me.canvasMap.Layer.ToImage(Me.canvasMap.Width, Me.canvasMap.Height, Brushes.White)
+                bmp.Save(Me.dlgSaveAs.FileName, fmt)
+            End Using
         Catch ex As Exception
             MessageBox.Show(ex.Message, MessageBoxType.Error)
         End Try
