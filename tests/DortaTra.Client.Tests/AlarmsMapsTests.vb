@@ -199,6 +199,18 @@ Public Class AlarmsMapsTests
     End Sub
 
     <Fact>
+    Public Sub MapListLeavesOutAPrivateMapAddedForAnotherOwner()
+        Using db As New AlarmsDatabase(), view As New FormViewMaps
+            MapServices.Init()
+            UserServices.CurrentUserID = -1   ' logged out: the unknown user, below Admin
+            view.Show()
+            MapServices.Items.Add(New ConfigMap With {.Name = "Private", .OwnerID = UserServices.GodUserID, .IsPublic = False})
+            MapServices.Items.Add(New ConfigMap With {.Name = "Public", .OwnerID = UserServices.GodUserID, .IsPublic = True})
+            Assert.Equal({"Public"}, Ctl(Of ListView)(view, "lstConfigs").Items.Cast(Of ListViewItem).Select(Function(i) DirectCast(i.Tag, ConfigMap).Name).ToArray())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub StatusFiltersChooseByLocationInstrumentTypeFamilyAndAlarmGroup()
         Using db As New AlarmsDatabase()
             Dim counts As CurrentData = DataSetServices.CurrentData(db.Ids("0.5"))

@@ -396,6 +396,14 @@ Namespace Maps
                 e.Map IsNot Nothing AndAlso
                 ListViewItemTag.IndexOf(e.Map, lstConfigs) < 0 Then
 
+                Dim currentUser As Global.Security.ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
+                If Not e.Map.IsPublic AndAlso
+                    currentUser.Authority.CompareTo(Global.Security.UserAuthorities.Admin) < 0 AndAlso
+                    currentUser.UserID <> e.Map.OwnerID Then
+
+                    Exit Sub
+                End If
+
                 AddConfig(e.Map)
                 ' Sorting and regrouping place the new row in its order and group.
                 lstConfigs.Sort()
