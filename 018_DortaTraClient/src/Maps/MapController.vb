@@ -425,7 +425,13 @@ Namespace Maps
 			End If
 
 			Dim ctrlLayer As PLayer = Me.m_ctrlMap.Layer
+			Dim ctrlOldBackground As PImage = TryCast(Me.GetMapNodeByTag(ctrlLayer.AllNodes,
+																																		MapNodeTagType.MapBackground,
+																																		Nothing), PImage)
 			ctrlLayer.RemoveAllChildren()
+			If (ctrlOldBackground IsNot Nothing) AndAlso (ctrlOldBackground.Image IsNot Nothing) Then
+				ctrlOldBackground.Image.Dispose()
+			End If
 
 			' Add a background to the map.
 			Dim ctrlBackground As PImage = New PImage()
@@ -1072,7 +1078,11 @@ Namespace Maps
 			' The spotlight is managed only for items that have a text annotation. An item without
 			' one never gets or loses a spotlight here.
 			If (TypeOf ctrlText Is PText) Then
+				Dim brOldText As Brush = DirectCast(ctrlText, PText).TextBrush
 				DirectCast(ctrlText, PText).TextBrush = New SolidBrush(colors.ControlText)
+				If (brOldText IsNot Nothing) AndAlso (brOldText IsNot Brushes.Black) Then
+					brOldText.Dispose()
+				End If
 
 				' Set the alarm spotlight.
 				ctrlText = Me.GetMapNodeByTag(ctrlItem.AllNodes,
@@ -1104,13 +1114,18 @@ Namespace Maps
 						pgpAlarm.AddEllipse(ctrlSpotlight.Bounds)
 
 						Dim pbGradient As Drawing2D.PathGradientBrush = New Drawing2D.PathGradientBrush(pgpAlarm)
+						pgpAlarm.Dispose()
 						Dim clrSpotlight As Color = colors.Highlight
 						' The colour fades from alpha 192 at the centre to fully transparent at
 						' the ellipse edge. Each call replaces the brush, so the pulse restarts
 						' from 192.
 						pbGradient.CenterColor = Color.FromArgb(192, clrSpotlight)
 						pbGradient.SurroundColors = New Color() {Color.FromArgb(0, clrSpotlight)}
+						Dim brOldSpotlight As Brush = ctrlSpotlight.Brush
 						ctrlSpotlight.Brush = pbGradient
+						If (TypeOf brOldSpotlight Is Drawing2D.PathGradientBrush) Then
+							brOldSpotlight.Dispose()
+						End If
 					End If
 				ElseIf (ctrlText IsNot Nothing) Then
 					' With no warning, the spotlight is dropped, and the timer stops pulsing this
