@@ -316,6 +316,9 @@ Public Class FormSetupStdReport
             If index >= cmbRoomStatus.Items.Count Then index = cmbRoomStatus.Items.Count - 1
             If index >= 0 Then cmbRoomStatus.SelectedIndex = index
             cmbRoomStatus.EndUpdate()
+            ' The class level list changed above while the previous standard's room statuses were
+            ' still listed, so the particle sizes are filtered again with the new room statuses.
+            Call cmbClassLevel_SelectedIndexChanged(Me, EventArgs.Empty)
         End If
     End Sub
 
