@@ -514,6 +514,19 @@ Namespace ParticleStandards
                e.StdReport IsNot Nothing AndAlso _
                ListViewItemTag.IndexOf(e.StdReport, lstConfigs) < 0 Then
 
+                ' A private setup is listed only for its owner or a user of Admin authority or
+                ' higher, as in BuildConfigList.
+
+                Dim cfgUser As ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser()
+
+                If e.StdReport.IsPublic = False AndAlso _
+                   (cfgUser Is Nothing OrElse _
+                    (cfgUser.Authority.CompareTo(UserAuthorities.Admin) < 0 AndAlso _
+                     cfgUser.UserID <> e.StdReport.OwnerID)) Then
+
+                    Exit Sub
+                End If
+
                 ' Add the new configuration.
 
                 AddConfig(e.StdReport)
