@@ -211,6 +211,20 @@ Public Class AlarmsMapsTests
     End Sub
 
     <Fact>
+    Public Sub StatusRowLosesTheNoDataColoursOnceAReadingArrives()
+        Using db As New AlarmsDatabase(), lv As New ListView
+            Dim ctl As New RtStatusDataSetsListViewController With {.ListView = lv}
+            Dim data As CurrentData = DataSetServices.CurrentData(db.Ids("TEMP"))
+            data.UpdateStatus(DataCollectionTypes.Continuous, DataCollectionState.Stopped, String.Empty, 0)
+            Assert.True(ctl.AddDataSet(data))
+            Assert.Equal(data.StatusColors.Highlight, lv.Items(0).BackColor)   ' no reading: the no-data colours
+            data.UpdateData(New DataPoint(20, AlarmsDatabase.T0, New Status(StatusBits.None)))
+            ctl.UpdateDataSetData(data)
+            Assert.Equal(lv.BackColor, lv.Items(0).BackColor)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub StatusFiltersChooseByLocationInstrumentTypeFamilyAndAlarmGroup()
         Using db As New AlarmsDatabase()
             Dim counts As CurrentData = DataSetServices.CurrentData(db.Ids("0.5"))

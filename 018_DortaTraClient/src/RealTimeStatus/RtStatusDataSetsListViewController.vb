@@ -277,6 +277,12 @@ Namespace RealTimeStatus
 			If (dataCurrent.HasDataPoint() = False) Then
 				item.BackColor = dataCurrent.StatusColors.Highlight
 				item.ForeColor = dataCurrent.StatusColors.HighlightText
+			Else
+				Dim statusCurrent As CurrentStatusDataSet = DortaTra.Database.Alarming.AlarmServices.DataSetStatuses(dataCurrent.Config.DataSetID)
+				If (statusCurrent Is Nothing OrElse statusCurrent.AlarmStatus.Equals(AlarmStatuses.Unknown) = True) Then
+					item.BackColor = System.Drawing.Color.Empty
+					item.ForeColor = System.Drawing.Color.Empty
+				End If
 			End If
 
 			' Done
