@@ -125,6 +125,11 @@ Public Class FormViewUsers
         RemoveHandler DortaTra.Database.Database.UserServices.ModifiedUser, AddressOf Me.UserServices_ModifiedUser
         RemoveHandler DortaTra.Database.Database.UserServices.RemovedUser, AddressOf Me.UserServices_RemovedUser
         RemoveHandler DortaTra.Database.Database.UserServices.UserLoggedIn, AddressOf UserServices_UserLoggedIn
+
+        If Not m_fontBold Is Nothing Then
+            m_fontBold.Dispose()
+            m_fontBold = Nothing
+        End If
     End Sub
 
     ''' <summary>
@@ -523,7 +528,16 @@ Public Class FormViewUsers
     ''' Built from the list view's own font, so only the style differs from the other rows.
     ''' </summary>
     Private Sub CreateBoldListViewFont()
+        Dim fontOld As Font = m_fontBold
         m_fontBold = New Font(Me.lstUsers.Font, FontStyle.Bold)
+        If Not fontOld Is Nothing Then
+            For Each lvitem As ListViewItem In Me.lstUsers.Items
+                If Not lvitem Is Nothing AndAlso lvitem.Font Is fontOld Then
+                    lvitem.Font = m_fontBold
+                End If
+            Next
+            fontOld.Dispose()
+        End If
     End Sub
 
 #End Region
