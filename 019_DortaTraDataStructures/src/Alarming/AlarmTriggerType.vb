@@ -77,7 +77,7 @@ Namespace Alarming
             As Boolean
 
             ' The type strings are compared ordinally and case-sensitively.
-            Return m_sType.Equals(typeTrigger.m_sType)
+            Return String.Equals(m_sType, typeTrigger.m_sType)
         End Function  '  Equals
 
         Public Overrides Function Equals(obj As Object) _
