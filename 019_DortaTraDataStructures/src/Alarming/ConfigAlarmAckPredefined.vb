@@ -246,7 +246,7 @@ Namespace Alarming
         '
         Public Sub CopyTo(ByVal array As System.Array, ByVal iArrayIndex As Integer) Implements ICollection.CopyTo
             If (m_hashConfigs IsNot Nothing) Then
-                m_hashConfigs.CopyTo(array, iArrayIndex)
+                m_hashConfigs.Values.CopyTo(array, iArrayIndex)
             End If
         End Sub
 
