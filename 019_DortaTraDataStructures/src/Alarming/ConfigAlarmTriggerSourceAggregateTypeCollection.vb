@@ -245,7 +245,7 @@ Namespace Alarming
 
         Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
 
-            If (m_colConfigs Is Nothing) Then return Nothing
+            If (m_colConfigs Is Nothing) Then return New ArrayList().GetEnumerator()
 
             return m_colConfigs.GetEnumerator()
 
