@@ -130,7 +130,7 @@ Namespace Alarming
                 Try
                     itor = Me.GetEnumerator()
 
-                    While (itor.MoveNext())
+                    While (itor IsNot Nothing) AndAlso (itor.MoveNext())
                         cfgAlarmTrigSrc = CType(itor.Current(), ConfigAlarmTriggerSourceLocation)
 
                         ' Null entries are skipped, so the copy can hold fewer items than Count.
