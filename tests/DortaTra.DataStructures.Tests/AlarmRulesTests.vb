@@ -61,11 +61,46 @@ Public Class AlarmRulesTests
         Assert.Equal(AlarmStatuses.FaultAlarm, status)
         Assert.Equal(2, current.StatusesInAlarm)
 
-        ' Normal samples are not recorded; clearing empties the window.
+        ' A normal sample is not delayed; clearing empties the window.
         status = AlarmStatuses.Normal
         Assert.False(current.CheckAlarmDelay(status, trigger))
         current.ClearAlarmDelayHistory()
         Assert.Equal(0, current.StatusesInAlarm)
+    End Sub
+
+    <Fact>
+    Public Sub NormalSamplesAgeOldAlarmsOutOfTheDelayWindow()
+        Dim trigger As ConfigAlarmTrigger = DelayTrigger(2, 3)
+        Dim current As New CurrentStatusDataSet(1)
+        Dim status As AlarmStatus = AlarmStatuses.Alarm
+        current.CheckAlarmDelay(status, trigger)
+        For i As Integer = 1 To 3
+            status = AlarmStatuses.Normal
+            current.CheckAlarmDelay(status, Nothing)
+        Next
+
+        ' The first alarm is four samples back, so this one is the only alarm of the last three.
+        status = AlarmStatuses.Alarm
+        current.CheckAlarmDelay(status, trigger)
+        Assert.Equal(AlarmStatuses.Warning, status)
+    End Sub
+
+    <Fact>
+    Public Sub ShrinkingAPartlyFilledWindowKeepsTheNewestSamples()
+        Dim trigger As ConfigAlarmTrigger = DelayTrigger(2, 10)
+        Dim current As New CurrentStatusDataSet(1)
+        Dim status As AlarmStatus
+        For Each sample As AlarmStatus In {AlarmStatuses.Warning, AlarmStatuses.Warning, AlarmStatuses.Warning,
+                                           AlarmStatuses.Alarm, AlarmStatuses.Warning, AlarmStatuses.Warning}
+            status = sample
+            current.CheckAlarmDelay(status, trigger)
+        Next
+
+        ' Of the last four samples, the fourth above and this one are alarms.
+        trigger.AlarmDelayTotalCount = 4
+        status = AlarmStatuses.Alarm
+        Assert.True(current.CheckAlarmDelay(status, trigger))
+        Assert.Equal(AlarmStatuses.Alarm, status)
     End Sub
 
     <Fact>

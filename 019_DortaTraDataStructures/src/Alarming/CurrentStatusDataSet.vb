@@ -88,9 +88,20 @@ Namespace Alarming
         ''' while the count is still short.
         ''' </summary>
         Public Function CheckAlarmDelay(ByRef statusAlarm As AlarmStatus, ByVal cfgTrigger As ConfigAlarmTrigger) As Boolean
-            ' Normal and lower statuses return early without recording anything, so only
-            ' non-normal samples advance the window.
+            ' Normal and lower statuses record an uncounted False in an existing history, so older
+            ' flags age out, and then return early.
             If statusAlarm.ID <= AlarmStatusID.Normal Then
+                If Not m_alarmDelayHistory Is Nothing Then
+                    If m_currentAlarmDelayHistoryIndex >= m_alarmDelayHistory.Count Then
+                        For i0 As Integer = 1 To m_alarmDelayHistory.Count - 1
+                            m_alarmDelayHistory.Set(i0 - 1, m_alarmDelayHistory.Get(i0))
+                        Next
+                        m_alarmDelayHistory.Set(m_alarmDelayHistory.Count - 1, False)
+                    Else
+                        m_alarmDelayHistory.Set(m_currentAlarmDelayHistoryIndex, False)
+                        m_currentAlarmDelayHistoryIndex += 1
+                    End If
+                End If
                 Return False
             End If
 
@@ -119,10 +130,10 @@ Namespace Alarming
                         Dim altList As New BitArray(m_alarmDelayHistory)
                         Dim i As Integer
 
-                        ' When shrinking, keep the newest entries by clamping the index to the
-                        ' last bit and copying backwards. For example, length 10, index 10 and new
+                        ' When shrinking, keep the newest entries by starting at the newest written
+                        ' bit and copying backwards. For example, length 10, index 10 and new
                         ' Y 4: bits 9, 8, 7 and 6 land in 3, 2, 1 and 0.
-                        m_currentAlarmDelayHistoryIndex = Eval.IIf(m_currentAlarmDelayHistoryIndex >= altList.Count, altList.Count - 1, m_currentAlarmDelayHistoryIndex)
+                        m_currentAlarmDelayHistoryIndex = Eval.IIf(m_currentAlarmDelayHistoryIndex >= altList.Count, altList.Count - 1, m_currentAlarmDelayHistoryIndex - 1)
                         For i = cfgTrigger.AlarmDelayTotalCount - 1 To 0 Step -1
                             m_alarmDelayHistory.Set(i, altList.Get(m_currentAlarmDelayHistoryIndex))
                             m_currentAlarmDelayHistoryIndex -= 1
