@@ -83,7 +83,7 @@ Namespace DataSets
                 Dim sTypeName As String = String.Empty
 
                 ' None has an empty display name.
-                If m_sType.Length <= 0 Then
+                If String.IsNullOrEmpty(m_sType) Then
                     Return String.Empty
 
                 Else
@@ -112,11 +112,11 @@ Namespace DataSets
         End Function
 
         Public Overrides Function GetHashCode() As Integer
-            Return m_sType.GetHashCode()
+            Return If(m_sType, String.Empty).GetHashCode()
         End Function
 
         Public Overloads Function Equals(ByVal type As AggregateFunctionType) As Boolean
-            If m_sType.Equals(type.m_sType) Then
+            If String.Equals(If(m_sType, String.Empty), If(type.m_sType, String.Empty)) Then
                 Return True
             Else
                 Return False
