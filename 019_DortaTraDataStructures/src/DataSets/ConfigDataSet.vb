@@ -314,9 +314,9 @@ Namespace DataSets
             If AggregateType.Equals(AggregateFunctionTypes.None) AndAlso cfg.AggregateType.Equals(AggregateFunctionTypes.None) Then
                 Return 0
             ElseIf AggregateType.Equals(AggregateFunctionTypes.None) Then
-                Return 1
-            ElseIf cfg.AggregateType.Equals(AggregateFunctionTypes.None) Then
                 Return -1
+            ElseIf cfg.AggregateType.Equals(AggregateFunctionTypes.None) Then
+                Return 1
             Else
                 Return AggregateType.Name.CompareTo(cfg.AggregateType.Name)
             End If
