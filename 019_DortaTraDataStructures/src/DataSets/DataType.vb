@@ -112,7 +112,7 @@ Namespace DataSets
 
                 ' An empty type, such as DataTypes.None, has an empty name, and FullName is empty
                 ' as well.
-                If (m_sType.Length <= 0) Then
+                If (String.IsNullOrEmpty(m_sType)) Then
                     Return String.Empty
                 End If
 
@@ -125,7 +125,7 @@ Namespace DataSets
                 If (Me.IsNormalizedParticleCount() OrElse Me.IsParticleCount() OrElse Me.IsDifferentialParticleCount() OrElse Me.IsIAQMassConcentration() OrElse Me.IsSummationParticleCount()) Then
                     ' Every particle kind shows only its size. "LC0.5" and "D0.5" both become
                     ' "0.5" followed by the micron word, and FullName adds the kind.
-                    sTypeName = Me.ToParticleSizeString() + " " + Core.Strings.DataTypeMicron
+                    sTypeName = Me.ToParticleSizeString(culture) + " " + Core.Strings.DataTypeMicron
                 Else
                     ' If the DataType string is in the standard list of types, then get the full name here.
                     If (s_typeDictionary.TryGetValue(m_sType, resDataType)) Then
@@ -527,10 +527,10 @@ Namespace DataSets
         ''' therefore different keys, although CompareTo ranks them equal.
         ''' </summary>
         Public Overrides Function GetHashCode() As Integer
-            Return m_sType.GetHashCode()
+            Return If(m_sType, String.Empty).GetHashCode()
         End Function
         Public Overloads Function Equals(type As DataType) As Boolean
-            If (m_sType.Equals(type.m_sType)) Then
+            If (String.Equals(If(m_sType, String.Empty), If(type.m_sType, String.Empty))) Then
                 Return True
             End If
             Return False
