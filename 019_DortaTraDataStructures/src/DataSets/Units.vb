@@ -370,7 +370,7 @@ Public Structure Units
     Public ReadOnly Property NameShort(ByVal culture As CultureInfo) As String
         Get
             ' An empty code returns empty text instead of looking anything up.
-            If (m_sType.Length <= 0) Then
+            If (String.IsNullOrEmpty(m_sType)) Then
                 Return String.Empty
             End If
 
@@ -411,7 +411,7 @@ Public Structure Units
     ''' </summary>
     Public ReadOnly Property NameLong(ByVal culture As CultureInfo) As String
         Get
-            If (m_sType.Length <= 0) Then
+            If (String.IsNullOrEmpty(m_sType)) Then
                 Return String.Empty
             End If
 
@@ -553,7 +553,7 @@ Public Structure Units
         ' This is an ordinal, case-sensitive comparison of stored codes. Known aliases are already
         ' canonical, so Units("SEC") equals Units("s"). Unrecognised texts that differ in case are
         ' not equal.
-        Return m_sType.Equals(unit.m_sType)
+        Return String.Equals(If(m_sType, String.Empty), If(unit.m_sType, String.Empty), StringComparison.Ordinal)
     End Function
 
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
