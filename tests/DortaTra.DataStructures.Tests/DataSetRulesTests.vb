@@ -61,6 +61,11 @@ Public Class DataSetRulesTests
     End Sub
 
     <Fact>
+    Public Sub CentimetresOfMercuryConvertToMillimetres()
+        Assert.Equal(10.0, UnitsScale.Get(UnitTypes.cmHg, UnitTypes.mmHg))
+    End Sub
+
+    <Fact>
     Public Sub StatusColourFollowsTheWorstFaultFirst()
         Assert.Equal(Color.Magenta, New Status(StatusBits.Service Or StatusBits.Overflow).Color)
         Assert.Equal(Color.Magenta, New Status(StatusBits.BadLaser Or StatusBits.BadFlow).Color)

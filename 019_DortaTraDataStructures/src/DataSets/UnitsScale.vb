@@ -207,7 +207,7 @@ Public Class UnitsScale
             m_hashScales.Add(New UnitsScalePair(UnitTypes.cmHg, UnitTypes.InchesH2O), mmHG_To_InchesH2O * 10)
             m_hashScales.Add(New UnitsScalePair(UnitTypes.cmHg, UnitTypes.InchesHg), mmHG_To_InchesHG * 10)
             m_hashScales.Add(New UnitsScalePair(UnitTypes.cmHg, UnitTypes.mmH2O), mmHG_To_mmH2O * 10)
-            m_hashScales.Add(New UnitsScalePair(UnitTypes.cmHg, UnitTypes.mmHg), 10)
+            m_hashScales.Add(New UnitsScalePair(UnitTypes.cmHg, UnitTypes.mmHg), 10.0)
             m_hashScales.Add(New UnitsScalePair(UnitTypes.cmHg, UnitTypes.Pascals), mmHG_To_Pascals * 10)
             m_hashScales.Add(New UnitsScalePair(UnitTypes.cmHg, UnitTypes.Kilopascals), mmHG_To_Pascals * 10 / 1000)
             m_hashScales.Add(New UnitsScalePair(UnitTypes.cmHg, UnitTypes.Bar), mmHG_To_Bar * 10)
