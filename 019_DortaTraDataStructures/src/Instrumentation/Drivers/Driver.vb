@@ -38,7 +38,7 @@ Namespace Instrumentation.Drivers
         Public Sub New()
             ' Note: The user must set the contact ID to a valid ID after creating an instance of this class.
             '----------------------------------------------------------------------------
-            m_iLocationID = ConfigInstrumentContact.InvalidContactID
+            m_iPreviousLocationID = ConfigInstrumentContact.InvalidContactID
             '----------------------------------------------------------------------------
             m_iID = ConfigInstrumentContact.InvalidContactID
             m_iConnID = -1
