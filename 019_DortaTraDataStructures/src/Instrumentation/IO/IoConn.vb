@@ -66,7 +66,7 @@ Namespace Instrumentation.IO
             ' Clear runs before the queue reference is dropped. Clearing raises ClearingItems,
             ' which detaches this connection's handlers from every driver. After this, Service and
             ' SendMessage return early because the queue is Nothing.
-            m_qDrivers.Clear()
+            If m_qDrivers IsNot Nothing Then m_qDrivers.Clear()
             m_qDrivers = Nothing
             m_cfgConn = Nothing
         End Sub
