@@ -61,10 +61,10 @@ Namespace Locations
                        ByVal bValidForPortables As Boolean,
                        ByVal isApexZ As Boolean)
             m_iLocationID = iLocationID
+            m_IsApexZ = isApexZ
             NameLong = sNameLong
             NameShort = sNameShort
             ValidForPortables = bValidForPortables
-            m_IsApexZ = isApexZ
         End Sub
 
         Public Function Clone() As Object Implements ICloneable.Clone
