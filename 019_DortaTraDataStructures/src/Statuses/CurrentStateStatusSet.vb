@@ -25,10 +25,10 @@ Public Class CurrentStateStatusSet
     If status Is Nothing Then Return False
     If status.Config Is Nothing Then Return False
 
-    ' Removal from the dictionary, by StateType, decides the return value.
-    If Not m_dictionary.Remove(status.Config.StateType) Then Return False
+    ' Removal from the list decides the return value; the dictionary entry for its StateType follows.
+    If Not m_list.Remove(status) Then Return False
 
-    m_list.Remove(status)
+    m_dictionary.Remove(status.Config.StateType)
     RemoveHandler status.UpdatedStatus, AddressOf CurrentStatus_UpdatedStatus
     Return True
   End Function
