@@ -59,6 +59,7 @@ Namespace Statuses
     ''' Reads the status objects of the StatusType.
     ''' </summary>
     Public Function GetStatusesOfType(ByVal typeStatus As StatusType) As CurrentStateStatusCollection
+      If IsNothing(m_collection) Then Return Nothing
       Return m_collection.GetStatusesOfType(typeStatus)
     End Function
 
@@ -66,6 +67,7 @@ Namespace Statuses
     ''' Reads the status objects of the StateType.
     ''' </summary>
     Public Function GetStatusesOfType(ByVal typeState As StateType) As CurrentStateStatusCollection
+      If IsNothing(m_collection) Then Return Nothing
       Return m_collection.GetStatusesOfType(typeState)
     End Function
 
@@ -74,6 +76,7 @@ Namespace Statuses
     ''' </summary>
     Public ReadOnly Property Count() As Integer
       Get
+        If IsNothing(m_collection) Then Return 0
         Return m_collection.Count
       End Get
     End Property
@@ -87,6 +90,7 @@ Namespace Statuses
     ''' specified key.
     ''' </summary>
     Public Function ContainsKey(ByVal key As StatusKey) As Boolean
+      If IsNothing(m_collection) Then Return False
       Return m_collection.ContainsKey(key)
     End Function
 
@@ -94,12 +98,14 @@ Namespace Statuses
     ''' Returns true if the collection contains the specified status object.
     ''' </summary>
     Public Function Contains(ByVal status As CurrentStateStatus) As Boolean
+      If IsNothing(m_collection) Then Return False
       Return m_collection.Contains(status)
     End Function
 
     Public Function GetEnumerator() As System.Collections.Generic.IEnumerator(Of CurrentStateStatus) Implements System.Collections.Generic.IEnumerable(Of CurrentStateStatus).GetEnumerator
       ' Enumerates the wrapped collection directly, so its order and contents are what callers
       ' see.
+      If IsNothing(m_collection) Then Return System.Linq.Enumerable.Empty(Of CurrentStateStatus)().GetEnumerator()
       Return m_collection.GetEnumerator
     End Function
 
