@@ -139,7 +139,7 @@ Namespace DataTables
 
 		Public Sub CopyTo(ByVal array As Array, ByVal iArrayIndex As Integer) Implements ICollection.CopyTo
 			If Not m_hashConfigs Is Nothing Then
-				m_hashConfigs.CopyTo(array, iArrayIndex)
+				m_hashConfigs.Values.CopyTo(array, iArrayIndex)
 			End If
 		End Sub
 
