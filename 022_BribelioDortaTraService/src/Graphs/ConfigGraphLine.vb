@@ -218,7 +218,7 @@ Namespace Graphs
                     value = value.Substring(0, ConfigGraphLine.MaxParamLength)
                 End If
                 ' Case-sensitive, so a case-only change counts as a modification.
-                If m_sParam1.Equals(value) = False Then
+                If String.Equals(m_sParam1, value) = False Then
                     m_sParam1 = value
                     m_bWasModified = True
                 End If
