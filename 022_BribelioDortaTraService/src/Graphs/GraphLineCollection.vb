@@ -98,7 +98,7 @@ Public Class GraphLineCollection
 
     Public Sub CopyTo(ByVal array As System.Array, ByVal iArrayIndex As Integer) Implements System.Collections.ICollection.CopyTo
         If m_hashConfigs Is Nothing Then Return
-        m_hashConfigs.CopyTo(array, iArrayIndex)
+        m_hashConfigs.Values.CopyTo(array, iArrayIndex)
     End Sub
     Public ReadOnly Property IsSynchronized() As Boolean Implements System.Collections.ICollection.IsSynchronized
         Get
