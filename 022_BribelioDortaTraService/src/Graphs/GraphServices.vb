@@ -181,7 +181,7 @@ Namespace Graphs
         Try
           For Each cfgGraphAxis In cfgGraph.Axes
             ' These returns happen before anything of the graph row is written. An exception from
-            ' the data set list save is only logged, and the update goes on.
+            ' the data set list save is logged, and the update stops without writing the graph row.
             If cfgGraphAxis Is Nothing Then Return False
             cfgDataSetList = cfgGraphAxis.DataSetList
             If cfgDataSetList Is Nothing Then Return False
@@ -193,6 +193,7 @@ Namespace Graphs
           Next
         Catch ex As Exception
           Logging.DiagnosticServices.Log(ex)
+          Return False
         End Try
 
         ' build the sql update statement
