@@ -80,13 +80,15 @@ Public Class ConfigMapCollection
 
         Dim bRestartRequested As Boolean
         Dim cfg As ConfigMap
+        Dim entry As DictionaryEntry
         ' Removing an entry invalidates the Hashtable enumerator, so the scan restarts after every
         ' removal. Removing k maps costs up to k+1 passes.
         Do
             bRestartRequested = False
-            For Each cfg In Me
+            For Each entry In m_hashConfigs
+                cfg = CType(entry.Value, ConfigMap)
                 If cfg IsNot Nothing AndAlso iOwnerID = cfg.OwnerID Then
-                    Remove(cfg.MapID)
+                    Remove(CInt(entry.Key))
                     bRemovedItem = True
                     bRestartRequested = True
                     Exit For '... since collection was modified, we need to restart the for-each
