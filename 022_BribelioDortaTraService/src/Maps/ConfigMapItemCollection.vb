@@ -259,7 +259,7 @@ Public Class ConfigMapItemCollection
 
         ' (1) Validate our member variable
         If m_colConfigs Is Nothing Then
-            objEnum = Nothing
+            objEnum = (New Object() {}).GetEnumerator()
         Else
             ' (2) Return our results
             objEnum = m_colConfigs.Values.GetEnumerator
