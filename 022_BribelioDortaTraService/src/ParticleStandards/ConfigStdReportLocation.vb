@@ -14,9 +14,9 @@ Namespace ParticleStandards
         Private m_iID As Integer = -1
         Private m_iStdReportID As Integer = -1
         ''' <summary>
-        ''' Defaults to 1, unlike the -1 defaults of the ID fields.
+        ''' Defaults to -1, like the other ID fields.
         ''' </summary>
-        Private m_iLocationID As Integer = 1
+        Private m_iLocationID As Integer = -1
 #End Region
 
 #Region " Public Properties "
