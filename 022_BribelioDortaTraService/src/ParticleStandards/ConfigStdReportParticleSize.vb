@@ -62,17 +62,19 @@ Namespace ParticleStandards
 
         ''' <summary>Use this function to compare configuration objects.</summary>
         Public Overloads Function Equals(ByVal cfg As ConfigStdReportParticleSize) As Boolean
-            ' Only ID is compared: entries with different report or particle size are equal when
-            ' IDs match, and two unsaved entries at -1 are equal too.
+            ' ID, report and particle size are compared, so unsaved entries at -1 differ when their
+            ' report or particle size differs.
             If cfg Is Nothing Then Return False
             If Not (m_iID = cfg.m_iID) Then Return False
+            If Not (m_iStdReportID = cfg.m_iStdReportID) Then Return False
+            If Not m_typeParticleSize.Equals(cfg.m_typeParticleSize) Then Return False
 
             Return True
         End Function
 
         Public Overrides Function Equals(ByVal obj As Object) As Boolean
             ' The collection's Contains, Remove and IndexOf go through ArrayList, which calls this
-            ' override, so they match by ID.
+            ' override, so they match by ID, report and particle size.
             If obj IsNot Nothing AndAlso TypeOf obj Is ConfigStdReportParticleSize Then
                 Return Equals(CType(obj, ConfigStdReportParticleSize))
             End If
@@ -88,7 +90,7 @@ End Namespace
 Namespace ParticleStandards
     ''' <summary>
     ''' Particle sizes of a report, at most one per ParticleSize when filled through Add, while
-    ''' removal and lookup by instance match by ID.
+    ''' removal and lookup by instance match by ID, report and particle size.
     ''' </summary>
     Public Class ConfigStdReportParticleSizeCollection
         Implements ICollection, ICloneable
@@ -153,7 +155,8 @@ Namespace ParticleStandards
             If (m_colConfigs Is Nothing) OrElse (cfg Is Nothing) Then
                 Return False
             End If
-            ' Matches the first item with the same ID, which may be a different object than cfg;
+            ' Matches the first item with the same ID, report and particle size, which may be a
+            ' different object than cfg;
             ' the event still reports cfg.
             If Not m_colConfigs.Contains(cfg) Then
                 Return False
