@@ -114,10 +114,10 @@ Namespace ParticleStandards.EU
                 Next kvp
 
                 ' Past the last key of 1000, the count grows by 27 per 1000. An area of 1500 gives
-                ' 27 × 1.5 = 40.5, which CInt rounds to the even value 40.
+                ' 27 × 1.5 = 40.5, which is rounded up to 41.
                 If (iMinLocations < 0) Then
 
-                    iMinLocations = CInt(27 * (dRoomArea / 1000))
+                    iMinLocations = CInt(Ceiling(27 * (dRoomArea / 1000)))
                 End If
 
                 ' Account for the minimum number of locations, which is 1
