@@ -232,9 +232,9 @@ Public Class StdRulesFederal209eMetric
         If dParticleSize <= 0 Then Return ClassLevel.CannotClassify
 
         Dim dClass = dConcentration / ((0.5 / dParticleSize) ^ 2.2)
-        ' A ratio of 1 or less, including zero concentration, becomes class 1 instead of its log.
+        ' A ratio of 10 or less, including zero concentration, becomes class 1 instead of its log.
         ' This also keeps log10 away from zero and negatives.
-        If dClass <= 1 Then
+        If dClass <= 10 Then
             dClass = 1
         Else
             dClass = System.Math.Log10(dClass)
