@@ -202,8 +202,8 @@ Public Class StdRulesIso14644_1
         If dParticleSize <= 0 Then Return ClassLevel.CannotClassify
 
         Dim dClass = dConcentration / ((0.1 / dParticleSize) ^ 2.08)
-        ' A ratio of 1 or less, including zero concentration, becomes class 1 instead of its log.
-        If dClass <= 1 Then
+        ' A ratio of 10 or less, including zero concentration, becomes class 1 instead of its log.
+        If dClass <= 10 Then
             dClass = 1
         Else
             dClass = System.Math.Log10(dClass)
