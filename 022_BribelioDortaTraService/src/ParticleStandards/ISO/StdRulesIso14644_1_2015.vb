@@ -155,9 +155,9 @@ Public Class StdRulesIso14644_1_2015
                 End If
             Next
 
-            ' Above 1000 the count scales at 27 per 1000. CInt rounds half to even, so area 1500
-            ' gives 40.5 and then 40.
-            If iMinimum < 0 Then iMinimum = CInt(27 * (dRoomArea / 1000))
+            ' Above 1000 the count scales at 27 per 1000, rounded up, so area 1500
+            ' gives 40.5 and then 41.
+            If iMinimum < 0 Then iMinimum = CInt(System.Math.Ceiling(27 * (dRoomArea / 1000)))
 
             Return System.Math.Max(iMinimum, 1)
         End Get
@@ -236,9 +236,9 @@ Public Class StdRulesIso14644_1_2015
         If dParticleSize <= 0 Then Return ClassLevel.CannotClassify
 
         Dim dClass = dConcentration / ((0.1 / dParticleSize) ^ 2.08)
-        ' A ratio of 1 or less, including zero concentration, becomes class 1 instead of its log.
+        ' A ratio of 10 or less, including zero concentration, becomes class 1 instead of its log.
         ' This also keeps log10 away from zero and negatives.
-        If dClass <= 1 Then
+        If dClass <= 10 Then
             dClass = 1
         Else
             dClass = System.Math.Log10(dClass)
