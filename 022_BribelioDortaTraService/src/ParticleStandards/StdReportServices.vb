@@ -293,7 +293,7 @@ Namespace ParticleStandards
 			If cfgReportNew.ClassLevel IsNot Nothing Then 'ClassLevel is only applicable to ISO Standards.  This check is necessary when working with the default report (all standards).
 				If Not cfgReportNew.ClassLevel.Equals(cfgReportOld.ClassLevel) Then
 					sFormatter = LogStdReportClassChanged
-					sText = String.Format(sFormatter, cfgReportOld.ClassLevel.Name, cfgReportNew.ClassLevel.Name, sUniqueName)
+					sText = String.Format(sFormatter, If(cfgReportOld.ClassLevel IsNot Nothing, cfgReportOld.ClassLevel.Name, String.Empty), cfgReportNew.ClassLevel.Name, sUniqueName)
 					LogServices.Write(LogEntryType.Modify, sText, False)
 				End If
 			End If
