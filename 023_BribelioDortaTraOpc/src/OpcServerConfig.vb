@@ -232,12 +232,13 @@ Friend Class OpcServerConfigEncryption
     ''' -----------------------------------------------------------------------------
     Public Shared Function CreateEncryptor() As ICryptoTransform
 
-        Dim algorithm As SymmetricAlgorithm = CreateAlgorithm()
-        If algorithm Is Nothing Then
-            Return Nothing
-        End If
+        Using algorithm As SymmetricAlgorithm = CreateAlgorithm()
+            If algorithm Is Nothing Then
+                Return Nothing
+            End If
 
-        Return algorithm.CreateEncryptor
+            Return algorithm.CreateEncryptor
+        End Using
 
     End Function
 
@@ -248,12 +249,13 @@ Friend Class OpcServerConfigEncryption
     ''' -----------------------------------------------------------------------------
     Public Shared Function CreateDecryptor() As ICryptoTransform
 
-        Dim algorithm As SymmetricAlgorithm = CreateAlgorithm()
-        If algorithm Is Nothing Then
-            Return Nothing
-        End If
+        Using algorithm As SymmetricAlgorithm = CreateAlgorithm()
+            If algorithm Is Nothing Then
+                Return Nothing
+            End If
 
-        Return algorithm.CreateDecryptor
+            Return algorithm.CreateDecryptor
+        End Using
 
     End Function
 
