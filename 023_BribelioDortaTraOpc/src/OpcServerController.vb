@@ -50,17 +50,18 @@ Public Class OpcServerController
         Dim sFilePath As String = String.Empty
         Try
             Dim regPath As String = "SOFTWARE\EvriVia\DortaTra\Install"
-            Dim regInstall As RegistryKey = Registry.LocalMachine.OpenSubKey(regPath)
-            If regInstall IsNot Nothing Then
-                Dim objPath = regInstall.GetValue("Path")
-                If objPath IsNot Nothing AndAlso TypeOf objPath Is String Then
-                    sFilePath = Path.GetFullPath(CType(objPath, String))
-                    sFilePath = Path.Combine(sFilePath, Constants.OpcServerFileName)
-                    If Not File.Exists(sFilePath) Then
-                        sFilePath = String.Empty
+            Using regInstall As RegistryKey = Registry.LocalMachine.OpenSubKey(regPath)
+                If regInstall IsNot Nothing Then
+                    Dim objPath = regInstall.GetValue("Path")
+                    If objPath IsNot Nothing AndAlso TypeOf objPath Is String Then
+                        sFilePath = Path.GetFullPath(CType(objPath, String))
+                        sFilePath = Path.Combine(sFilePath, Constants.OpcServerFileName)
+                        If Not File.Exists(sFilePath) Then
+                            sFilePath = String.Empty
+                        End If
                     End If
                 End If
-            End If
+            End Using
         Catch
         End Try
 
@@ -171,9 +172,11 @@ Public Class OpcServerController
                 If serviceController.Status = ServiceControllerStatus.Running OrElse _
                         serviceController.Status = ServiceControllerStatus.StartPending Then
                     bStarted = True
-                ElseIf serviceController.Status = ServiceControllerStatus.Stopped OrElse _
-                        serviceController.Status = ServiceControllerStatus.Paused Then
+                ElseIf serviceController.Status = ServiceControllerStatus.Stopped Then
                     serviceController.Start()
+                    bStarted = True
+                ElseIf serviceController.Status = ServiceControllerStatus.Paused Then
+                    serviceController.Continue()
                     bStarted = True
                 End If
                 ' Reached only when reading Status succeeded, which means the service exists.
@@ -299,18 +302,19 @@ Public Class OpcServerController
         Try
             ' The service's ImagePath is compared with the installed executable.
             Dim regPath As String = "SYSTEM\CurrentControlSet\Services\" + Constants.OpcServerServiceName
-            Dim regService As RegistryKey = Registry.LocalMachine.OpenSubKey(regPath)
-            If regService IsNot Nothing Then
-                Dim objPath = regService.GetValue("ImagePath")
-                If objPath IsNot Nothing AndAlso TypeOf objPath Is String Then
-                    Dim sFilePath As String = Path.GetFullPath(CType(objPath, String))
-                    ' Both paths are normalized with GetFullPath, then compared ordinally and
-                    ' case-sensitively. An empty install path throws here and yields False.
-                    If Path.GetFullPath(FetchFilePath()).Equals(sFilePath) Then
-                        bIsPathCorrect = True
+            Using regService As RegistryKey = Registry.LocalMachine.OpenSubKey(regPath)
+                If regService IsNot Nothing Then
+                    Dim objPath = regService.GetValue("ImagePath")
+                    If objPath IsNot Nothing AndAlso TypeOf objPath Is String Then
+                        Dim sFilePath As String = Path.GetFullPath(CType(objPath, String))
+                        ' Both paths are normalized with GetFullPath, then compared ordinally and
+                        ' case-sensitively. An empty install path throws here and yields False.
+                        If Path.GetFullPath(FetchFilePath()).Equals(sFilePath) Then
+                            bIsPathCorrect = True
+                        End If
                     End If
                 End If
-            End If
+            End Using
         Catch
         End Try
 
