@@ -49,6 +49,8 @@ Public Class FormPanelMain
     End Get
   End Property
 
+  Private Declare Function DeleteObject Lib "gdi32.dll" (hObject As IntPtr) As Boolean
+
 
   Private Sub ImageLinkLabel1_LinkClicked(sender As Object, e As EventArgs) Handles lnkApexDataDownload.LinkClicked
     DortaTra.WpfForms.ApexZ.ApexDataDownload.DownloadData(AppInfo.MainForm)
@@ -63,11 +65,16 @@ Public Class FormPanelMain
     Dim mIconSource As System.Windows.Media.Imaging.BitmapSource
     ' The WPF import dialog takes a BitmapSource, so the GDI+ bitmap is converted through its
     ' HBITMAP and scaled to 96 x 96 pixels.
-    mIconSource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(
-                                  mIcon.GetHbitmap(),
-                                  IntPtr.Zero,
-                                  System.Windows.Int32Rect.Empty,
-                                  System.Windows.Media.Imaging.BitmapSizeOptions.FromWidthAndHeight(96, 96))
+    Dim hBitmap As IntPtr = mIcon.GetHbitmap()
+    Try
+      mIconSource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(
+                                    hBitmap,
+                                    IntPtr.Zero,
+                                    System.Windows.Int32Rect.Empty,
+                                    System.Windows.Media.Imaging.BitmapSizeOptions.FromWidthAndHeight(96, 96))
+    Finally
+      DeleteObject(hBitmap)
+    End Try
     DortaTra.WpfForms.ApexZ.ImportLSDxFile.GetFileNameAndImport(AppInfo.MainForm, mIconSource)
 
   End Sub
