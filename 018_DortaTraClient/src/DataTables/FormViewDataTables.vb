@@ -363,9 +363,13 @@ Public Class FormViewDataTables
     ''' BuildConfigList.
     ''' </summary>
     Private Sub DataTableServices_AddedDataTable(ByVal sender As Object, ByVal e As EventArgsDataTable)
+        ' Private tables follow the same visibility rule as BuildConfigList.
+        Dim currentUser As ConfigUser = DortaTra.Database.Database.UserServices.CurrentUser
         If e IsNot Nothing _
         AndAlso e.DataTable IsNot Nothing _
-        AndAlso ListViewItemTag.IndexOf(e.DataTable, Me.lstConfigs) < 0 Then
+        AndAlso ListViewItemTag.IndexOf(e.DataTable, Me.lstConfigs) < 0 _
+        AndAlso (e.DataTable.IsPublic OrElse (currentUser IsNot Nothing AndAlso _
+            (currentUser.Authority.CompareTo(UserAuthorities.Admin) >= 0 OrElse currentUser.UserID = e.DataTable.OwnerID))) Then
             'Add new item.
             Me.AddConfig(e.DataTable)
 
