@@ -408,7 +408,7 @@ Namespace DataCollection.RealTime
                                                       Return match.Success
                                                   End Function).Where(Function(param)
                                                                           'Confirm it is numeric value
-                                                                          Return IsNumeric(param.Value)
+                                                                          Return Integer.TryParse(param.Value, Nothing)
                                                                       End Function).Select(Function(param)
                                                                                                 'Add locations from the driver to be the results
                                                                                                 Return Integer.Parse(param.Value)
