@@ -27,7 +27,7 @@ Public Structure DataCollectionType
 #Region "Traditional Fields Public Properties"
     ''' <summary>
     ''' A default instance of the structure skips the constructor and leaves this Nothing, and Name,
-    ''' GetHashCode and Equals all dereference it.
+    ''' GetHashCode and Equals then treat it as None.
     ''' </summary>
     Private m_sType As String
 #End Region
@@ -67,7 +67,7 @@ Public Structure DataCollectionType
 
             ' Matching is ordinal and case sensitive, so "downloaded" is not Downloaded and falls
             ' through to the exception below.
-            If m_sType.Equals(DataCollectionTypeStrings.None) = True OrElse m_sType.Length <= 0 Then Return Core.Strings.DataCollectionTypeNone
+            If String.IsNullOrEmpty(m_sType) OrElse m_sType.Equals(DataCollectionTypeStrings.None) = True Then Return Core.Strings.DataCollectionTypeNone
             If m_sType.Equals(DataCollectionTypeStrings.Downloaded) = True Then Return Core.Strings.DataCollectionTypeDownloaded
             If m_sType.Equals(DataCollectionTypeStrings.Continuous) = True Then Return Core.Strings.DataCollectionTypeContinuous
 
@@ -81,13 +81,13 @@ Public Structure DataCollectionType
     ''' <returns>A unique hash code for this item</returns>
     Public Overrides Function GetHashCode() As Integer
         ' Built from the same string that Equals compares, so equal types always hash equally.
-        Return m_sType.GetHashCode
+        Return If(m_sType, String.Empty).GetHashCode
     End Function
 
     ''' <summary>Determine if two object are equal</summary>
     ''' <param name="typeCollection">The object to test for equality</param>
     Public Overloads Function Equals(ByVal typeCollection As DataCollectionType) As Boolean
-        Return m_sType.Equals(typeCollection.m_sType)
+        Return String.Equals(If(m_sType, String.Empty), If(typeCollection.m_sType, String.Empty))
     End Function
 
     ''' <summary>Determine if two object are equal</summary>
