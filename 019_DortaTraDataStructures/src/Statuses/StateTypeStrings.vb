@@ -208,7 +208,7 @@ Namespace Statuses
       Get
         Dim res As Global.Bribelio.Core.Resources.Resource(Of String) = Nothing
         ' On a miss TryGetValue leaves res as Nothing, which selects the fallback below.
-        s_colResourceNames.TryGetValue(m_sType, res)
+        s_colResourceNames.TryGetValue(If(m_sType, String.Empty), res)
 
         If Not IsNothing(res) Then
           Return res.FetchLocalizedValue
@@ -242,7 +242,7 @@ Namespace Statuses
     ''' </summary>
     Public Overloads Overrides Function GetHashCode() As Integer
       ' Must stay consistent with Equals: both use only the trimmed type string.
-      Return m_sType.GetHashCode
+      Return If(m_sType, String.Empty).GetHashCode
     End Function
 
     ''' <summary>
@@ -250,7 +250,7 @@ Namespace Statuses
     ''' </summary>
     Public Overloads Function Equals(ByVal typeState As StateType) As Boolean
       ' String.Equals(String) is ordinal and case-sensitive.
-      Return m_sType.Equals(typeState.m_sType)
+      Return String.Equals(If(m_sType, String.Empty), If(typeState.m_sType, String.Empty))
     End Function
 
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
