@@ -121,7 +121,7 @@ Namespace Statuses
     ''' </summary>
     Public Overloads Overrides Function GetHashCode() As Integer
       ' Must stay consistent with Equals: both use only the trimmed type string.
-      Return m_sType.GetHashCode
+      Return If(m_sType, String.Empty).GetHashCode
     End Function
 
     ''' <summary>
@@ -129,7 +129,7 @@ Namespace Statuses
     ''' </summary>
     Public Overloads Function Equals(ByVal typeStatus As StatusType) As Boolean
       ' String.Equals(String) is ordinal and case-sensitive.
-      Return m_sType.Equals(typeStatus.m_sType)
+      Return String.Equals(If(m_sType, String.Empty), If(typeStatus.m_sType, String.Empty))
     End Function
 
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
