@@ -127,7 +127,7 @@ Public Class DataTableServices
         ' data set list
         Try
             ' The data set list is saved first so data_set_list_id points at a stored list. A
-            ' failure here is only logged, and the table row is still updated.
+            ' failure here is logged, and the table row is not updated.
             With DataSetListServices.Items
                 ' An unknown list is added. A known list is written only if it changed or has
                 ' items removed.
@@ -139,6 +139,7 @@ Public Class DataTableServices
             End With
         Catch ex As System.Exception
             Logging.DiagnosticServices.Log(ex)
+            Return False
         End Try
 
         ' execute
