@@ -114,9 +114,7 @@ Public Class GraphCollection
 
     Public Sub CopyTo(ByVal array As System.Array, ByVal iArrayIndex As Integer) Implements System.Collections.ICollection.CopyTo
         If m_hashConfigs Is Nothing Then Return
-        ' Hashtable.CopyTo writes DictionaryEntry pairs, so the target array must accept
-        ' DictionaryEntry, not ConfigGraph.
-        m_hashConfigs.CopyTo(array, iArrayIndex)
+        m_hashConfigs.Values.CopyTo(array, iArrayIndex)
     End Sub
     Public ReadOnly Property IsSynchronized() As Boolean Implements System.Collections.ICollection.IsSynchronized
         Get
