@@ -167,9 +167,7 @@ Namespace ParticleStandards
         Public Sub CopyTo(array As Array, iArrayIndex As Integer) Implements ICollection.CopyTo
 
             If m_hashConfigs IsNot Nothing Then
-                ' Hashtable.CopyTo writes DictionaryEntry key/value pairs, so the target array
-                ' must accept DictionaryEntry elements.
-                Call m_hashConfigs.CopyTo(array, iArrayIndex)
+                Call m_hashConfigs.Values.CopyTo(array, iArrayIndex)
             End If
 
         End Sub
