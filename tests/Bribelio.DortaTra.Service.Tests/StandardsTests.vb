@@ -66,6 +66,8 @@ Public Class StandardsTests
         Assert.True(cls51.CompareTo(ClassLevelIso14644_1.Class5) > 0 AndAlso ClassLevelIso14644_1.Class5.CompareTo(cls51) < 0)
         Assert.Same(ClassLevel.OutOfRange, iso.Classify(RoomStatus.AtRest, Size(0.5), 10000000000.0))
         Assert.Same(ClassLevel.CannotClassify, iso.Classify(RoomStatus.AtRest, DataTypes.SampleTime, 1))
+        ' Below the class 1 limit of 10 per m³ at 0.1 µm the room is class 1, never below.
+        Assert.Equal("1.0", iso.Classify(RoomStatus.AtRest, Size(0.1), 5).Type)
 
         Dim iso15 As New StdRulesIso14644_1_2015()
         Assert.Equal(3520.0, iso15(ClassLevelIso14644_1_2015.Class5, RoomStatus.AtRest, Size(0.5)))
@@ -76,7 +78,7 @@ Public Class StandardsTests
         Assert.Equal(1, iso15.MinLocations(Nothing, RoomAirFlow.Unidirectional, 2))
         Assert.Equal(3, iso15.MinLocations(Nothing, RoomAirFlow.Unidirectional, 5))
         Assert.Equal(27, iso15.MinLocations(Nothing, RoomAirFlow.Unidirectional, 1000))
-        Assert.Equal(40, iso15.MinLocations(Nothing, RoomAirFlow.Unidirectional, 1500))
+        Assert.Equal(41, iso15.MinLocations(Nothing, RoomAirFlow.Unidirectional, 1500))
         Assert.Equal(1, iso15.MinRoomSamples(Nothing, RoomAirFlow.Unidirectional, 1000, 27))
         Assert.Equal(0.20066, iso15.MinSampleVolume(ClassLevelIso14644_1_2015.Class5, RoomStatus.AtRest, Size(0.5)), 5)
         ' The room class keeps the higher of two sizes' classes.
@@ -84,6 +86,7 @@ Public Class StandardsTests
         Dim clsB As ClassLevel = iso15.Classify(RoomStatus.AtRest, Size(0.5), 40000)
         Assert.IsType(Of ClassLevelIso14644_1_2015)(clsA)
         Assert.Equal("6.1", clsB.Type)
+        Assert.Equal("1.0", iso15.Classify(RoomStatus.AtRest, Size(0.1), 5).Type)
         Assert.True(clsB.CompareTo(clsA) > 0 AndAlso clsA.CompareTo(clsB) < 0)
     End Sub
 
@@ -109,7 +112,7 @@ Public Class StandardsTests
         Assert.Equal("C", gmp03.Classify(RoomStatus.AtRest, Size(0.5), 300000).Type)
 
         Assert.Equal(3, gmp09.MinLocations(ClassLevelEuGmp.GradeB, RoomAirFlow.Unidirectional, 5))
-        Assert.Equal(40, gmp09.MinLocations(ClassLevelEuGmp.GradeB, RoomAirFlow.Unidirectional, 1500))
+        Assert.Equal(41, gmp09.MinLocations(ClassLevelEuGmp.GradeB, RoomAirFlow.Unidirectional, 1500))
         Assert.Equal(1, gmp09.MinRoomSamples(ClassLevelEuGmp.GradeB, RoomAirFlow.Unidirectional, 100, 5))
         Assert.Equal(1, gmp03.MinLocations(ClassLevelEuGmp.GradeB, RoomAirFlow.Unidirectional, 100))
         ' Volumes in ft³: grade A 1 m³; 20 particles at the limit with a 2 L floor; 2003 without floor.
@@ -140,6 +143,7 @@ Public Class StandardsTests
         Dim clsM As ClassLevel = fedM.Classify(RoomStatus.AtRest, Size(0.5), 1000)
         Assert.Equal(0, clsM.CompareTo(ClassLevelFederal209eMetric.ClassM3))
         Assert.Equal("M3.5", fedM.Classify(RoomStatus.AtRest, Size(0.5), 1001).Type)
+        Assert.Equal("M1.0", fedM.Classify(RoomStatus.AtRest, Size(0.5), 2).Type)
         Assert.Same(ClassLevel.OutOfRange, fedM.Classify(RoomStatus.AtRest, Size(0.5), 20000000))
 
         Dim fedF As New StdRulesFederal209eFeet()
