@@ -77,7 +77,7 @@ Public Class FormSelectLocation
             Dim locDet As LocationDetails = Nothing
             Dim sAssignedFormat As String = "Type: {0} Conn: {1} Address: {2}"
             Dim sAss As String = ""
-            For i As Integer = 1 To 999
+            For i As Integer = DortaTra.DataStructures.Locations.Constants.MinLocationID To DortaTra.DataStructures.Locations.Constants.MaxLocationID
                 Dim loc As DataStructures.Locations.ConfigLocation = DortaTra.Database.Locations.LocationServices.Items(i)
                 ' And binds tighter than Or, so this skips numbers with no location, and skips
                 ' used numbers unless used locations are both shown and allowed.

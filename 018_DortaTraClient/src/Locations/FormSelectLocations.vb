@@ -81,7 +81,7 @@ Public Class FormSelectLocations
       Dim i As Integer
       ' Location numbers run from 1 to 999. Unconfigured numbers are skipped, and each number is
       ' shown padded, e.g. 7 as "007".
-      For i = 1 To 999
+      For i = DortaTra.DataStructures.Locations.Constants.MinLocationID To DortaTra.DataStructures.Locations.Constants.MaxLocationID
          Dim cfgLoc As lnqs.Locations.ConfigLocation = lndb.Locations.LocationServices.Items(i)
          If Not cfgLoc Is Nothing Then
             Dim nodItem As New ListViewItem(i.ToString("000"))

@@ -454,7 +454,7 @@ Namespace Locations
             sprLocations.SuspendLayout()
 
             ' For each location in the location database.
-            For iLocationID As Integer = 1 To 999
+            For iLocationID As Integer = DortaTra.DataStructures.Locations.Constants.MinLocationID To DortaTra.DataStructures.Locations.Constants.MaxLocationID
 
                 ' Get location.
                 Dim lctLoad As DortaTra.DataStructures.Locations.ConfigLocation = DortaTra.Database.Locations.LocationServices.Items(iLocationID)

@@ -88,7 +88,7 @@ Public Class FormSetupDriverLorledorAmcManifoldController
             Dim locationID As Integer = CInt(lvwItem.Tag)
 
             ' IDs outside 1 to 999 open the picker at location 1 instead.
-            If locationID < 1 OrElse locationID > 999 Then
+            If locationID < DortaTra.DataStructures.Locations.Constants.MinLocationID OrElse locationID > DortaTra.DataStructures.Locations.Constants.MaxLocationID Then
                 locationID = 1
             End If
 

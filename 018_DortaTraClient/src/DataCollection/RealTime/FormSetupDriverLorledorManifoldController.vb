@@ -91,7 +91,7 @@ Public Class FormSetupDriverLorledorManifoldController
             ' open location form
             Dim idLocation As Integer = CInt(itmPosition.Tag)
             ' Ids outside 1 to 999 are passed to the selector as 1.
-            If (idLocation < 1) OrElse (idLocation > 999) Then idLocation = 1
+            If (idLocation < DortaTra.DataStructures.Locations.Constants.MinLocationID) OrElse (idLocation > DortaTra.DataStructures.Locations.Constants.MaxLocationID) Then idLocation = 1
 
             Using frmLoc As New FormSelectLocation
             If frmLoc Is Nothing Then Return

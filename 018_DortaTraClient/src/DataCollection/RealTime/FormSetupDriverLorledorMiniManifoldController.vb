@@ -327,7 +327,7 @@ Public Class FormSetupDriverLorledorMiniManifoldController
     'get the location currently mapped to this postion
     Dim iLocationID As Integer = DirectCast(itmSel.Tag, Integer)
     ' Location IDs outside 1 to 999 (e.g. the default 0 for position 1) start the selector at 1.
-    If iLocationID < 1 OrElse iLocationID > 999 Then iLocationID = 1
+    If iLocationID < DortaTra.DataStructures.Locations.Constants.MinLocationID OrElse iLocationID > DortaTra.DataStructures.Locations.Constants.MaxLocationID Then iLocationID = 1
 
     Using frm As New Client.Locations.FormSelectLocation
     If frm Is Nothing Then Return

@@ -295,7 +295,7 @@ Namespace DataCollection.RealTime
             cfgContact.Enabled = True
             ' The first number from 1 to 999 that no contact's LocationID uses becomes the
             ' LocationID. Driver parameters are not checked here.
-            For locationNum As Integer = 1 To 999
+            For locationNum As Integer = DortaTra.DataStructures.Locations.Constants.MinLocationID To DortaTra.DataStructures.Locations.Constants.MaxLocationID
                 Dim existingContact As DataStructures.Instrumentation.Drivers.ConfigInstrumentContact
                 existingContact = DortaTra.Database.Instrumentation.InstrumentContactServices.InstrumentContacts.Cast(Of DataStructures.Instrumentation.Drivers.ConfigInstrumentContact)().FirstOrDefault(Function(c) c.LocationID = locationNum)
 
@@ -425,7 +425,7 @@ Namespace DataCollection.RealTime
                                           End If
                                       End Sub)
             'Check for first available location
-            For locationNum As Integer = 1 To 999
+            For locationNum As Integer = DortaTra.DataStructures.Locations.Constants.MinLocationID To DortaTra.DataStructures.Locations.Constants.MaxLocationID
                 'exit loop when available location is found
                 If Results.ContainsKey(locationNum) = False Then
                     NoLocationFound = locationNum
