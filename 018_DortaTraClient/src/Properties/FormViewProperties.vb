@@ -543,10 +543,10 @@ Namespace Properties
 
             ' Get unit
             If propertyKey.Equals("summation_volume_unit") Then
-                ' Summation volume unit is stored as an integer unit type ID with 14 when none is
+                ' Summation volume unit is stored as an integer unit type ID with MetersCubed when none is
                 ' stored; SavePropertyUnits uses the same fallback, so the two must change
                 ' together.
-                Dim unitvalue As Integer = 14
+                Dim unitvalue As Integer = DortaTra.DataStructures.DataSets.UnitTypeID.MetersCubed
                 unitvalue = PropertyManager.Get(propertyKey, unitvalue)
                 defUnit = New DortaTra.DataStructures.DataSets.Units(DortaTra.Database.DataSets.UnitServices.TypeIDToTypeString(CType(unitvalue, DortaTra.DataStructures.DataSets.UnitTypeID)))
             Else
@@ -674,7 +674,7 @@ Namespace Properties
             Dim sumVolumeUnit As Integer
 
             If sPropKey.Equals("summation_volume_unit") Then
-                sumVolumeUnit = 14
+                sumVolumeUnit = DortaTra.DataStructures.DataSets.UnitTypeID.MetersCubed
                 sumVolumeUnit = PropertyManager.Get(sPropKey, sumVolumeUnit)
                 curUnit = New DortaTra.DataStructures.DataSets.Units(DortaTra.Database.DataSets.UnitServices.TypeIDToTypeString(CType(sumVolumeUnit, DortaTra.DataStructures.DataSets.UnitTypeID)))
             Else
