@@ -364,7 +364,7 @@ Namespace DataTables
          Dim dp As DataPoint
 
          ' Default init
-         Dim dataStatus As New Status(CType(0, StatusBits)) ' We start with nothing
+         Dim dataStatus As New Status(StatusBits.None) ' We start with nothing
          For iCol As Integer = m_ctrlTable.ActiveSheet.Columns.Count - 1 To 1 Step -1
             m_ctrlTable.ActiveSheet.Columns(iCol).Tag = dataStatus
          Next
@@ -796,7 +796,7 @@ Namespace DataTables
 
             ' Add statistical info on status bits if there are flags
             ' First, find out which status bits are present in the data
-            Dim dataStatus As New Status(CType(0, StatusBits)) ' We start with nothing
+            Dim dataStatus As New Status(StatusBits.None) ' We start with nothing
             For index As Integer = 1 To m_cfgTable.DataSetList.Items.Count
                dataStatus = New Status(dataStatus.Value Or CType(.Columns(index).Tag, Status).Value)
             Next
