@@ -23,12 +23,8 @@ Public Class ViewLinkNavigator
 #Region "Members used for Navigation"
 
   Private m_lnkCurrent As ViewLink = Nothing
-  ''' <summary>
-  ''' The capacity of 10 matches MaxBackLinks and MaxForwardLinks, but those constants are not read
-  ''' here, so a change must be made in both places.
-  ''' </summary>
-  Private m_qBackLinks As New FixedDeque(10)
-  Private m_qForwardLinks As New FixedDeque(10)
+  Private m_qBackLinks As New FixedDeque(MaxBackLinks)
+  Private m_qForwardLinks As New FixedDeque(MaxForwardLinks)
 
   Private m_bIsInvokingLink As Boolean = False
 
