@@ -256,9 +256,9 @@ Public Class FormMain
             OrElse e.Control Is Me.m_toolStrip _
             OrElse e.Control Is Me.m_statusStrip _
             OrElse e.Control Is Me.m_ctlLinkRoadmap Then
-            ' CancelControlEventArgs is cast to CancelEventArgs to cancel. Cancelling keeps the
-            ' container and strips at their own font when the form's font changes.
-            CType(e, ComponentModel.CancelEventArgs).Cancel = True
+            ' Cancelling keeps the container and strips at their own font when the form's font
+            ' changes.
+            e.Cancel = True
         End If
     End Sub
 

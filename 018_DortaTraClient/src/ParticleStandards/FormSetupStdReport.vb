@@ -205,7 +205,7 @@ Public Class FormSetupStdReport
 
             colItems.Sort()
             ' loop through all standard data types and add them to a checked list
-            For Each itemObj As Object In CType(colItems, IEnumerable)
+            For Each itemObj As Object In colItems
                 Dim item3 As DataType = CType(itemObj, DataType)
                 selected = Not m_cfgReport.ParticleSizes.GetByDataType(item3) Is Nothing
                 lstParticleSizes.Items.Add(item3, selected)
@@ -643,7 +643,7 @@ Public Class FormSetupStdReport
 
         colItems.Sort()
         ' loop through all standard data types and add them to a checked list
-        For Each item As Object In CType(colItems, IEnumerable)
+        For Each item As Object In colItems
             Dim item3 As DataType = CType(item, DataType)
             Dim selected As Boolean = Not m_cfgReport.ParticleSizes.GetByDataType(item3) Is Nothing
             lstParticleSizes.Items.Add(item3, selected)
