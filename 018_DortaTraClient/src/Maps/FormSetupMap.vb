@@ -58,8 +58,7 @@ Public Class FormSetupMap
         s = Strings.ViewableByPublic
         cmbViewRights.Items.Add(New ComboBoxItem(s, True))
         cmbViewRights.EndUpdate()
-        Dim index2 As Integer = ComboBoxItem.FindItem(m_cfgMap.IsPublic, cmbViewRights)
-        cmbViewRights.SelectedIndex = index2
+        cmbViewRights.SelectedIndex = ComboBoxItem.FindItem(m_cfgMap.IsPublic, cmbViewRights)
 
         ' Determine if security changes may be made by user:
         ' -------------------------------------------------
