@@ -93,8 +93,8 @@ Partial Public Class FormSetupAutoMaintenance
         Dim bitProperty As Boolean
         Dim quip As String
         Dim item As ComboBoxItem
-        Dim time1 As Integer
-        Dim time2 As Integer
+        Dim newExpireTime As Integer
+        Dim oldExpireTime As Integer
 
         'To ensure User validation when called from the Main menu/advanced
         Me.DialogResult = DialogResult.None
@@ -125,30 +125,30 @@ Partial Public Class FormSetupAutoMaintenance
         End If
 
         ' Used when the combo has no selection.
-        time1 = DatabaseWindowServices.AutoMaintenance.DefaultExpireTime
+        newExpireTime = DatabaseWindowServices.AutoMaintenance.DefaultExpireTime
 
         If cmbExpireTime.SelectedIndex >= 0 Then
             item = DirectCast(cmbExpireTime.SelectedItem, ComboBoxItem)
             If Not item Is Nothing AndAlso Not item.Data Is Nothing Then
-                time1 = DirectCast(item.Data, Integer)
+                newExpireTime = DirectCast(item.Data, Integer)
             End If
         End If
 
-        time2 = PropertyManager.Get("db_auto_expire_older_than", DatabaseWindowServices.AutoMaintenance.DefaultExpireTime)
+        oldExpireTime = PropertyManager.Get("db_auto_expire_older_than", DatabaseWindowServices.AutoMaintenance.DefaultExpireTime)
 
-        If (time1 <> time2) Then
+        If (newExpireTime <> oldExpireTime) Then
 
             changed = True
 
-            PropertyManager.Set("db_auto_expire_older_than", time1)
+            PropertyManager.Set("db_auto_expire_older_than", newExpireTime)
 
             With New TimeSpanFormatter
                 .Format = TimeSpanFormatter.FormatType.LocalizedDays
                 'new
-                .TimeSpan = New TimeSpan(time1, 0, 0, 0)
+                .TimeSpan = New TimeSpan(newExpireTime, 0, 0, 0)
                 Dim newvalue As String = .ToString
                 'old
-                .TimeSpan = New TimeSpan(time2, 0, 0, 0)
+                .TimeSpan = New TimeSpan(oldExpireTime, 0, 0, 0)
                 Dim oldvalue As String = .ToString
                 quip = String.Format(Strings.LogDatabaseAutoExpireTimeChanged, oldvalue, newvalue)
                 LogServices.Write(Logging.LogEntryType.Modify, quip, False)
