@@ -1295,7 +1295,7 @@ Partial Public Class FormViewRealTime
             cfgContact.Pause = False
         End If
 
-        ' Coarse Hack to Update only Neptune when updating Sampling/Pause (108612) 
+        ' Coarse Hack to Update only Neptune when updating Sampling/Pause
         InstrumentContactServices.UpdateRACDrivers(True, cfgContact)
 
         ' log changes
@@ -1331,7 +1331,7 @@ Partial Public Class FormViewRealTime
         ' update and log changes
         cfgContact.Pause = bPause
 
-        ' Coarse Hack to Update only Neptune when updating Sampling/Pause (108612) 
+        ' Coarse Hack to Update only Neptune when updating Sampling/Pause
         InstrumentContactServices.UpdateRACDrivers(False, cfgContact)
 
         ' log changes
@@ -1695,8 +1695,8 @@ Partial Public Class FormViewRealTime
         ' DriverRt. The menu item is shown only for enabled contacts with an RtLorledorApexZ driver. The
         ' dialog is modal.
         Dim myDriver = ConnectionServices.GetIoConnectionsByType(ConnectionType.Websocket)(selCfgContact.ConnectionID).Drivers.GetByDriverID(selCfgContact.DriverID)
-        Dim myApexSnmpDriver = CType(myDriver, DriverRt)
-        Using myForm = New FormApexRealtimeStatus(myApexSnmpDriver)
+        Dim myApexDriver = CType(myDriver, DriverRt)
+        Using myForm = New FormApexRealtimeStatus(myApexDriver)
         myForm.ShowDialog()
         End Using
     End Sub
