@@ -46,9 +46,9 @@ Namespace Alarming
             ' A fault state is its plain-state ID plus 40. With bFault set, an ID of 2 becomes 42;
             ' with it cleared, 42 becomes 2. IDs already on the requested side are kept, and IDs
             ' from 31 to 39 pass through unchanged either way.
-            If (bFault AndAlso (CInt(iAlarmStatusID) <= 30)) Then
+            If (bFault AndAlso (iAlarmStatusID <= AlarmStatusID.Alarm)) Then
                 iAlarmStatusID = CType(CInt(iAlarmStatusID) + 40, AlarmStatusID)
-            ElseIf (Not bFault AndAlso (CInt(iAlarmStatusID) >= 40)) Then
+            ElseIf (Not bFault AndAlso (iAlarmStatusID >= AlarmStatusID.FaultNone)) Then
                 iAlarmStatusID = CType(CInt(iAlarmStatusID) - 40, AlarmStatusID)
             End If
 
@@ -74,7 +74,7 @@ Namespace Alarming
         Public Function InFault() As Boolean
             ' Every ID of 40 or more counts as a fault, matching the offset added by the fault
             ' constructor.
-            Return (CInt(m_iAlarmStatusID) >= 40)
+            Return (m_iAlarmStatusID >= AlarmStatusID.FaultNone)
         End Function  '  InFault
 
 
