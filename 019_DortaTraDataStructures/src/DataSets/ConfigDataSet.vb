@@ -84,7 +84,7 @@ Namespace DataSets
         Public Function Contains(ByVal config As ConfigDataSet) As Boolean
             If config Is Nothing Then
                 Return False
-            ElseIf config.DataSetID = -1 Then
+            ElseIf config.DataSetID = ConfigDataSet.InvalidDataSetID Then
                 Return Me.ContainsDataSetKey(config.DataSetKey)
             Else
                 Return m_dictionaryItemsByID.ContainsKey(config.DataSetID)
