@@ -21,18 +21,18 @@ Public Class InstrumentCollection
 
 		If hashInstruments IsNot Nothing Then
 			Dim instrument As ConfigInstrument
-			Dim dctnry As DictionaryEntry
+			Dim entry As DictionaryEntry
 
 			' Source keys are ignored and each value is re-keyed by its own InstrumentID. Two
 			' values sharing an ID make Hashtable.Add throw here, unlike Add below, which returns
 			' False.
-			For Each dctnry In hashInstruments
-				instrument = dctnry.Value
+			For Each entry In hashInstruments
+				instrument = entry.Value
 
 				If instrument IsNot Nothing Then
 					m_hashConfigs.Add(instrument.InstrumentID, instrument)
 				End If
-			Next dctnry
+			Next entry
 		End If
 	End Sub
 
