@@ -731,7 +731,7 @@ Namespace Graphs
                        CInt(cfgLine.Axis).ToString & ", " & _
                        CInt(cfgLine.LineType).ToString & ", " & _
                        CInt(cfgLine.LineStyle).ToString & ", " & _
-                       CInt(cfgLine.LineWidth).ToString & ", " & _
+                       cfgLine.LineWidth.ToString & ", " & _
                        Database.DatabaseServices.DB.Main.Convert.FloatToSql(cfgLine.LineValue) & ", " & _
                        Database.DatabaseServices.DB.Main.Convert.StringToSql(cfgLine.Param1) & ")"
                 Database.DatabaseServices.DB.Main.SqlExecute(sSql)
@@ -755,7 +755,7 @@ Namespace Graphs
                        " axis = " & CInt(cfgLine.Axis).ToString & "," & _
                        " type = " & CInt(cfgLine.LineType).ToString & "," & _
                        " line_style = " & CInt(cfgLine.LineStyle).ToString & "," & _
-                       " line_width = " & CInt(cfgLine.LineWidth).ToString & "," & _
+                       " line_width = " & cfgLine.LineWidth.ToString & "," & _
                        " line_value = " & Database.DatabaseServices.DB.Main.Convert.FloatToSql(cfgLine.LineValue) & "," & _
                        " param1 = " & Database.DatabaseServices.DB.Main.Convert.StringToSql(cfgLine.Param1) & _
                        " WHERE" & _
