@@ -119,8 +119,7 @@ Public Class StdRulesIso14644_1
             'Rule 1a:
             'N = sqrt(area) rounded up. 
 
-            Dim i = System.Math.Max(CInt(Math.RoundUp(System.Math.Sqrt(dRoomArea) - 0.001)), 1)   'eg. 1.000000000001 should still round to 1
-            Return i
+            Return System.Math.Max(CInt(Math.RoundUp(System.Math.Sqrt(dRoomArea) - 0.001)), 1)   'eg. 1.000000000001 should still round to 1
         End Get
     End Property
 
@@ -159,8 +158,7 @@ Public Class StdRulesIso14644_1
             ' floor.
             Dim dVolume_L = Math.RoundToDecimalPlace(System.Math.Max((20 / dConcentration * 1000), 2), 3)  'the liters of air needed to sample so that you expect 20 hits
             ' 5.682 times 0.03531466672 gives 0.2007.
-            Dim dVolume_m3 = dVolume_L * 0.03531466672
-            Return dVolume_m3
+            Return dVolume_L * Global.DortaTra.DataStructures.DataSets.UnitsScale.L_To_Ft3
         End Get
     End Property
 
