@@ -190,7 +190,7 @@ Namespace ParticleStandards
                 ' × 0.03531466672 liters into ft³: a limit of 3520 gives 20 / 3520 × 1000 = 5.68 L
                 ' = 0.2007 ft³. A limit of 0 gives infinity, because this is Double division and
                 ' does not throw.
-                Return 20 / Me.ConcentrationLimit(clsLevel, iRoomStatus, typeParticleSize) * 1000 * 0.03531466672
+                Return 20 / Me.ConcentrationLimit(clsLevel, iRoomStatus, typeParticleSize) * 1000 * DataStructures.DataSets.UnitsScale.L_To_Ft3
             End Get
         End Property
 

@@ -167,7 +167,7 @@ Namespace ParticleStandards.EU
                 If (ClassLevelEuGmp.GradeA.Equals(clsLevel)) Then
 
                     ' This amount represents 1 cubic meter in units of cubic feet
-                    Return 35.31466672
+                    Return DataStructures.DataSets.UnitsScale.M3_To_Ft3
 
                 Else : Dim ci As Double = MyBase.ConcentrationLimit(clsLevel, iRoomStatus, typeParticleSize)
                     ' Zero limits, and the -1 returned when no table exists, fall back to the
@@ -181,7 +181,7 @@ Namespace ParticleStandards.EU
                         ' of 2, rounded to 3 places and then converted to cubic feet. For example,
                         ' ci 3,520 gives 5.682 L, about 0.2007 ft³. For ci 352,000 the result is
                         ' 0.057 L, which is raised to 2 L, about 0.0706 ft³.
-                        Return Math.RoundToDecimalPlace(Max(20.0# / ci * 1000.0#, 2.0#), 3) * 0.03531466672
+                        Return Math.RoundToDecimalPlace(Max(20.0# / ci * 1000.0#, 2.0#), 3) * DataStructures.DataSets.UnitsScale.L_To_Ft3
                     End If
                 End If
             End Get

@@ -143,7 +143,7 @@ Namespace ParticleStandards.Federal
                 Dim dLocations As Double
 
                 ' The room area arrives in m² and is converted to ft² here.
-                dArea = dRoomArea * 10.76391042  'square feet in 1 square meter 
+                dArea = dRoomArea * DataStructures.DataSets.UnitsScale.M2_To_Ft2  'square feet in 1 square meter 
 
                 dClassLevel = 0
                 If clsLevel Is Nothing = False Then
@@ -279,7 +279,7 @@ Namespace ParticleStandards.Federal
 
             ' Dividing by ft³ per m³ turns a per-m³ input into per ft³. For example, 3530 per m³
             ' at 0.5 µm gives 99.96 per ft³, which is Class 100.
-            Dim dClassLevel As Double = dConcentration / 35.31466672
+            Dim dClassLevel As Double = dConcentration / DataStructures.DataSets.UnitsScale.M3_To_Ft3
 
             'Particles greater than 0.5 microns
             '   C(as stated in standard)/ML * (Sm/0.5)**2.2 =

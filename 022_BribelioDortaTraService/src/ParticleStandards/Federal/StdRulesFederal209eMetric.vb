@@ -170,7 +170,7 @@ Public Class StdRulesFederal209eMetric
             ' 35.31466672 is the number of cubic feet in a cubic meter, so a limit of 1000 becomes
             ' 28.32 and the volume 20 / 28.32 = 0.706. A limit below 0.001, including the -1 for
             ' an unknown pair, is raised to 0.001, giving 20000.
-            dConcentration = dConcentration / 35.31466672
+            dConcentration = dConcentration / Global.DortaTra.DataStructures.DataSets.UnitsScale.M3_To_Ft3
             'Sample size for each location is not less than the reciprocal of the critaria times 0.35, but not less 
             'than 100 liters, but the sample size may need to be increased if acceptable counting occurs
             'Air sample volume must be adequate to permit statistically valid counting, and not less than 1 cubic
