@@ -81,10 +81,10 @@ namespace Bribelio.Instrumentation.Modbus.Packets
 			//  ---------------------
 			//  length =         5 bytes
 			//
-			if (binary.ByteCount < 5)
+			if (binary.ByteCount < ByteLength)
 			{ return new ReceiveModbusPacketResult<ReadBitsRequestPacket>(binary, PacketError.Incomplete, Strings.ReceivedModbusPacketIsIncomplete); }
 			// A request has a fixed length, so extra bytes make it Invalid rather than Incomplete.
-			if (binary.ByteCount > 5)
+			if (binary.ByteCount > ByteLength)
 			{ return new ReceiveModbusPacketResult<ReadBitsRequestPacket>(binary, PacketError.Invalid, Strings.ReceivedModbusPacketIsTooLong); }
 
 			//	function code:   1 byte
