@@ -263,8 +263,7 @@ namespace QuaveTix.ViewModels
     /// </summary>
     protected override async Task<bool> DiscardData()
     {
-      var loaded = await LoadData();
-      return loaded;
+      return await LoadData();
     }
 
     protected override async Task<Calibration> GetCalibration() => await Instrument.GetCalibration();
@@ -351,8 +350,7 @@ namespace QuaveTix.ViewModels
     protected override async Task<InstrumentConfigResults> SaveConfig()
     {
       var newConfig = GetConfig();
-      var newConfigResult = await Instrument.UpdateConfig(newConfig);
-      return newConfigResult;
+      return await Instrument.UpdateConfig(newConfig);
     }
 
     /// <summary>
