@@ -12,18 +12,18 @@ namespace QuaveTix.ViewModels
         /// </summary>
         public int TimeZoneInfoToApexZTimeZone(TimeZoneInfo timeZone)
         {
-            TimeSpan offet = timeZone.BaseUtcOffset;
+            TimeSpan offset = timeZone.BaseUtcOffset;
             int newTimezoneSetting;
 
             // The offset is encoded as hours*100 plus minutes with the sign carried through.
             // UTC-03:30 gives -330, and UTC+05:30 gives 530.
-            if (offet.Hours < 0)
+            if (offset.Hours < 0)
             {
-                newTimezoneSetting = offet.Hours * 100 - Math.Abs(offet.Minutes);
+                newTimezoneSetting = offset.Hours * 100 - Math.Abs(offset.Minutes);
             }
             else
             {
-                newTimezoneSetting = offet.Hours * 100 + offet.Minutes;
+                newTimezoneSetting = offset.Hours * 100 + offset.Minutes;
             }
 
             return newTimezoneSetting;
