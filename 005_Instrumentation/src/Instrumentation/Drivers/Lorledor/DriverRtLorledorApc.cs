@@ -105,7 +105,7 @@ public class DriverRtLorledorApc : DriverRtModbus
 		msgCmdID = LorledorStarModbusMsgCommandID.GetDeviceInfo;
 		// The device-info read decides the model, map version and firmware that every later init
 		// step depends on, so it is the only command queued at start.
-		QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+		QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
 		             (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2,
 		             m_delResponseDeviceInfo, m_delTimeoutRestart);
 		
@@ -117,7 +117,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         LorledorStarModbusMsgCommandID msgCmdID;
 
         msgCmdID = LorledorStarModbusMsgCommandID.InstrumentStartValidating;
-        QueueMessageToFront(m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+        QueueMessageToFront(m_msgBuilder.BuildMessage(msgCmdID),
         				    (int)msgCmdID, 0, MaxRetries, TimeoutMedium,
         				    null, m_delTimeoutRestart);
     }
@@ -127,7 +127,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         LorledorStarModbusMsgCommandID msgCmdID;
 
         msgCmdID = LorledorStarModbusMsgCommandID.InstrumentStopValidating;
-        QueueMessageToFront(m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+        QueueMessageToFront(m_msgBuilder.BuildMessage(msgCmdID),
         				    (int)msgCmdID, 0, MaxRetries, TimeoutMedium,
         				    null, m_delTimeoutRestart);
     }
@@ -145,52 +145,52 @@ public class DriverRtLorledorApc : DriverRtModbus
 			return;
 		
 		msgCmdID = LorledorStarModbusMsgCommandID.SetModeRemote;
-		QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+		QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
         			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium, m_delResponseInit,
         			 m_delTimeoutRestart);
 
 		msgCmdID = LorledorStarModbusMsgCommandID.InstrumentStop; 
-		QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+		QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
         			 (int)msgCmdID, TimeoutMedium, MaxRetries, TimeoutMedium,
         			 null, m_delTimeoutRestart);
 
         msgCmdID = LorledorStarModbusMsgCommandID.GetDataEnables; 
-        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
         			 (int)msgCmdID, TimeoutMedium/2, MaxRetries, TimeoutMedium/2, m_delResponseInit,
         			 m_delTimeoutRestart);
 
         msgCmdID = LorledorStarModbusMsgCommandID.GetDataTypes; 
-        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
         			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, m_delResponseInit,
         			 m_delTimeoutRestart);
 		
         msgCmdID = LorledorStarModbusMsgCommandID.GetDataUnits; 
-        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
         			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, m_delResponseInit,
 			         m_delTimeoutRestart);
 		
         msgCmdID = LorledorStarModbusMsgCommandID.SetClockHigh; 
-        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, (short)0),
+        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID, (short)0),
         			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, m_delResponseInit,
 			         m_delTimeoutRestart);
 
         msgCmdID = LorledorStarModbusMsgCommandID.SetClockLow; 
-        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, (short)0),
+        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID, (short)0),
         			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         m_delTimeoutRestart);
 		
         msgCmdID = LorledorStarModbusMsgCommandID.SaveClock;
-        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
         			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, m_delResponseInit,
 			         m_delTimeoutRestart);
 
         msgCmdID = LorledorStarModbusMsgCommandID.SetInitialDelayHigh; 
-        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, (short)0),
+        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID, (short)0),
         			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         m_delTimeoutRestart);
 
         msgCmdID = LorledorStarModbusMsgCommandID.SetInitialDelayLow; 
-        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, (short)0),
+        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID, (short)0),
         			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         m_delTimeoutRestart);
         
@@ -208,7 +208,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         	value = Eval.IIf(m_OneSecondDataRecording, (short)ParamHoldTimeDefault, ExpressConvert.IntToShorts(int.Parse(param))[1]);
         }
         catch {}
-        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, value),
+        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID, value),
         			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         m_delTimeoutRestart);
 
@@ -218,7 +218,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         	value = Eval.IIf(m_OneSecondDataRecording, (short)ParamHoldTimeDefault, ExpressConvert.IntToShorts(int.Parse(param))[0]);
         }
         catch {}
-        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, value),
+        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID, value),
         			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         m_delTimeoutRestart);
 
@@ -233,7 +233,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         }
         catch {}
         msgCmdID = LorledorStarModbusMsgCommandID.SetSampleTimeHigh; 
-        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, value),
+        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID, value),
         			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         m_delTimeoutRestart);
 
@@ -243,7 +243,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         }
         catch {}
         msgCmdID = LorledorStarModbusMsgCommandID.SetSampleTimeLow; 
-        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, value),
+        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID, value),
         			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         m_delTimeoutRestart);
 
@@ -253,7 +253,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         if (m_msgBuilder.ModbusMapVersion >= 138 && m_cfgContact.LocationID <= 200)
         {
 	        msgCmdID = LorledorStarModbusMsgCommandID.GetLocationNameCount; 
-	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
 	        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2,
 	        			 m_delResponseInit, m_delTimeoutRestart);
 	
@@ -318,20 +318,20 @@ public class DriverRtLorledorApc : DriverRtModbus
         if (!m_ApplyLocationNumberWorkaround)
         {
 	        msgCmdID = LorledorStarModbusMsgCommandID.SetLocationNumber; 
-	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, Convert.ToInt16(m_cfgContact.LocationID)),
+	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID, Convert.ToInt16(m_cfgContact.LocationID)),
 	        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 		        		 m_delTimeoutRestart);
         }
         
         msgCmdID = LorledorStarModbusMsgCommandID.SaveAll; 
-        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
         			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         m_delTimeoutRestart);
         
         if (m_ApplyLocationNumberWorkaround)
         {
 	        msgCmdID = LorledorStarModbusMsgCommandID.SetLocationNumber; 
-	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, Convert.ToInt16(m_cfgContact.LocationID)),
+	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID, Convert.ToInt16(m_cfgContact.LocationID)),
 	        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 		        		 m_delTimeoutRestart);
         }
@@ -341,7 +341,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         if (!m_PortableUsage)
         {
 	        msgCmdID = LorledorStarModbusMsgCommandID.GetLocationNumber; 
-	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
 	        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, m_delResponseInit,
 	        			 m_delTimeoutRestart);
         }
@@ -350,7 +350,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         // step with it.
         m_RecordIndex = -1;
         msgCmdID = LorledorStarModbusMsgCommandID.SetDataIndex; 
-        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, m_RecordIndex),
+        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID, m_RecordIndex),
 					 (int)msgCmdID, TimeoutMedium/2, MaxRetries, TimeoutMedium/2, null,
 			         m_delTimeoutRestart);
         
@@ -358,7 +358,7 @@ public class DriverRtLorledorApc : DriverRtModbus
 		if (m_NumberOfBufferRecords > 0 && m_cfgContact.DataBufferDownloadEnabled && !m_OneSecondDataRecording)
 		{
 	        msgCmdID = LorledorStarModbusMsgCommandID.GetData; 
-	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
 	        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium,
 	        			 m_delResponseBufferDownload, m_delTimeoutRestart);
 		}
@@ -368,14 +368,14 @@ public class DriverRtLorledorApc : DriverRtModbus
 		if (m_OneSecondDataRecording && IsOneSecondDataUpdateEnabled())
 		{
 	        msgCmdID = LorledorStarModbusMsgCommandID.EnableOneSecondDataUpdate; 
-	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
 	        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         null);
 		}
 		else if (!m_OneSecondDataRecording && IsOneSecondDataUpdateEnabled())
 		{
 	        msgCmdID = LorledorStarModbusMsgCommandID.DisableOneSecondDataUpdate; 
-	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+	        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
 	        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 			         null);
 		}
@@ -383,7 +383,7 @@ public class DriverRtLorledorApc : DriverRtModbus
         // InstrumentStart is the last command queued, so its response moves the driver to sampling
         // only after all setup writes have been queued.
         msgCmdID = LorledorStarModbusMsgCommandID.InstrumentStart; 
-        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
         			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium,
         			 m_delResponseRunning, m_delTimeoutRestart);
 	}
@@ -464,12 +464,12 @@ public class DriverRtLorledorApc : DriverRtModbus
 		}
             
         msgCmdID = LorledorStarModbusMsgCommandID.InstrumentStop;
-        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID), 
+        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID), 
                      (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, 
                      m_delResponseStopping, m_delTimeoutStop);
 
 		msgCmdID = LorledorStarModbusMsgCommandID.SetModeLocal;
-		QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID), 
+		QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID), 
 		             (int)msgCmdID, TimeoutMedium, MaxRetries, TimeoutMedium/2, 
 		             m_delResponseStopping, m_delTimeoutStop);
     }
@@ -820,7 +820,7 @@ public class DriverRtLorledorApc : DriverRtModbus
                     else
                     {
                         msgCmdID = LorledorStarModbusMsgCommandID.GetSerialNumber;
-                        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+                        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
                                          (int)msgCmdID, 15000, MaxRetries, TimeoutMedium/2, m_delResponseRunning,
                                          m_delTimeoutRestart);
                     }
@@ -832,7 +832,7 @@ public class DriverRtLorledorApc : DriverRtModbus
                 	if (m_statusContact.InstrumentID == ExpressConvert.ShortsToInt(arrDataRegRead[0], arrDataRegRead[1]))
                 	{
                         msgCmdID = LorledorStarModbusMsgCommandID.GetDeviceStatus;
-                        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+                        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
                                     (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, m_delResponseRunning,
                                     m_delTimeoutRestart);
                     }
@@ -863,7 +863,7 @@ public class DriverRtLorledorApc : DriverRtModbus
                         	DiagnosticServices.LogDebug(String.Format("Location {0} - New Data Flag set, retrieving latest record.", InstrumentContactConfig.LocationID));
                         	
 					        msgCmdID = LorledorStarModbusMsgCommandID.GetData;
-					        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+					        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
 					                    (int)msgCmdID, 0, MaxRetries, TimeoutMedium,
 					                    m_delResponseData, m_delTimeoutRestart);
 					                    
@@ -874,27 +874,27 @@ public class DriverRtLorledorApc : DriverRtModbus
 					   		{
 					   			DiagnosticServices.LogInfo(String.Format("Location {0} - Attempting to update instrument clock.", InstrumentContactConfig.LocationID));
 						        msgCmdID = LorledorStarModbusMsgCommandID.InstrumentStop; 
-						        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+						        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
 						        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, m_delResponseStopping,
 						        			 m_delTimeoutRestart);	
 						        			 
 						        msgCmdID = LorledorStarModbusMsgCommandID.SetClockHigh; 
-						        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, (short)0),
+						        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID, (short)0),
 						        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, m_delResponseInit,
 						        			 m_delTimeoutRestart);
 						
 						        msgCmdID = LorledorStarModbusMsgCommandID.SetClockLow; 
-						        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID, (short)0),
+						        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID, (short)0),
 						        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, null,
 						        			 m_delTimeoutRestart);
 						        			 
 						        msgCmdID = LorledorStarModbusMsgCommandID.SaveClock;
-						        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+						        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
 						        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium/2, m_delResponseInit,
 						        			 m_delTimeoutRestart);
 						        			 
 						        msgCmdID = LorledorStarModbusMsgCommandID.InstrumentStart; 
-						        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+						        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
 						        			 (int)msgCmdID, 0, MaxRetries, TimeoutMedium, null,
 						        			 m_delTimeoutRestart);
 						     }
@@ -905,14 +905,14 @@ public class DriverRtLorledorApc : DriverRtModbus
 					        msgCmdID = LorledorStarModbusMsgCommandID.GetDeviceStatus;
 					        // In one-second mode the status is polled with 250 in place of the
 					        // half-sample value.
-					        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+					        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
 					                    (int)msgCmdID, 250, MaxRetries, TimeoutMedium/2,
 					                    m_delResponseRunning, m_delTimeoutRestart);
 						}
 						else
 						{
 					        msgCmdID = LorledorStarModbusMsgCommandID.GetDeviceStatus;
-					        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage((LorledorStarModbusMsgCommandID)msgCmdID),
+					        QueueMessage((DriverMsg)m_msgBuilder.BuildMessage(msgCmdID),
 					                    (int)msgCmdID, Convert.ToInt32(m_SampleTime/2*1000), MaxRetries, TimeoutMedium/2,
 					                    m_delResponseRunning, m_delTimeoutRestart);
 					    }
