@@ -219,13 +219,13 @@ namespace Instrumentation.Drivers.Lorledor
                     flArFlowRate /= 100.0f;
 
                 nDeviceRegAddress = ModbusConvert.PlcAddressToZeroBasedAddress(40001);
-                m_msgBuilder.ModbusMapVersion = (short) modbusMsg.ReadRegisters[nDeviceRegAddress];
+                m_msgBuilder.ModbusMapVersion = modbusMsg.ReadRegisters[nDeviceRegAddress];
 
                 nDeviceRegAddress = ModbusConvert.PlcAddressToZeroBasedAddress(40004);
-                m_siFirmwareVersion = (short) modbusMsg.ReadRegisters[nDeviceRegAddress];
+                m_siFirmwareVersion = modbusMsg.ReadRegisters[nDeviceRegAddress];
 
                 nDeviceRegAddress = ModbusConvert.PlcAddressToZeroBasedAddress(40024);
-                m_siRecordCount = (short) modbusMsg.ReadRegisters[nDeviceRegAddress];
+                m_siRecordCount = modbusMsg.ReadRegisters[nDeviceRegAddress];
 
                 // Register layouts grew over map versions: view volume is present from 142, flow
                 // units from 141 and the halved-name flag from 148. Older maps use defaults.

@@ -337,7 +337,7 @@ namespace Instrumentation.Drivers.Lorledor
                      {
                         bValue = arrShorts[iRegID] != 0;
                      }
-                     inputInfo = (InstrumentDataInputSettings)m_inputSerialChannels[iMfoldIndx];
+                     inputInfo = m_inputSerialChannels[iMfoldIndx];
                      inputInfo.Enabled = bValue;
                      iMfoldIndx++; 
                   }
@@ -359,7 +359,7 @@ namespace Instrumentation.Drivers.Lorledor
                      {
                         bValue = arrShorts[iRegID] != 0;
                      }
-                     inputInfo = (InstrumentDataInputSettings)m_inputAnalogChannels[iMfoldIndx];
+                     inputInfo = m_inputAnalogChannels[iMfoldIndx];
                      inputInfo.Enabled = bValue;
                      iMfoldIndx++;
                   }
@@ -371,7 +371,7 @@ namespace Instrumentation.Drivers.Lorledor
                   for (iRegID = iRegID; iRegID <= iEndID; iMfoldIndx++, iRegID += 2) // This is a short address
                   {
                      sData = ExpressConvert.ShortsToStr(arrShorts, iRegID, iRegID + 1);
-                     inputInfo = (InstrumentDataInputSettings)m_inputSerialChannels[iMfoldIndx];
+                     inputInfo = m_inputSerialChannels[iMfoldIndx];
                      inputInfo.DataType = new DataType(sData);
                      // A channel whose type reads as None or is not selectable is disabled, even
                      // if GetDataEnables turned it on.
@@ -387,7 +387,7 @@ namespace Instrumentation.Drivers.Lorledor
                   for (iRegID = iRegID; iRegID <= iEndID; iMfoldIndx++, iRegID += 2) // This is a short address
                   {
                      sData = ExpressConvert.ShortsToStr(arrShorts, iRegID, iRegID + 1);
-                     inputInfo = (InstrumentDataInputSettings)m_inputAnalogChannels[iMfoldIndx];
+                     inputInfo = m_inputAnalogChannels[iMfoldIndx];
                      inputInfo.DataType = new DataType(sData);
                      if (inputInfo.DataType.Equals(DataTypes.None) || !inputInfo.DataType.IsSelectable())
                      {
@@ -402,7 +402,7 @@ namespace Instrumentation.Drivers.Lorledor
                   iEndID = ModbusConvert.PlcAddressToZeroBasedAddress(30015);
                   for (iRegID = iRegID; iRegID <= iEndID; iRegID += 2) // This is a short address
                   {
-                     inputInfo = (InstrumentDataInputSettings)m_inputSerialChannels[iMfoldIndx];
+                     inputInfo = m_inputSerialChannels[iMfoldIndx];
                      // Trend channels are stored without units, whatever units the device reports
                      // for that register pair.
                      if (inputInfo.AggregateType.Equals(AggregateFunctionTypes.Trend))
@@ -422,7 +422,7 @@ namespace Instrumentation.Drivers.Lorledor
                   iEndID = ModbusConvert.PlcAddressToZeroBasedAddress(30071);
                   for (iRegID = iRegID; iRegID <= iEndID; iRegID += 2) // This is a short address
                   {
-                     inputInfo = (InstrumentDataInputSettings)m_inputAnalogChannels[iMfoldIndx];
+                     inputInfo = m_inputAnalogChannels[iMfoldIndx];
                      if (inputInfo.AggregateType.Equals(AggregateFunctionTypes.Trend))
                      {
                         inputInfo.Units = UnitTypes.None;

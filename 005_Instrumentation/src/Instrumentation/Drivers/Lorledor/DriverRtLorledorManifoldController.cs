@@ -642,7 +642,7 @@ namespace Instrumentation.Drivers.Lorledor
                 m_ManifoldController = true;
 
                 iAddress = ModbusConvert.PlcAddressToZeroBasedAddress(40024);
-                m_NumberOfBufferRecords = (short)arrShorts[iAddress];
+                m_NumberOfBufferRecords = arrShorts[iAddress];
                 // The buffer record count is remembered as the last known count.
                 m_LastRecordCount = m_NumberOfBufferRecords;
 

@@ -838,7 +838,7 @@ namespace Instrumentation.Drivers.Lorledor
 
                 // Before map version 138 there is no validity word, so every channel counts as
                 // valid.
-                ushort validBits = (ushort)UInt16.MaxValue;
+                ushort validBits = UInt16.MaxValue;
                 if (m_msgBuilder.ModbusMapVersion >= 138)
                 {
                     iChannel = ModbusConvert.PlcAddressToZeroBasedAddress(30074);
@@ -958,7 +958,7 @@ namespace Instrumentation.Drivers.Lorledor
                     writer.WriteDataPoint(DataPointToBeWritten);
                 }
 
-                validBits = (ushort)UInt16.MaxValue;
+                validBits = UInt16.MaxValue;
                 if (m_msgBuilder.ModbusMapVersion >= 138)
                 {
                     // Analog validity uses register 30073, while particle validity uses 30074.

@@ -165,7 +165,7 @@ namespace Instrumentation.Drivers.Lorledor
                 (int)commandGetDeviceInfo,
                 0,  // delay msecs
                 2,  // Retries
-                (int)500,  // response timeout
+                500,  // response timeout
                 m_delResponseDeviceInfo,
                 m_delTimeoutRestart);
 
@@ -191,7 +191,7 @@ namespace Instrumentation.Drivers.Lorledor
                 (int)commandGetDataEnables,
                 500,  // delay msecs
                 2,  // Retries
-                (int)500,  // response timeout
+                500,  // response timeout
                 m_delResponseInit,
                 m_delTimeoutRestart);
 
@@ -206,7 +206,7 @@ namespace Instrumentation.Drivers.Lorledor
                 (int)commandSaveAll,
                 0,  // delay msecs
                 2,  // Retries
-                (int)500,  // response timeout
+                500,  // response timeout
                 m_delResponseRunning,
                 m_delTimeoutRestart);
 
@@ -221,7 +221,7 @@ namespace Instrumentation.Drivers.Lorledor
                 (int)commandSetLocationNumber,
                 0,  // delay msecs
                 2,  // Retries
-                (int)500,  // response timeout
+                500,  // response timeout
                 null,
                 m_delTimeoutRestart);
 
@@ -252,7 +252,7 @@ namespace Instrumentation.Drivers.Lorledor
                     (int)commandSetRelay,
                     0,  // delay msecs
                     2,  // Retries
-                    (int)500,  // response timeout
+                    500,  // response timeout
                     m_delResponseStopping,
                     m_delTimeoutStop);
 
@@ -262,7 +262,7 @@ namespace Instrumentation.Drivers.Lorledor
                     (int)commandSetRelay,
                     0,  // delay msecs
                     2,  // Retries
-                    (int)500,  // response timeout
+                    500,  // response timeout
                     m_delResponseStopping,
                     m_delTimeoutStop);
 
@@ -272,7 +272,7 @@ namespace Instrumentation.Drivers.Lorledor
                     (int)commandSetRelay,
                     0,  // delay msecs
                     2,  // Retries
-                    (int)500,  // response timeout
+                    500,  // response timeout
                     m_delResponseStopping,
                     m_delTimeoutStop);
 
@@ -282,7 +282,7 @@ namespace Instrumentation.Drivers.Lorledor
                     (int)commandSetRelay,
                     0,  // delay msecs
                     2,  // Retries
-                    (int)500,  // response timeout
+                    500,  // response timeout
                     m_delResponseStopping,
                     m_delTimeoutStop);
             }
@@ -396,7 +396,7 @@ namespace Instrumentation.Drivers.Lorledor
                         (int)commandSetRelay,
                         0,  // delay msecs
                         2,  // Retries
-                        (int)500,  // response timeout
+                        500,  // response timeout
                         null,  // Do nothing
                         null);
                 }
@@ -517,7 +517,7 @@ namespace Instrumentation.Drivers.Lorledor
                             (int)commandID,
                             delaySecsPrimary,  // delay msecs
                             2,  // Retries
-                            (int)500,  // response timeout
+                            500,  // response timeout
                             m_delResponseRunning,
                             m_delTimeoutRestart);
                         break;
@@ -539,7 +539,7 @@ namespace Instrumentation.Drivers.Lorledor
                                 (int)commandID,
                                 0,  // delay msecs
                                 2,  // Retries
-                                (int)1000,  // response timeout
+                                1000,  // response timeout
                                 m_delResponseData,
                                 m_delTimeoutRestart);
 
@@ -553,7 +553,7 @@ namespace Instrumentation.Drivers.Lorledor
                                 (int)commandID,
                                 delaySecsPrimary,  // delay msecs
                                 2,  // Retries
-                                (int)500,  // response timeout
+                                500,  // response timeout
                                 m_delResponseRunning,
                                 m_delTimeoutRestart);
                         }

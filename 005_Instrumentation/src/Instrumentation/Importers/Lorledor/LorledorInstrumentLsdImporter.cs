@@ -666,10 +666,10 @@ public class LorledorInstrumentLsdImporter : IDisposable
             }
 
             // Read the time value from the file and convert it to a date/time value.
-            dtTimestamp = ExpressConvert.IntToDateTime((int) readerBuffer.ReadInt32());
+            dtTimestamp = ExpressConvert.IntToDateTime(readerBuffer.ReadInt32());
 
             // Get state flag.
-            yChecksum = (byte) readerBuffer.ReadByte();
+            yChecksum = readerBuffer.ReadByte();
             yChecksum &= 0xEF; // filter off the battery flag from the statue (bit 5)
             yChecksum &= 0xDF; // filter off the pump stop flag from the status (bit 6)
             status = new Status(yChecksum);      
@@ -758,7 +758,7 @@ public class LorledorInstrumentLsdImporter : IDisposable
                 // No need to overwrite a data point if it already exists in the system...
                 return new ImportFileRecordResult(ImportFileRecordError.None); // This case is not a "problem!"
             }
-            dblAccumTime = (int)readerBuffer.ReadInt32(); 
+            dblAccumTime = readerBuffer.ReadInt32(); 
             m_dataSetWriter.WriteDataPoint(new DataPoint(dblAccumTime, dtTimestamp, status), false);
 
             // Import the total flow rate value as a data record. Go ahead and calculate the total flow volume from the total flow rate and domain interval change.
@@ -801,7 +801,7 @@ public class LorledorInstrumentLsdImporter : IDisposable
 
                 // The count is read for every slot, enabled or not, so the buffer offset always
                 // advances by 4 bytes.
-                iPrevDiffCountValue = (int) readerBuffer.ReadInt32();
+                iPrevDiffCountValue = readerBuffer.ReadInt32();
 
                 // If the probe is enabled, ensure the status is correct and extract the
                 // particle count and normalized particle count values...
