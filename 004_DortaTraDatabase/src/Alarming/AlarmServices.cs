@@ -530,7 +530,7 @@ namespace DortaTra.Database.Alarming
             // DataSetStatuses.
             foreach (ConfigAlarmTrigger trigger in s_colAlarmTriggers)
             {
-                cfgTrigger = (ConfigAlarmTrigger)trigger;
+                cfgTrigger = trigger;
                 UpdateAlarmGroupOwnedDataSets(cfgTrigger);
             }
         }

@@ -158,7 +158,7 @@ namespace DortaTra.Database.DataSets {
             ConfigDataSet cfgSet=null;
 
             // An unknown data set ID gives an empty name rather than throwing.
-            cfgSet=(ConfigDataSet) DataSetServices.Items[m_iDataSetID];
+            cfgSet=DataSetServices.Items[m_iDataSetID];
             if (cfgSet==null) {
                 return string.Empty;
             }

@@ -272,7 +272,7 @@ namespace DortaTra.Database.Instrumentation
                         objCfgContact.Enabled = (objReader.GetByte(3) != 0);
                         // The address is stored as a 16-bit value and widened to int in memory.
                         objCfgContact.InstrumentAddress = Convert.ToInt32(objReader.GetInt16(4));
-                        objCfgContact.LocationID = (int)objReader.GetInt32(5);
+                        objCfgContact.LocationID = objReader.GetInt32(5);
                         objCfgContact.DriverID = objReader.GetInt32(6);
 
                         // A NULL buffer-download column counts as enabled, while a NULL

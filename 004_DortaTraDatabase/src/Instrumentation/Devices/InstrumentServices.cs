@@ -233,7 +233,7 @@ namespace DortaTra.Database.Instrumentation.Devices
                 {
                     // sSQL is reused to hold the stored name. With no entry for the ID, no name
                     // event fires.
-                    sSQL = (string)m_colInstrumentNames[(int)iInstrumentID];
+                    sSQL = (string)m_colInstrumentNames[iInstrumentID];
                     if (sSQL != null)
                     {
                         if (!cfgInstruments.Name.Equals(sSQL))
