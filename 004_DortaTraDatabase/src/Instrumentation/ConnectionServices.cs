@@ -672,20 +672,20 @@ namespace DortaTra.Database.Instrumentation
                 }
                 if (configConnEthernet.IsNew)
                 {
-                    string[] connectionID3 = new string[] { "INSERT INTO port_ethernet (id, enable, type, ip_address, port) VALUES (", null, null, null, null, null, null, null, null, null, null };
+                    string[] strArrays3 = new string[] { "INSERT INTO port_ethernet (id, enable, type, ip_address, port) VALUES (", null, null, null, null, null, null, null, null, null, null };
                     int num1 = configConnEthernet.ConnectionID;
-                    connectionID3[1] = num1.ToString();
-                    connectionID3[2] = ", ";
-                    connectionID3[3] = DortaTra.Database.Database.DatabaseServices.DB.Main.Convert.BoolToSql(configConnEthernet.Enabled);
-                    connectionID3[4] = ", ";
-                    connectionID3[5] = DortaTra.Database.Database.DatabaseServices.DB.Main.Convert.StringToSql(configConnEthernet.ConnectionType.ToString());
-                    connectionID3[6] = ", ";
-                    connectionID3[7] = DortaTra.Database.Database.DatabaseServices.DB.Main.Convert.StringToSql(configConnEthernet.IPAddress.ToString());
-                    connectionID3[8] = ", ";
+                    strArrays3[1] = num1.ToString();
+                    strArrays3[2] = ", ";
+                    strArrays3[3] = DortaTra.Database.Database.DatabaseServices.DB.Main.Convert.BoolToSql(configConnEthernet.Enabled);
+                    strArrays3[4] = ", ";
+                    strArrays3[5] = DortaTra.Database.Database.DatabaseServices.DB.Main.Convert.StringToSql(configConnEthernet.ConnectionType.ToString());
+                    strArrays3[6] = ", ";
+                    strArrays3[7] = DortaTra.Database.Database.DatabaseServices.DB.Main.Convert.StringToSql(configConnEthernet.IPAddress.ToString());
+                    strArrays3[8] = ", ";
                     num1 = configConnEthernet.Port;
-                    connectionID3[9] = num1.ToString();
-                    connectionID3[10] = ")";
-                    str = string.Concat(connectionID3);
+                    strArrays3[9] = num1.ToString();
+                    strArrays3[10] = ")";
+                    str = string.Concat(strArrays3);
                     DortaTra.Database.Database.DatabaseServices.DB.Main.SqlExecute(str);
                     configConnEthernet.IsNew = false;
                     configConnEthernet.WasModified = false;
