@@ -35,7 +35,7 @@ namespace Security
       public const int MinPasswordLength = 6;
       public const int MaxPasswordLength = 32;
       public const int MinEmailAddressLength = 6;
-      public const int MinPhonNumberLength = 10;
+      public const int MinPhoneNumberLength = 10;
       public const int MaxPhoneNumberLength = 15;
       public const int MaxEmailPasswordLength = 256;   // 256 characters or 2048 bits
       public const int InvalidUserID = -1;

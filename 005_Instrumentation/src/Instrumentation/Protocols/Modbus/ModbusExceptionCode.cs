@@ -16,6 +16,6 @@ namespace Instrumentation.Protocols.Modbus
 		NegativeAcknowledge                  = 7,
 		MemoryParityError                    = 8,
 		GatewayPathUnavailable               = 10,
-		GatewayTargetDeviceFailedToResponsd  = 11
+		GatewayTargetDeviceFailedToRespond   = 11
 	}
 }

@@ -76,7 +76,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
         private const int DefaultWatchdogTimeout = 25000;
         private const string WatchdogEnabledSettingKey = "Watchdog Enabled";
         private const string WatchdogTimeoutSettingKey = "Watchdog Timeout";
-        private const string WatchdogAutoRestSettingKey = "Watchdog Auto Reset";
+        private const string WatchdogAutoResetSettingKey = "Watchdog Auto Reset";
 
         /// <summary>
         /// The last relay state sent for each channel, used to send only changes unless an update
@@ -109,7 +109,7 @@ namespace DortaTra.Instrumentation.Drivers.Lorledor.DataCollector
                 new KeyValuePair<string, string>(DataCollectorDriverSettingKey, DataCollectorDcon7045DriverKeyValue),
 
                 new KeyValuePair<string, string>(SlaveAddressSettingKey, slaveAddress.ToString()),
-                new KeyValuePair<string, string>(WatchdogAutoRestSettingKey, true.ToString()),
+                new KeyValuePair<string, string>(WatchdogAutoResetSettingKey, true.ToString()),
             };
 
             // Keys use the one-based three-digit channel, while line numbers stay zero-based. For
