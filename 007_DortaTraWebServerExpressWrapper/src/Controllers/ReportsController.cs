@@ -12,7 +12,7 @@ using Telerik.Reporting.Services;
 using Telerik.Reporting.Services.AspNetCore;
 using Telerik.Reporting.Cache.Interfaces;
 
-namespace WebApplication1.Controllers
+namespace DortaTra.WebServer.ExpressWrapper.Controllers
 {
     /// <summary>
     /// Serves stored reports through the Telerik report service, resolving report names against the
