@@ -26,7 +26,7 @@ namespace LORLEDOR.Cache.Instrument.Setting
             {
                 // Inner join with the settings, so an instrument that has no setting rows never
                 // appears in the result.
-                var qA =
+                var query =
                     from i in this.CurrentSession.Query<Instrument>().Fetch(inst => inst.Connection)
                     from ikv in i.InstrumentSetting.Settings
                     select new { i, ikv, pn = ikv.Name, pv = ikv.Value };
@@ -35,7 +35,7 @@ namespace LORLEDOR.Cache.Instrument.Setting
                 // Id, connection, product and model filters run in the database. Product and model
                 // match single setting rows, so when both are given a row must satisfy both and
                 // nothing is returned.
-                var results = (instrumentId != null) ? qA.Where(ias => ias.i.Id == instrumentId) : qA;
+                var results = (instrumentId != null) ? query.Where(ias => ias.i.Id == instrumentId) : query;
 
                 results = (connectionId != null) ? results.Where(ias => ias.i.Connection.Id == connectionId) : results;
 
