@@ -49,7 +49,7 @@ public class AppWrapper
             handlerGetServerInfo = new GetServerInfo(cb.mGetServerInfo);
             handlerGetItemInfo = new GetItemInfo(cb.mGetItemInfo);
 
-            ((GenericServer)m_drv).DefineCallbacks(handlerAddItem, handlerDeleteItem, handlerShutDownRequest, handlerSetItemValue, handlerGetRefreshNeed, handlerSetServerState, handlerGetServerInfo, handlerGetItemInfo);
+            m_drv.DefineCallbacks(handlerAddItem, handlerDeleteItem, handlerShutDownRequest, handlerSetItemValue, handlerGetRefreshNeed, handlerSetServerState, handlerGetServerInfo, handlerGetItemInfo);
         }
     }
 
@@ -65,7 +65,6 @@ public class AppWrapper
     public unsafe static int mciRefreshItems(int numItems, int* appHandles)
     {
         int i;
-        int numUpd;
         int[] appHnds = null;
 
         appHnds = new int[numItems];
@@ -77,14 +76,11 @@ public class AppWrapper
 
         // Returns whatever count the plugin reports as updated, which the native caller receives
         // unchanged.
-        numUpd = m_drv.RefreshItems(appHnds);
-
-        return numUpd;
+        return m_drv.RefreshItems(appHnds);
     }
 
     public unsafe static int mciGetPropertyValue(uint ItemHandle, uint PropID, tagVARIANT* Value)
     {
-        int retVal;
         uint propId;
         int err;
         Object wpProp = null;
@@ -94,17 +90,17 @@ public class AppWrapper
         // Negative plugin results are returned as they are, leaving the native VARIANT untouched.
         if (err >= 0)
         {
-            IntPtr jj;
+            IntPtr variant;
             if (wpProp == null)
             {
                 Value = null;
             }
             else
             {
-                jj = new IntPtr((void*)Value);
+                variant = new IntPtr(Value);
                 // Writes the converted object into the caller's VARIANT, so Value must point to
                 // writable storage.
-                Marshal.GetNativeVariantForObject(wpProp, jj);
+                Marshal.GetNativeVariantForObject(wpProp, variant);
 
                 propId = PropID;
                 switch (propId)
@@ -121,9 +117,7 @@ public class AppWrapper
             }
         }
 
-        retVal = err;
-
-        return retVal;
+        return err;
     }
 
     public unsafe static int mciBrowseGetFullItemID(char* szItemDataID, COpcString* currentBranch, char** szItemID)
