@@ -27,7 +27,7 @@ namespace LORLEDOR.Cache.Instrument.Data
         public void Dispose()
         {
             // Errors during disposal are swallowed so that disposal always completes.
-            try { ((IDisposable)sessionFactory).Dispose(); } catch { }
+            try { sessionFactory.Dispose(); } catch { }
             sessionFactory = null;
         }
 

@@ -372,7 +372,7 @@ namespace LORLEDOR.Service
                 logger.Log(string.Format("Error: InstrumentService Dispose Error.\r\n{0}", ex), LogType.Error);
             }
 
-            ((IDisposable)cacheController).Dispose();
+            cacheController.Dispose();
 
             // Nulling the controllers makes any later call on this instance fail with a
             // NullReferenceException, which the per-method catch blocks turn into error replies.

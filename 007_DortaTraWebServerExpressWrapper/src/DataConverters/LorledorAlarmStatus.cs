@@ -26,7 +26,7 @@ namespace DortaTra.WebServer.ExpressWrapper.DataConverters
         /// Convert the current status of a data set to a LorledorAlarmStatus instance
         /// </summary>
         /// <param name="alarm">An DortaTra.DataStructures.Alarming.CurrentStatusDataSet object</param>
-        public LorledorAlarmStatus(CurrentStatusDataSet alarm) : this(((CurrentStatus)alarm).AlarmStatus)
+        public LorledorAlarmStatus(CurrentStatusDataSet alarm) : this(alarm.AlarmStatus)
         {
         }
 

@@ -38,7 +38,7 @@ namespace LORLEDOR.Communication.Socket.Concretes
                         locations,
                         enableJsonExceptions
                     ).Cast<SimplifiedSample>().ToList()
-                    select (IDeviceRecord)utility.GetDeviceRecordFromRaw(sample)
+                    select utility.GetDeviceRecordFromRaw(sample)
                 ).ToList();
         }
 

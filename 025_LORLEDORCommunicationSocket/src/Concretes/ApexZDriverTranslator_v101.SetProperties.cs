@@ -86,16 +86,16 @@ namespace LORLEDOR.Communication.Socket.Concretes
                                 // Data is parsed via ToString, so a non-integer value throws
                                 // FormatException and stops the whole group before UpdateRecipe
                                 // runs.
-                                updatedRecipe.sampleParam.sampleHold = int.Parse(((object)setting.Data).ToString());
+                                updatedRecipe.sampleParam.sampleHold = int.Parse(setting.Data.ToString());
                                 break;
                             case "Sample Time":
-                                updatedRecipe.sampleParam.sampleTime = int.Parse(((object)setting.Data).ToString());
+                                updatedRecipe.sampleParam.sampleTime = int.Parse(setting.Data.ToString());
                                 break;
                             case "Initial Delay":
-                                updatedRecipe.sampleParam.sampleDelay = int.Parse(((object)setting.Data).ToString());
+                                updatedRecipe.sampleParam.sampleDelay = int.Parse(setting.Data.ToString());
                                 break;
                             case "Sample Cycle":
-                                updatedRecipe.sampleParam.sampleCycles = int.Parse(((object)setting.Data).ToString());
+                                updatedRecipe.sampleParam.sampleCycles = int.Parse(setting.Data.ToString());
                                 break;
                             default:
                                 // Names outside these four leave the recipe untouched but are
@@ -114,7 +114,7 @@ namespace LORLEDOR.Communication.Socket.Concretes
                         int locationNumber;
                         // Entries with another name or a non-integer value are skipped silently,
                         // yet SetProperties still records them with the group's true result.
-                        if (setting.Name != "Location Number" || !int.TryParse(((object)setting.Data).ToString(), out locationNumber))
+                        if (setting.Name != "Location Number" || !int.TryParse(setting.Data.ToString(), out locationNumber))
                         {
                             continue;
                         }
