@@ -81,9 +81,7 @@ namespace LORLEDOR.Cache.Instrument.Data
 
             SchemaMetadataUpdater.QuoteTableAndColumns(config);
 
-            var sessionFactory = config.BuildSessionFactory();
-
-            return sessionFactory;
+            return config.BuildSessionFactory();
         }
         
         private string GetConnectionString(string databaseProviderName)
@@ -114,9 +112,7 @@ namespace LORLEDOR.Cache.Instrument.Data
             // new map class is picked up with no further change.
             mapper.AddMappings(assembly.GetTypes().Where(t => t.IsClass && !t.IsAbstract && typeof (IEntityMap).IsAssignableFrom(t)));
 
-            HbmMapping mappings = mapper.CompileMappingForAllExplicitlyAddedEntities();
-
-            return mappings;
+            return mapper.CompileMappingForAllExplicitlyAddedEntities();
         }
 
         private void InitializeDatabaseData(ISessionFactory sessionFactory)

@@ -699,9 +699,7 @@ namespace LORLEDOR.Service
       // The setting is a comma-separated list of absolute URIs. An invalid entry makes the Uri
       // constructor throw and stops the service from starting. A missing setting yields no base
       // addresses.
-      var baseAddresses = ((configurationProvider["LORLEDOR.Service.DataCollector.BaseAddresses"] ?? string.Empty).Split(new[] { ',' }, StringSplitOptions.RemoveEmptyEntries)).Select(ba => new Uri(ba)).ToArray();
-
-      return baseAddresses;
+      return ((configurationProvider["LORLEDOR.Service.DataCollector.BaseAddresses"] ?? string.Empty).Split(new[] { ',' }, StringSplitOptions.RemoveEmptyEntries)).Select(ba => new Uri(ba)).ToArray();
     }
 
     /// <summary>Removes the specified subscriber, by instance identifier.</summary>

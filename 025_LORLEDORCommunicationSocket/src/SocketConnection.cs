@@ -302,9 +302,7 @@ namespace LORLEDOR.Communication.Socket
             {
                 lock (connectionLock)
                 {
-                    var result = ApexZDriverTranslator.SetDefaultSetting(location);
-
-                    return result;
+                    return ApexZDriverTranslator.SetDefaultSetting(location);
                 }
             }
             catch (Exception)
@@ -342,9 +340,7 @@ namespace LORLEDOR.Communication.Socket
             {
                 lock (connectionLock)
                 {
-                    var results = ApexZDriverTranslator.SetProperties(settings, retryExcludedException);
-
-                    return results;
+                    return ApexZDriverTranslator.SetProperties(settings, retryExcludedException);
                 }
             }
             catch (Exception)
@@ -386,9 +382,7 @@ namespace LORLEDOR.Communication.Socket
                 // Serialised against the other calls on connectionLock.
                 lock (connectionLock)
                 {
-                    var data = ApexZDriverTranslator.SendCommand(command, value);
-
-                    return data;
+                    return ApexZDriverTranslator.SendCommand(command, value);
                 }
             }
             catch (Exception)

@@ -165,9 +165,7 @@ namespace Bribelio.Core
 
       TimeSpan timeSpan = utcNow.Subtract( this );
 
-      DateTime dateTime = now.Subtract( timeSpan );
-
-      return dateTime;
+      return now.Subtract( timeSpan );
     }
 
   } // Ticks

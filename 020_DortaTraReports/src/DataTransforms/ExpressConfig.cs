@@ -55,9 +55,7 @@ namespace DortaTra.Reports.DataTransforms {
         }
 
         private NetworkSensor CreateNetworkSensor(IDataReader result) {
-            var network = new NetworkSensor();
-
-            return network;
+            return new NetworkSensor();
         }
 
         /// <summary>

@@ -430,8 +430,7 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.User
 					authResult.ErrorMessage = Strings.ErrorLoginInvalid;
 
 					// Process failed login attempt for username, password combination.
-					authResult = ProcessFailedLoginAttempt(authResult, attempt);
-					return authResult;
+					return ProcessFailedLoginAttempt(authResult, attempt);
 				}
 			}
 
@@ -537,8 +536,7 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.User
 		[Obsolete("Method is obsolete, please use Login instead")]
 		public LorledorAuthorizationResult ValidateUser(string username, string password)
 		{
-			var authResult = Login(username, password);
-			return authResult;
+			return Login(username, password);
 		}
 
 		/// <summary>

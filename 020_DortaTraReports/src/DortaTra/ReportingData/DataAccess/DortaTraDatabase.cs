@@ -64,9 +64,7 @@ namespace DortaTra.ReportingData.DataAccess
             // an empty input gives one empty string.
             var dataTypesArray = dataTypes.Replace(" ", string.Empty).Split(',');
 
-            var records = dataRecordsTransform.GetRecords(startDate, endDate, location, dataTypesArray);
-
-            return records;
+            return dataRecordsTransform.GetRecords(startDate, endDate, location, dataTypesArray);
         }
 
         public IEnumerable<Sensor> GetSensors()
@@ -82,8 +80,7 @@ namespace DortaTra.ReportingData.DataAccess
                 ? DortaTra.Database.Database.UserServices.Items
                 : DortaTra.Database.Database.UserServices.LoadUsers(Connection)).Cast<ConfigUser>();
 
-            var lorledorUsers = users.Select((configUser) => new LorledorUser(configUser)).ToList();
-            return lorledorUsers;
+            return users.Select((configUser) => new LorledorUser(configUser)).ToList();
         }
 
         private static DatabaseConnectionSQLite OpenMainDb()
