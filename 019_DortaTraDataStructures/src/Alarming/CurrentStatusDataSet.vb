@@ -83,6 +83,24 @@ Namespace Alarming
         End Sub
 
         ''' <summary>
+        ''' Appends one sample to the delay history, so the window advances.
+        ''' </summary>
+        Private Sub RecordDelaySample(ByVal bDelay As Boolean)
+            If m_currentAlarmDelayHistoryIndex >= m_alarmDelayHistory.Count Then
+                ' Shift all values down by one
+                For i1 As Integer = 1 To m_alarmDelayHistory.Count - 1
+                    ' When the history is full, shifting left drops the oldest sample at index
+                    ' 0, and the newest goes in the last slot.
+                    m_alarmDelayHistory.Set(i1 - 1, m_alarmDelayHistory.Get(i1))
+                Next
+                m_alarmDelayHistory.Set(m_alarmDelayHistory.Count - 1, bDelay)
+            Else
+                m_alarmDelayHistory.Set(m_currentAlarmDelayHistoryIndex, bDelay)
+                m_currentAlarmDelayHistoryIndex += 1
+            End If
+        End Sub
+
+        ''' <summary>
         ''' Records one sample in the delay history and reports whether the delayed-alarm count is
         ''' met. statusAlarm is ByRef and may be stepped down to Normal, Warning or FaultNormal
         ''' while the count is still short.
@@ -91,17 +109,7 @@ Namespace Alarming
             ' Normal and lower statuses record an uncounted False in an existing history, so older
             ' flags age out, and then return early.
             If statusAlarm.ID <= AlarmStatusID.Normal Then
-                If Not m_alarmDelayHistory Is Nothing Then
-                    If m_currentAlarmDelayHistoryIndex >= m_alarmDelayHistory.Count Then
-                        For i0 As Integer = 1 To m_alarmDelayHistory.Count - 1
-                            m_alarmDelayHistory.Set(i0 - 1, m_alarmDelayHistory.Get(i0))
-                        Next
-                        m_alarmDelayHistory.Set(m_alarmDelayHistory.Count - 1, False)
-                    Else
-                        m_alarmDelayHistory.Set(m_currentAlarmDelayHistoryIndex, False)
-                        m_currentAlarmDelayHistoryIndex += 1
-                    End If
-                End If
+                If Not m_alarmDelayHistory Is Nothing Then RecordDelaySample(False)
                 Return False
             End If
 
@@ -150,24 +158,12 @@ Namespace Alarming
             End If
 
             ' Does this alarm include Delayed Alarm Tracking
-            Dim i1 As Integer
 
             ' With no configuration, push an uncounted False so the window still advances, then
             ' judge the sample against the trigger stored by the last Update.
             If cfgTrigger Is Nothing AndAlso statusAlarm.ID > AlarmStatusID.Normal Then   '   *** unknown configuration
                 ' Delay any Warning and Alarm status when there is no configuration
-                If m_currentAlarmDelayHistoryIndex >= m_alarmDelayHistory.Count Then
-                    ' Shift all values down by one
-                    For i1 = 1 To m_alarmDelayHistory.Count - 1
-                        ' When the history is full, shifting left drops the oldest sample at index
-                        ' 0, and the newest goes in the last slot.
-                        m_alarmDelayHistory.Set(i1 - 1, m_alarmDelayHistory.Get(i1))
-                    Next
-                    m_alarmDelayHistory.Set(m_alarmDelayHistory.Count - 1, False)
-                Else
-                    m_alarmDelayHistory.Set(m_currentAlarmDelayHistoryIndex, False)
-                    m_currentAlarmDelayHistoryIndex += 1
-                End If
+                RecordDelaySample(False)
 
                 ' This uses m_cfgTrigger from the last Update, not the argument, which is Nothing
                 ' here.
@@ -217,16 +213,7 @@ Namespace Alarming
                         Dim bDelay As Boolean = If(bAlarm, True, bWarning)
 
                         ' Add value to the History
-                        If m_currentAlarmDelayHistoryIndex >= m_alarmDelayHistory.Count Then
-                           ' Shift all values down by one
-                           For i1 = 1 To m_alarmDelayHistory.Count - 1
-                              m_alarmDelayHistory.Set(i1 - 1, m_alarmDelayHistory.Get(i1))
-                           Next
-                           m_alarmDelayHistory.Set(m_alarmDelayHistory.Count - 1, bDelay)
-                        Else
-                           m_alarmDelayHistory.Set(m_currentAlarmDelayHistoryIndex, bDelay)
-                           m_currentAlarmDelayHistoryIndex += 1
-                        End If
+                        RecordDelaySample(bDelay)
 
                         ' With the delay disabled, the sample is still recorded, but the status
                         ' passes through unchanged and the method returns False.
