@@ -104,8 +104,7 @@ namespace QuaveTix.Views.ApexDataDownload
 
             try
             {
-                // With no records the save is skipped, the busy indicator never shows and the
-                // Download button stays disabled, yet Downloaded still becomes true.
+                // With no records the save is skipped and the busy indicator never shows.
                 if ((viewModel?.DataRecords?.Count ?? 0) > 0)
                 {
                     BusyIndicator.IsBusy = true;
@@ -116,12 +115,12 @@ namespace QuaveTix.Views.ApexDataDownload
 
                     // Not reset when SaveToDatabase throws; the catch below closes instead.
                     BusyIndicator.IsBusy = false;
-
-                    DownloadButton.IsEnabled = true;
-                    // After a successful save the same button closes the window, handled by the
-                    // Downloaded check in OnDownloadClick.
-                    DownloadButton.Content = @"Close";
                 }
+
+                DownloadButton.IsEnabled = true;
+                // After the download the same button closes the window, handled by the
+                // Downloaded check in OnDownloadClick.
+                DownloadButton.Content = @"Close";
             }
             catch (Exception)
             {
