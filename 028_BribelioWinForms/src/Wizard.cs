@@ -215,14 +215,14 @@ namespace Bribelio.WinForms
 				return;
 
 			// Runs before the page leaves the collection, so Count still includes it: the
-			// following page is preferred, otherwise the one before.
+			// following page is preferred, otherwise the one before, or none for the only page.
 			if ( m_currentPage == e.Page )
 			{
 				int index = m_pages.IndexOf( m_currentPage );
 				if ( index + 1 < m_pages.Count )
 					m_currentPage = m_pages[ index + 1 ];
 				else
-					m_currentPage = m_pages[ index - 1 ];
+					m_currentPage = index > 0 ? m_pages[ index - 1 ] : null;
 			}
 			ShowPage( m_currentPage );
 		}

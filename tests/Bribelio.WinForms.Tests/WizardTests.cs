@@ -99,5 +99,15 @@ namespace Bribelio.WinForms.Tests
             Assert.Throws<ArgumentOutOfRangeException>(() => m_wizard.Back());
             Assert.Same(m_page1, m_wizard.CurrentPage);
         }
+
+        [Fact]
+        public void RemovingTheOnlyPageLeavesNoCurrentPage()
+        {
+            m_wizard.Pages.Remove(m_page2);
+            m_wizard.Pages.Remove(m_page1);
+
+            Assert.Null(m_wizard.CurrentPage);
+            Assert.False(m_wizard.NextButtonEnabled);
+        }
     }
 }
