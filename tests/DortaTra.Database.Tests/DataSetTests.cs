@@ -112,6 +112,17 @@ namespace DortaTra.Database.Tests
         }
 
         [Fact]
+        public void ACollectionRefusesANewIdentifierWithAKeyItAlreadyHolds()
+        {
+            var col = new CurrentDataCollection();
+            Assert.True(col.Add(new CurrentData(new ConfigDataSet(1, 504, Location, 1, new DataType("0.5"), UnitTypes.Count, false))));
+
+            Assert.False(col.Add(new CurrentData(new ConfigDataSet(2, 504, Location, 1, new DataType("0.5"), UnitTypes.Count, false))));
+            Assert.Equal(1, col.Count);
+            Assert.False(col.ContainsDataSetID(2));
+        }
+
+        [Fact]
         public void SummationEmitsPerBlockOrRollsOverTheLastReadings()
         {
             var block = new Summation(Summation.SummationType.Block, 1, 1.0, UnitTypes.FeetCubed);

@@ -62,14 +62,13 @@ namespace DortaTra.Database.DataSets
             if (AddingItemEvent != null) { AddingItemEvent(this, args); }
             if (data.Config.DataSetID == -1) { return false;  }
             // The identifier is checked again after the event, because a handler may have given it
-            // one that is already used.
+            // one that is already used. A key already held under another identifier is refused too.
             if (ContainsDataSetID(data.Config.DataSetID) == true) { return false; }
+            if (ContainsDataSetKey(data.Config.DataSetKey) == true) { return false; }
 
             // Add
             m_listItems.Add(data);
             m_dictionaryItemsByID.Add(data.Config.DataSetID, data);
-            // A duplicate key with a new identifier makes this throw after the list and identifier
-            // map have already been updated.
             m_dictionaryItemsByKey.Add(data.Config.DataSetKey, data);
 
             // Throw event
