@@ -51,6 +51,16 @@ namespace DortaTra.Core.Tests
       }
 
       [Fact]
+      public void ConfigUsersWithTheSameIdAreOneKeyInAHashedSet()
+      {
+         var saved = new ConfigUser { UserID = 7, NameFull = "Saved Name" };
+         var edited = new ConfigUser { UserID = 7, NameFull = "Edited Name", PasswordLogin = "secret1" };
+
+         Assert.True(edited.Equals(saved));
+         Assert.Contains(edited, new System.Collections.Generic.HashSet<ConfigUser> { saved });
+      }
+
+      [Fact]
       public void DiagnosticLogWritesOneDatedFilePerDayWithTimestampedLines()
       {
          string dir = Path.Combine(Path.GetTempPath(), "diag-" + Guid.NewGuid().ToString("N"));

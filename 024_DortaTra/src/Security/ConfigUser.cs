@@ -325,26 +325,7 @@ namespace Security
 
       public override int GetHashCode()
       {
-         return unchecked
-         (
-            (((((((((((((((
-              17 * 23 + AutoLogoutTime.GetHashCode()) * 23
-              + Authority.GetHashCode()) * 23
-              + Description.GetHashCode()) * 23
-              + EmailAddress.GetHashCode()) * 23
-              + EmailNotificationEnabled.GetHashCode()) * 23
-              + Enabled.GetHashCode()) * 23
-              + NameFull.GetHashCode()) * 23
-              + NameLogin.GetHashCode()) * 23
-              + PasswordChangeOnLogin.GetHashCode()) * 23
-              + PasswordEnabled.GetHashCode()) * 23
-              + PasswordExpires.GetHashCode()) * 23
-              + PasswordLogin.GetHashCode()) * 23
-              + PasswordModifyDate.GetHashCode()) * 23
-              + PhoneNumber.GetHashCode()) * 23
-              + SmsNotificationEnabled.GetHashCode()) * 23
-              + UserID.GetHashCode()
-         );
+         return unchecked(17 * 23 + UserID.GetHashCode());
       }
 
 
