@@ -81,4 +81,14 @@ Public Class DataSetRulesTests
         Assert.Equal(StatusBits.None, Status.Copy(DataTypes.Temperature, New Status(StatusBits.BadFlow)).Value)
     End Sub
 
+    <Fact>
+    Public Sub ACollectionRefusesANewIdentifierWithAKeyItAlreadyHolds()
+        Dim col As New ConfigDataSetCollection()
+        Assert.True(col.Add(New ConfigDataSet(1, 504, 20, 1, New DataType("0.5"), UnitTypes.Count, False)))
+
+        Assert.False(col.Add(New ConfigDataSet(2, 504, 20, 1, New DataType("0.5"), UnitTypes.Count, False)))
+        Assert.Equal(1, col.Count)
+        Assert.False(col.ContainsDataSetID(2))
+    End Sub
+
 End Class

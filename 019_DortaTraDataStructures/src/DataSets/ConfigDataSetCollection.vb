@@ -36,9 +36,12 @@ Public Class ConfigDataSetCollection : Inherits BaseConfigDataSetCollection
         If ContainsDataSetID(cfgDataSet.DataSetID) = True Then
             Return False
         End If
+        If ContainsDataSetKey(cfgDataSet.DataSetKey) = True Then
+            Return False
+        End If
 
-        ' An item only gets here with an ID not yet in the ID lookup, and it goes into the list
-        ' and both lookups together.
+        ' An item only gets here with an ID and a key not yet in the lookups, and it goes into the
+        ' list and both lookups together.
         m_listItems.Add(cfgDataSet)
         m_dictionaryItemsByID.Add(cfgDataSet.DataSetID, cfgDataSet)
         m_dictionaryItemsByKey.Add(cfgDataSet.DataSetKey, cfgDataSet)
