@@ -126,6 +126,16 @@ Public Class PresentationTests
     End Sub
 
     <Fact>
+    Public Sub GraphBuilderFailsWhenALeftDataSetIsMissingThoughTheRightOneLoads()
+        Dim cfg As ConfigGraph = NewGraph()
+        cfg.Axes(AxisPosition.Left).DataSetList = PresentationDatabase.List(99999)
+        Using ctl As New ZedGraphControl
+            Assert.False(New GraphBuilder(ctl, cfg).Build())
+            Assert.Empty(ctl.GraphPane.CurveList)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SetupGraphRefusesControlLinesOutOfOrderAndStoresThemOnceInOrder()
         Dim cfg As ConfigGraph = NewGraph()
         Assert.True(GraphServices.Items.Add(cfg))

@@ -213,6 +213,7 @@ Public Class GraphBuilder
                         End If
                     Next
                 End If
+                If Not blnOK Then Exit For
             Next
         End If
 
