@@ -50,6 +50,19 @@ namespace DortaTra.WebServer.Tests
         }
 
         [Fact]
+        public void AlarmReportCountsTheSamplesOfADataSetsOnlyAlarm()
+        {
+            int ds = AddDataSet(42, DataTypes.Temperature);
+            AddAlarmLog(ds, Start.AddMinutes(30), AlarmStatusID.Alarm, AlarmStatusID.Normal);
+            AddPoint(ds, 90, Start.AddMinutes(40));
+            AddPoint(ds, 91, Start.AddMinutes(50));
+
+            var entry = Assert.Single(new AlarmTransform(DatabaseServices.DB.Main).AlarmLogEntries(Start, End, new[] { 42 }));
+            Assert.Null(entry.DateTimeAlarmCleared);
+            Assert.Equal(2, entry.SampleCount);
+        }
+
+        [Fact]
         public void HistoricRecordsMergeTypesByTimeAndTakeTheStatusOfTheirAlarmWindow()
         {
             int temp = AddDataSet(41, DataTypes.Temperature), rh = AddDataSet(41, DataTypes.RelativeHumidity);

@@ -402,9 +402,8 @@ namespace DortaTra.Reports.DataTransforms
         /// </summary>
         protected List<ReportAlarmLogEntry> AssembleDataSetEntries(List<ReportAlarmLogEntry> sortedEntries)
         {
-            // Lists of zero or one entry are returned unchanged, so their SampleCount is never
-            // set.
-            if (sortedEntries.Count < 2)
+            // An empty list is returned unchanged.
+            if (sortedEntries.Count < 1)
                 return sortedEntries;
 
             ReportAlarmLogEntry entry = null;
