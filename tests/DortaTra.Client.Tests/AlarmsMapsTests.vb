@@ -111,6 +111,41 @@ Public Class AlarmsMapsTests
     End Sub
 
     <Fact>
+    Public Sub DelayCountThatIsNoWholeNumberIsRefusedWithAMessage()
+        Using db As New AlarmsDatabase()
+            Dim failure As Exception = Nothing
+            Dim refused As Boolean = False
+            Dim cfg As ConfigAlarmTrigger = AlarmsDatabase.WithDialog(Of FormSetupAlarmTrigger, ConfigAlarmTrigger)(
+                Function() AlarmWindowServices.CreateAlarmTrigger(AlarmTriggerTypes.DataLimits),
+                Sub(f)
+                    Ctl(Of TextBox)(f, "txtName").Text = "Delayed"
+                    Ctl(Of CheckBox)(f, "chkAlarmHigh").Checked = True
+                    Ctl(Of TextBox)(f, "txtAlarmHigh").Text = "40"
+                    Ctl(Of CheckBox)(f, "chkboxAlarmDelaysEnabled").Checked = True
+                    Ctl(Of TextBox)(f, "txtboxAlarmDelayCount").Text = "2.5"
+                    Ctl(Of TextBox)(f, "txtboxAlarmDelayTotalCount").Text = "5"
+                    Dim unbox As Action = WhenShown("MessageBoxForm", Sub(m)
+                                                                          refused = True
+                                                                          m.Close()
+                                                                      End Sub)
+                    Try
+                        Ctl(Of Button)(f, "btnOK").PerformClick()
+                        ' With the delay off, the count left in its box is saved as none.
+                        Ctl(Of CheckBox)(f, "chkboxAlarmDelaysEnabled").Checked = False
+                        Ctl(Of Button)(f, "btnOK").PerformClick()
+                    Catch ex As Exception
+                        failure = ex
+                        Ctl(Of Button)(f, "btnCancel").PerformClick()
+                    End Try
+                    unbox()
+                End Sub)
+            Assert.Null(failure)
+            Assert.True(refused)
+            Assert.Equal({-1, 5}, {cfg.AlarmDelayCount, cfg.AlarmDelayTotalCount})
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub EvaluationLogsCrossingsAndTheReaderKeepsItsRange()
         Using db As New AlarmsDatabase()
             db.CreateTrigger("Half micron", 40, 20)

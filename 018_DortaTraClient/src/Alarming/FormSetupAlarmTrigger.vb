@@ -679,15 +679,16 @@ Public Class FormSetupAlarmTrigger
                     End If
 
                     ' save the alarm delays to config
-                    If Me.txtboxAlarmDelayCount.Text.Length > 0 Then
+                    If Integer.TryParse(Me.txtboxAlarmDelayCount.Text, Nothing) Then
                         m_cfgTrigger.AlarmDelayCount = Integer.Parse(Me.txtboxAlarmDelayCount.Text)
                     Else
-                        ' An empty count is stored as -1. Load shows any count of zero or less as
-                        ' an empty field, so the round trip keeps it empty.
+                        ' An empty count, or one that is no Integer (left while the delay is off),
+                        ' is stored as -1. Load shows any count of zero or less as an empty field,
+                        ' so the round trip keeps it empty.
                         m_cfgTrigger.AlarmDelayCount = -1
                     End If
 
-                    If Me.txtboxAlarmDelayTotalCount.Text.Length > 0 Then
+                    If Integer.TryParse(Me.txtboxAlarmDelayTotalCount.Text, Nothing) Then
                         m_cfgTrigger.AlarmDelayTotalCount = Integer.Parse(Me.txtboxAlarmDelayTotalCount.Text)
                     Else
                         m_cfgTrigger.AlarmDelayTotalCount = -1
@@ -891,7 +892,8 @@ Public Class FormSetupAlarmTrigger
             Else
                 If Me.chkboxAlarmDelaysEnabled.Checked Then
                     ' These counts are validated only while the delay checkbox is checked. When it
-                    ' is unchecked, the saved counts come from whatever text the boxes hold.
+                    ' is unchecked, a box holding an Integer is saved as that count, any other text
+                    ' as -1.
                     Dim intXCount As Integer = Integer.Parse(Me.txtboxAlarmDelayCount.Text)
                     Dim intYQuantity As Integer = Integer.Parse(Me.txtboxAlarmDelayTotalCount.Text)
                     If intXCount <= 0 Then
@@ -973,9 +975,12 @@ Public Class FormSetupAlarmTrigger
 
                 Dim fltValue As Double
                 ' The text is parsed with the current culture and NumberStyles.Number, which
-                ' allows a sign, a decimal point and thousands separators.
+                ' allows a sign, a decimal point and thousands separators. The delay counts are
+                ' saved as Integers, so they must parse as one as well.
                 If Not Double.TryParse(txtField.Text, Globalization.NumberStyles.Number, _
-                    Nothing, fltValue) Then
+                    Nothing, fltValue) OrElse _
+                    ((txtField Is Me.txtboxAlarmDelayCount OrElse txtField Is Me.txtboxAlarmDelayTotalCount) AndAlso _
+                     Not Integer.TryParse(txtField.Text, Nothing)) Then
                     Me.tabMain.SelectedTab = Me.pgLimits
                     MessageBox.Show( _
                         String.Format(Strings.ErrorAlarmTriggerLimitNotNumeric, typLimit.Name), _
