@@ -32,6 +32,34 @@ Public Class ContactSetupTests
     End Sub
 
     <Fact>
+    Public Sub SamplerAboveLocation255IsRefusedBeforeTheCallersConfigsChange()
+        Dim contact As New ConfigInstrumentContact With {.ContactID = 9100, .Enabled = True, .LocationID = 300, .InstrumentAddress = 5,
+            .ConnectionType = DortaTra.DataStructures.Instrumentation.IO.ConnectionType.ModbusEthernet}
+        Dim cfgDriver = Global.Instrumentation.Drivers.DriverFactory.MakeConfig(DriverTypeID.RtLorledorApc)
+        Dim refused As Boolean = False
+        WhenShown("FormSetupInstrumentContact", Sub(f)
+                                                    Ctl(Of ComboBox)(f, "cmbType").SelectedItem = New DriverType(DriverTypeID.RtLorledorActiveCountSampler)
+                                                    Ctl(Of ComboBox)(f, "cmbAddress").SelectedItem = 7
+                                                    Ctl(Of CheckBox)(f, "chkEnable").Checked = False
+                                                    Dim unbox As Action = WhenShown("MessageBoxForm", Sub(m)
+                                                                                                          refused = True
+                                                                                                          m.Close()
+                                                                                                      End Sub)
+                                                    Ctl(Of Button)(f, "btnOK").PerformClick()
+                                                    unbox()
+                                                    Ctl(Of Button)(f, "btnCancel").PerformClick()
+                                                End Sub)
+        Using frm As New FormSetupInstrumentContact With {.ConfigInstrumentContact = contact, .ConfigDriver = cfgDriver}
+            Assert.Equal(DialogResult.Cancel, frm.ShowDialog())
+        End Using
+        ' Cancelled after the refusal: the caller's contact and driver are as they were.
+        Assert.True(refused)
+        Assert.True(contact.Enabled)
+        Assert.Equal(5, contact.InstrumentAddress)
+        Assert.Equal(DriverTypeID.RtLorledorApc, cfgDriver.DriverType.ID)
+    End Sub
+
+    <Fact>
     Public Sub RealTimePanelShowsEitherEnableOrDisableForTheSelectedConnection()
         Using panel As New FormPanelRealTime()
             panel.SelectedConnection = New DortaTra.Database.Instrumentation.IO.ConfigConnEthernetModbus With {.Enabled = True}

@@ -222,6 +222,17 @@ Public Class FormSetupInstrumentContact
             Exit Sub
         End If
 
+        ' RtLorledorActiveCountSampler accepts only location ids up to 255; the dialog then stays open.
+        If DriverTypeID.RtLorledorActiveCountSampler = CType(cmbType.SelectedItem, DriverType).ID AndAlso
+           255 < locationId Then
+            MessageBox.Show(String.Format(
+                            Strings.RTBadLocationNumber,
+                            Strings.DriverTypeLorledorActiveCountSampler,
+                            255),
+                            MessageBoxType.Error)
+            Exit Sub
+        End If
+
         ' If authentication fails nothing is written and the dialog stays open.
         Dim result As Boolean = SecurityWindowServices.AuthenticateCurrentUser()
 
@@ -243,16 +254,6 @@ Public Class FormSetupInstrumentContact
                 m_cfgDriver.DriverType = m_cfgDriverClone.DriverType
                 ' The caller's driver object is updated in place rather than replaced.
                 m_cfgDriver.Parameters.CopyFrom(m_cfgDriverClone.Parameters)
-                ' RtLorledorActiveCountSampler accepts only location ids up to 255; the dialog then stays open.
-                If DriverTypeID.RtLorledorActiveCountSampler = m_cfgDriver.DriverType.ID AndAlso
-                   255 < locationId Then
-                    MessageBox.Show(String.Format(
-                                    Strings.RTBadLocationNumber,
-                                    Strings.DriverTypeLorledorActiveCountSampler,
-                                    255),
-                                    MessageBoxType.Error)
-                    Exit Sub
-                End If
             End If
             DialogResult = DialogResult.OK
         End If
