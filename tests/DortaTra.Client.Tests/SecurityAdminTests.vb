@@ -256,6 +256,11 @@ Public Class SecurityAdminTests
             Assert.Contains("two days", messages())
             Assert.Contains("one hour", messages())
             Assert.DoesNotContain("ten days", messages())
+            ' The window narrows to a day in place, as time passing does: the next entry drops only what aged out.
+            Dim recent = Enumerable.Range(0, sheet.RowCount).Where(Function(r) CDate(sheet.Cells(r, 1).Value) > now.AddHours(-23)).Select(Function(r) sheet.Cells(r, 4).Text).ToList()
+            DirectCast(GetType(FormViewEventLog).GetField("m_cfgLog", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(view), Logging.ConfigLog).RollingDuration = TimeSpan.FromDays(1)
+            LogServices.Write(Logging.LogEntryType.Post, "rolling entry", False)
+            Assert.Equal(recent.Concat({"rolling entry"}), messages())
             ' Static: from twelve to five days ago.
             setup(Sub(f)
                       Ctl(Of RadioButton)(f, "radStatic").Checked = True

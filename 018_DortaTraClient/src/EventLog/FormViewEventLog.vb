@@ -452,9 +452,6 @@ Public Class FormViewEventLog
                             Next iRow
                             If iRemove > 0 Then .RemoveRows(0, iRemove)
                         End If
-                        If iRemove > 0 Then
-                            .RowCount -= iRemove
-                        End If
                     End If
                 End If
             End With
