@@ -61,11 +61,11 @@ namespace DortaTra.WebServer.WebSockets
                 WebSocket webSocket = await httpContext.WebSockets.AcceptWebSocketAsync();
                 WebSocketClient webSocketClient = new WebSocketClient(webSocket, expressWrapper, userService, configService, cipherService);
                 // The client stays in the broadcast list for exactly as long as Run is executing.
-                openSockets.Add(webSocketClient);
+                lock (openSockets) openSockets.Add(webSocketClient);
                 // Awaits the whole socket session; the request only completes once the client
                 // disconnects.
                 await webSocketClient.Run();
-                openSockets.Remove(webSocketClient);
+                lock (openSockets) openSockets.Remove(webSocketClient);
             }
             else
             {
@@ -80,25 +80,25 @@ namespace DortaTra.WebServer.WebSockets
             // raised it.
             try
             {
-                // Indexes rather than foreach because Invoke adds and removes clients on other
-                // threads while this loop runs; a foreach would throw if the list changed
-                // mid-iteration.
-                for (int i = 0; i < openSockets.Count; i++)
-                {
-                    WebSocketClient socket = openSockets[i];
-                    // Each send runs as its own task and is not awaited, so one slow client never
-                    // delays the rest or the event source that raised the broadcast.
-                    Task.Factory.StartNew(async () =>
+                // The lock keeps Invoke, on other threads, from adding or removing clients while
+                // this loop runs.
+                lock (openSockets)
+                    for (int i = 0; i < openSockets.Count; i++)
                     {
-                        // Authorization is checked when the task runs, not when the broadcast
-                        // starts, so a client that logs in or out in between is judged by its
-                        // current state.
-                        if (socket.IsAuthorized())
+                        WebSocketClient socket = openSockets[i];
+                        // Each send runs as its own task and is not awaited, so one slow client never
+                        // delays the rest or the event source that raised the broadcast.
+                        Task.Factory.StartNew(async () =>
                         {
-                            await socket.SendMessage(message);
-                        }
-                    });
-                }
+                            // Authorization is checked when the task runs, not when the broadcast
+                            // starts, so a client that logs in or out in between is judged by its
+                            // current state.
+                            if (socket.IsAuthorized())
+                            {
+                                await socket.SendMessage(message);
+                            }
+                        });
+                    }
             }
             catch (Exception)
             {
