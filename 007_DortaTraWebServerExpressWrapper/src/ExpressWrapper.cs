@@ -202,19 +202,19 @@ namespace DortaTra.WebServer.ExpressWrapper
 			// Column order is rowid (data_point has no id column), val, date_time, and the reader indexes below depend on it. Rows
 			// come newest first, and skip/take page from that end.
 			string query = $"select rowid, val, date_time from data_point where data_set_id = {id} and date_time between {DB.Main.Convert.DateTimeToSql(startTime)} and {DB.Main.Convert.DateTimeToSql(endTime.Value)} ORDER BY date_time DESC LIMIT {take} OFFSET {skip}";
-			IDataReader reader = DB.Main.SqlSelect(query);
-			if (reader != null)
-				while (reader.Read())
-				{
-					// Value comes from column 1 and Timestamp from column 2, following the select
-					// order.
-					result.Add(new LorledorHistoricRecord()
+			using (IDataReader reader = DB.Main.SqlSelect(query))
+				if (reader != null)
+					while (reader.Read())
 					{
-						Id = reader.GetInt32(0),
-						Timestamp = reader.GetDateTime(2),
-						Value = reader.GetDouble(1)
-					});
-				}
+						// Value comes from column 1 and Timestamp from column 2, following the select
+						// order.
+						result.Add(new LorledorHistoricRecord()
+						{
+							Id = reader.GetInt32(0),
+							Timestamp = reader.GetDateTime(2),
+							Value = reader.GetDouble(1)
+						});
+					}
 			return result;
 		}
 
@@ -224,13 +224,13 @@ namespace DortaTra.WebServer.ExpressWrapper
 			if (!endTime.HasValue) endTime = DateTime.Now.AddHours(1);
 
 			string query = $"select count(*) from data_point where data_set_id = {id} and date_time between {DB.Main.Convert.DateTimeToSql(startTime)} and {DB.Main.Convert.DateTimeToSql(endTime.Value)}";
-			IDataReader reader = DB.Main.SqlSelect(query);
-			if (reader != null)
-				while (reader.Read())
-				{
-					// Only the first row is read. A null reader or an empty result gives 0.
-					return reader.GetInt32(0);
-				}
+			using (IDataReader reader = DB.Main.SqlSelect(query))
+				if (reader != null)
+					while (reader.Read())
+					{
+						// Only the first row is read. A null reader or an empty result gives 0.
+						return reader.GetInt32(0);
+					}
 			return 0;
 
 		}

@@ -1,14 +1,20 @@
 using System;
 using System.Data;
+using System.Data.SQLite;
+using System.IO;
 using System.Linq;
 using DortaTra.Database.Alarming;
 using DortaTra.Database.Database;
 using DortaTra.Database.Instrumentation.Devices;
 using DortaTra.Database.Properties;
+using DortaTra.Database.Statuses;
 using DortaTra.DataStructures.Alarming;
 using DortaTra.DataStructures.DataSets;
 using DortaTra.DataStructures.Instrumentation.Devices;
+using DortaTra.DataStructures.Statuses;
+using DortaTra.WebServer.ExpressWrapper;
 using DortaTra.WebServer.ExpressWrapper.DataConverters;
+using DortaTra.WebServer.ExpressWrapper.Services.Status;
 using Newtonsoft.Json.Linq;
 using Security;
 using Xunit;
@@ -72,6 +78,36 @@ namespace DortaTra.WebServer.Tests
                 Assert.Equal("Unknown Request", (string)unknown["error"]);
                 Assert.Equal("", (string)unknown["data"]);
             }
+        }
+
+        [Fact]
+        public void FetchingHistoricDataLeavesTheDatabaseFreeForOtherWriters()
+        {
+            DateTime t0 = new DateTime(2024, 6, 3, 8, 0, 0);
+            int dataSet = WebServerFixture.AddDataSet(52, DataTypes.Temperature);
+            WebServerFixture.AddPoint(dataSet, 20, t0);
+
+            using (var client = new SocketClient(server.Port))
+            {
+                Assert.True((bool)client.Send("Login", new { username = "user", password = "" })["data"]["success"]);
+                Assert.Equal(1, (int)client.Send("GetHistoricData", new { id = dataSet, startDateTime = t0, endDateTime = t0.AddHours(1) })["data"]["count"]);
+            }
+            // A reader left open would hold the file's shared lock, and this write would fail.
+            using (var other = new SQLiteConnection("Data Source=" + Path.Combine(server.Folder, "main.db3") + ";Version=3;Default Timeout=1"))
+            using (var write = new SQLiteCommand("BEGIN EXCLUSIVE; COMMIT;", other))
+            {
+                other.Open();
+                write.ExecuteNonQuery();
+            }
+        }
+
+        [Fact]
+        public void TheSystemStatusIsRefreshedWhenNoHandlerIsSubscribed()
+        {
+            var service = new SystemStatusService(new ExpressStatusServicesWrapper());
+            LorledorSystemStatus initial = service.SystemStatus;
+            service.systemStatusUpdateHandler(null, new EventArgsCurrentCompositeStateStatus<CurrentSystemStatus>(StatusServices.SystemStatus));
+            Assert.NotSame(initial, service.SystemStatus);
         }
 
         [Fact]

@@ -69,10 +69,10 @@ namespace DortaTra.WebServer.ExpressWrapper.Services.Status
 		/// <param name="e">The event arguments for system status.</param>
 		public void systemStatusUpdateHandler(object sender, EventArgsCurrentCompositeStateStatus<CurrentSystemStatus> e)
 		{
+			systemStatus = new LorledorSystemStatus(e.Status);
 			var handler = UpdatedSystemStatus;
 			if (handler != null)
 			{
-				systemStatus = new LorledorSystemStatus(e.Status);
 				SystemStatusEventArgs args = new SystemStatusEventArgs(systemStatus);
 				handler(this, args);
 			}
