@@ -135,7 +135,10 @@ namespace LORLEDOR.Instrument.Driver
                                 // Drivers that report NONE are never kept as candidates.
                                 if (compatibility != CompatibilityMatch.NONE)
                                 {
-                                    matchingObjects.Add(new KeyValuePair<CompatibilityMatch, IDriver>(compatibility, driverObject));
+                                    lock (compatibleLock)
+                                    {
+                                        matchingObjects.Add(new KeyValuePair<CompatibilityMatch, IDriver>(compatibility, driverObject));
+                                    }
                                 }
                             }
                             catch (Exception)
@@ -165,8 +168,12 @@ namespace LORLEDOR.Instrument.Driver
 
             // Keeps only matches at or above the configured minimum and takes the highest. When
             // none qualify, the default pair gives a null driver rather than an exception.
-            KeyValuePair<CompatibilityMatch, IDriver> Response = matchingObjects.Where(mo => mo.Key >= compatibilityLevel).OrderByDescending(mo => mo.Key).FirstOrDefault();
-            return Response.Value;
+            // The lock keeps a late answer from being added while the list is read.
+            lock (compatibleLock)
+            {
+                KeyValuePair<CompatibilityMatch, IDriver> Response = matchingObjects.Where(mo => mo.Key >= compatibilityLevel).OrderByDescending(mo => mo.Key).FirstOrDefault();
+                return Response.Value;
+            }
         }
 
         #endregion
