@@ -314,6 +314,7 @@ namespace Bribelio.Instrumentation
             try
             {
                 m_socket.EndDisconnect( scope.Tag as IAsyncResult );
+                m_socket.Close();
                 // The reference is cleared on success and on failure, so a closed connection never
                 // holds a socket.
                 m_socket = null;

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Net;
 using System.Net.Sockets;
+using System.Reflection;
 using System.Threading;
 using Bribelio.Core;
 using Bribelio.Core.Multitasking;
@@ -112,9 +113,12 @@ namespace Bribelio.Instrumentation.Tests
         Assert.Equal(new[] { "000100000006010300020002", "000200000006010300090005" }, requests);
         Assert.Equal(new IExecutionStatus[] { read, refused }, ended);
 
+        var socket = (Socket)typeof(TcpPortConnection).GetField("m_socket", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(connection);
         var close = connection.Close();
         WaitFor(connection, close);
         Assert.True(controller.IsConnectionClosed || controller.IsConnectionBroken);
+        // Closing releases the socket.
+        Assert.Throws<ObjectDisposedException>(() => socket.Available);
       }
       finally
       {
