@@ -54,13 +54,13 @@ namespace QuaveTix.Views.ApexConfigView.Settings
 
                 if (combobox.Name == "DateFormatComboBox")
                 {
-                    // The combo box's displayed text is stored as the format string.
-                    ApexZViewModel.Settings.dateTimeParam.dateFormat = combobox.Text;
+                    // The newly selected item is stored as the format string (Text still shows the old one here).
+                    ApexZViewModel.Settings.dateTimeParam.dateFormat = Convert.ToString(combobox.SelectedItem);
                 }
 
                 if (combobox.Name == "TimeFormatComboBox")
                 {
-                    ApexZViewModel.Settings.dateTimeParam.timeFormat = combobox.Text;
+                    ApexZViewModel.Settings.dateTimeParam.timeFormat = Convert.ToString(combobox.SelectedItem);
                 }
             }
         }
