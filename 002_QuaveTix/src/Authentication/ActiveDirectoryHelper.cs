@@ -137,7 +137,8 @@ namespace QuaveTix.Authentication
         {
             try
             {
-                using (var context = GetDomainContext(domainName, useSsl, username, clearTextPassword))
+                // The context is left open: the returned user still loads its properties through it (user.Context).
+                var context = GetDomainContext(domainName, useSsl, username, clearTextPassword);
                 using (var userPrincipalFilter = new UserPrincipal(context))
                 using (var searcher = new PrincipalSearcher(userPrincipalFilter))
                 {
