@@ -186,5 +186,13 @@ namespace DortaTra.Notification.Tests
             using (var sink = new SmtpSink()) closed = sink.Port;
             Assert.Equal(EmailErrorMessages.Unknown, EmailClient.TestServer(LocalServer(closed), CancellationToken.None).Result);
         }
+
+        [Fact]
+        public void ATestMailThatCannotBeSentFailsInsteadOfReportingSuccess()
+        {
+            int closed;
+            using (var sink = new SmtpSink()) closed = sink.Port;
+            Assert.ThrowsAny<Exception>(() => EmailClient.SendTestEmail("dortatra@localhost", LocalServer(closed), new ConfigUser { EmailAddress = "ann@localhost" }).GetAwaiter().GetResult());
+        }
     }
 }

@@ -252,7 +252,7 @@ namespace DortaTra.WpfForms.Notification
          }
          catch ( Exception x )
          {
-            Console.WriteLine(x.Message);
+            PromptErrorMessage(x.Message);
          }
       }
 

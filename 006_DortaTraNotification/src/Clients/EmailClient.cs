@@ -22,7 +22,7 @@ namespace DortaTra.Notification.Clients
 
         /// <summary>
         /// The test mail is sent with the configuration's own SslMode and AuthenticationType.
-        /// Errors are only logged, so the result is always true.
+        /// Errors are logged and rethrown, so the caller can show them.
         /// </summary>
         public static async Task<bool> SendTestEmail(string sender, ConfigNotification configNotification, ConfigUser reciever)
         {
@@ -54,6 +54,7 @@ namespace DortaTra.Notification.Clients
             {
                 DiagnosticServices.Log(ex);
                 DiagnosticServices.Log($"Failed to send  test email to {reciever.EmailAddress}");
+                throw;
             }
             return true;
         }
