@@ -187,9 +187,9 @@ namespace LORLEDOR.Cache.Instrument.Data
                        }
                        else if(databaseProviderName.Equals("SQLExpress", StringComparison.OrdinalIgnoreCase))
                        {
-                           // The SQLExpress path still uses the Compact dialect, with the SQL
+                           // The SQLExpress path uses the SQL Server dialect, with the SQL
                            // Server client driver.
-                           db.Dialect<ModifiedMsSqlCe40Dialect>();
+                           db.Dialect<MsSql2008Dialect>();
                            db.Driver<Sql2008ClientDriver>();
                        }
                    });

@@ -199,9 +199,9 @@ namespace LORLEDOR.Cache.Instrument.Setting
                     // Any provider name other than the two handled here sets no dialect or driver.
                     if (databaseProviderName.Equals("SQLExpress", StringComparison.OrdinalIgnoreCase))
                     {
-                        // The SQL Express branch also uses the Compact dialect together with the
+                        // The SQL Express branch uses the SQL Server dialect together with the
                         // SQL client driver.
-                        db.Dialect<ModifiedMsSqlCe40Dialect>();
+                        db.Dialect<MsSql2008Dialect>();
                         db.Driver<Sql2008ClientDriver>();
                     }
                 }

@@ -141,6 +141,21 @@ namespace LORLEDOR.Service.Tests
         }
 
         [Fact]
+        public void SQLExpressProvider_ConfiguresBothCachesWithTheSqlServerDialect()
+        {
+            var configuration = new ConfigurationProvider();
+            foreach (var cache in new[] { "Instrument.Data.Cache.Database.", "Instrument.Setting.Cache.Database." })
+            {
+                configuration.Add(cache + "ProviderName", "SQLExpress");
+                configuration.Add(cache + "SQLExpress.ConnectionString", @"Server=.\SQLEXPRESS;Database=Cache;Integrated Security=True");
+            }
+
+            var dialect = typeof(NHibernate.Dialect.MsSql2008Dialect).AssemblyQualifiedName;
+            Assert.Equal(dialect, new LORLEDOR.Cache.Instrument.Data.DatabaseSessionFactory(configuration).Configuration.GetProperty(NHibernate.Cfg.Environment.Dialect));
+            Assert.Equal(dialect, new LORLEDOR.Cache.Instrument.Setting.DatabaseSessionFactory(configuration).Configuration.GetProperty(NHibernate.Cfg.Environment.Dialect));
+        }
+
+        [Fact]
         public void SettingCache_KeepsConnectionsAndInstrumentsAcrossSessions()
         {
             var configuration = Configuration(folder);
