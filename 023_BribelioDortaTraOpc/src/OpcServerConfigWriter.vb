@@ -90,12 +90,13 @@ Public Class OpcServerConfigWriter
     End Sub
 
     ''' <summary>
-    ''' Replaces the file in the application base directory. Returns False on any failure, and
-    ''' in that case the file may already have been truncated.
+    ''' Replaces the file in the application base directory. Returns False on any failure. The
+    ''' file is written only after the whole configuration is serialized, so a failed
+    ''' serialization leaves it as it was.
     ''' </summary>
     Private Shared Function DoWrite(ByVal cfgOpcServer As ConfigOpcServer) As Boolean
         Dim encryptor As ICryptoTransform = Nothing
-        Dim stream As FileStream = Nothing
+        Dim stream As MemoryStream = Nothing
         Dim crypto_stream As CryptoStream = Nothing
         Dim xmlTextWriter As XmlTextWriter = Nothing
 
@@ -103,7 +104,7 @@ Public Class OpcServerConfigWriter
             Dim sFilePath As String = AppDomain.CurrentDomain.BaseDirectory
             sFilePath = Path.Combine(sFilePath, Constants.OpcServerConfigFileName)
 
-            stream = New FileStream(sFilePath, FileMode.Create)
+            stream = New MemoryStream()
             If stream Is Nothing Then
                 Return False
             End If
@@ -174,12 +175,14 @@ Public Class OpcServerConfigWriter
             xmlTextWriter.WriteEndDocument()
 
             xmlTextWriter.Flush()
+            crypto_stream.FlushFinalBlock()
+            File.WriteAllBytes(sFilePath, stream.ToArray())
 
         Catch ex As Exception
             Return False
         Finally
             ' Wrappers are closed outermost first, so the crypto stream can write its final
-            ' block before the file is closed. Each close is guarded so one failure does not
+            ' block before the stream is closed. Each close is guarded so one failure does not
             ' skip the rest.
             If xmlTextWriter IsNot Nothing Then
                 Try

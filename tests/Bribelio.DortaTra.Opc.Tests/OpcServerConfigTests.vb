@@ -45,6 +45,24 @@ Public Class OpcServerConfigTests
     End Sub
 
     <Fact>
+    Public Sub FailedWriteKeepsTheSavedConfig()
+        Dim cfg As New ConfigOpcServer
+        cfg.DA.Items.Add(New ConfigOpcDaItem(1, "A", New OpcDaItemData(1, DateTime.Now, OpcDaItemQualities.Good.NonSpecific)))
+        Assert.True(OpcServerConfigWriter.Write(cfg))
+        ' An item with no data stops the serialization partway.
+        Dim cfgBroken As New ConfigOpcServer
+        cfgBroken.DA.Items.Add(New ConfigOpcDaItem(2, "B", Nothing))
+
+        Assert.False(OpcServerConfigWriter.Write(cfgBroken))
+        Dim cfgRead As ConfigOpcServer = OpcServerConfigReader.Read()
+
+        Assert.NotNull(cfgRead)
+        Assert.Equal(cfg.ServerID, cfgRead.ServerID)
+        Assert.Equal({"A"}, cfgRead.DA.Items.Cast(Of ConfigOpcDaItem)().Select(Function(i) i.Name))
+        File.Delete(s_sFilePath)
+    End Sub
+
+    <Fact>
     Public Sub ItemsRaiseAddedAndUpdatedThroughTheServerConfigAndClonesStayApart()
         Dim cfg As New ConfigOpcServer
         Dim events As New List(Of String)
