@@ -55,7 +55,8 @@ Namespace OpcServer
       If IsSupported() Then
         s_cfgOpcServer = New ConfigOpcServer()
         s_opcServerController = New OpcServerController()
-        s_qCommands = New Queue(1024)
+        ' Synchronized, as item events enqueue on their own threads while the service task dequeues.
+        s_qCommands = Queue.Synchronized(New Queue(1024))
 
         ' The timer is created stopped. It only starts once a main form exists, through
         ' AppInfo_MainFormChanged.
