@@ -149,6 +149,7 @@ namespace Bribelio.WinForms
 			m_pages.AddedItem += new EventHandler<WizardPageEventArgs>( m_pages_AddedItem );
 			m_pages.ReplacedItem += new EventHandler<WizardPageReplacedEventArgs>( m_pages_ReplacedItem );
 			m_pages.RemovingItem += new EventHandler<WizardPageEventArgs>( m_pages_RemovingItem );
+			m_pages.RemovedItem += new EventHandler<EventArgs>( m_pages_RemovedItem );
 			m_pages.Cleared += new EventHandler<EventArgs>( m_pages_Cleared );
 		}
 
@@ -156,7 +157,7 @@ namespace Bribelio.WinForms
 
 		private void Wizard_Load(object sender, System.EventArgs e)
 		{
-			ShowPage( m_pages[ 0 ] ); 
+			ShowPage( m_pages.Count > 0 ? m_pages[ 0 ] : null ); 
 			// Escape triggers the cancel button only at run time, and only once the control sits
 			// on a form.
 			if ((this.FindForm() != null) && !this.DesignMode)
@@ -216,6 +217,7 @@ namespace Bribelio.WinForms
 
 			// Runs before the page leaves the collection, so Count still includes it: the
 			// following page is preferred, otherwise the one before, or none for the only page.
+			// It is shown once the page has left, so the buttons count only the pages that stay.
 			if ( m_currentPage == e.Page )
 			{
 				int index = m_pages.IndexOf( m_currentPage );
@@ -224,6 +226,10 @@ namespace Bribelio.WinForms
 				else
 					m_currentPage = index > 0 ? m_pages[ index - 1 ] : null;
 			}
+		}
+
+		private void m_pages_RemovedItem(object sender, EventArgs e)
+		{
 			ShowPage( m_currentPage );
 		}
 
@@ -538,7 +544,10 @@ namespace Bribelio.WinForms
 				if ( DesignMode )
 					m_nextButton.Enabled = false;
 				else
+				{
+					m_nextButton.Enabled = true;
 					m_nextButton.DialogResult = DialogResult.OK;
+				}
 			}
 			else
 			{

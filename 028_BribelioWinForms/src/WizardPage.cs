@@ -70,6 +70,8 @@ namespace Bribelio.WinForms
         public event EventHandler<WizardPageReplacedEventArgs> ReplacedItem;
         /// <summary>Raised before a page leaves the collection.</summary>
         public event EventHandler<WizardPageEventArgs> RemovingItem;
+        /// <summary>Raised after a page left the collection.</summary>
+        public event EventHandler<EventArgs> RemovedItem;
         /// <summary>Raised after every page was removed.</summary>
         public event EventHandler<EventArgs> Cleared;
 
@@ -107,6 +109,8 @@ namespace Bribelio.WinForms
             if (RemovingItem != null)
                 RemovingItem(this, new WizardPageEventArgs(this[index]));
             base.RemoveItem(index);
+            if (RemovedItem != null)
+                RemovedItem(this, EventArgs.Empty);
         }
 
         protected override void ClearItems()

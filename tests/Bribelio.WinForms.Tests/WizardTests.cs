@@ -109,5 +109,39 @@ namespace Bribelio.WinForms.Tests
             Assert.Null(m_wizard.CurrentPage);
             Assert.False(m_wizard.NextButtonEnabled);
         }
+
+        [Fact]
+        public void RemovingTheFirstPageLeavesBackDisabledOnTheOnlyPage()
+        {
+            m_wizard.Pages.Remove(m_page1);
+
+            Assert.Same(m_page2, m_wizard.CurrentPage);
+            Assert.False(m_wizard.BackButtonEnabled);
+        }
+
+        [Fact]
+        public void APageAddedAfterClearingCanBeFinished()
+        {
+            m_wizard.Pages.Clear();
+            m_wizard.Pages.Add(m_page1);
+
+            Assert.Same(m_page1, m_wizard.CurrentPage);
+            Assert.True(m_wizard.NextButtonEnabled);
+        }
+
+        [Fact]
+        public void AWizardWithoutPagesLoads()
+        {
+            using (Form form = new Form())
+            {
+                Wizard wizard = new Wizard();
+                form.Controls.Add(wizard);
+
+                form.Show();
+
+                Assert.Null(wizard.CurrentPage);
+                Assert.NotNull(form.CancelButton);
+            }
+        }
     }
 }
