@@ -28,6 +28,8 @@ namespace DortaTra.WebServer.WebSockets
         private readonly ExpressWrapper.ExpressWrapper expressWrapper;
         private readonly JsonSerializerSettings serializerSettings;
         private readonly WebSocket webSocket;
+        // A WebSocket takes one send at a time; the reply, the logout notice and broadcasts share it.
+        private readonly SemaphoreSlim sendLock = new SemaphoreSlim(1, 1);
 
         public WebSocketClient(
             WebSocket webSocket,
@@ -429,7 +431,15 @@ namespace DortaTra.WebServer.WebSockets
                             cmdJson.Error = ex.Message;
                         }
                         // The reply is always sent as a single, complete text frame.
-                        await webSocket.SendAsync(encodeMessage(cmdJson), received.MessageType, true, token);
+                        await sendLock.WaitAsync();
+                        try
+                        {
+                            await webSocket.SendAsync(encodeMessage(cmdJson), received.MessageType, true, token);
+                        }
+                        finally
+                        {
+                            sendLock.Release();
+                        }
                         break;
 
                     default:
@@ -449,7 +459,15 @@ namespace DortaTra.WebServer.WebSockets
             {
                 if (webSocket.State == WebSocketState.Open)
                 {
-                    await webSocket.SendAsync(encodeMessage(message), WebSocketMessageType.Text, true, CancellationToken.None);
+                    await sendLock.WaitAsync();
+                    try
+                    {
+                        await webSocket.SendAsync(encodeMessage(message), WebSocketMessageType.Text, true, CancellationToken.None);
+                    }
+                    finally
+                    {
+                        sendLock.Release();
+                    }
                     return true;
                 }
             }
