@@ -128,7 +128,7 @@ Public Class FormSetupAlarmTrigger
                 End With
             End If
 
-            If cmbAggregateType.Visible AndAlso m_cfgTrigger.AggregateTypes.Count > 0 Then
+            If cmbAggregateType.Items.Count > 0 AndAlso m_cfgTrigger.AggregateTypes.Count > 0 Then
                 Dim cfgLimitAlarms As ConfigAlarmTriggerSourceAggregateType = m_cfgTrigger.AggregateTypes(0)
                 If Not cfgLimitAlarms Is Nothing Then
                     Dim intIndex As Integer = ComboBoxItem.FindItem( _
