@@ -102,6 +102,7 @@ Public Class StdReportDataReader
     End Property
 
     Public Sub Clear()
+        If m_colCountDataSets IsNot Nothing Then m_colCountDataSets.Clear()
         If m_colNormalizedDataSets IsNot Nothing Then m_colNormalizedDataSets.Clear()
         If m_colSampleTimeDataSets IsNot Nothing Then m_colSampleTimeDataSets.Clear()
         If m_colSampleVolumeDataSets IsNot Nothing Then m_colSampleVolumeDataSets.Clear()
