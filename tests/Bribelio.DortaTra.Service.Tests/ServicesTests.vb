@@ -249,29 +249,10 @@ Public Class ServicesTests
         Dim dsTime As DataSet = rdr.SampleTimeDataSets(0)
         Assert.Equal(2.0, UnitServices.Convert(dsTime(1).Value, dsTime.Units, UnitTypes.Minutes), 6)
         Assert.Equal(2.0, rdr.SampleVolumeDataSets(0)(1).Value)
-        rdr.LocationID = iLocation + 1
-        Assert.False(rdr.Load())
-    End Sub
-
-    <Fact>
-    Public Sub ReportDataReaderDropsItsCountsWhenTheLocationChanges()
-        Const iInstrument As Integer = 602, iLocation As Integer = 32
-        Dim t1 As New Date(2024, 3, 2, 10, 0, 0)
-        Global.DortaTra.Database.Instrumentation.Devices.InstrumentServices.Items.Add(
-            New Global.DortaTra.DataStructures.Instrumentation.Devices.ConfigInstrument(iInstrument, "APC", "Report APC 2", t1, 1.0F, UnitTypes.CubicFeetPerMinute))
-        For Each sType As String In {"0.5", "C0.5"}
-            Dim writer As New DataSetWriter With {.InstrumentID = iInstrument, .LocationID = iLocation, .InstrumentChannel = 1,
-                                                  .DataType = New DataType(sType), .Units = UnitTypes.Count}
-            writer.WriteDataPoint(New DataPoint(70, t1, New Status(StatusBits.None)))
-        Next
-
-        Dim rdr As New StdReportDataReader With {.LocationID = iLocation, .ParticleSize = DataType.CreateAirborneParticleCountType(0.5)}
-        Assert.True(rdr.SetTimeRange(t1.AddMinutes(-1), t1.AddMinutes(1)))
-        Assert.True(rdr.Load())
-        Assert.Single(rdr.ParticleCountDataSets)
-        ' The counts go with the other collections, not only the normalized ones.
+        ' A new location drops the counts with the other collections.
         rdr.LocationID = iLocation + 1
         Assert.Empty(rdr.ParticleCountDataSets)
+        Assert.False(rdr.Load())
     End Sub
 
 End Class
