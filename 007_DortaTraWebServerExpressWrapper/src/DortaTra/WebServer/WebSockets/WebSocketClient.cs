@@ -431,15 +431,7 @@ namespace DortaTra.WebServer.WebSockets
                             cmdJson.Error = ex.Message;
                         }
                         // The reply is always sent as a single, complete text frame.
-                        await sendLock.WaitAsync();
-                        try
-                        {
-                            await webSocket.SendAsync(encodeMessage(cmdJson), received.MessageType, true, token);
-                        }
-                        finally
-                        {
-                            sendLock.Release();
-                        }
+                        await send(cmdJson, received.MessageType, token);
                         break;
 
                     default:
@@ -459,15 +451,7 @@ namespace DortaTra.WebServer.WebSockets
             {
                 if (webSocket.State == WebSocketState.Open)
                 {
-                    await sendLock.WaitAsync();
-                    try
-                    {
-                        await webSocket.SendAsync(encodeMessage(message), WebSocketMessageType.Text, true, CancellationToken.None);
-                    }
-                    finally
-                    {
-                        sendLock.Release();
-                    }
+                    await send(message, WebSocketMessageType.Text, CancellationToken.None);
                     return true;
                 }
             }
@@ -476,6 +460,22 @@ namespace DortaTra.WebServer.WebSockets
                 return false;
             }
             return false;
+        }
+
+        /// <summary>
+        /// Sends one whole message; the lock keeps a second send off the socket until it is done.
+        /// </summary>
+        private async Task send(Object message, WebSocketMessageType messageType, CancellationToken token)
+        {
+            await sendLock.WaitAsync();
+            try
+            {
+                await webSocket.SendAsync(encodeMessage(message), messageType, true, token);
+            }
+            finally
+            {
+                sendLock.Release();
+            }
         }
 
         /// <summary>
